@@ -1,0 +1,11 @@
+Imports System.Data.SqlClient
+Namespace BinData
+''' <summary>
+''' SqlClient-only counterpart of the first FromDataReader overload of IKsDataReader.
+''' </summary>
+Public Interface IKsSqlReader
+    Function FromSqlReader(ByRef Reader As SqlDataReader, ByVal IdFldName As String) As Boolean
+
+
+End Interface
+End Namespace

@@ -1,0 +1,25 @@
+Namespace Logging.Server
+    Public Class KsSvrLogEntryInfo
+        Inherits KsSvrLogEntryBase
+        '
+        Public Sub New()
+            MyBase.New()
+            Format = "UTF"
+            EntryType = "INF"
+        End Sub
+        Public Sub New(ByVal InfoText As String)
+            MyBase.New()
+            EntryType = "INF"
+            Text = InfoText
+        End Sub
+        '
+        Public Property Text() As String
+            Get
+                Return _Content
+            End Get
+            Set(ByVal value As String)
+                _Content = (String.Empty & value).Trim
+            End Set
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,36 @@
+Imports System.Net.Sockets
+Imports System.Net.NetworkInformation
+
+Namespace TCP
+    ''' <summary>
+    ''' Helpers that query the local machine's TCP connection table.
+    ''' </summary>
+    Public Class KsTcpHelpers
+
+        ''' <summary>
+        ''' Looks up the client's remote endpoint among the machine's active TCP connections and
+        ''' returns its state through Result. Matching uses only the remote address and port, so the
+        ''' first connection to that endpoint wins. Result is untouched when nothing matches. Any
+        ''' exception yields False.
+        ''' </summary>
+        Public Function GetMyTcpState(ByVal Clt As TcpClient, ByRef Result As TcpState) As Boolean
+            Try
+                Dim IfFound As Boolean = False
+                Dim IpGlobProps As IPGlobalProperties = IPGlobalProperties.GetIPGlobalProperties()
+                Dim ConnTcpInfos() As TcpConnectionInformation = IpGlobProps.GetActiveTcpConnections()
+                Dim Count As Integer = 0 : Dim SearchMe As String = Clt.Client.RemoteEndPoint.ToString().ToLower()
+                Dim CurString As String = String.Empty
+                For Each Info As TcpConnectionInformation In ConnTcpInfos
+                    CurString = Info.RemoteEndPoint.Address.ToString().ToLower() & ":" & Info.RemoteEndPoint.Port.ToString()
+                    If SearchMe.Equals(CurString) _
+                                                Then Result = Info.State : IfFound = True : Exit For
+                Next
+                Return IfFound
+            Catch myEx As Exception
+            End Try
+            Return False
+        End Function
+
+
+    End Class
+End Namespace

@@ -1,0 +1,3 @@
+Namespace Threading
+    Public Delegate Sub QuavitoThrdInterchangeEventHandler(ByVal sender As Object, ByRef e As QuavitoThreadInterchangeEventArgs)
+End Namespace

@@ -1,0 +1,3 @@
+Namespace General
+
+End Namespace

@@ -1,0 +1,14 @@
+Imports System.Xml.Serialization
+
+Namespace TlvHandling
+
+''' <summary>
+''' A marker with no data that flags a method as converting from Tlv; only methods can carry it.
+''' </summary>
+<AttributeUsage(AttributeTargets.Method)> _
+<TmxCodeInfo("Hans Beispiel", "2009-12-22", "1.0.0")> _
+Public Class TmxInternalFromTlvAttribute
+    Inherits Attribute
+
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Namespace ShiftTripMovement
+
+Public Enum TmxEmptyKmSortModes
+    NoSort = 0
+    CarIDAndDate = 1
+    CarTrfcLicAndDate = 2     'Verkehrskennzeichen
+    CarLicenceAndDate = 3     'Pflicht(bindungs)-Kennzeichen
+    DriverNbrAndDate = 4
+    DriverNameAndDate = 5
+    DriverNbrDepAndDate = 6
+    DriverNameDepAndDate = 7
+    EmptyKm = 8
+End Enum
+
+End Namespace

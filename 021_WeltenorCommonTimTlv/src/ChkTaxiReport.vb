@@ -1,0 +1,3 @@
+Public Class ChkTaxiReport
+
+End Class
