@@ -208,9 +208,9 @@ Public Class DAPfData : Inherits ObleZa.Common.DAP.TLV.DAPTLVAsciiText
                     mClsByteEnd = TLV_Factory.GetTLVofStream(Data, intStart, intNext, booLesen)
 
                 Case 4388
-                    ' Type 4 is ASCII binary and 20 (0x14) is Base64 binary. The flag is kept so
+                    ' Counted from &HA0, type 4 (&HA4) is ASCII binary and 20 (&HB4) is Base64 binary. The flag is kept so
                     ' the Value getter re-encodes with the same type.
-                    Select Case clsInfo.BtType
+                    Select Case clsInfo.BtType - &HA0
                         Case 4
                             Dim clsLokAscii As DAPTLVAsciiBinary = TLV_Factory.GetTLVofStream(Data, intStart, intNext, booLesen)
                             mBooIsAsciiData = True

@@ -242,7 +242,7 @@ Public Class DAPSvrSysRequestedData
 
                 Case &H2306
                     ' Eval the type of the Data-section
-                    Select Case tmpTlv.BtType
+                    Select Case tmpTlv.BtType - &HA0
                         Case CByte(&H4)
                             Dim tmpTlvBin As DAPTLVAsciiBinary = DirectCast(TLV_Factory.GetTLVofStream(Data, tmpStartpos, tmpendpos, booSuccess), DAPTLVAsciiBinary)
                             mBooIsAscii = True

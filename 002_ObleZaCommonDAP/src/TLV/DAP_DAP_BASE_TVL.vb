@@ -213,7 +213,7 @@ Namespace TLV
             Dim mStrHead As String = TAGhex & Hex(mBytDataType).PadLeft(2, "0") & LengthHex
             Dim mStrValue As String = ""
             If IsEmpty = False Then
-                Select Case mBytDataType
+                Select Case mBytDataType - &HA0 ' the Ascii types start at &HA0, the Base64 types at &HB0
                     Case 4, 5, 9
                         Dim byt As Byte
                         For Each byt In mValue
@@ -257,7 +257,7 @@ Namespace TLV
                     If intlen > 0 Then
                         Dim i As Integer
                         Dim I2 As Integer
-                        Select Case mBytDataType
+                        Select Case mBytDataType - &HA0
                             Case 4, 5, 9
                                 Dim strValue As String = Data.Substring(18, intlen)
                                 ReDim mValue((intlen \ 2) - 1)
@@ -301,11 +301,11 @@ Namespace TLV
         ''' </summary>
         Private Sub CalcLength()
             If IsEmpty = False Then
-                If mBytDataType > 170 And mBytDataType < 32 Then
+                If mBytDataType > 175 And mBytDataType < 192 Then
                     mIntLength = Convert.ToBase64String(mValue).Length
                 ElseIf mBytDataType < 176 Then
                     mIntLength = mValue.Length
-                    If mBytDataType = 4 Or mBytDataType = 5 Or mBytDataType = 9 Then mIntLength = mIntLength * 2
+                    If mBytDataType = &HA4 Or mBytDataType = &HA5 Or mBytDataType = &HA9 Then mIntLength = mIntLength * 2
                 End If
             End If
         End Sub

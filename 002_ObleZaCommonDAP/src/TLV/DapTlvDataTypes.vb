@@ -113,17 +113,23 @@ Namespace TLV
 
 		''' <summary>B64-Unicode-String – [Base64:FF *60_seq ODER OFF(Base64=SEQ](FF[Base64-seq]FF]EOL)</summary>
 		AscBase64String = &HB0
+		Base64String = &HB0
 		''' <summary>B64-Raw-Ascii/Ansi: Base64-Stream; Uuencode-Data; Hex-Datasream; Hexxa-Adr.</summary>
 		AscBase64Binary = &HB4
+		Base64Binary = &HB4
 
 		''' <summary>B64-Raw-Ascii/Ansi: Unicode-String escaped [ff=esc./UC-hex4L]</summary>
 		AscBase64Unicode = &HB5
+		Base64Unicode = &HB5
 		''' <summary>B64-Raw-Ascii/Ansi-CT: MD5-Prüfsummen-String</summary>
 		AscBase64MD5 = &HB9
+		Base64Hash = &HB9
 		''' <summary>B64-Raw-Ascii/Ansi-CT: IP-Adr-Port-String xxx.xxx.xxx.xxx:xxxxx / xxxx:...:xxxx:xxxxx</summary>
 		AscBase64IP = &HBA
+		Base64IP = &HBA
 		''' <summary>B64-Raw-Ascii/Ansi-CT: IP-Adr-Port-Byte HEX[23 AB 45 BC] Hexadresse; Byte-Array IP:xxxxx </summary>
 		AscBase64IPbyte = &HBB
+		Base64IPuc = &HBB
 
 		''' <summary>Unbekannter Datentyp, keine weiteren Infos</summary>
 		Unknown = &HFF

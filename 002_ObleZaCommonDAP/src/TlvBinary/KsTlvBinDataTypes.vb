@@ -12,6 +12,8 @@ Namespace TlvBinary
 	Public Enum KsTlvBinDataTypes As Byte
 		''' <summary>Byte-Array</summary>
 		ByteArray = &H0
+		''' <summary>Byte-Array (KsTlvBinArray)</summary>
+		TypeRaw = &H0
 		''' <summary>Byte</summary>
 		[Byte] = &H1
 		''' <summary>Signed-Byte</summary>
@@ -21,11 +23,17 @@ Namespace TlvBinary
 		ShortInt = &H3
 		''' <summary>Integer-16bit-signed</summary>
 		ShortIntSigned = &H4
+		''' <summary>Integer-16bit-signed (KsTlvBinInt16)</summary>
+		TypeINT16 = &H4
+		''' <summary>Integer-16bit (KsTlvBinUInt16)</summary>
+		TypeUINT16 = &H3
 
 		''' <summary>Integer-32bit</summary>
 		[Integer] = &H5
 		''' <summary>Integer-32bit-signed</summary>
 		IntegerSigned = &H6
+		''' <summary>Integer-32bit-signed (KsTlvBinInt32)</summary>
+		TypeINT32 = &H6
 
 		''' <summary>Integer-64bit</summary>
 		LongInt = &H7

@@ -49,7 +49,7 @@ Namespace TlvBinary
                 Actual = 0
                 Do While Actual < Total - 1
                     NewTlv = New KsTlvBinInfoEx(mBytData, Actual)
-                    If ColTlvs.Add(NewTlv) Then
+                    If NewTlv.TotLength > 0 AndAlso ColTlvs.Add(NewTlv) Then
                         Actual += NewTlv.TotLength
                     Else
                         IsOk = False

@@ -554,13 +554,13 @@ Namespace TlvBinary
                     'Teste auf die verschiedenen Datentypen
                     Select Case TC
                         Case TypeCode.Boolean
-                            Return CType(BitConverter.ToBoolean(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToBoolean(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.Byte
-                            Return CType(GetDataBytes(0), NativeType)
+                            Return CType(CObj(GetDataBytes(0)), NativeType)
 
                         Case TypeCode.DateTime
-                            Return CType(DateTime.FromBinary(BitConverter.ToInt64(GetDataBytes, 0)), NativeType)
+                            Return CType(CObj(DateTime.FromBinary(BitConverter.ToInt64(GetDataBytes, 0))), NativeType)
 
                         Case TypeCode.Decimal
                             Dim deci(3) As Integer
@@ -572,34 +572,34 @@ Namespace TlvBinary
                             Return CType(Convert.ChangeType(newDeci, GetType(NativeType)), NativeType)
 
                         Case TypeCode.Double
-                            Return CType(BitConverter.ToDouble(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToDouble(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.Int16
-                            Return CType(BitConverter.ToInt16(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToInt16(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.Int32
-                            Return CType(BitConverter.ToInt32(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToInt32(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.Int64
-                            Return CType(BitConverter.ToInt64(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToInt64(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.SByte
-                            Return CType(GetDataBytes(0), NativeType)
+                            Return CType(CObj(GetDataBytes(0)), NativeType)
 
                         Case TypeCode.Single
-                            Return CType(BitConverter.ToSingle(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToSingle(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.String
-                            Return CType(New UnicodeEncoding().GetString(GetDataBytes), NativeType)
+                            Return CType(CObj(New UnicodeEncoding().GetString(GetDataBytes)), NativeType)
 
                         Case TypeCode.UInt16
-                            Return CType(BitConverter.ToUInt16(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToUInt16(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.UInt32
-                            Return CType(BitConverter.ToUInt32(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToUInt32(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.UInt64
-                            Return CType(BitConverter.ToUInt64(GetDataBytes, 0), NativeType)
+                            Return CType(CObj(BitConverter.ToUInt64(GetDataBytes, 0)), NativeType)
 
                     End Select
 

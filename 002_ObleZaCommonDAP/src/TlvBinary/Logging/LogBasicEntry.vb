@@ -50,6 +50,11 @@ Namespace TlvBinary.Logging
 
 #Region " Subs "
 
+        Private Sub NewInit()
+            ' Der Eintrag ist ein Container benannter Unter-Tags (wie KsTlvNamedBinObjCont)
+            mBytTypId = KsTlvBinDataTypes.ObjContNamed
+        End Sub
+
         Private Sub Initilize()
             Me.TagDict = New KsTagCollector
 

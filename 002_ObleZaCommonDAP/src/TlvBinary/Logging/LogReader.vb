@@ -131,7 +131,7 @@ Namespace TlvBinary.Logging
 				' grows by each record's total length.
 				While (num < (fs.Length - 1))
 					fs.Position = num
-					Dim TmpTlv As New KsTlvBinInfoEx(num, fs)
+					Dim TmpTlv As New KsTlvBinInfoEx(fs, num)
 					num += TmpTlv.TotLength
 					tlvInfoCol.Add(TmpTlv)
 				End While
