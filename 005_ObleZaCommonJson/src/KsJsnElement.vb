@@ -101,7 +101,7 @@ Public Class KsJsnElement
             Rest = Rest.Substring(1)
             Dim E As IKsJsnConvert = Nothing
             Dim NewPos As Integer = -1
-            If Not KsJsnStrHlp.GetNextElementShd(Rest, 0, E, NewPos) Then Return False
+            If Not New KsJsnStrHlp().GetNextElement(Rest, 0, E, NewPos) Then Return False
             If E Is Nothing OrElse TypeOf E Is KsJsnElement Then Return False
             ' *** Nach dem Wert darf nichts mehr folgen
             If NewPos < Rest.Length AndAlso Rest.Substring(NewPos).Trim((" ," & vbCrLf & vbTab).ToCharArray()).Length > 0 Then Return False
