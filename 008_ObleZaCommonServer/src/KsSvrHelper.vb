@@ -7,7 +7,7 @@ Imports ObleZa.Common.Server.DEX
 ''' Shared constants and version banners for the server types. The banners are computed once,
 ''' when the class is first used.
 ''' </summary>
-Friend Class GblValues
+Partial Friend Class GblValues
 
     ''' <summary>
     ''' Result codes a worker request handler reports. -1 is kept apart from the 0 (OK) and 1

@@ -1025,13 +1025,13 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
 
     End Function
 
-    Public Function Start() As Boolean Implements IKsSvrLogger.Start
+    Public Overloads Function Start() As Boolean Implements IKsSvrLogger.Start
 
         MyBase.Start()
 
     End Function
 
-    Public Overloads Function [Stop](ByVal StopTime As Integer) As Boolean
+    Public Overloads Function [Stop](ByVal StopTime As Integer) As Boolean Implements IKsSvrLogger.Stop
 
         ' Values below 2 are raised, so Stop(0) waits up to 2 seconds.
         If StopTime <= 2 Then StopTime = 2

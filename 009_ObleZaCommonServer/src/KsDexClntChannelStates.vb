@@ -20,4 +20,17 @@ Public Enum KsDexClntChannelStates As Integer
     xClosed = 52
     xBrokenConn = 53
     xError = 99
+    ''' <summary>
+    ''' The users of KsDexClientSync (TmxDbSvrConn) name the states so; these names stand for
+    ''' the same values.
+    ''' </summary>
+    Connected = WaitForWork
+    ReadyToConnect = Initialized
+    NoConnection = NotAvailable
+    Disconnecting = xClosingConn
+    DisconnectNow = xClosingConn
+    Disconnected = xClosed
+    Disposed = xClosed
+    DisconnectError = xBrokenConn
+    ConnectionError = xError
 End Enum

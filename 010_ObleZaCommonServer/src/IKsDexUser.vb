@@ -9,6 +9,8 @@ Public Interface IKsDexUser
     ReadOnly Property UserName() As String
     ReadOnly Property IsOp() As Boolean
     ReadOnly Property IsLocked() As Boolean
+    ReadOnly Property UserPwd() As String
+    WriteOnly Property NextTransfStrWithPwd() As Boolean
 
     Function HasRight(ByVal Right As String) As Boolean
 

@@ -9,6 +9,8 @@ Public Interface IKsDexUserAdmin
     Property IsOperator() As Boolean
     Property IsLocked() As Boolean
     Property UserPwd() As String
+    Property UserID() As String
+    Property UserName() As String
 
     ' AddRight() adds the Right to the Users RightList if it is not set already.
     ' The Function returns true if the right was added or false (if it already existed..)

@@ -10,6 +10,7 @@ Public Interface IKsDexUserReaderObject
     ' ReadUserData() explicitely reads the Userdata from the (from UserDataSource()) referenced DB and returns true on success
     '
     Function ReadUserData() As Boolean
+    ReadOnly Property UserData() As Dictionary(Of String, IKsDexUser)
 
     ' These three Properties together are all information needed to create an Instanz of the IKsDexUserReaderObject
     '

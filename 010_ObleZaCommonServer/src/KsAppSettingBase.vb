@@ -331,9 +331,8 @@ Public MustInherit Class KsAppSettingBase
             End If
         Catch ex As Exception
             success = False
-        Finally
-            Return success
         End Try
+        Return success
     End Function
 
 #End Region
@@ -451,9 +450,8 @@ Public MustInherit Class KsAppSettingBase
             End If
         Catch ex As Exception
             retval = False
-        Finally
-            Return retval
         End Try
+        Return retval
     End Function
 
 #End Region

@@ -477,7 +477,7 @@ Public Class KsPrgrRequest
                 xRC = False
                 Exit Function
             End If
-            If Not (Reqst.Header(Http.KsHttpHeaderFields.RspETag).Equals(Me.TaskID)) Then
+            If Not (Reqst.Headers(Http.KsHttpHeaderFields.RspETag).Equals(Me.TaskID)) Then
                 xRC = False
                 Exit Function
             End If
@@ -561,7 +561,7 @@ Public Class KsPrgrRequest
                 Resp.ContentType = String.Empty
                 xRC = False
             Else
-                Resp.Header(Http.KsHttpHeaderFields.RspETag) = Me.TaskID
+                Resp.Headers(Http.KsHttpHeaderFields.RspETag) = Me.TaskID
             End If
             Return xRC
         Catch e As Exception

@@ -406,7 +406,7 @@ Public Class KsPrgrResponse
             ' TaskID here has just been overwritten from the content, so this checks that the
             ' ETag matches the TaskID carried in the body. On a mismatch the object still
             ' holds the decoded values.
-            If Not Resp.Item(KsHttpHeaderFields.RspETag).Equals(Me.TaskID) Then
+            If Not Resp.Headers(KsHttpHeaderFields.RspETag).Equals(Me.TaskID) Then
                 Return False
             End If
             Return btRet
@@ -452,7 +452,7 @@ Public Class KsPrgrResponse
             If Not Me.FromContentStr(Reqst.ContentISO8859_1) Then
                 Return False
             End If
-            If Not Reqst.Item(KsHttpHeaderFields.RspETag).Equals(Me.TaskID) Then
+            If Not Reqst.Headers(KsHttpHeaderFields.RspETag).Equals(Me.TaskID) Then
                 Return False
             End If
             Return btRet
@@ -504,7 +504,7 @@ Public Class KsPrgrResponse
                 Resp.StatusMsg = "Internal Error"
                 btRet = False
             Else
-                Resp.Item(KsHttpHeaderFields.RspETag) = Me.TaskID
+                Resp.Headers(KsHttpHeaderFields.RspETag) = Me.TaskID
                 Resp.StatusCode = 200
                 Resp.StatusMsg = "OK"
             End If
@@ -529,7 +529,7 @@ Public Class KsPrgrResponse
                 Resp.ContentType = String.Empty
                 btRet = False
             Else
-                Resp.Item(KsHttpHeaderFields.RspETag) = Me.TaskID
+                Resp.Headers(KsHttpHeaderFields.RspETag) = Me.TaskID
             End If
             Return btRet
         Catch ex As Exception

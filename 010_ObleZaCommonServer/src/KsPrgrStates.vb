@@ -11,5 +11,12 @@ Public Enum KsPrgrStates
     ReadyProblem = 5
     ReadyError = 6
     Aborted = 7
+    ''' <summary>
+    ''' The progress client names the outcomes so; these names stand for the same values.
+    ''' </summary>
+    KsFinished = ReadyOK
+    KsFinAndTrash = ReadyProblem
+    KsPrgrErr = ReadyError
+    KsAutoTrash = Aborted
 
 End Enum

@@ -159,7 +159,7 @@ Public Class KsPrgrTaskHdlr
 
             ' The result starts as True and only the 500 and 404 paths set False. The 410 path
             ' returns True and its status is carried only in Resp.
-            Me.GetResponse = True
+            GetResponse = True
             'Liegt die gewünschte Nr in der Sammlung?
 
             If Me.ContainsEntry(EntryNr) = True Then
@@ -203,7 +203,7 @@ Public Class KsPrgrTaskHdlr
                                 Resp(KsHttpHeaderFields.RspETag) = TaskID
                                 Resp.StatusCode = 500
                                 Resp.StatusMsg = "Internal Error"
-                                Me.GetResponse = False
+                                GetResponse = False
                                 Exit Function
                             End If
                         Else
@@ -211,7 +211,7 @@ Public Class KsPrgrTaskHdlr
                             Resp(KsHttpHeaderFields.RspETag) = TaskID
                             Resp.StatusCode = 500
                             Resp.StatusMsg = "Internal Error"
-                            Me.GetResponse = False
+                            GetResponse = False
                             Exit Function
                         End If
                     ElseIf String.IsNullOrEmpty(Entry.DataFile) = False Then
@@ -232,7 +232,7 @@ Public Class KsPrgrTaskHdlr
                                 Resp(KsHttpHeaderFields.RspETag) = TaskID
                                 Resp.StatusCode = 500
                                 Resp.StatusMsg = "Internal Error"
-                                Me.GetResponse = False
+                                GetResponse = False
                                 Exit Function
                             End If
                         Else
@@ -246,7 +246,7 @@ Public Class KsPrgrTaskHdlr
                         Resp(KsHttpHeaderFields.RspETag) = TaskID
                         Resp.StatusCode = 500
                         Resp.StatusMsg = "Internal Error"
-                        Me.GetResponse = False
+                        GetResponse = False
                         Exit Function
                     End If
                     ' The HTTP variant leaves the entry in the collection, so the same number can
@@ -266,7 +266,7 @@ Public Class KsPrgrTaskHdlr
                     Resp(KsHttpHeaderFields.RspETag) = TaskID
                     Resp.StatusCode = 500
                     Resp.StatusMsg = "Internal Error"
-                    Me.GetResponse = False
+                    GetResponse = False
                     Exit Function
                 End If
                 X = Nothing
@@ -275,7 +275,7 @@ Public Class KsPrgrTaskHdlr
                 Resp(KsHttpHeaderFields.RspETag) = TaskID
                 Resp.StatusCode = 404
                 Resp.StatusMsg = "Not found"
-                Me.GetResponse = False
+                GetResponse = False
                 Exit Function
             End If
 
@@ -284,7 +284,7 @@ Public Class KsPrgrTaskHdlr
             Resp(KsHttpHeaderFields.RspETag) = TaskID
             Resp.StatusCode = 500
             Resp.StatusMsg = "Internal Error"
-            Me.GetResponse = False
+            GetResponse = False
             Exit Function
         End Try
     End Function
@@ -304,7 +304,7 @@ Public Class KsPrgrTaskHdlr
 
         Try
 
-            Me.GetResponse = True
+            GetResponse = True
             'Liegt die gewünschte Nr in der Sammlung?
             If Me.ContainsEntry(EntryNr) = True Then
                 Entry = Nothing
@@ -332,7 +332,7 @@ Public Class KsPrgrTaskHdlr
                                 ' 105 stands for any failure while building the response.
                                 Resp.ReturnCode = 105
                                 Resp.ReturnMessage = "Fehler in den unteren Verarbeitungsschichten"
-                                Me.GetResponse = False
+                                GetResponse = False
                                 Exit Function
                             End If
                         Else
@@ -340,7 +340,7 @@ Public Class KsPrgrTaskHdlr
                             Resp.RequestID = TaskID
                             Resp.ReturnCode = 105
                             Resp.ReturnMessage = "Fehler in den unteren Verarbeitungsschichten"
-                            Me.GetResponse = False
+                            GetResponse = False
                             Exit Function
                         End If
                     ElseIf String.IsNullOrEmpty(Entry.DataFile) = False Then
@@ -354,7 +354,7 @@ Public Class KsPrgrTaskHdlr
                                 Resp.RequestID = TaskID
                                 Resp.ReturnCode = 105
                                 Resp.ReturnMessage = "Fehler in den unteren Verarbeitungsschichten"
-                                Me.GetResponse = False
+                                GetResponse = False
                                 Exit Function
                             End If
                         Else
@@ -381,7 +381,7 @@ Public Class KsPrgrTaskHdlr
                     Resp.RequestID = TaskID
                     Resp.ReturnCode = 105
                     Resp.ReturnMessage = "Fehler in den unteren Verarbeitungsschichten"
-                    Me.GetResponse = False
+                    GetResponse = False
                     Exit Function
                 End If
                 X = Nothing
@@ -392,7 +392,7 @@ Public Class KsPrgrTaskHdlr
                 Resp.RequestID = TaskID
                 Resp.ReturnCode = 407
                 Resp.ReturnMessage = "Datei nicht gefunden oder Datei nicht mehr vorhanden"
-                Me.GetResponse = False
+                GetResponse = False
                 Exit Function
             End If
 
@@ -401,7 +401,7 @@ Public Class KsPrgrTaskHdlr
             Resp.RequestID = TaskID
             Resp.ReturnCode = 105
             Resp.ReturnMessage = "Fehler in den unteren Verarbeitungsschichten"
-            Me.GetResponse = False
+            GetResponse = False
         End Try
     End Function
 

@@ -1344,7 +1344,7 @@ Public Class KsTcpSvrCommonLogger
     End Function
 
 
-    Public Function Start() As Boolean Implements IKsSvrLogger.Start
+    Public Overloads Function Start() As Boolean Implements IKsSvrLogger.Start
         Try
             MyBase.Start()
             Return True

@@ -406,7 +406,7 @@ Namespace Data
         ''' </summary>
         ''' <param name="FieldNr">Index des zu schreibenden Datenfeldes</param>
         ''' <returns>TRUE, falls angefügt sonst FALSE</returns>
-        Public Function AddField(ByRef DataReader As Common.DbDataReader, ByVal FieldNr As Integer) As Boolean
+        Public Function AddField(ByRef DataReader As System.Data.Common.DbDataReader, ByVal FieldNr As Integer) As Boolean
 
             Try
 
@@ -519,7 +519,7 @@ Namespace Data
         ''' </summary>
         ''' <param name="DataReader">Der Daten-Reader, der die Felder liefert</param>
         ''' <returns>TRUE, falls angefügt sonst FALSE</returns>
-        Public Function AddField(ByRef DataReader As Common.DbDataReader) As Boolean
+        Public Function AddField(ByRef DataReader As System.Data.Common.DbDataReader) As Boolean
 
             Try
 

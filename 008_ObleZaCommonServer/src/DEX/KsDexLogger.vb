@@ -74,7 +74,7 @@ Public Class KsDexLogger
     ''' Adds an error protocol entry
     ''' </summary>
     ''' <returns>True if entry was successfully added to the logging queue, otherwise false</returns>
-    Public Function AddErrorEntry(ByVal Data As String) As Boolean
+    Public Function AddErrorEntry(ByVal Data As String) As Boolean Implements IKsDexLogger.AddErrorEntry
         Return AddError(Data)
     End Function
 

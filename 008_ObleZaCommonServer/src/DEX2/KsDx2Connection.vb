@@ -300,7 +300,7 @@ Namespace DEX2
                                     sslStream = New System.Net.Security.SslStream(netStream, False)
                                     ' No client certificate is required. TLS 1.0 to 1.2 are
                                     ' offered, and the server certificate's revocation is checked.
-                                    sslStream.AuthenticateAsServer(_X509Cert, False, Security.Authentication.SslProtocols.Tls12 Or Security.Authentication.SslProtocols.Tls11 Or Security.Authentication.SslProtocols.Tls, True)
+                                    sslStream.AuthenticateAsServer(_X509Cert, False, System.Security.Authentication.SslProtocols.Tls12 Or System.Security.Authentication.SslProtocols.Tls11 Or System.Security.Authentication.SslProtocols.Tls, True)
                                     _Logger.AddTraceEntry(String.Concat("KsDx2Connection.DoWork: ", DbgS, "SSL-Stream initalized"))
 
                                 Catch ex As System.Exception

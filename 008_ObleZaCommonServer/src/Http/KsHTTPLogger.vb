@@ -66,7 +66,7 @@ Public Class KsHTTPLogger
     ''' This method has no Implements clause, so callers holding only IKsHttpLogger or the wrapper
     ''' cannot reach it.
     ''' </summary>
-    Public Function AddErrorEntry(ByVal Data As String) As Boolean
+    Public Function AddErrorEntry(ByVal Data As String) As Boolean Implements IKsHttpLogger.AddErrorEntry
         Return AddError(Data)
     End Function
 

@@ -596,9 +596,9 @@ Namespace Http
                                                     False)
                            LSSLStrm.AuthenticateAsServer(_X509Cert, _
                                                          False, _
-                                                         Security.Authentication.SslProtocols.Tls12 Or _
-                                                         Security.Authentication.SslProtocols.Tls11 Or _
-                                                         Security.Authentication.SslProtocols.Tls, _
+                                                         System.Security.Authentication.SslProtocols.Tls12 Or _
+                                                         System.Security.Authentication.SslProtocols.Tls11 Or _
+                                                         System.Security.Authentication.SslProtocols.Tls, _
                                                          True)
                            _Logger.AddTraceEntryHTTP(LSt & "SSL-Stream initalized")
                         Catch ex As Exception

@@ -5,13 +5,13 @@ Namespace Http
 ''' </summary>
 Friend Class KsHttpStdLoopWorker
     Implements IKsHttpServerLoopWorker
-    Public WriteOnly Property ConfigObject() As Object Implements Common.Server.IKsHttpServerLoopWorker.ConfigObject
+    Public WriteOnly Property ConfigObject() As Object Implements IKsHttpServerLoopWorker.ConfigObject
         Set(ByVal value As Object)
 
         End Set
     End Property
 
-    Public WriteOnly Property ControlConnections() As Object Implements Common.Server.IKsHttpServerLoopWorker.ControlConnections
+    Public WriteOnly Property ControlConnections() As Object Implements IKsHttpServerLoopWorker.ControlConnections
         Set(ByVal value As Object)
 
         End Set
@@ -21,13 +21,13 @@ Friend Class KsHttpStdLoopWorker
     ''' The getter has no Return, so it yields the Boolean default, False, and the caller's loop
     ''' never stops on this flag.
     ''' </summary>
-    Public ReadOnly Property ExitLoop() As Boolean Implements Common.Server.IKsHttpServerLoopWorker.ExitLoop
+    Public ReadOnly Property ExitLoop() As Boolean Implements IKsHttpServerLoopWorker.ExitLoop
         Get
 
         End Get
     End Property
 
-    Public ReadOnly Property LastException() As System.Exception Implements Common.Server.IKsHttpServerLoopWorker.LastException
+    Public ReadOnly Property LastException() As System.Exception Implements IKsHttpServerLoopWorker.LastException
         Get
             Return Nothing
         End Get
@@ -36,44 +36,44 @@ Friend Class KsHttpStdLoopWorker
     ''' <summary>
     ''' With no Return, this yields False on every call.
     ''' </summary>
-    Public Function LoopFunction() As Boolean Implements Common.Server.IKsHttpServerLoopWorker.LoopFunction
+    Public Function LoopFunction() As Boolean Implements IKsHttpServerLoopWorker.LoopFunction
 
     End Function
 
-    Public WriteOnly Property MainLogger() As Common.Server.IKsDexLogger Implements Common.Server.IKsHttpServerLoopWorker.MainLogger
+    Public WriteOnly Property MainLogger() As Common.Server.IKsDexLogger Implements IKsHttpServerLoopWorker.MainLogger
         Set(ByVal value As Common.Server.IKsDexLogger)
 
         End Set
     End Property
 
-    Public WriteOnly Property ServerLogger() As Common.Server.IKsDexLogger Implements Common.Server.IKsHttpServerLoopWorker.ServerLogger
+    Public WriteOnly Property ServerLogger() As Common.Server.IKsDexLogger Implements IKsHttpServerLoopWorker.ServerLogger
         Set(ByVal value As Common.Server.IKsDexLogger)
 
         End Set
     End Property
 
-    Public Event ServerNotify As Common.Server.KsSvrWorkerEventHandler Implements Common.Server.IKsHttpServerLoopWorker.ServerNotify
+    Public Event ServerNotify As Common.Server.KsSvrWorkerEventHandler Implements IKsHttpServerLoopWorker.ServerNotify
 
-    Public Function SetConfigData() As Boolean Implements Common.Server.IKsHttpServerLoopWorker.SetConfigData
+    Public Function SetConfigData() As Boolean Implements IKsHttpServerLoopWorker.SetConfigData
         ' Reports success without reading WorkerConfigFile, which is discarded.
         Return True
     End Function
 
-    Public WriteOnly Property WorkConnections() As Object Implements Common.Server.IKsHttpServerLoopWorker.WorkConnections
+    Public WriteOnly Property WorkConnections() As Object Implements IKsHttpServerLoopWorker.WorkConnections
         Set(ByVal value As Object)
 
         End Set
     End Property
 
 
-    Public WriteOnly Property WorkerConfigFile() As String Implements Common.Server.IKsHttpServerLoopWorker.WorkerConfigFile
+    Public WriteOnly Property WorkerConfigFile() As String Implements IKsHttpServerLoopWorker.WorkerConfigFile
         Set(ByVal value As String)
 
         End Set
     End Property
 
 
-    Public Function GetUsers() As System.Collections.Generic.Dictionary(Of String, Common.Server.IKsDexUser) Implements Common.Server.IKsHttpServerLoopWorker.GetUsers
+    Public Function GetUsers() As System.Collections.Generic.Dictionary(Of String, Common.Server.IKsDexUser) Implements IKsHttpServerLoopWorker.GetUsers
         ' Gives Nothing rather than an empty dictionary, so callers must check for Nothing before
         ' iterating.
         Return Nothing

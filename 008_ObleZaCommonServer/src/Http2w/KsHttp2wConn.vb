@@ -107,7 +107,7 @@ Namespace Http2w
 
         Private _UserData As Dictionary(Of String, IKsDexUser)
 
-        Private _X509Cert As Security.Cryptography.X509Certificates.X509Certificate2 = Nothing
+        Private _X509Cert As System.Security.Cryptography.X509Certificates.X509Certificate2 = Nothing
 
         ''' <summary>
         ''' Internalstuff for collecting data if the handleing ken ...
@@ -333,8 +333,8 @@ Namespace Http2w
             End Get
         End Property
 
-        Public WriteOnly Property X509Cert As Security.Cryptography.X509Certificates.X509Certificate2
-            Set(value As Security.Cryptography.X509Certificates.X509Certificate2)
+        Public WriteOnly Property X509Cert As System.Security.Cryptography.X509Certificates.X509Certificate2
+            Set(value As System.Security.Cryptography.X509Certificates.X509Certificate2)
                 _X509Cert = value
             End Set
         End Property
@@ -457,7 +457,7 @@ Namespace Http2w
                                 ' request that finds data pending, always over the same
                                 ' NetworkStream. No client certificate is asked for, and
                                 ' certificate revocation is checked.
-                                SSLDataStream.AuthenticateAsServer(_X509Cert, False, Security.Authentication.SslProtocols.None, True)
+                                SSLDataStream.AuthenticateAsServer(_X509Cert, False, System.Security.Authentication.SslProtocols.None, True)
 
                                 Do
                                     RecLen = SSLDataStream.Read(Buf, 0, Buf.Length)

@@ -769,7 +769,7 @@ Namespace DEX
         End If
       End If
       Dim Arg4Progress As New KsSvrClientProgressEventArgs(KsSvrClientProgressEventArgs.KsSvrClientProgressArgsStates.ProgressCount, _
-                                                       Current \ Multi4Progress, MaxValue \ Multi4Progress, Multi4Progress)
+                                                       CInt(Current \ Multi4Progress), CInt(MaxValue \ Multi4Progress), Multi4Progress)
       If IsSend Then
         RaiseEvent SendProgress(Me, Arg4Progress)
       Else

@@ -490,11 +490,11 @@ Namespace Http
                     Else
                         _ExitStep = 25
                         ' A read of 0 bytes does not end the loop. It keeps polling every
-                        ' millisecond until the response state leaves Ready/Reading/HeaderReceived
+                        ' millisecond until the response state leaves NoData/Reading/HeaderReceived
                         ' or StopWork is set.
                         Threading.Thread.Sleep(1)
                     End If
-                Loop While ((_RecState = KsMsgReceiveState.Ready) Or (_RecState = KsMsgReceiveState.Reading) Or (_RecState = KsMsgReceiveState.HeaderReceived)) And (Not _StopWork)
+                Loop While ((_RecState = KsMsgReceiveState.NoData) Or (_RecState = KsMsgReceiveState.Reading) Or (_RecState = KsMsgReceiveState.HeaderReceived)) And (Not _StopWork)
 
                 _ExitStep = 26
                 If _StopWork Then Return False
@@ -833,7 +833,7 @@ Namespace Http
             Return _NewTcp
         End Function
 
-        Private Function ValidateSslServerCert(ByVal Sender As Object, ByVal Cert As Security.Cryptography.X509Certificates.X509Certificate, ByVal Chain As Security.Cryptography.X509Certificates.X509Chain, ByVal SslPolErr As Net.Security.SslPolicyErrors) As Boolean
+        Private Function ValidateSslServerCert(ByVal Sender As Object, ByVal Cert As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal Chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal SslPolErr As Net.Security.SslPolicyErrors) As Boolean
             Try
                 ' Any one of the three policy error flags rejects the certificate. An exception
                 ' while checking also rejects it.

@@ -241,6 +241,11 @@ Public Class KSSimpleContent
         End Get
     End Property
 
+    Public Function ToContentString() As String
+        Dim IsOk As Boolean
+        Return ToContentString(IsOk)
+    End Function
+
     Public Function ToContentString(ByRef IsOk As Boolean) As String
         Return pvtToContentStrOld(IsOk)
     End Function

@@ -12,6 +12,8 @@ Namespace DEX
         Unicode16_Val = 3
         Unicode16_Kompl = 4
         BinaryHeaderCont = 5
+        ''' <summary>The server names the plain ISO header so.</summary>
+        Plain = ISO_8859
 
     End Enum
 

@@ -65,13 +65,13 @@ Public Class KsDexHelpers
         End Try
     End Function
 
-    Public Shared Function EncryptData(ByVal User As IKsDexUser, ByRef DataObj As KsDexMessageBase) As Boolean
+    Public Shared Function EncryptData(ByVal User As IKsDexUser, ByVal DataObj As KsDexMessageBase) As Boolean
         ' The Base64 conversion of UserPwd is outside any Try, so a bad key throws here, while the
         ' String overload returns False.
         Return EncryptData(Convert.FromBase64String(User.UserPwd), DataObj)
     End Function
 
-    Public Shared Function EncryptData(ByVal UserPwd As String, ByRef DataObj As KsDexMessageBase) As Boolean
+    Public Shared Function EncryptData(ByVal UserPwd As String, ByVal DataObj As KsDexMessageBase) As Boolean
         Try
             Return EncryptData(Convert.FromBase64String(UserPwd), DataObj)
         Catch ex As Exception
@@ -84,7 +84,7 @@ Public Class KsDexHelpers
     ''' it with ciphertext, and DecryptData recomputes the hash from the decrypted bytes. Any
     ''' exception returns False, but fields set before the failure keep their new values.
     ''' </summary>
-    Public Shared Function EncryptData(ByVal Key As Byte(), ByRef DataObj As KsDexMessageBase) As Boolean
+    Public Shared Function EncryptData(ByVal Key As Byte(), ByVal DataObj As KsDexMessageBase) As Boolean
         Try
             EncryptData = True
 
@@ -111,12 +111,12 @@ Public Class KsDexHelpers
         End Try
     End Function
 
-    Public Shared Function DecryptData(ByVal User As IKsDexUser, ByRef DataObj As KsDexMessageBase) As Boolean
+    Public Shared Function DecryptData(ByVal User As IKsDexUser, ByVal DataObj As KsDexMessageBase) As Boolean
         ' As with EncryptData, a bad Base64 UserPwd throws here rather than returning False.
         Return DecryptData(Convert.FromBase64String(User.UserPwd), DataObj)
     End Function
 
-    Public Shared Function DecryptData(ByVal UserPwd As String, ByRef DataObj As KsDexMessageBase) As Boolean
+    Public Shared Function DecryptData(ByVal UserPwd As String, ByVal DataObj As KsDexMessageBase) As Boolean
         Try
             Return DecryptData(Convert.FromBase64String(UserPwd), DataObj)
         Catch ex As Exception
@@ -124,7 +124,7 @@ Public Class KsDexHelpers
         End Try
     End Function
 
-    Public Shared Function DecryptData(ByVal Key As Byte(), ByRef DataObj As KsDexMessageBase) As Boolean
+    Public Shared Function DecryptData(ByVal Key As Byte(), ByVal DataObj As KsDexMessageBase) As Boolean
         Try
             DecryptData = True
 

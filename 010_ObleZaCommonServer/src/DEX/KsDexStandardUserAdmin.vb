@@ -509,7 +509,7 @@ Public Class KsDexStandardUserAdmin
     ''' Gets user data of this user administration.
     ''' </summary>
     ''' <returns>Copy of the user data.</returns>
-    Public ReadOnly Property UserData() As Dictionary(Of String, IKsDexUser)
+    Public ReadOnly Property UserData() As Dictionary(Of String, IKsDexUser) Implements IKsDexUserReaderObject.UserData
         Get
             ' The serialize/deserialize round trip returns a deep copy, so callers cannot change
             ' _UserData. Every stored user type must be serializable.

@@ -176,7 +176,7 @@ Public Class KsDexUser
         End Get
     End Property
 
-    Public ReadOnly Property UserPwd() As String
+    Public ReadOnly Property UserPwd() As String Implements IKsDexUser.UserPwd
         Get
             Return _Pwd
         End Get
@@ -192,7 +192,7 @@ Public Class KsDexUser
         Return MyClone()
     End Function
 
-    Public WriteOnly Property NextTransfStringWithPwd() As Boolean
+    Public WriteOnly Property NextTransfStringWithPwd() As Boolean Implements IKsDexUser.NextTransfStrWithPwd
         Set(ByVal value As Boolean)
             _InternalFlagWithPWD = value
         End Set
@@ -233,7 +233,7 @@ Public Class KsDexUser
         Return Me.MyClone
     End Function
 
-    Public Property UserID() As String
+    Public Property UserID() As String Implements IKsDexUserAdmin.UserID
         Get
             Return _UserID
         End Get
@@ -242,7 +242,7 @@ Public Class KsDexUser
         End Set
     End Property
 
-    Public Property UserName() As String
+    Public Property UserName() As String Implements IKsDexUserAdmin.UserName
         Get
             Return _UserName
         End Get

@@ -206,7 +206,7 @@ Public Class KsDx2BaseReceiver
     ''' <returns>True, wenn keine Fehler aufgetreten sind</returns>
     Public Function AddReceivedData(ByVal Data As IO.MemoryStream) As Boolean
         Try
-            Return AddReceivedData(New System.Text.ASCIIEncoding().GetString(Data.ToArray))
+            Return AddReceivedData(New System.Text.UTF8Encoding().GetString(Data.ToArray))
 
         Catch ex As Exception
             Return False
@@ -220,7 +220,7 @@ Public Class KsDx2BaseReceiver
     ''' <returns>True, wenn keine Fehler aufgetreten sind</returns>
     Public Function AddReceivedData(ByVal Data As Byte()) As Boolean
         Try
-            Return AddReceivedData(New System.Text.ASCIIEncoding().GetString(Data))
+            Return AddReceivedData(New System.Text.UTF8Encoding().GetString(Data))
 
         Catch ex As Exception
             Return False

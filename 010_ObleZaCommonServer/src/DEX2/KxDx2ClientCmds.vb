@@ -13,6 +13,12 @@ Namespace DEX2
         TaskAbort = 5
         TaskState = 6
         UserCheck = 7
+        ''' <summary>Other names of the commands above, as callers write them.</summary>
+        Connclose = CloseConnection
+        ConnOpen = OpenConnection
+        Poll = PollData
+        TaskStates = TaskState
+        UsrChk = UserCheck
 
     End Enum
 

@@ -6,7 +6,6 @@ Imports System
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Text
-Imports System.Text.UnicodeEncoding
 
 Namespace Data
 

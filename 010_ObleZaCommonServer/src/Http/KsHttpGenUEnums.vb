@@ -9,6 +9,19 @@ Namespace Http
         Post
         Put
         Trace
+        ''' <summary>Other names of the methods above, as callers write them.</summary>
+        METHODNONE = [Unknown]
+        KsPOST = Post
+        KsPUT = Put
+        ''' <summary>
+        ''' Methods of the two-way HTTP control (Http2w). They are no HTTP request-line methods,
+        ''' so a parsed request never carries them.
+        ''' </summary>
+        Request = 20
+        DisconnW8
+        ReconnW8
+        Disconnect
+        PingMeth
     End Enum
 
     Public Enum KsHttpHeaderFields
@@ -80,5 +93,23 @@ Namespace Http
         xTmxUser
         xTmxClient
         xTmxSessID
+        ''' <summary>Other names of the fields above, as callers write them.</summary>
+        General_Authorization = ReqAuthorization
+        cAuthorization = ReqAuthorization
+        kshfT_USERINFO = ReqAuthorization
+        UserAgent = ReqUserAgent
+        User_Agent = ReqUserAgent
+        Receiver_UserAgent = ReqUserAgent
+        HEADER_USERAGENT = ReqUserAgent
+        kshfUserAgent = ReqUserAgent
+        HEADER_SERVER = RspServer
+        headerServer = RspServer
+        cServer = RspServer
+        XKeyHeader = RspServer
+        cETag = RspETag
+        kshfT_TASKID = RspETag
+        KsAllow = EntAllow
+        Entity_ContentRange = EntContentRange
+        Entity_TransferEncoding = GenTransferEncoding
     End Enum
 End Namespace

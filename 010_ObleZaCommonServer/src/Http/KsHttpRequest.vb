@@ -157,7 +157,7 @@ Public Class KsHttpRequest
         Get
             ' The base indexer is keyed by the enum's integer value; any exception reads as "".
             Try
-                Return MyBase.Item(CInt(Header))
+                Return MyBase.HeaderValue(CInt(Header))
             Catch ex As Exception
                 Return String.Empty
             End Try
@@ -165,7 +165,7 @@ Public Class KsHttpRequest
         Set(ByVal value As String)
             Try
                 ' Null becomes "" and the value is trimmed; a failing set is ignored.
-                MyBase.Item(CInt(Header)) = (String.Empty & value).Trim
+                MyBase.HeaderValue(CInt(Header)) = (String.Empty & value).Trim
 
             Catch ex As Exception
             End Try
@@ -186,6 +186,15 @@ Public Class KsHttpRequest
 
 
 #End Region
+
+    ''' <summary>
+    ''' Length of the body to send: the blob size when a blob holds the content, else the bytes in
+    ''' memory.
+    ''' </summary>
+    Private Function GetContentLength() As Long
+        If _BlobIsUsed Then Return Math.Max(GetBlobSize(), 0L)
+        Return _ContentData.Length
+    End Function
 
 #Region " public member of Interface KsHttpMessageBase "
 
