@@ -656,6 +656,39 @@ Public Class KsJsnObjHandler
     End Function
 
     ''' <summary>
+    ''' value of object as Date, read from its string with Format ("O" when empty), the
+    ''' counterpart of SetValOfObjDate
+    ''' </summary>
+    Public Function GetValOfObjDate(ByVal JsnObj As KsJsnObject, ByVal ElementName As String, ByVal Format As String, ByRef Value As DateTime) As Boolean
+
+        Try
+            If String.IsNullOrEmpty(Format) Then
+                Format = "O"
+            ElseIf Format.ToUpper.Trim.Equals("UTC") Then
+                Format = "yyyyMMddHHmmssfffffff"
+            End If
+            If JsnObj(ElementName, _CaseSensitive) Is Nothing Then
+                Return False
+            End If
+
+            With JsnObj(ElementName, _CaseSensitive)
+                If TypeOf .Value Is KsJsnValue Then
+                    With DirectCast(.Value, KsJsnValue)
+                        If .ValueType <> KsJsnValueTypes.String Then
+                            Return False
+                        End If
+                        Return .ToDateTime(Format, Value)
+                    End With
+                End If
+            End With
+            Return False
+        Catch ex As Exception
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
     ''' value of object as KsJsnArray
     ''' </summary>
     ''' <param name="JsnObj">KsJsnObject</param>

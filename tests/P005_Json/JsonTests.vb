@@ -47,6 +47,14 @@ Namespace P005_Json
             Dim Txt As String = String.Empty
             Assert.True(Obj.ToJson(Txt, False))
             Assert.Equal("{""bin"":""AQID"",""n"":null}", Txt)
+
+            ' A date written with a format reads back with it; a non-string element is refused.
+            Dim Dt As New DateTime(2026, 3, 4, 5, 6, 7)
+            Assert.True(Hdl.SetValOfObjDate(Obj, "d", "KsDT", Dt))
+            Dim Back As DateTime
+            Assert.True(Hdl.GetValOfObjDate(Obj, "d", "KsDT", Back))
+            Assert.Equal(Dt, Back)
+            Assert.False(Hdl.GetValOfObjDate(Obj, "n", "KsDT", Back))
         End Sub
 
         <Fact>

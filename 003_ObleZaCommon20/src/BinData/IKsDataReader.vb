@@ -1,6 +1,6 @@
 Imports System.Data.Common
 
-Namespace BinData
+Namespace DbHelper
 Public Interface IKsDataReader
     ''' <summary>
     ''' IdFldName names a reader field; the second overload adds the Add flag.

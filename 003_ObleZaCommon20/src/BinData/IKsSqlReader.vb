@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Namespace BinData
+Namespace DbHelper
 ''' <summary>
 ''' SqlClient-only counterpart of the first FromDataReader overload of IKsDataReader.
 ''' </summary>

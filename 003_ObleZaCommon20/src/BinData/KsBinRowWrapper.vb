@@ -185,7 +185,7 @@ Public Class KsBinRowWrapper
         End If
       End If
 
-      tmpEntry = Me._MyRow.Item(Name)
+      tmpEntry = Me._MyRow.Field(Name)
 
 
       ' Each case compares the stored value with the new one before the assignment below
@@ -561,7 +561,7 @@ Public Class KsBinRowWrapper
       End If
 
       If _MyRow.ContainsField(Name) Then
-        Return _MyRow.Item(Name).Value
+        Return _MyRow.Field(Name).Value
       End If
 
 
@@ -574,7 +574,7 @@ Public Class KsBinRowWrapper
       End If
       ' Without OnReadAddfileIfMiss the field may still be missing here. The outcome then depends
       ' on Item, and any exception it raises becomes Nothing.
-      Return _MyRow.Item(Name).Value
+      Return _MyRow.Field(Name).Value
 
     Catch ex As Exception
       Return Nothing

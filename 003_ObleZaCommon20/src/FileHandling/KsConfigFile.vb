@@ -268,7 +268,7 @@ Namespace FileHandling
               If SetClear.AddLine(LneData, _Pwd, IsCmpRd) Then
                 If IsCmpRd = False Then
                   'looks good, takeover
-                  _dictSetts.Add(SetClear.DataName, SetClear)
+                  _dictSetts.Add(SetClear.DataName.ToLower, SetClear)
                   SetClear = Nothing
                 End If
               End If

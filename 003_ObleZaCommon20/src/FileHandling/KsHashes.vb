@@ -24,6 +24,12 @@ Public Enum KsFileHashStates
     Aborted = 10
     Disposed = 98
     [Error] = 99
+    ' Names KsFileHash reports the same states under.
+    Starting = StartHash
+    Progress = Hashing
+    Finished = HashCompleted
+    Abbruch = Aborted
+    AbbruchExt = Disposed
 End Enum
 
 

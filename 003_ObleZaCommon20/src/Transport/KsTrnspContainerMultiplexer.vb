@@ -375,7 +375,7 @@ Namespace Transport
             Next
             '-> Ok: Evaluated all Handler-infos. now go for multiplexer-info
             For i As Integer = 1 To Result.Count - 1
-               CurInfoHndlr = Result(i)
+               CurInfoHndlr = Result.Item(i)
                With InfoMpx
                   .CounterError += CurInfoHndlr.CounterError
                   .CounterMisc += CurInfoHndlr.CounterMisc

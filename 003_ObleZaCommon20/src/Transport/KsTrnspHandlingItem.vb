@@ -528,7 +528,7 @@ Namespace Transport
         End Function
 
         Public Property Intent As Integer _
-                   Implements IKsJsnItem.Intent
+                   Implements IKsJsnConvert.Intent
             Get
                 Return Me._Intent
             End Get
@@ -540,7 +540,7 @@ Namespace Transport
         End Property
 
         Public Property Level As Integer _
-                   Implements IKsJsnItem.Level
+                   Implements IKsJsnConvert.Level
             Get
                 Return Me._Level
             End Get

@@ -277,7 +277,7 @@ Public Class UserItems
     Public Function FromKsData(ByVal RowSet As KsDataRowSet) As Boolean Implements IKsDataSerialRowSet.FromKsData
         Try
             For i As Integer = 1 To RowSet.RowCount
-                If Not Me.AddUser(RowSet.Item(i)) Then Return False
+                If Not Me.AddUser(RowSet.Row(i)) Then Return False
             Next
             Return True
         Catch ex As Exception

@@ -205,7 +205,7 @@ Public Class KsDbConnPoolCounter
 
     End Function
 
-    Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements IKsJsnItem.ToJsnText
+    Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements IKsJsnItem.ToJsonText
         Try
             Dim JsnObj As IKsJsnConvert = Nothing
             If (Me.SetJsnObjFromItemData(JsnObj)) Then

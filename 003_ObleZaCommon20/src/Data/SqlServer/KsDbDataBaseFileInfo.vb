@@ -266,18 +266,18 @@ Public Class KsDbDataBaseFileInfo
     '
     '# Gibt die Tabelleninformationen an einem spezifischen (Sortier-)Index zurück
     '------------------------------------------------------------------
-    Default Public ReadOnly Property TblInfo(ByVal Index As Integer) As KsDbTableShortInfo
+    Default Public ReadOnly Property Item(ByVal Index As Integer) As KsDbTableShortInfo
         Get
             Try
                 ' An index out of range returns Nothing instead of throwing.
                 If Index < 0 Or Index > _TblInfos.Count - 1 Then
-                    TblInfo = Nothing
+                    Item = Nothing
                     Exit Property
                 End If
-                TblInfo = _TblInfos(Index)
+                Item = _TblInfos(Index)
             Catch ex As Exception
                 AddToLog(ex)
-                TblInfo = Nothing
+                Item = Nothing
             End Try
         End Get
     End Property

@@ -234,7 +234,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
     ''' <param name="Result">Anzahl der Zeilen</param>
     ''' <returns>True bei Erfolg</returns>
     Public Function BackupRowCounter(ByRef CMD As DbCommand, TableName As String, ByRef Result As Long) As Boolean Implements IKsDbBackupSysInterface.BackupRowCounter
-        Dim Reader As Data.Common.DbDataReader = Nothing
+        Dim Reader As DbDataReader = Nothing
         Dim RowCount As Long = 0
         Try
             BackupRowCounter = True
@@ -464,7 +464,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
     ''' <param name="TableName">Tabellenname</param>
     ''' <param name="EnableIdentInsert">Enable/Disable-Flag</param>
     ''' <returns>True bei Erfolg</returns>
-    Public Function IdentityHandler(ByRef CMD As Data.Common.DbCommand, TableName As String, EnableIdentInsert As Boolean) As Boolean Implements IKsDbBackupSysInterface.IdentityHandler
+    Public Function IdentityHandler(ByRef CMD As DbCommand, TableName As String, EnableIdentInsert As Boolean) As Boolean Implements IKsDbBackupSysInterface.IdentityHandler
         Try
             IdentityHandler = True
             If CMD Is Nothing Then

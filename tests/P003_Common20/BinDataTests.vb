@@ -1,0 +1,53 @@
+Imports Xunit
+Imports ObleZa.Common20.BinData
+
+Namespace P003_Common20
+
+    Public Class BinDataTests
+
+        Private Shared Function MakeRow(Key As String, Nr As Integer, Name As String) As KsBinDataRow
+            Dim Row As New KsBinDataRow With {.RowKey = Key}
+            Row.Add(Nr, "Nr")
+            Row.Add(Name, "Name")
+            Row.Add(New DateTime(2024, 5, 17, 8, 30, 0, DateTimeKind.Utc), "Start")
+            Row.Add(12.34D, "Betrag")
+            Row.Add(New Byte() {1, 2, 3}, "Daten")
+            Row.Add(New String() {"a", "äb"}, "Liste")
+            Return Row
+        End Function
+
+        <Fact>
+        Public Sub RowSet_WrittenAndReadBack_KeepsRowsAndValues()
+            Dim RowSet As New KsBinDataRowSet With {.RowSetName = "Fahrer"}
+            Assert.True(RowSet.Add(MakeRow("1", 7, "Meier")))
+            Assert.True(RowSet.Add(MakeRow("2", 8, "Müller")))
+            Dim Bytes As Byte() = RowSet.GetBytes()
+            Assert.Equal(RowSet.GetTotalLen + 4, Bytes.Length)
+
+            Dim Back As New KsBinDataRowSet
+            Assert.True(Back.FromBytes(Bytes, 0))
+            Assert.Equal("Fahrer", Back.RowSetName)
+            Assert.Equal(2, Back.Count)
+            Dim Row As KsBinDataRow = Back("2")
+            Assert.Equal(8, Row("Nr").ValueInt32)
+            Assert.Equal("Müller", Row("Name").ValueString)
+            Assert.Equal(New DateTime(2024, 5, 17, 8, 30, 0, DateTimeKind.Utc), Row("Start").ValueDate)
+            Assert.Equal(DateTimeKind.Utc, Row("Start").ValueDate.Kind)
+            Assert.Equal(12.34D, Row("Betrag").ValueDecimal)
+            Assert.Equal(New Byte() {1, 2, 3}, Row("Daten").ValueBytes)
+            Assert.Equal(New String() {"a", "äb"}, CType(Row("Liste").Value, String()))
+        End Sub
+
+        <Fact>
+        Public Sub RowSet_RefusesDuplicateKey_AndTruncatedBytes()
+            Dim RowSet As New KsBinDataRowSet
+            Assert.True(RowSet.Add(MakeRow("1", 7, "Meier")))
+            Assert.False(RowSet.Add(MakeRow("1", 9, "Schulz")))
+            Dim Bytes As Byte() = RowSet.GetBytes()
+            Array.Resize(Bytes, Bytes.Length - 5)
+            Assert.False(New KsBinDataRowSet().FromBytes(Bytes, 0))
+        End Sub
+
+    End Class
+
+End Namespace
