@@ -768,7 +768,7 @@ EndFor:
             MsgBox("Beim Update traten Fehler auf!", MsgBoxStyle.OkOnly)
         Else
             If _RestartProg = True And _UpdType.Type.ToLower = "cnp" Then
-                System.Diagnostics.Process.Start("QuavitoUserClient10.exe")
+                System.Diagnostics.Process.Start("IxnoRio.exe")
                 Me.Close()
             End If
         End If
