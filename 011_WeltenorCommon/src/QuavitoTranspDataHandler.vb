@@ -232,7 +232,7 @@ Public Class QuavitoTranspDataHandler
               ' likely to pick different delays. There are at most 10 attempts with 0 to 199 ms
               ' sleeps, about 2 s worst case.
               Dim RndTime As New Random(BitConverter.ToInt32(BitConverter.GetBytes(DtNow.Ticks), 0))
-              Threading.Thread.Sleep(RndTime.Next(_MaxWaitTime))
+              System.Threading.Thread.Sleep(RndTime.Next(_MaxWaitTime))
             End Try
           Loop Until RetryCntr = 0 Or _FS IsNot Nothing
           If _FS IsNot Nothing Then
@@ -256,7 +256,7 @@ Public Class QuavitoTranspDataHandler
                 RetryCntr -= 1
                 Dim DtNow As DateTime = Now
                 Dim RndTime As New Random(BitConverter.ToInt32(BitConverter.GetBytes(DtNow.Ticks), 0))
-                Threading.Thread.Sleep(RndTime.Next(_MaxWaitTime))
+                System.Threading.Thread.Sleep(RndTime.Next(_MaxWaitTime))
               End Try
             Loop Until RetryCntr = 0 Or _FS IsNot Nothing
             If _FS IsNot Nothing Then
@@ -278,7 +278,7 @@ Public Class QuavitoTranspDataHandler
                 RetryCntr -= 1
                 Dim DtNow As DateTime = Now
                 Dim RndTime As New Random(BitConverter.ToInt32(BitConverter.GetBytes(DtNow.Ticks), 0))
-                Threading.Thread.Sleep(RndTime.Next(_MaxWaitTime))
+                System.Threading.Thread.Sleep(RndTime.Next(_MaxWaitTime))
               End Try
             Loop Until RetryCntr = 0 Or _FS IsNot Nothing
             If _FS IsNot Nothing Then

@@ -445,7 +445,7 @@ Public Class TmxDataPathHandler
           StrmR = New FileStream(FileName, FileMode.Open)
         Catch ex As Exception
           StrmR = Nothing
-          Threading.Thread.Sleep(GetRandomTime)
+          System.Threading.Thread.Sleep(GetRandomTime)
         End Try
       Loop While Not (StrmR IsNot Nothing Or Now.Subtract(StartCount).TotalMilliseconds > 5000)
 
@@ -554,7 +554,7 @@ Public Class TmxDataPathHandler
           StrmW = New FileStream(Filename, FileMode.Create)
         Catch ex As Exception
           StrmW = Nothing
-          Threading.Thread.Sleep(GetRandomTime)
+          System.Threading.Thread.Sleep(GetRandomTime)
         End Try
       Loop While Not (StrmW IsNot Nothing Or Now.Subtract(StartCount).TotalMilliseconds > 5000)
 

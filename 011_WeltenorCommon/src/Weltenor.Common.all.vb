@@ -15,15 +15,15 @@ Public Class TmxSaveFileOperations
     ''' <summary>
     ''' Occurs when a copy progress
     ''' </summary>
-    Public Event KsCopyProgress As TmxFileCopyProgressEventHandler
+    Public Event KsCopyProgress As QuavitoFileCopyProgressEventHandler
     ''' <summary>
     ''' Occurs when a check progress
     ''' </summary>
-    Public Event KsCheckProgress As TmxFileCopyProgressEventHandler
+    Public Event KsCheckProgress As QuavitoFileCopyProgressEventHandler
     ''' <summary>
     ''' Occurs when a compare, hash or delete progress
     ''' </summary>
-    Public Event KsWorkProgress As TmxFileCopyProgressEventHandler
+    Public Event KsWorkProgress As QuavitoFileCopyProgressEventHandler
 #End Region
 
 #Region "Base Declarations"

@@ -42,8 +42,8 @@ Namespace FktHdl
         Private _CrptHash As String
         Private _TaskNotReady As Boolean
 
-        ''' <summary>The nativ type, if data needs to be converted. see TmxProgressHdlr.TmxPrgHdrNativeType</summary>
-        Private _NativeDataType As TmxProgressHdlr.TmxPrgHdrNativeType
+        ''' <summary>The nativ type, if data needs to be converted. see QuavitoProgressHdlr.QuavitoPrgHdrNativeType</summary>
+        Private _NativeDataType As QuavitoProgressHdlr.QuavitoPrgHdrNativeType
 
         ''' <summary>
         ''' New sets default to no encryption and the Binary native type. The text fields start
@@ -55,7 +55,7 @@ Namespace FktHdl
             _CryptionType = String.Empty
             _DataHash = String.Empty
             _CrptHash = String.Empty
-            _NativeDataType = TmxProgressHdlr.TmxPrgHdrNativeType.Binary
+            _NativeDataType = QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary
         End Sub
 
         Public Property DataLength As Long
@@ -125,11 +125,11 @@ Namespace FktHdl
             End Set
         End Property
 
-        Public Property NativeDataType As TmxProgressHdlr.TmxPrgHdrNativeType
+        Public Property NativeDataType As QuavitoProgressHdlr.QuavitoPrgHdrNativeType
             Get
                 Return _NativeDataType
             End Get
-            Set(ByVal value As TmxProgressHdlr.TmxPrgHdrNativeType)
+            Set(ByVal value As QuavitoProgressHdlr.QuavitoPrgHdrNativeType)
                 _NativeDataType = value
             End Set
         End Property
@@ -219,7 +219,7 @@ Namespace FktHdl
                                         ' CType does not check the enum range, so any integer is
                                         ' accepted. A non-numeric argument leaves NativeDataType
                                         ' unchanged.
-                                        NativeDataType = CType(Integer.Parse(sArg), TmxProgressHdlr.TmxPrgHdrNativeType)
+                                        NativeDataType = CType(Integer.Parse(sArg), QuavitoProgressHdlr.QuavitoPrgHdrNativeType)
                                     Catch ex As Exception
                                     End Try
                                 Case 103 : TaskNotReady = True
@@ -255,7 +255,7 @@ Namespace FktHdl
             End Try
         End Function
 
-        Public Function SetItemDataFromJsnObj(ByVal JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.SetItemDataFromJsnObj
+        Public Function SetItemDataFromJsnObj(ByVal JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.SetItemDataFromJsnObj
             Try
                 Dim IsOk As Boolean = True
                 ' The implicit conversion throws if JsnObj is not a KsJsnObject, and the Catch
@@ -278,7 +278,7 @@ Namespace FktHdl
                     ' the read returned. NativeDataType therefore takes whatever iVal holds at
                     ' that point, with no enum range check.
                     AndBuff.BoolVal = .GetValOfObjInt32(TheJsn, cNmeNativDT, iVal)
-                    NativeDataType = CType(iVal, TmxProgressHdlr.TmxPrgHdrNativeType)
+                    NativeDataType = CType(iVal, QuavitoProgressHdlr.QuavitoPrgHdrNativeType)
                 End With
 
                 Return AndBuff.BoolVal
@@ -293,10 +293,10 @@ Namespace FktHdl
         ''' Unlike ToDataString, TaskNotReady is always written, as a Boolean. IsCrypted is written
         ''' as a Boolean rather than the "1"/"0" text.
         ''' </summary>
-        Public Function SetJsnObjFromItemData(ByRef JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.SetJsnObjFromItemData
+        Public Function SetJsnObjFromItemData(ByRef JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.SetJsnObjFromItemData
             Try
                 Dim IsOk As Boolean = True
-                Dim TheJsn As ObleZa.Common.Json.KsJsnObject = JsnObj
+                Dim TheJsn As ObleZa.Common.Json.KsJsnObject = New ObleZa.Common.Json.KsJsnObject
                 Dim JsnValHdl As Weltenor.Common.JSON.TmxJsonObjHandler = New Weltenor.Common.JSON.TmxJsonObjHandler
                 Dim AndBuff As Weltenor.Common.JSON.FlgBoolean = New Weltenor.Common.JSON.FlgBoolean(True)
                 AndBuff.TriggerTrue = False
@@ -325,7 +325,7 @@ Namespace FktHdl
             End Try
         End Function
 
-        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.ToJsonText
+        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.ToJsonText
             Try
                 Dim JsnObj As ObleZa.Common.Json.IKsJsnConvert = Nothing
 
@@ -765,7 +765,7 @@ Namespace FktHdl
         ''' Fields are written directly, bypassing the setters. There is no trimming, no GUID for an
         ''' empty TaskID, no min/max swap and no clamping.
         ''' </summary>
-        Public Function SetItemDataFromJsnObj(ByVal JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.SetItemDataFromJsnObj
+        Public Function SetItemDataFromJsnObj(ByVal JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.SetItemDataFromJsnObj
             Try
                 Dim IsOk As Boolean = True
                 Dim TheJsn As ObleZa.Common.Json.KsJsnObject = JsnObj
@@ -799,10 +799,10 @@ Namespace FktHdl
         End Function
 
 
-        Public Function SetJsnObjFromItemData(ByRef JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.SetJsnObjFromItemData
+        Public Function SetJsnObjFromItemData(ByRef JsnObj As ObleZa.Common.Json.IKsJsnConvert) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.SetJsnObjFromItemData
             Try
                 Dim IsOk As Boolean = True
-                Dim TheJsn As ObleZa.Common.Json.KsJsnObject = JsnObj
+                Dim TheJsn As ObleZa.Common.Json.KsJsnObject = New ObleZa.Common.Json.KsJsnObject
                 Dim JsnValHdl As Weltenor.Common.JSON.TmxJsonObjHandler = New Weltenor.Common.JSON.TmxJsonObjHandler
                 Dim AndBuff As Weltenor.Common.JSON.FlgBoolean = New Weltenor.Common.JSON.FlgBoolean(True)
                 AndBuff.TriggerTrue = False
@@ -835,7 +835,7 @@ Namespace FktHdl
             End Try
         End Function
 
-        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.ToJsonText
+        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.ToJsonText
             Try
                 Dim JsnObj As ObleZa.Common.Json.IKsJsnConvert = Nothing
 

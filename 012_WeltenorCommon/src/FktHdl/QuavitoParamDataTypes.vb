@@ -17,6 +17,8 @@ Namespace FktHdl
 
     ' XX Numeric pure data types ...
     ByteStream = &H0
+    ' data carried as Base64 text (TmxGatewayAccessBaseClass.GetOK)
+    Base64 = ByteStream
     [Byte] = &H1
     [SByte] = &H2
     UInt16 = &H3
@@ -37,6 +39,10 @@ Namespace FktHdl
     StrIso8859 = &H22
     StrUTF8 = &H25
     StrUTF7 = &H26
+    ' the text of a data type line (TmxParameters)
+    Ksh_Text = StrUTF8
+    ' a plain string, as a String value takes it (TmxGatewayAccessBaseClass, 015, 019)
+    [String] = StrUnicode
 
     ' XX Date & Time ...
     DateQUAVITO = &H30

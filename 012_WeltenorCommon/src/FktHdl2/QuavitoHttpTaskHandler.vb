@@ -19,7 +19,7 @@ Namespace FktHdl2
         ''' </summary>
         Private _MyTasks As New Dictionary(Of String, IQuavitoHttpTask)
         Private _StopThrd As Boolean = False
-        Private _WorkerThrd As Threading.Thread = Nothing
+        Private _WorkerThrd As System.Threading.Thread = Nothing
 
         ''' <summary>
         ''' Units: MaxLifeTime, ActionTimeOut and CheckIntervall are in seconds, StopTimeOut in
@@ -273,7 +273,7 @@ Namespace FktHdl2
                             _StopThrd = True
                             Do
                                 TimeOut = (Now.Subtract(prsTm).TotalSeconds > 1.0)
-                                Threading.Thread.Sleep(10)
+                                System.Threading.Thread.Sleep(10)
                             Loop While Not (TimeOut Or (_WorkerThrd Is Nothing))
 
                             If TimeOut Then
@@ -284,7 +284,7 @@ Namespace FktHdl2
                                     prsTm = Now
                                     Do
                                         TimeOut = (Now.Subtract(prsTm).TotalSeconds > 1.0)
-                                        Threading.Thread.Sleep(10)
+                                        System.Threading.Thread.Sleep(10)
                                     Loop While Not (TimeOut Or (_WorkerThrd Is Nothing))
 
                                     If TimeOut Then

@@ -10,7 +10,7 @@ Namespace JSON
     ''' through its Boolean result. Exceptions, including a NullReferenceException when JsnObj is
     ''' Nothing, are caught and turned into False.
     ''' </summary>
-    Public Class QuavitoJsonObjHandler
+    Public Class TmxJsonObjHandler
 #Region " GetValue of JsonType Methods "
         ''' <summary>
         ''' Reads a numeric element as Double. Value is assigned only on success, so when the
@@ -146,7 +146,7 @@ LExit:
                 Dim Elem As KsJsnElement = JsnObj(ElementName)
                 If TypeOf Elem.Value Is KsJsnValue Then
                     Dim V = DirectCast(Elem.Value, KsJsnValue)
-                    If Not V.ValueType = KsJsnValueTypes.Bool Then
+                    If Not V.ValueType = KsJsnValueTypes.Boolean Then
                         GetValOfObjBool = False
                         GoTo LExit
                     Else
@@ -455,7 +455,7 @@ LExit:
                     Dim Elem As KsJsnElement = JsnObj(ElementName)
                     If TypeOf Elem.Value Is KsJsnValue Then
                         Dim V = DirectCast(Elem.Value, KsJsnValue)
-                        If Not V.ValueType = KsJsnValueTypes.Bool Then
+                        If Not V.ValueType = KsJsnValueTypes.Boolean Then
                             SetValOfObjBool = False
                             GoTo LExit
                         Else

@@ -30,7 +30,7 @@ Public Class TmxJsonCnvValues
 
             If wkVal Is Nothing Then
                 Return String.Empty
-            ElseIf wkVal.ValueType = KsJsnValueTypes.JsnString Then
+            ElseIf wkVal.ValueType = KsJsnValueTypes.String Then
                 ' Types are not converted across JSON kinds: a number or boolean stored here
                 ' yields String.Empty, not its text.
                 Return wkVal.ValStr
@@ -64,7 +64,7 @@ Public Class TmxJsonCnvValues
 
             If wkVal Is Nothing Then
                 Return 0
-            ElseIf wkVal.ValueType = KsJsnValueTypes.JsnNumber Then
+            ElseIf wkVal.ValueType = KsJsnValueTypes.Number Then
                 ' Only a JSON number is read; a numeric string such as "12" returns 0. Any
                 ' exception from the ValInt32 conversion is caught and also yields 0, so a stored
                 ' 0 cannot be told apart from a missing or unreadable value.
@@ -97,7 +97,7 @@ Public Class TmxJsonCnvValues
 
             If wkVal Is Nothing Then
                 Return 0
-            ElseIf wkVal.ValueType = KsJsnValueTypes.JsnNumber Then
+            ElseIf wkVal.ValueType = KsJsnValueTypes.Number Then
                 ' As in the Int32 reader, only a JSON number is read and any conversion exception
                 ' yields 0.
                 Return wkVal.ValInt64
@@ -129,7 +129,7 @@ Public Class TmxJsonCnvValues
 
             If wkVal Is Nothing Then
                 Return 0
-            ElseIf wkVal.ValueType = KsJsnValueTypes.JsnNumber Then
+            ElseIf wkVal.ValueType = KsJsnValueTypes.Number Then
                 ' Only a JSON number is read; a numeric string returns 0.
                 Return wkVal.ValDouble
             End If
@@ -160,7 +160,7 @@ Public Class TmxJsonCnvValues
 
             If wkVal Is Nothing Then
                 Return False
-            ElseIf wkVal.ValueType = KsJsnValueTypes.JsnBoolean Then
+            ElseIf wkVal.ValueType = KsJsnValueTypes.Boolean Then
                 ' Only a JSON boolean is read; the string "true" returns False, the same as a
                 ' missing value.
                 Return wkVal.ValBool
@@ -216,7 +216,7 @@ Public Class TmxJsonCnvValues
                 ' date readers returns this same value, so it is the one result for any missing or
                 ' unreadable date.
                 Return New DateTime(599266080000000000)
-            ElseIf wkVal.ValueType = KsJsnValueTypes.JsnString Then
+            ElseIf wkVal.ValueType = KsJsnValueTypes.String Then
                 wkVal.ToDateTime(Format, dtVal)
                 Return dtVal
             End If
@@ -239,7 +239,7 @@ Public Class TmxJsonCnvValues
             ' plain value, or a value that is not a string, also gives empty.
             If TypeOf Element.Value Is KsJsnValue Then
                 Dim wkVal As KsJsnValue = DirectCast(Element.Value, KsJsnValue)
-                If wkVal.ValueType = KsJsnValueTypes.JsnString Then
+                If wkVal.ValueType = KsJsnValueTypes.String Then
                     Return wkVal.ValStr
                 End If
             End If
@@ -257,7 +257,7 @@ Public Class TmxJsonCnvValues
         Try
             If TypeOf Element.Value Is KsJsnValue Then
                 Dim wkVal As KsJsnValue = DirectCast(Element.Value, KsJsnValue)
-                If wkVal.ValueType = KsJsnValueTypes.JsnNumber Then
+                If wkVal.ValueType = KsJsnValueTypes.Number Then
                     ' Only a JSON number is read; any exception from ValInt32, or a Nothing
                     ' Element, yields 0.
                     Return wkVal.ValInt32
@@ -277,7 +277,7 @@ Public Class TmxJsonCnvValues
         Try
             If TypeOf Element.Value Is KsJsnValue Then
                 Dim wkVal As KsJsnValue = DirectCast(Element.Value, KsJsnValue)
-                If wkVal.ValueType = KsJsnValueTypes.JsnNumber Then
+                If wkVal.ValueType = KsJsnValueTypes.Number Then
                     Return wkVal.ValInt64
                 End If
             End If
@@ -295,7 +295,7 @@ Public Class TmxJsonCnvValues
         Try
             If TypeOf Element.Value Is KsJsnValue Then
                 Dim wkVal As KsJsnValue = DirectCast(Element.Value, KsJsnValue)
-                If wkVal.ValueType = KsJsnValueTypes.JsnNumber Then
+                If wkVal.ValueType = KsJsnValueTypes.Number Then
                     Return wkVal.ValDouble
                 End If
             End If
@@ -313,7 +313,7 @@ Public Class TmxJsonCnvValues
         Try
             If TypeOf Element.Value Is KsJsnValue Then
                 Dim wkVal As KsJsnValue = DirectCast(Element.Value, KsJsnValue)
-                If wkVal.ValueType = KsJsnValueTypes.JsnBoolean Then
+                If wkVal.ValueType = KsJsnValueTypes.Boolean Then
                     ' Only a JSON boolean is read; any other type or a Nothing Element yields
                     ' False.
                     Return wkVal.ValBool
@@ -344,7 +344,7 @@ Public Class TmxJsonCnvValues
         Try
             If TypeOf Element.Value Is KsJsnValue Then
                 Dim wkVal As KsJsnValue = DirectCast(Element.Value, KsJsnValue)
-                If wkVal.ValueType = KsJsnValueTypes.JsnString Then
+                If wkVal.ValueType = KsJsnValueTypes.String Then
                     If String.IsNullOrEmpty(Format) Then
                         Format = "O"
                     End If

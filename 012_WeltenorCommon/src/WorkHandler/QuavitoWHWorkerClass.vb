@@ -10,7 +10,7 @@ Namespace WorkHandler
         Implements IDisposable
 
         Protected _WorkerID As String = Guid.NewGuid.ToString()
-        Protected _MyThread As Threading.Thread
+        Protected _MyThread As System.Threading.Thread
         Protected _startTime As DateTime = Now
 
         Protected _WorkerState As QuavitoWHWorkerStates = QuavitoWHWorkerStates.Created
@@ -92,7 +92,7 @@ Namespace WorkHandler
                             Dim MyMsg As New QuavitoWrkHdlrDtaMessage("Starte Verarbeitung der Anfrage...", "Db-Server.QuavitoWHWorkerClass.StartWork")
                             _RqstTsk.AddSendItm(New QuavitoWHdataItem(_RqstTsk.RequestID, False, MyMsg))
                             _StopWork = False
-                            _MyThread = New Threading.Thread(AddressOf DoWork)
+                            _MyThread = New System.Threading.Thread(AddressOf DoWork)
                             ' As a background thread it does not keep the process alive on
                             ' shutdown.
                             _MyThread.IsBackground = True
@@ -271,26 +271,26 @@ Namespace WorkHandler
                 If Not _MyThread Is Nothing Then
                     ' first check: is thread allready terminatet?
                     Select Case True
-                        Case (_MyThread.ThreadState And Threading.ThreadState.Unstarted) = Threading.ThreadState.Unstarted
+                        Case (_MyThread.ThreadState And System.Threading.ThreadState.Unstarted) = System.Threading.ThreadState.Unstarted
                             Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is unstarted. No further action needed")
                             _MyThread = Nothing
 
-                        Case (_MyThread.ThreadState And Threading.ThreadState.Stopped) = Threading.ThreadState.Stopped
+                        Case (_MyThread.ThreadState And System.Threading.ThreadState.Stopped) = System.Threading.ThreadState.Stopped
                             Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is stopped. No further action needed")
                             _MyThread = Nothing
 
-                        Case (_MyThread.ThreadState And Threading.ThreadState.Aborted) = Threading.ThreadState.Aborted
+                        Case (_MyThread.ThreadState And System.Threading.ThreadState.Aborted) = System.Threading.ThreadState.Aborted
                             Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is aborted. No further action needed")
                             _MyThread = Nothing
 
                         ' A thread already asked to stop gets the full wait before it is aborted.
-                        Case (_MyThread.ThreadState And Threading.ThreadState.StopRequested) = Threading.ThreadState.StopRequested
+                        Case (_MyThread.ThreadState And System.Threading.ThreadState.StopRequested) = System.Threading.ThreadState.StopRequested
                             Dim StartTime As DateTime = Now
                             Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is stop-requested. Will wait for " & WaitTimeMilliSecs.ToString("#,##0") & " ms")
                             Do
                                 Thread.Sleep(10)
-                                If (_MyThread.ThreadState And Threading.ThreadState.Stopped) = Threading.ThreadState.Stopped Or _
-                                   (_MyThread.ThreadState And Threading.ThreadState.Aborted) = Threading.ThreadState.Aborted Then
+                                If (_MyThread.ThreadState And System.Threading.ThreadState.Stopped) = System.Threading.ThreadState.Stopped Or _
+                                   (_MyThread.ThreadState And System.Threading.ThreadState.Aborted) = System.Threading.ThreadState.Aborted Then
                                     Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is stopped or aborted after " & Now.Subtract(StartTime).TotalMilliseconds.ToString("#,##0") & " ms")
                                     _MyThread = Nothing
                                 End If
@@ -301,13 +301,13 @@ Namespace WorkHandler
                                 _MyThread = Nothing
                             End If
 
-                        Case (_MyThread.ThreadState And Threading.ThreadState.AbortRequested) = Threading.ThreadState.AbortRequested
+                        Case (_MyThread.ThreadState And System.Threading.ThreadState.AbortRequested) = System.Threading.ThreadState.AbortRequested
                             Dim StartTime As DateTime = Now
                             Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is abort-requested. Will wait for " & WaitTimeMilliSecs.ToString("#,##0") & " ms")
                             Do
                                 Thread.Sleep(10)
-                                If (_MyThread.ThreadState And Threading.ThreadState.Stopped) = Threading.ThreadState.Stopped Or _
-                                   (_MyThread.ThreadState And Threading.ThreadState.Aborted) = Threading.ThreadState.Aborted Then
+                                If (_MyThread.ThreadState And System.Threading.ThreadState.Stopped) = System.Threading.ThreadState.Stopped Or _
+                                   (_MyThread.ThreadState And System.Threading.ThreadState.Aborted) = System.Threading.ThreadState.Aborted Then
                                     Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is stopped or aborted after " & Now.Subtract(StartTime).TotalMilliseconds.ToString("#,##0") & " ms")
                                     _MyThread = Nothing
                                 End If
@@ -328,8 +328,8 @@ Namespace WorkHandler
                             _MyThread.Abort()
                             Do
                                 Thread.Sleep(10)
-                                If (_MyThread.ThreadState And Threading.ThreadState.Stopped) = Threading.ThreadState.Stopped Or _
-                                   (_MyThread.ThreadState And Threading.ThreadState.Aborted) = Threading.ThreadState.Aborted Then
+                                If (_MyThread.ThreadState And System.Threading.ThreadState.Stopped) = System.Threading.ThreadState.Stopped Or _
+                                   (_MyThread.ThreadState And System.Threading.ThreadState.Aborted) = System.Threading.ThreadState.Aborted Then
                                     Call WriteTraceItm("TmhWhWorkerClass.ThreadDispose", "Thread is stopped or aborted after " & Now.Subtract(StartTime).TotalMilliseconds.ToString("#,##0") & " ms")
                                     _MyThread = Nothing
                                 End If

@@ -10,7 +10,7 @@ Public Class QuavitoDbReachCheck
 	Private _CheckWithPing As Boolean = True
 	Private _CheckInterv As Integer = 10
 	Private _SvrIsReachable As Boolean = False
-	Private _Thrd As Threading.Thread = Nothing
+	Private _Thrd As System.Threading.Thread = Nothing
 	Private _CNN As SqlClient.SqlConnection = Nothing
 	Private _StopThread As Boolean = False
     Private _LastMsg As String = String.Empty
@@ -145,7 +145,7 @@ Public Class QuavitoDbReachCheck
 				If Me._Thrd Is Nothing Then Return False
 				' The worker counts as running unless its state has the Unstarted or Stopped bit
 				' set; with no worker, or after dispose, this is False.
-				Return (CInt(Me._Thrd.ThreadState) And CInt(Threading.ThreadState.Unstarted Or Threading.ThreadState.Stopped)) = 0
+				Return (CInt(Me._Thrd.ThreadState) And CInt(System.Threading.ThreadState.Unstarted Or System.Threading.ThreadState.Stopped)) = 0
 			Catch ex As Exception
 				Return False
 			End Try
@@ -162,12 +162,12 @@ Public Class QuavitoDbReachCheck
 			Start = True
 			' An existing worker is never replaced; the result comes from its current state.
 			If Not (Me._Thrd Is Nothing) Then
-				Start = (CInt(Me._Thrd.ThreadState) And CInt(Threading.ThreadState.Running)) = 0 Or (CInt(Me._Thrd.ThreadState) And CInt(Threading.ThreadState.Unstarted)) = Threading.ThreadState.Unstarted
+				Start = (CInt(Me._Thrd.ThreadState) And CInt(System.Threading.ThreadState.Running)) = 0 Or (CInt(Me._Thrd.ThreadState) And CInt(System.Threading.ThreadState.Unstarted)) = System.Threading.ThreadState.Unstarted
 				Return Start
 			End If
 			' A new worker is made only when none exists. The worker clears _Thrd when it ends, so
 			' Start after a completed Stop builds a fresh thread.
-			Me._Thrd = New Threading.Thread(AddressOf Me.CheckConnWorker)
+			Me._Thrd = New System.Threading.Thread(AddressOf Me.CheckConnWorker)
 			' Background, so a worker that is still running does not keep the process alive.
 			Me._Thrd.IsBackground = True
 			' Reset before starting, or a flag left by an earlier Stop would end the new worker on
@@ -257,7 +257,7 @@ Public Class QuavitoDbReachCheck
 			' 5 s, Stop returns False.
 			Do
 				StopIntv = Now.Subtract(StopUntil)
-				Threading.Thread.Sleep(5)
+				System.Threading.Thread.Sleep(5)
 			Loop While (Not Me._Thrd Is Nothing) And StopIntv.TotalMilliseconds <= 5000
 
 			If StopIntv.TotalMilliseconds > 5000 Then
@@ -477,9 +477,9 @@ Public Class QuavitoDbReachCheck
                 End If
                 ' Short poll, so a stop or dispose request is noticed within a few milliseconds
                 ' between checks.
-                Threading.Thread.Sleep(10)
+                System.Threading.Thread.Sleep(10)
             Loop
-        Catch thEx As Threading.ThreadAbortException
+        Catch thEx As System.Threading.ThreadAbortException
         Catch ex As Exception
 			Me._LastMsg = "[CHECK] -> Error on ""worker loop"": [" &
 						  ex.GetType.Name & "] - " & ex.Message
@@ -536,8 +536,8 @@ Public Class QuavitoDbReachCheck
 					Dim DispIntv As TimeSpan
 					Dim isAborted As Boolean
 					Do
-						Threading.Thread.Sleep(5)
-						isAborted = (CInt(Me._Thrd.ThreadState) And CInt(Threading.ThreadState.Aborted)) = Threading.ThreadState.Aborted
+						System.Threading.Thread.Sleep(5)
+						isAborted = (CInt(Me._Thrd.ThreadState) And CInt(System.Threading.ThreadState.Aborted)) = System.Threading.ThreadState.Aborted
 						DispIntv = Now.Subtract(DisposeUntil)
 					Loop While Not (isAborted Or DispIntv.TotalMilliseconds > 1500)
 				End If

@@ -1,0 +1,96 @@
+Imports Xunit
+Imports Weltenor.Common.FktHdl
+Imports Weltenor.Common.Tools.Security
+
+Namespace P011_WeltenorCommon
+
+    Public Class ProgressResultTests
+
+        <Fact>
+        Public Sub ResultInfoSetDecodesServerLines()
+            Dim Data As String = "002#4711" & vbCrLf & "004#BLOB!QuavitoSelItmLstBIN" & vbCrLf & "005#1" & vbCrLf &
+                                 "006#AES" & vbCrLf & "007#aGFzaDE=" & vbCrLf & "008#aGFzaDI=" & vbCrLf & "009#5"
+            Dim Rs As New TmxProgressResultInfoSet
+            Assert.True(Rs.FormDataString(Data))
+            Assert.Equal(4711L, Rs.DataLength)
+            Assert.Equal("BLOB!QuavitoSelItmLstBIN", Rs.DataType)
+            Assert.True(Rs.IsCrypted)
+            Assert.Equal("AES", Rs.CryptionType)
+            Assert.Equal("aGFzaDE=", Rs.DataHash)
+            Assert.Equal("aGFzaDI=", Rs.CryptHash)
+            Assert.Equal(QuavitoProgressHdlr.QuavitoPrgHdrNativeType.BLOB, Rs.NativeDataType)
+            Assert.False(Rs.TaskNotReady)
+        End Sub
+
+        <Fact>
+        Public Sub ResultInfoSetSkipsBadLinesAndTracksNotReady()
+            Dim Rs As New TmxProgressResultInfoSet
+            ' A line without code, an unreadable length and a crypt flag other than "1" change nothing.
+            Assert.True(Rs.FormDataString("xx" & vbCrLf & "002#abc" & vbCrLf & "005#true" & vbCrLf & "103#Task not ready"))
+            Assert.Equal(0L, Rs.DataLength)
+            Assert.False(Rs.IsCrypted)
+            Assert.True(Rs.TaskNotReady)
+            ' The written form reads back; without a 103 line the task counts as ready again.
+            Assert.True(Rs.FormDataString(Rs.ToDataString()))
+            Assert.True(Rs.TaskNotReady)
+            Assert.True(Rs.FormDataString("004#QuavitoMsg"))
+            Assert.False(Rs.TaskNotReady)
+        End Sub
+
+        <Fact>
+        Public Sub ResultInfoSetJsonRoundTrip()
+            Dim Rs As New TmxProgressResultInfoSet
+            Rs.DataLength = 12
+            Rs.DataType = "QuavitoMsg"
+            Rs.IsCrypted = True
+            Rs.DataHash = "h1"
+            Rs.NativeDataType = QuavitoProgressHdlr.QuavitoPrgHdrNativeType.UTF8String
+            Dim Txt As String = Nothing
+            Assert.True(Rs.ToJsonText(Txt, False))
+            Dim Back As New TmxProgressResultInfoSet
+            Assert.True(Back.FromJsonText(Txt))
+            Assert.Equal(12L, Back.DataLength)
+            Assert.Equal("QuavitoMsg", Back.DataType)
+            Assert.True(Back.IsCrypted)
+            Assert.Equal("h1", Back.DataHash)
+            Assert.Equal(QuavitoProgressHdlr.QuavitoPrgHdrNativeType.UTF8String, Back.NativeDataType)
+        End Sub
+
+        <Fact>
+        Public Sub ParametersTravelAsLinesAndReadBack()
+            Dim Prm As New TmxParameters
+            Prm.DataType = Prm.TmxHttpDataType
+            Prm.Add(New QuavitoParamItem("fkTaxiID", 17, QuavitoParamDataTypes.Int32))
+            Prm.Add(New QuavitoParamItem("Name", "Müller|Taxi", QuavitoParamDataTypes.StrUTF8))
+            Prm.Add(New QuavitoParamItem("Active", True))
+            Dim Back As New TmxParameters
+            Assert.True(Back.FromString(Prm.ToString(True), True))
+            Assert.Equal("xTmxParamCollDex", Back.DataType)
+            Assert.Equal(3, Back.Count)
+            Assert.Equal(17, Back.ParamByName("fkTaxiID").Int32)
+            Assert.Equal("Müller|Taxi", Back.ParamByName("Name").String)
+            Assert.True(Back.ParamByName("Active").Boolean)
+            ' A missing name gives an empty item, not an exception.
+            Assert.Equal(String.Empty, Back.ParamByName("nope").String)
+        End Sub
+
+    End Class
+
+    Public Class SecurityTests
+
+        Private Shared Function PwdHash(ByVal Pwd As String) As String
+            Dim Hsh As New QuavitoHashCodes
+            Hsh.DataToHashUCString = Pwd
+            Assert.True(Hsh.ComputeSHA1())
+            Return Hsh.HashAsBase64
+        End Function
+
+        <Fact>
+        Public Sub PasswordHashIsStableAndDiffersPerInput()
+            Assert.Equal(PwdHash("Taxi#2010"), PwdHash("Taxi#2010"))
+            Assert.NotEqual(PwdHash("Taxi#2010"), PwdHash("Taxi#2011"))
+        End Sub
+
+    End Class
+
+End Namespace
