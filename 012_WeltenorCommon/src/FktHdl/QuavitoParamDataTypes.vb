@@ -60,6 +60,59 @@ Namespace FktHdl
     ' XX User Type - dont care ...
     UnKnown = &HFF
 
+    ' XX the names the callers use for the types above (013, 014, 015, 019) ...
+    Keine = UnKnown
+    Blob = ByteStream
+    Blob_InitData = ByteStream
+    TlvBin64 = ByteStream
+    QUAVITO_PRPMD_BLOBTLV = TlvStruct
+    KsObj = SerialObj
+    C_Long = Int32
+    [Integer] = Int32
+    Int = Int32
+    Integer32 = Int32
+    is4ByteInteger = Int32
+    Ganzzahl = Int32
+    TmxPInt32 = Int32
+    QUAVITO_PRPMD_LNG32 = Int32
+    TmxUInt32 = UInt32
+    Number = Int64
+    isDecimal = [Decimal]
+    C_Boolean = [Boolean]
+    isBoolean = [Boolean]
+    Bool01 = [Boolean]
+    TmxPBool = [Boolean]
+    TmxBoolean = [Boolean]
+    boolQuavitoParamDataType = [Boolean]
+    QUAVITO_PRPMD_BOOL1 = [Boolean]
+    DateTime = [Date]
+    DateTime02 = [Date]
+    isDateTime = [Date]
+    C_Date = [Date]
+    Date_ddMMyyyyTHHmmss = [Date]
+    datetimeQuavitoParamDataType = [Date]
+    QUAVITO_PRPMD_DATL64 = [Date]
+    Str = StrUnicode
+    Text = StrUnicode
+    AnyStr = StrUnicode
+    tString = StrUnicode
+    tPDTString = StrUnicode
+    isString = StrUnicode
+    isShortString = StrUnicode
+    String_Single = StrUnicode
+    UnicodeText = StrUnicode
+    TmxPStr = StrUnicode
+    TmxPStr01 = StrUnicode
+    C_VarCharVariable = StrUnicode
+    strgQuavitoParamDataType = StrUnicode
+    QUAVITO_PRPMD_NTS = StrUnicode
+    QUAVITO_PRPMD_CHR = StrUnicode
+    QUAVITO_PRPMD_ARR32 = StrUnicode
+    tStringASC = StrAscii
+    tStringUTF8 = StrUTF8
+    STRING_AS_UTF8 = StrUTF8
+    StringUTF7 = StrUTF7
+
   End Enum
 
 #End Region

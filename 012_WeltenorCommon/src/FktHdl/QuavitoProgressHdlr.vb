@@ -641,6 +641,14 @@ Namespace FktHdl
       UniCodeString = 3
       Base64 = 4
       BLOB = 5
+      ' a data-base stream that the receiver unpacks record by record (DecodeProgressData)
+      DBSTRMUNPACKED = 6
+      ' the names the data-server connection (TmxDbSvrConn) reads
+      dtnNone = Binary
+      dtnTextA = AsciiStr
+      dtnTextU8 = UTF8String
+      dtnTextU16 = UniCodeString
+      dtnBlob = BLOB
     End Enum
 
 
