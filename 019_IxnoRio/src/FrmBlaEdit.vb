@@ -12,6 +12,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api
 ''' </summary>
 Public Class frmBlaEdit
     Inherits System.Windows.Forms.Form
+    Private _GtwAcc As QuavitoGateWayAccess
     Private _LastMousePos As Point
     Private _frmStartPos As Point
     Private _frmMoveStartPos As Point
@@ -470,9 +471,9 @@ Public Class frmBlaEdit
         Dim Msg As String
         Dim Dlgres As DialogResult
         Dim Frm As frmBLAprev
-        Dim ErrLst As QuavitoDbAccResult            'Die Rotine liefert ein DB-Access-Result zurück, das auch im Fehlerfall
+        Dim ErrLst As TmxDbAccResult            'Die Rotine liefert ein DB-Access-Result zurück, das auch im Fehlerfall
         Dim ErrMsgAdd01 As String
-        Dim ErrLst02 As QuavitoDbAccResult
+        Dim ErrLst02 As TmxDbAccResult
         Dim ErrMsgAdd02 As String
         ' Without a gateway the click does nothing and shows no message.
         If _GtwAcc Is Nothing = False Then
@@ -504,8 +505,8 @@ Public Class frmBlaEdit
                     If .HasResult Then Prev = .Result
                 End With
                 Select Case True
-                    Case TypeOf Prev Is QuavitoDbAccResult
-                        ErrLst = DirectCast(Prev, QuavitoDbAccResult)
+                    Case TypeOf Prev Is TmxDbAccResult
+                        ErrLst = DirectCast(Prev, TmxDbAccResult)
                         ' Only return value 999 without an error opens the preview. Any other
                         ' return is shown as an error or database message.
                         If ErrLst.DbRetVal = 999 And Not ErrLst.IsError Then
@@ -525,8 +526,8 @@ Public Class frmBlaEdit
                                     ' result uses the previewed inputs.
                                     Ret = Me._GtwAcc.BLhnGenAbrDALLAVEL(BlaData, IDlist, 10)
                                     If Me._GtwAcc.HasResult Then
-                                        If (TypeOf Me._GtwAcc.Result Is QuavitoDbAccResult) Then
-                                            ErrLst02 = DirectCast(Me._GtwAcc.Result, QuavitoDbAccResult)
+                                        If (TypeOf Me._GtwAcc.Result Is TmxDbAccResult) Then
+                                            ErrLst02 = DirectCast(Me._GtwAcc.Result, TmxDbAccResult)
                                             If ErrLst02.IsError Then
                                                 ErrMsgAdd02 = "Fehlernummer: " & ErrLst02.DbRetVal.ToString & vbNewLine & vbNewLine & ErrLst02.DbMessage
                                                 QuavitoMsgBox.ShowHint(Me, ErrMsgAdd02, ErrLst02.ErrTitle, ucQuavitoMsg.SymbolMode.ErrorMessage)
@@ -540,8 +541,8 @@ Public Class frmBlaEdit
                                 Case DialogResult.Retry   'Weiter mit PDF-Creation
                                     Ret = Me._GtwAcc.BLhnGenAbrDALLAVEL(BlaData, IDlist, 11)   'Erstellung des PDFs aus der Vorschau heraus
                                     If Me._GtwAcc.HasResult Then
-                                        If (TypeOf Me._GtwAcc.Result Is QuavitoDbAccResult) Then
-                                            ErrLst02 = DirectCast(Me._GtwAcc.Result, QuavitoDbAccResult)
+                                        If (TypeOf Me._GtwAcc.Result Is TmxDbAccResult) Then
+                                            ErrLst02 = DirectCast(Me._GtwAcc.Result, TmxDbAccResult)
                                             If ErrLst02.IsError Then
                                                 ErrMsgAdd02 = "Fehlernummer: " & ErrLst02.DbRetVal.ToString & vbNewLine & vbNewLine & ErrLst02.DbMessage
                                                 QuavitoMsgBox.ShowHint(Me, ErrMsgAdd02, ErrLst02.ErrTitle, ucQuavitoMsg.SymbolMode.ErrorMessage)

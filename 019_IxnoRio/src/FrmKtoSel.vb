@@ -6,35 +6,35 @@ Public Class FrmKtoSel
     Private _FirstCall As Boolean = True
     Private _IsIntern As Boolean = False
 
-    Private _Result As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaKonto
-    Friend ReadOnly Property QuavitoKtoResult() As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaKonto
+    Private _Result As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.TmxQuavariaKonto
+    Friend ReadOnly Property QuavitoKtoResult() As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.TmxQuavariaKonto
         Get
             Return _Result
         End Get
     End Property
 
-    Private _KtoLst As New List(Of Kasse.QuavitoQuavariaKonto)
+    Private _KtoLst As New List(Of Kasse.TmxQuavariaKonto)
     Private _KtoNr As Integer = 0
 
-    Private _SortMode As Kasse.QuavitoQuavariaKontenCol.QuavitoQuavariaKtoSortModes
+    Private _SortMode As Kasse.TmxQuavariaKontenCol.TmxQuavariaKtoSortModes
     Private _SortAsc As Boolean = True
 
     Public Function QuavitoShowDialog(ByVal Owner As IWin32Window, _
-                                  ByVal KtoList As Kasse.QuavitoQuavariaKontenCol, _
+                                  ByVal KtoList As Kasse.TmxQuavariaKontenCol, _
                                   ByVal KtoNr As Integer) As System.Windows.Forms.DialogResult
         ' The list is rebuilt on every call, so accounts from an earlier showing of the dialog
         ' never carry over. A null KtoList leaves the dialog empty.
-        _KtoLst = New List(Of Kasse.QuavitoQuavariaKonto)
+        _KtoLst = New List(Of Kasse.TmxQuavariaKonto)
         _KtoNr = KtoNr
 
         If Not KtoList Is Nothing Then
-            Dim Cnt As Kasse.QuavitoQuavariaKonto
+            Dim Cnt As Kasse.TmxQuavariaKonto
             For Each Cnt In KtoList
                 _KtoLst.Add(Cnt)
             Next
             ' The incoming accounts are copied into a separate list, so sorting here does not
             ' reorder the caller's collection.
-            _KtoLst.Sort(New Kasse.QuavitoQuavariaKontenCol.SortAsc(Kasse.QuavitoQuavariaKontenCol.QuavitoQuavariaKtoSortModes.KtoNr))
+            _KtoLst.Sort(New Kasse.TmxQuavariaKontenCol.SortAsc(Kasse.TmxQuavariaKontenCol.TmxQuavariaKtoSortModes.KtoNr))
         End If
 
         Call InitList()
@@ -170,9 +170,9 @@ Public Class FrmKtoSel
             ' The sort works on _KtoLst itself, so the chosen order also stays in place for the
             ' next InitList call.
             If _SortAsc Then
-                Me._KtoLst.Sort(New Kasse.QuavitoQuavariaKontenCol.SortAsc(_SortMode))
+                Me._KtoLst.Sort(New Kasse.TmxQuavariaKontenCol.SortAsc(_SortMode))
             Else
-                Me._KtoLst.Sort(New Kasse.QuavitoQuavariaKontenCol.SortDesc(_SortMode))
+                Me._KtoLst.Sort(New Kasse.TmxQuavariaKontenCol.SortDesc(_SortMode))
             End If
 
             ' A positive number narrows the list. Zero or a negative number lists every account.
@@ -182,7 +182,7 @@ Public Class FrmKtoSel
                 Dim TxT As String = String.Empty
                 Dim Found As Boolean = False
 
-                For Each cnt As Kasse.QuavitoQuavariaKonto In Me._KtoLst
+                For Each cnt As Kasse.TmxQuavariaKonto In Me._KtoLst
                     Found = False
                     ' Only accounts with a positive ID that are not IsBook are ever listed, with
                     ' or without the prefix filter.
@@ -211,7 +211,7 @@ Public Class FrmKtoSel
                     End If
                 Next
             Else
-                For Each cnt As Kasse.QuavitoQuavariaKonto In Me._KtoLst
+                For Each cnt As Kasse.TmxQuavariaKonto In Me._KtoLst
                     If cnt.ID > 0 And Not cnt.IsBook Then
                         Row = Me.lvwSel.Rows.Add
                         With Row
@@ -240,7 +240,7 @@ Public Class FrmKtoSel
         ' name.
         Select Case e.Column.ColumnIDX
             Case 0
-                Me._SortMode = Kasse.QuavitoQuavariaKontenCol.QuavitoQuavariaKtoSortModes.KtoNr
+                Me._SortMode = Kasse.TmxQuavariaKontenCol.TmxQuavariaKtoSortModes.KtoNr
                 ' Clearing the other two columns leaves the sort mark on the clicked column only.
                 Me.lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.quavitoSrtNothing
                 Me.lvwSel.Headers(2).SortMode = QuavitoCcListSortMode.quavitoSrtNothing
@@ -254,7 +254,7 @@ Public Class FrmKtoSel
                     _SortAsc = True
                 End If
             Case 1
-                Me._SortMode = Kasse.QuavitoQuavariaKontenCol.QuavitoQuavariaKtoSortModes.Datev
+                Me._SortMode = Kasse.TmxQuavariaKontenCol.TmxQuavariaKtoSortModes.KtoDtv
                 Me.lvwSel.Headers(0).SortMode = QuavitoCcListSortMode.quavitoSrtNothing
                 Me.lvwSel.Headers(2).SortMode = QuavitoCcListSortMode.quavitoSrtNothing
                 If e.Column.SortMode = QuavitoCcListSortMode.quavitoSrtASC Then
@@ -265,7 +265,7 @@ Public Class FrmKtoSel
                     _SortAsc = True
                 End If
             Case 2
-                Me._SortMode = Kasse.QuavitoQuavariaKontenCol.QuavitoQuavariaKtoSortModes.KtoBez
+                Me._SortMode = Kasse.TmxQuavariaKontenCol.TmxQuavariaKtoSortModes.KtoBez
                 Me.lvwSel.Headers(0).SortMode = QuavitoCcListSortMode.quavitoSrtNothing
                 Me.lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.quavitoSrtNothing
                 If e.Column.SortMode = QuavitoCcListSortMode.quavitoSrtASC Then

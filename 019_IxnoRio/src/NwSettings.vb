@@ -29,7 +29,7 @@ Friend Class NwSettings
   Private _NewLoaderUpd As Boolean = False
   Private _LoaderVers As String = String.Empty
 
-  Private _params As New Weltenor.Common.FktHdl.QuavitoParameters
+  Private _params As New Weltenor.Common.FktHdl.TmxParameters
 
   Private _LastEx As Exception = Nothing
 
@@ -191,7 +191,7 @@ Friend Class NwSettings
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
-  Friend ReadOnly Property Parameter As Weltenor.Common.FktHdl.QuavitoParameters
+  Friend ReadOnly Property Parameter As Weltenor.Common.FktHdl.TmxParameters
     Get
       Return _params
     End Get
@@ -229,7 +229,7 @@ Friend Class NwSettings
       value = (String.Empty & value).Trim
       If (value.Length > 0) And (value.EndsWith(lStr) = False) Then value &= lStr
 
-      If _params Is Nothing Then _params = New Weltenor.Common.FktHdl.QuavitoParameters
+      If _params Is Nothing Then _params = New Weltenor.Common.FktHdl.TmxParameters
       If _params.ContainsKey(cDIRBASEOUT) = False Then _params.Add(New Weltenor.Common.FktHdl.QuavitoParamItem(cDIRBASEOUT,
                                                                                                           value,
                                                                                                           Weltenor.Common.FktHdl.QuavitoParamDataTypes.UnicodeText)) Else _params(cDIRBASEOUT).String = value
@@ -566,7 +566,7 @@ Friend Class NwSettings
   Private Sub CheckParams()
 
     Try
-      If _params Is Nothing Then _params = New Weltenor.Common.FktHdl.QuavitoParameters
+      If _params Is Nothing Then _params = New Weltenor.Common.FktHdl.TmxParameters
       If _params.ContainsKey(cAUTOUPDTE) = False Then _params.Add(New Weltenor.Common.FktHdl.QuavitoParamItem(cAUTOUPDTE,
                                                                                                         False,
                                                                                                         Weltenor.Common.FktHdl.QuavitoParamDataTypes.Boolean))

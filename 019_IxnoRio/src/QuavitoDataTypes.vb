@@ -137,7 +137,7 @@ End Class
 Friend Class QuavitoDataProgressEventArgs
     Inherits EventArgs
 
-    Private _Progress As Weltenor.Common.FktHdl.QuavitoProgressInfo
+    Private _Progress As Weltenor.Common.FktHdl.TmxProgressInfo
     Private _Abort As Boolean = False
     Private _ShowDataSpeed As Boolean = False
     Private _DataText As String = String.Empty
@@ -145,11 +145,11 @@ Friend Class QuavitoDataProgressEventArgs
     ''' <summary>
     ''' ShowDataSpeed stays False and DataText stays empty with this constructor.
     ''' </summary>
-    Friend Sub New(ByVal Prgr As Weltenor.Common.FktHdl.QuavitoProgressInfo)
+    Friend Sub New(ByVal Prgr As Weltenor.Common.FktHdl.TmxProgressInfo)
         _Progress = Prgr
     End Sub
 
-    Friend Sub New(ByVal Prgr As Weltenor.Common.FktHdl.QuavitoProgressInfo, _
+    Friend Sub New(ByVal Prgr As Weltenor.Common.FktHdl.TmxProgressInfo, _
                    ByVal ShowSpeed As Boolean, _
                    ByVal DText As String)
         _Progress = Prgr
@@ -158,7 +158,7 @@ Friend Class QuavitoDataProgressEventArgs
         _DataText = (String.Empty & DText).Trim
     End Sub
 
-    Friend ReadOnly Property Progress() As Weltenor.Common.FktHdl.QuavitoProgressInfo
+    Friend ReadOnly Property Progress() As Weltenor.Common.FktHdl.TmxProgressInfo
         Get
             Return _Progress
         End Get

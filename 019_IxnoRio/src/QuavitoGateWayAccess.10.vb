@@ -1,6 +1,6 @@
 Imports ObleZa.Common.Server.Data
 Partial Friend Class QuavitoGateWayAccess
-    Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+    Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
     Implements IDisposable
 
 

@@ -3,7 +3,7 @@ Imports Weltenor.Server.Clients
 
 Partial Friend Class QuavitoGateWayAccess
 
-  Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+  Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
   Implements IDisposable
 
 #Region "Public Functions"
@@ -30,7 +30,7 @@ Partial Friend Class QuavitoGateWayAccess
         Return False
       End If
 
-      Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+      Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
       With Params
         .Add("Month", New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add("fkTaxiID", New Weltenor.Common.FktHdl.QuavitoParamItem("fkTaxiID", fkTaxiID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
@@ -93,7 +93,7 @@ Partial Friend Class QuavitoGateWayAccess
         Return False
       End If
 
-      Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+      Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
       With Params
         .Add("Month", New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         ' TaxiIDs and PersIDs go out as semicolon lists such as "3;7;12", or "0" for all, as the
@@ -105,7 +105,7 @@ Partial Friend Class QuavitoGateWayAccess
       If Me.SendProgressRequest("QuavitoFClt/1.0/Shifts/Lists/ShiftData", Params, "Abfrage Liste Schichtdaten", ServerReturnObject) Then
         Select Case prtDataConn.ResultDataType.ToLower
           Case "QuavitoSelItmLstBIN".ToLower
-            Me.prtResult = Common.DataAcc.DataExchange.QuavitoSelectionItemCollection.Deserial(prtDataConn.ResultData)
+            Me.prtResult = Common.DataAcc.DataExchange.TmxSelectionItemCollection.Deserial(prtDataConn.ResultData)
 
           Case "QuavitoSelItmLstTLV".ToLower
             ' The TLV variant yields no result object here, so callers see True with prtResult
@@ -147,7 +147,7 @@ Partial Friend Class QuavitoGateWayAccess
         Return False
       End If
 
-      Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+      Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
       With Params
         .Add("ID", New Weltenor.Common.FktHdl.QuavitoParamItem("ID", ShiftID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add("WithTrips", New Weltenor.Common.FktHdl.QuavitoParamItem("WithTrips", WithTrips, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
@@ -164,7 +164,7 @@ Partial Friend Class QuavitoGateWayAccess
           Case "QuavitoDbAccResultQuavitoTLV".ToLower
             ' The payload is Base64 of UTF-8 text. Invalid Base64 throws a FormatException, which
             ' ends in the Catch block with False.
-            prtResult = New Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
+            prtResult = New Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
 
           Case "QuavitoMsg".ToLower
             ' Returning here skips the rest, but the Finally block still raises the closing event.
@@ -206,7 +206,7 @@ Partial Friend Class QuavitoGateWayAccess
         Return False
       End If
 
-      Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+      Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
       With Params
         .Add("ID", New Weltenor.Common.FktHdl.QuavitoParamItem("ID", ShiftID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add("WithTrips", New Weltenor.Common.FktHdl.QuavitoParamItem("WithTrips", WithTrips, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
@@ -222,7 +222,7 @@ Partial Friend Class QuavitoGateWayAccess
 
           Case "QuavitoDbAccResultQuavitoTLV".ToLower
             ' This is the same decoding as for a single shift: Base64 first, then UTF-8 text.
-            prtResult = New Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
+            prtResult = New Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
 
           Case "QuavitoMsg".ToLower
             Return Me.ShowQuavitoMsg(prtDataConn.ResultData)
@@ -260,7 +260,7 @@ Partial Friend Class QuavitoGateWayAccess
         Return False
       End If
 
-      Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+      Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
       With Params
         .Add("ID", New Weltenor.Common.FktHdl.QuavitoParamItem("ID", ShiftID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add("WithTrips", New Weltenor.Common.FktHdl.QuavitoParamItem("WithTrips", WithTrips, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
@@ -276,7 +276,7 @@ Partial Friend Class QuavitoGateWayAccess
 
           Case "QuavitoDbAccResultQuavitoTLV".ToLower
             ' This is the same decoding as for a single shift: Base64 first, then UTF-8 text.
-            prtResult = New Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
+            prtResult = New Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
 
           Case "QuavitoMsg".ToLower
             Return Me.ShowQuavitoMsg(prtDataConn.ResultData)
@@ -315,7 +315,7 @@ Partial Friend Class QuavitoGateWayAccess
         Return False
       End If
 
-      Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+      Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
       With Params
         .Add(New Common.FktHdl.QuavitoParamItem("ID", ShiftID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add(New Common.FktHdl.QuavitoParamItem("WithTrips", True, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
@@ -331,7 +331,7 @@ Partial Friend Class QuavitoGateWayAccess
           'als Base64 kodiert
 
           Case "QuavitoDbAccResultQuavitoTLV".ToLower
-            Dim aDbAccResult As New Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
+            Dim aDbAccResult As New Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
             ' Only a wrapped result whose inner type is exactly "TextUTF8" is taken. This
             ' comparison is case-sensitive, unlike the outer one. Any other inner type leaves
             ' prtResult unset while the function returns True.
@@ -427,7 +427,7 @@ Partial Friend Class QuavitoGateWayAccess
         End If
       Next
       Dim datResStr As New System.Text.StringBuilder
-      Dim datResObj As Weltenor.Common.FktHdl.QuavitoParameters = Nothing
+      Dim datResObj As Weltenor.Common.FktHdl.TmxParameters = Nothing
 
       Dim Ctr As Integer = 0
       Dim SError As Boolean = False
@@ -442,7 +442,7 @@ Partial Friend Class QuavitoGateWayAccess
         RaiseEvent_Action(Me, New QuavitoGatewayAccessActionEventArg("Datenexportabfrage " & Ctr.ToString & " von " & VchlkList.Count.ToString))
 
         ' command abfrage
-        Dim Params As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+        Dim Params As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
         With Params
 
           Select Case Modus
@@ -489,10 +489,10 @@ Partial Friend Class QuavitoGateWayAccess
 
             ' A parameter-set answer switches the final result from text to datResObj. Each
             ' further answer of this kind replaces it, so only the last one is kept.
-            Case Common.FktHdl.QuavitoParameters.QuavitoDexDataTypeS.ToLower
+            Case Common.FktHdl.TmxParameters.TmxDexDataTypeS.ToLower
               ' ergebnis aufnehmen,
               datResStr = Nothing
-              datResObj = New Common.FktHdl.QuavitoParameters()
+              datResObj = New Common.FktHdl.TmxParameters()
               If Not datResObj.FromString(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData))) Then
                 Throw New ApplicationException("Fehler bei der Datenkonvertierung")
               End If

@@ -9,7 +9,7 @@ Imports ObleZa.Common.Server.Data
 
 
 Partial Friend Class QuavitoGateWayAccess
-    Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+    Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
     Implements IDisposable
 
 
@@ -53,7 +53,7 @@ Partial Friend Class QuavitoGateWayAccess
                         ' The reply arrives as Base64 text. It is decoded to bytes and then
                         ' read as UTF-8 before the result object parses it. The return value
                         ' is not set from this result, so it stays True on this path.
-                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
                         '
                     Case "QuavitoMsg".ToLower
                         ' The server answered with a message instead of data. The return comes
@@ -116,11 +116,11 @@ Partial Friend Class QuavitoGateWayAccess
                 Select Case prtDataConn.ResultDataType.ToLower
                     '
                     Case "QuavitoDbAccResultQuavitoTLV".ToLower
-                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
                         ' The close counts as done only when the server's RetCode is 0. Any
                         ' other code returns False, while prtResult still holds the reply for
                         ' reading.
-                        ShiftClose = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult).RetCode = 0)
+                        ShiftClose = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult).RetCode = 0)
                         '
                     Case "QuavitoMsg".ToLower
                         ' A message reply skips the RetCode check. The return comes from
@@ -188,9 +188,9 @@ Partial Friend Class QuavitoGateWayAccess
                 Select Case prtDataConn.ResultDataType.ToLower
                     '
                     Case "QuavitoDbAccResultQuavitoTLV".ToLower
-                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
                         ' Locking or unlocking succeeds only when RetCode is 0.
-                        ShiftLock = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult).RetCode = 0)
+                        ShiftLock = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult).RetCode = 0)
                         '
                     Case "QuavitoMsg".ToLower
                         ShiftLock = ShowQuavitoMsg(prtDataConn.ResultData)
@@ -248,9 +248,9 @@ Partial Friend Class QuavitoGateWayAccess
                 Select Case prtDataConn.ResultDataType.ToLower
                     '
                     Case "QuavitoDbAccResultQuavitoTLV".ToLower
-                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
                         ' The driver change counts as done only when RetCode is 0.
-                        ShiftEditPerson = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult).RetCode = 0)
+                        ShiftEditPerson = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult).RetCode = 0)
                         '
                     Case "QuavitoMsg".ToLower
                         ShiftEditPerson = ShowQuavitoMsg(prtDataConn.ResultData)
@@ -307,9 +307,9 @@ Partial Friend Class QuavitoGateWayAccess
                 Select Case prtDataConn.ResultDataType.ToLower
                     '
                     Case "QuavitoDbAccResultQuavitoTLV".ToLower
-                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
                         ' The vehicle change counts as done only when RetCode is 0.
-                        ShiftEditVehicle = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult).RetCode = 0)
+                        ShiftEditVehicle = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult).RetCode = 0)
                         '
                     Case "QuavitoMsg".ToLower
                         ShiftEditVehicle = ShowQuavitoMsg(prtDataConn.ResultData)
@@ -372,9 +372,9 @@ Partial Friend Class QuavitoGateWayAccess
                 Select Case prtDataConn.ResultDataType.ToLower
                     '
                     Case "QuavitoDbAccResultQuavitoTLV".ToLower
-                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                        prtResult = New Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult(New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
                         ' The type change counts as done only when RetCode is 0.
-                        ShiftEditType = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoDbAccResult).RetCode = 0)
+                        ShiftEditType = (CType(prtResult, Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult).RetCode = 0)
                         '
                     Case "QuavitoMsg".ToLower
                         ShiftEditType = ShowQuavitoMsg(prtDataConn.ResultData)
@@ -445,7 +445,7 @@ Partial Friend Class QuavitoGateWayAccess
                     '
                     Case "QuavitoShftAccItmListBin".ToLower
                         ' Only the binary list format is read into a result object.
-                        prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountList.Deserial(prtDataConn.ResultData)
+                        prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountList.Deserial(prtDataConn.ResultData)
                         '
                     Case "QuavitoShftAccItmListTlv".ToLower, "QuavitoShftAccItmListQuavitoTlv".ToLower
                         '
@@ -513,7 +513,7 @@ Partial Friend Class QuavitoGateWayAccess
                         ' As in GetShiftsForAccounting, only the binary list format yields a
                         ' result. The TLV list formats leave prtResult as Nothing while the
                         ' function still returns True.
-                        prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountList.Deserial(prtDataConn.ResultData)
+                        prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountList.Deserial(prtDataConn.ResultData)
                         '
                     Case "QuavitoShftAccItmListTlv".ToLower, "QuavitoShftAccItmListQuavitoTlv".ToLower
                         '
@@ -584,7 +584,7 @@ Partial Friend Class QuavitoGateWayAccess
                         Dim DtaFile As String = prtDataConn.ResultData
                         ' The binary list is read from the returned data. The TLV list formats
                         ' are not read and leave prtResult as Nothing.
-                        prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountList.Deserial(DtaFile)
+                        prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountList.Deserial(DtaFile)
                     '
                     Case "QuavitoShftAccItmListTlv".ToLower, "QuavitoShftAccItmListQuavitoTlv".ToLower
                         '

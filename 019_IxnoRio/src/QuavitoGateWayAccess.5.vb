@@ -8,7 +8,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.BLA
 Imports Weltenor.Comm.DALLAVEL
 
 Partial Class QuavitoGateWayAccess
-  Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+  Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
   Implements System.IDisposable
 
 '*************************************************************************************
@@ -638,7 +638,7 @@ Partial Class QuavitoGateWayAccess
       ' result on _DallavelConn for the caller.
       If _DallavelConn.HasDbResult = True Then
 
-        Dim dbRes As QuavitoDbAccResult = _DallavelConn.LastDbResult
+        Dim dbRes As TmxDbAccResult = _DallavelConn.LastDbResult
         Select Case dbRes.DbRetVal
           Case 998
             'PDF erstellt

@@ -15,7 +15,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.TimMonitoring
 ''' build named parameters, send, then decode prtDataConn.ResultData by its ResultDataType into
 ''' prtResult. The Boolean return and prtResult must both be checked.
 ''' </summary>
-Friend Class QuavitoGateWayAccess
+Partial Friend Class QuavitoGateWayAccess
 	Inherits QuavitoGatewayAccessBaseClass
 	Implements IDisposable
 

@@ -9,7 +9,7 @@ Imports System.Text
 #End Region
 
 Partial Friend Class QuavitoGateWayAccess
-	Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+	Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
 
 
 #Region " Personal-Umsatz-Listen "
@@ -37,7 +37,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
                    ' The key is added through the Dictionary's own Add(key, value). Adding a
                    ' second "PersID" would throw ArgumentException, which the Catch turns into
@@ -151,7 +151,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
                    DirectCast(prtParams, System.Collections.Generic.Dictionary(Of String, Weltenor.Common.FktHdl.QuavitoParamItem)).Add("PersID", New Weltenor.Common.FktHdl.QuavitoParamItem("PersID", PersID, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
                End With
@@ -259,7 +259,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    ' Month goes as Int32, and the vehicle list is passed through unchanged as a
@@ -332,7 +332,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
@@ -410,7 +410,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
                End With
@@ -469,7 +469,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
                End With
@@ -536,7 +536,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
@@ -599,7 +599,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
@@ -680,7 +680,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
@@ -742,7 +742,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
@@ -818,7 +818,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                Me.ResetClass()
 
-               Dim prtParams As Weltenor.Common.FktHdl.QuavitoParameters = Me.GetNewParams
+               Dim prtParams As Weltenor.Common.FktHdl.TmxParameters = Me.GetNewParams
                With prtParams
 
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))

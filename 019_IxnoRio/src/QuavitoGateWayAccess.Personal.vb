@@ -6,7 +6,7 @@ Imports Weltenor.Common
 Imports Weltenor.Common.DataAcc.DataTransportClasses
 
 Partial Class QuavitoGateWayAccess
-    Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+    Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
 
     ''' <summary>
     ''' Fordert den Server, den Datensatz mit den ID <paramref name="PersID"/>
@@ -17,7 +17,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function GetPersData(PersID As Integer) As Boolean
         Const ProcNam As String = "GetPersData"
         Dim CmdName As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean
 
         Try
@@ -38,7 +38,7 @@ Partial Class QuavitoGateWayAccess
             ' leaves state from the previous call in place.
             MyBase.ResetClass()
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("ID", New Common.FktHdl.QuavitoParamItem("ID", PersID, Common.FktHdl.QuavitoParamDataTypes.Integer))
                 .Add("WithBaseData", New Common.FktHdl.QuavitoParamItem("WithBaseData", True, Common.FktHdl.QuavitoParamDataTypes.Boolean))
@@ -56,7 +56,7 @@ Partial Class QuavitoGateWayAccess
             If MyBase.prtDataConn.SendCommand(CmdName, Params) Then
                 Select Case MyBase.prtDataConn.ResultDataType.ToLower()
                     Case "QuavitoPersonBIN".ToLower()
-                        MyBase.prtResult = Personal.QuavitoPersonItem.Deserial(MyBase.prtDataConn.ResultData)
+                        MyBase.prtResult = Personal.TmxPersonItem.Deserial(MyBase.prtDataConn.ResultData)
                     Case "QuavitoPersonTLV".ToLower()
                         MyBase.prtResult = Nothing
                     Case "QuavitoMsg".ToLower()
@@ -104,7 +104,7 @@ Partial Class QuavitoGateWayAccess
         Dim CmdName As String
         Dim Progress As String
         Dim Tmp As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim bolHasErr As Boolean
         Dim bolRet As Boolean = True
 
@@ -118,7 +118,7 @@ Partial Class QuavitoGateWayAccess
 
             MyBase.ResetClass()
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("WriteData", New Common.FktHdl.QuavitoParamItem("WriteData",
                                                                  RS.ToDataLine(HasIDKey:=True,
@@ -179,7 +179,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function GetAddressList(PersID As Integer, ShowDeleted As Boolean) As Boolean
         Const ProcNam As String = "GetAddressList"
         Dim CmdName As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean
 
         Try
@@ -196,7 +196,7 @@ Partial Class QuavitoGateWayAccess
 
             MyBase.ResetClass()
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("ShowDeleted", New Common.FktHdl.QuavitoParamItem("ShowDeleted", ShowDeleted, Common.FktHdl.QuavitoParamDataTypes.Boolean))
             End With
@@ -204,7 +204,7 @@ Partial Class QuavitoGateWayAccess
             If MyBase.prtDataConn.SendCommand(CmdName, Params) Then
                 Select Case MyBase.prtDataConn.ResultDataType.ToLower()
                     Case "QuavitoSelItmLstBIN".ToLower()
-                        MyBase.prtResult = DataAcc.DataExchange.QuavitoSelectionItemCollection.Deserial(MyBase.prtDataConn.ResultData)
+                        MyBase.prtResult = DataAcc.DataExchange.TmxSelectionItemCollection.Deserial(MyBase.prtDataConn.ResultData)
                     Case "QuavitoSelItmLstTLV".ToLower()
                         MyBase.prtResult = Nothing
                     Case "QuavitoMsg".ToLower()
@@ -233,21 +233,21 @@ Partial Class QuavitoGateWayAccess
     ''' Callers cannot tell a failed load from an empty list, because both give a new empty
     ''' collection. After a TLV answer, the result is Nothing rather than an empty collection.
     ''' </summary>
-    Friend Function GetPersAddDataList(PersID As Integer) As Personal.QuavitoPersonAddData01Col
+    Friend Function GetPersAddDataList(PersID As Integer) As Personal.TmxPersonAddData01Col
         Const ProcNam As String = "GetPersAddDataList"
         Try
             ' With two arguments this call resolves to the Boolean overload below, not to this one
             ' or the ByRef variant.
             If Me.GetPersAddDataList(PersID, False) Then
-                Return DirectCast(MyBase.prtResult, Personal.QuavitoPersonAddData01Col)
+                Return DirectCast(MyBase.prtResult, Personal.TmxPersonAddData01Col)
             Else
-                Return New Personal.QuavitoPersonAddData01Col
+                Return New Personal.TmxPersonAddData01Col
             End If
 
         Catch ex As Exception
             ' A prtResult of another type makes DirectCast throw, and that ends here as an empty
             ' collection.
-            Return New Personal.QuavitoPersonAddData01Col
+            Return New Personal.TmxPersonAddData01Col
 
         End Try
     End Function
@@ -255,20 +255,20 @@ Partial Class QuavitoGateWayAccess
     ''' <summary>
     ''' IsOk lets the caller tell a failed load from a list that is really empty.
     ''' </summary>
-    Friend Function GetPersAddDataList(PersID As Integer, WithDel As Boolean, ByRef IsOk As Boolean) As Personal.QuavitoPersonAddData01Col
+    Friend Function GetPersAddDataList(PersID As Integer, WithDel As Boolean, ByRef IsOk As Boolean) As Personal.TmxPersonAddData01Col
         Const ProcNam As String = "GetPersAddDataList"
         Try
             If Me.GetPersAddDataList(PersID, WithDel) Then
                 IsOk = True
-                Return DirectCast(MyBase.prtResult, Personal.QuavitoPersonAddData01Col)
+                Return DirectCast(MyBase.prtResult, Personal.TmxPersonAddData01Col)
             Else
                 IsOk = False
-                Return New Personal.QuavitoPersonAddData01Col
+                Return New Personal.TmxPersonAddData01Col
             End If
 
         Catch ex As Exception
             IsOk = False
-            Return New Personal.QuavitoPersonAddData01Col
+            Return New Personal.TmxPersonAddData01Col
 
         End Try
     End Function
@@ -280,7 +280,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function GetPersAddDataList(PersID As Integer, ShowDeleted As Boolean) As Boolean
         Const ProcNam As String = "GetPersAddDataList"
         Dim CmdName As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean
 
         Try
@@ -298,7 +298,7 @@ Partial Class QuavitoGateWayAccess
 
             MyBase.ResetClass()
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("PersID", New Common.FktHdl.QuavitoParamItem("PersID", PersID, Common.FktHdl.QuavitoParamDataTypes.Integer))
                 .Add("ShowDeleted", New Common.FktHdl.QuavitoParamItem("ShowDeleted", ShowDeleted, Common.FktHdl.QuavitoParamDataTypes.Boolean))
@@ -309,7 +309,7 @@ Partial Class QuavitoGateWayAccess
                     Case "QuavitoPersonBIN".ToLower()
                         ' The answer arrives under the person result type name but is deserialized
                         ' as an extra-data collection.
-                        MyBase.prtResult = Personal.QuavitoPersonAddData01Col.Deserial(MyBase.prtDataConn.ResultData)
+                        MyBase.prtResult = Personal.TmxPersonAddData01Col.Deserial(MyBase.prtDataConn.ResultData)
                     Case "QuavitoPersonTLV".ToLower()
                         MyBase.prtResult = Nothing
                     Case "QuavitoMsg".ToLower()
@@ -338,10 +338,10 @@ Partial Class QuavitoGateWayAccess
     ''' <summary>
     ''' Writes the whole extra-data collection in one request.
     ''' </summary>
-    Friend Function SetPersAddDataList(AddDataList As Personal.QuavitoPersonAddData01Col) As Boolean
+    Friend Function SetPersAddDataList(AddDataList As Personal.TmxPersonAddData01Col) As Boolean
         Const ProcNam As String = "SetPersAddDataList"
         Dim CmdName As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean
 
         Try
@@ -359,7 +359,7 @@ Partial Class QuavitoGateWayAccess
 
             MyBase.ResetClass()
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("DataType", New Common.FktHdl.QuavitoParamItem("DataType", 0, Common.FktHdl.QuavitoParamDataTypes.Integer))
                 ' The collection goes as a Base64 clone string in a Blob_InitData parameter.
@@ -399,7 +399,7 @@ Partial Class QuavitoGateWayAccess
         Const ProcNam As String = "GetRfidList"
         Dim CmdName As String
         Dim Progress As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean = True
         Dim RS As ObleZa.Common.Server.Data.KsDataRowSet
 
@@ -416,7 +416,7 @@ Partial Class QuavitoGateWayAccess
                 blnRet = True
             End If
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("RFID", New Common.FktHdl.QuavitoParamItem("RFID", RfID, Common.FktHdl.QuavitoParamDataTypes.Blob_InitData))
                 .Add("PersIdx", New Common.FktHdl.QuavitoParamItem("PersIdx", PersIdx, Common.FktHdl.QuavitoParamDataTypes.Integer))
@@ -464,7 +464,7 @@ Partial Class QuavitoGateWayAccess
         Const ProcNam As String = "SaveRfidItem"
         Dim CmdName As String
         Dim Progress As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean = True
         Dim RS As ObleZa.Common.Server.Data.KsDataRowSet
 
@@ -480,7 +480,7 @@ Partial Class QuavitoGateWayAccess
                 blnRet = True
             End If
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("ID", New Common.FktHdl.QuavitoParamItem("ID", ID, Common.FktHdl.QuavitoParamDataTypes.Integer))
 
@@ -533,7 +533,7 @@ Partial Class QuavitoGateWayAccess
         Const ProcNam As String = "BLhnGetTmplList"
         Dim CmdName As String
         Dim Progress As String
-        Dim Params As Common.FktHdl.QuavitoParameters
+        Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean = True
         Dim RS As ObleZa.Common.Server.Data.KsDataRowSetExt1
 
@@ -548,7 +548,7 @@ Partial Class QuavitoGateWayAccess
                 blnRet = True
             End If
 
-            Params = MyBase.GetNewParams()
+            Params = Me.GetNewParams()
             With Params
                 .Add("RFID", New Common.FktHdl.QuavitoParamItem("fkPersID", fkPersID, Common.FktHdl.QuavitoParamDataTypes.Integer))
                 .Add("PersIdx", New Common.FktHdl.QuavitoParamItem("WithDel", False, Common.FktHdl.QuavitoParamDataTypes.Boolean))

@@ -5,7 +5,7 @@ Imports Weltenor.Server.Clients
 
 Partial Friend Class QuavitoGateWayAccess
 
-    Inherits Weltenor.Server.Clients.QuavitoGatewayAccessBaseClass
+    Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
     Implements IDisposable
 
 #Region "Ereignisse"
@@ -16,7 +16,7 @@ Partial Friend Class QuavitoGateWayAccess
 
 #Region "Konstriktoren"
 
-    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.QuavitoDallavel)
+    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.TmxDallavel)
         MyBase.New(DataConn)
 
         SetWorkComp()
@@ -27,7 +27,7 @@ Partial Friend Class QuavitoGateWayAccess
 
     End Sub
 
-    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal WrkYear As Integer, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.QuavitoDallavel)
+    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal WrkYear As Integer, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.TmxDallavel)
         MyBase.New(DataConn)
 
         SetWorkComp()
@@ -38,7 +38,7 @@ Partial Friend Class QuavitoGateWayAccess
 
     End Sub
 
-    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal MsgBoxAuto As Boolean, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.QuavitoDallavel)
+    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal MsgBoxAuto As Boolean, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.TmxDallavel)
         MyBase.New(DataConn)
 
         SetWorkComp()
@@ -48,7 +48,7 @@ Partial Friend Class QuavitoGateWayAccess
 
     End Sub
 
-    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal WrkYear As Integer, ByVal MsgBoxAuto As Boolean, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.QuavitoDallavel)
+    Friend Sub New(ByRef DataConn As QuavitoDbSvrConn, ByVal WrkYear As Integer, ByVal MsgBoxAuto As Boolean, ByVal DallavelConn As Weltenor.Comm.DALLAVEL.TmxDallavel)
         MyBase.New(DataConn)
 
         WorkYear = WrkYear
@@ -358,8 +358,8 @@ Partial Friend Class QuavitoGateWayAccess
     ''' </summary>
     Friend Sub ShowDallavelRes(ByVal Owner As System.Windows.Forms.IWin32Window, ByRef Result As Object)
 
-        Dim DallavelResObj As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDbAccResult
-        Dim DallavelErrObj As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelErrorObj
+        Dim DallavelResObj As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDbAccResult
+        Dim DallavelErrObj As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelErrorObj
         Dim sMsg As String
         Dim sTitle As String
         Dim SyMode As Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode
@@ -374,9 +374,9 @@ Partial Friend Class QuavitoGateWayAccess
 
                 Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(Owner, "Die Abfrage konnte nicht ausgeführt werden", sTitle, Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.Warning)
 
-            ElseIf TypeOf Result Is Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDbAccResult = True Then
+            ElseIf TypeOf Result Is Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDbAccResult = True Then
 
-                DallavelResObj = DirectCast(Result, Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDbAccResult)
+                DallavelResObj = DirectCast(Result, Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDbAccResult)
 
                 If DallavelResObj.IsError = True Then
 
@@ -414,9 +414,9 @@ Partial Friend Class QuavitoGateWayAccess
 
                 DallavelResObj = Nothing
 
-            ElseIf TypeOf Result Is Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelErrorObj = True Then
+            ElseIf TypeOf Result Is Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelErrorObj = True Then
 
-                DallavelErrObj = DirectCast(Result, Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelErrorObj)
+                DallavelErrObj = DirectCast(Result, Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelErrorObj)
                 sMsg = "Fehlernummer: " & DallavelErrObj.ErrCode.ToString & vbCrLf & vbCrLf & DallavelErrObj.ErrMessage
                 Weltenor.Common.Gui.QuavitoMsgBox.ShowError(Owner, DallavelErrObj.ErrTitle, sMsg, DallavelErrObj.ErrSource, Nothing, Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.ErrorStop)
                 DallavelErrObj = Nothing

@@ -156,13 +156,13 @@ Friend Class QuavitoRegHdlKasse
   ''' ones. Konto3, Konto5 and Konto6 are always 0. Konto0, 1, 2 and 4 map to the cash, full,
   ''' reduced and no-tax accounts.
   ''' </summary>
-  Friend Function SetzeParameter(Params As Weltenor.Common.FktHdl.QuavitoParameters) As Boolean
+  Friend Function SetzeParameter(Params As Weltenor.Common.FktHdl.TmxParameters) As Boolean
     Try
       'default
       SetzeParameter = True
 
       'null prüfen
-      If Params Is Nothing Then Params = New Weltenor.Common.FktHdl.QuavitoParameters
+      If Params Is Nothing Then Params = New Weltenor.Common.FktHdl.TmxParameters
 
       'Params setzen
       If Not Params.ContainsKey("ExpMode") Then

@@ -4,7 +4,7 @@ Imports Weltenor.Common.FktHdl
 Imports Weltenor.Common.Tools
 Imports Weltenor.Server.Clients
 
-Partial Class TmxGateWayAccess
+Partial Class QuavitoGateWayAccess
     Inherits TmxGatewayAccessBaseClass
     Implements IDisposable
 
@@ -442,12 +442,12 @@ Partial Class TmxGateWayAccess
             ResetClass()
             Dim Params As TmxParameters = GetNewParams()
             If prtDataConn.SendCommand("GetRawDataShort", Params) Then
-                Dim DT As WelteNor.TControling.TmxKdCtrl.DataTransfObj.MainDataInfo = Nothing
+                Dim DT As WelteNor.TControling.QuavitoKdCtrl.DataTransfObj.MainDataInfo = Nothing
                 Select Case prtDataConn.ResultDataType.ToLower
                     Case "RawData1".ToLower
                         ' The payload goes through TmxSerialiser and must deserialize to
                         ' MainDataInfo. Otherwise the cast throws and the function returns False.
-                        prtResult = CType(Weltenor.Common.Tools.Misc.TmxSerialiser.DeserializeObj(prtDataConn.ResultData), WelteNor.TControling.TmxKdCtrl.DataTransfObj.MainDataInfo)
+                        prtResult = CType(Weltenor.Common.Tools.Misc.TmxSerialiser.DeserializeObj(prtDataConn.ResultData), WelteNor.TControling.QuavitoKdCtrl.DataTransfObj.MainDataInfo)
                     Case "TmxMsg".ToLower
                         Return ShowTmxMsg(prtDataConn.ResultData)
                 End Select

@@ -3,7 +3,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses
 Imports Weltenor.Common.FktHdl
 Imports Weltenor.Server.Clients
 
-Partial Class TmxGateWayAccess
+Partial Class QuavitoGateWayAccess
     Inherits TmxGatewayAccessBaseClass
     Implements IDisposable
 

@@ -8,7 +8,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.Misc
 Imports Weltenor.Server.Clients
 
 '--------------------------------------------------------------------------------
-Partial Friend Class TmxGateWayAccess
+Partial Friend Class QuavitoGateWayAccess
     Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
     Implements IDisposable
     '_________________________________________________________________________

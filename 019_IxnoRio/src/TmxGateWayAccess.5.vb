@@ -12,7 +12,7 @@ Imports TmxGlobalDTC                                           ' Globale Datenty
 Imports ObleZa.Common.Server.Data                             ' Neue Datenklassen ab 2013-04
 #End Region
 
-Friend Class TmxGateWayAccess
+Partial Friend Class QuavitoGateWayAccess
   Inherits TmxGatewayAccessBaseClass
   Implements IDisposable
 
@@ -202,7 +202,7 @@ Friend Class TmxGateWayAccess
           ' type has no Case Else and leaves prtResult as it was.
           Case "VehicleActivityDataListExt01Bin".ToLower
             ' Die Binserialisierung durchführen
-            prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxVehicleActivityDataList.Deserial(prtDataConn.ResultData)
+            prtResult = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoVehicleActivityDataList.Deserial(prtDataConn.ResultData)
           Case "VehicleActivityDataListExt01TmxTlv".ToLower
             prtResult = Nothing
           Case "TmxMsg".ToLower
@@ -397,11 +397,11 @@ Friend Class TmxGateWayAccess
       ' The owner control takes precedence over the owner form. With neither set, the hint is
       ' shown without an owner.
       If _OwnerControl IsNot Nothing Then
-        Weltenor.Common.Gui.TmxMsgBox.ShowHint(_OwnerControl, MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(_OwnerControl, MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
       ElseIf _OwnerForm IsNot Nothing Then
-        Weltenor.Common.Gui.TmxMsgBox.ShowHint(_OwnerForm, MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(_OwnerForm, MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
       Else
-        Weltenor.Common.Gui.TmxMsgBox.ShowHint(MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
       End If
 
       ' The server message decides what the calling request method returns.
@@ -416,30 +416,30 @@ Friend Class TmxGateWayAccess
       ' Standardmeldung basiswiese
       Dim Txt As String = String.Empty
       Dim Capt As String = String.Empty
-      Dim Symb As Gui.ucTmxMsg.SymbolMode
+      Dim Symb As Gui.ucQuavitoMsg.SymbolMode
 
       With MsgItm
         ' Symbol auswerten
         Select Case True
           ' Select Case True takes the first test that matches, so the order of these flag
           ' checks decides the symbol.
-          Case (.Style And MsgBoxStyle.Critical) = MsgBoxStyle.Critical : Symb = Gui.ucTmxMsg.SymbolMode.Critical
-          Case (.Style And MsgBoxStyle.Exclamation) = MsgBoxStyle.Exclamation : Symb = Gui.ucTmxMsg.SymbolMode.Attention
-          Case (.Style And MsgBoxStyle.Information) = MsgBoxStyle.Information : Symb = Gui.ucTmxMsg.SymbolMode.Information
-          Case (.Style And MsgBoxStyle.Question) = MsgBoxStyle.Question : Symb = Gui.ucTmxMsg.SymbolMode.Attention
+          Case (.Style And MsgBoxStyle.Critical) = MsgBoxStyle.Critical : Symb = Gui.ucQuavitoMsg.SymbolMode.Critical
+          Case (.Style And MsgBoxStyle.Exclamation) = MsgBoxStyle.Exclamation : Symb = Gui.ucQuavitoMsg.SymbolMode.Attention
+          Case (.Style And MsgBoxStyle.Information) = MsgBoxStyle.Information : Symb = Gui.ucQuavitoMsg.SymbolMode.Information
+          Case (.Style And MsgBoxStyle.Question) = MsgBoxStyle.Question : Symb = Gui.ucQuavitoMsg.SymbolMode.Attention
           ' A style with none of the four flags becomes -1, which is none of the named symbols.
-          Case Else : Symb = CType(-1, Gui.ucTmxMsg.SymbolMode)
+          Case Else : Symb = CType(-1, Gui.ucQuavitoMsg.SymbolMode)
         End Select
         Txt = .ToString(4)
         Capt = .Title
       End With
 
       If _OwnerControl IsNot Nothing Then
-        Weltenor.Common.Gui.TmxMsgBox.ShowHint(_OwnerControl, Txt, Capt, Symb)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(_OwnerControl, Txt, Capt, Symb)
       ElseIf _OwnerForm IsNot Nothing Then
-        Weltenor.Common.Gui.TmxMsgBox.ShowHint(_OwnerForm, Txt, Capt, Symb)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(_OwnerForm, Txt, Capt, Symb)
       Else
-        Weltenor.Common.Gui.TmxMsgBox.ShowHint(Txt, Capt, Symb)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(Txt, Capt, Symb)
       End If
 
       ' Showing the hint always counts as success for this overload.

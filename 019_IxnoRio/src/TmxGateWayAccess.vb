@@ -9,7 +9,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.Misc
 Imports Weltenor.Common.FktHdl
 Imports Weltenor.Common.TmxManagementHelper
 
-Partial Friend Class TmxGateWayAccess
+Partial Friend Class QuavitoGateWayAccess
     Inherits Weltenor.Server.Clients.TmxGatewayAccessBaseClass
     Implements IDisposable
     ''' <summary>
@@ -505,7 +505,7 @@ Partial Friend Class TmxGateWayAccess
             If Me.GetPersList("", True, True) Then
                 If Me.HasResult Then
                     _PersListSvr = CType(Me.Result, Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection)
-                    For Each si As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItem In _PersListSvr
+                    For Each si As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem In _PersListSvr
                         IDent = -1
                         strKZ = String.Empty
                         strName = String.Empty
@@ -628,7 +628,7 @@ Partial Friend Class TmxGateWayAccess
             If Me.GetFzgList(TmxFzgSortMode.SortByKonzNr, False) Then
                 If Me.HasResult Then
                     _FzgListSvr = CType(Me.Result, Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection)
-                    For Each si As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItem In _FzgListSvr
+                    For Each si As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem In _FzgListSvr
                         IDent = -1
                         strKZ = String.Empty
                         strName = String.Empty
@@ -711,15 +711,15 @@ Partial Friend Class TmxGateWayAccess
             Try
                 RefreshCommTypeList = True
                 '
-                MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.TmxGatewayAccessActionEventArg("Lade Kommunikationsarten..."))
+                MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg("Lade Kommunikationsarten..."))
                 MyBase.ResetClass()
                 '
                 Dim lPars As New Weltenor.Common.FktHdl.TmxParameters
                 With lPars
-                    .Add("SortType", New Weltenor.Common.FktHdl.TmxParamItem("SortType", _
-                        SortType, Weltenor.Common.FktHdl.TmxParamDataTypes.TmxUInt32))
-                    .Add("ShowDeleted", New Weltenor.Common.FktHdl.TmxParamItem("ShowDeleted", _
-                        ShowDeleted, Weltenor.Common.FktHdl.TmxParamDataTypes.TmxBoolean))
+                    .Add("SortType", New Weltenor.Common.FktHdl.QuavitoParamItem("SortType", _
+                        SortType, Weltenor.Common.FktHdl.QuavitoParamDataTypes.TmxUInt32))
+                    .Add("ShowDeleted", New Weltenor.Common.FktHdl.QuavitoParamItem("ShowDeleted", _
+                        ShowDeleted, Weltenor.Common.FktHdl.QuavitoParamDataTypes.TmxBoolean))
                 End With
                 If Me.prtDataConn.SendCommand("TmxCtrl/1.0/System/Listings/General/CommTypes", lPars) Then
                     ' The result type is matched case-insensitively. Only the binary form updates
@@ -741,7 +741,7 @@ Partial Friend Class TmxGateWayAccess
             End Try
         Finally
             ' Ends the action announced at the start on every path, including exceptions.
-            MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.TmxGatewayAccessActionEventArg(True))
+            MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg(True))
         End Try
     End Function
     ''' <summary>
@@ -754,7 +754,7 @@ Partial Friend Class TmxGateWayAccess
             Try
                 RefreshServerList = True
                 '
-                MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.TmxGatewayAccessActionEventArg("Lade Serverliste ..."))
+                MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg("Lade Serverliste ..."))
                 MyBase.ResetClass()
                 '
                 Dim lPars As New Weltenor.Common.FktHdl.TmxParameters
@@ -772,7 +772,7 @@ Partial Friend Class TmxGateWayAccess
                 Me.prtResult = Nothing
             End Try
         Finally
-            MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.TmxGatewayAccessActionEventArg(True))
+            MyBase.RaiseEvent_Action(Me, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg(True))
         End Try
     End Function
 #End Region

@@ -10,6 +10,7 @@ Imports Weltenor.Server
 Imports Weltenor.Common.DataAcc.DataTransportClasses
 
 Public Class UcUpdate
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Public Event CloseMe(ByVal sender As Object, ByVal e As EventArgs)
     Public Event CancelMe(ByVal sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoMainSelectEventArgs)
@@ -152,7 +153,7 @@ Public Class UcUpdate
 
     Private Sub AnalizeAndWriteUptInfos(ByVal Infos As String, ByVal DisplMode As DisplayMode)
         Dim SpltInfo As New System.IO.StringReader(Infos), TmpLin As String = Nothing
-        Dim SB As New Text.StringBuilder
+        Dim SB As New System.Text.StringBuilder
         Do
             TmpLin = SpltInfo.ReadLine
             If TmpLin IsNot Nothing Then

@@ -31,20 +31,20 @@ Partial Class frmBFht
         Me.Label7 = New System.Windows.Forms.Label
         Me.Label11 = New System.Windows.Forms.Label
         Me.lblFhtLen = New System.Windows.Forms.Label
-        Me.txtLen = New Weltenor.Common.Gui.ccTmxTextBoxDec
-        Me.txtTip = New Weltenor.Common.Gui.ccTmxTextBoxDec
-        Me.tmxCancel = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxOK = New Weltenor.Common.Gui.ccTmxButton
-        Me.cmbZhlg = New Weltenor.Common.Gui.ccTmxCombo
-        Me.txtPrice = New Weltenor.Common.Gui.ccTmxTextBoxDec
-        Me.txtBrf = New Weltenor.Common.Gui.ccTmxTextBox
-        Me.txtKst = New Weltenor.Common.Gui.ccTmxTextBox
-        Me.txtZiel = New Weltenor.Common.Gui.ccTmxTextBox
-        Me.txtStart = New Weltenor.Common.Gui.ccTmxTextBox
-        Me.txtBuch = New Weltenor.Common.Gui.ccTmxTextBox
+        Me.txtLen = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
+        Me.txtTip = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
+        Me.tmxCancel = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxOK = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.cmbZhlg = New Weltenor.Common.Gui.ccQuavitoCombo
+        Me.txtPrice = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
+        Me.txtBrf = New Weltenor.Common.Gui.ccQuavitoTextBox
+        Me.txtKst = New Weltenor.Common.Gui.ccQuavitoTextBox
+        Me.txtZiel = New Weltenor.Common.Gui.ccQuavitoTextBox
+        Me.txtStart = New Weltenor.Common.Gui.ccQuavitoTextBox
+        Me.txtBuch = New Weltenor.Common.Gui.ccQuavitoTextBox
         Me.tmxTitle = New Weltenor.Common.Gui.ccTitleLable
-        Me.tmxDel = New Weltenor.Common.Gui.ccTmxButton
-        Me.txtTourPrice = New Weltenor.Common.Gui.ccTmxTextBoxDec
+        Me.tmxDel = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.txtTourPrice = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
         Me.lblFp = New System.Windows.Forms.Label
         Me.SuspendLayout()
         '
@@ -190,12 +190,12 @@ Partial Class frmBFht
         Me.tmxCancel.TabIndex = 22
         Me.tmxCancel.Text = "Abbrechen"
         Me.tmxCancel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxCancel.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.CciMove_None
-        Me.tmxCancel.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.CciCancelBtn
-        Me.tmxCancel.TmxDrawFocusRect = True
-        Me.tmxCancel.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.CciClick
-        Me.tmxCancel.TmxIsMover = False
-        Me.tmxCancel.TmxWithShaddow = True
+        Me.tmxCancel.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.CciMove_None
+        Me.tmxCancel.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.CciCancelBtn
+        Me.tmxCancel.QuavitoDrawFocusRect = True
+        Me.tmxCancel.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.CciClick
+        Me.tmxCancel.QuavitoIsMover = False
+        Me.tmxCancel.QuavitoWithShaddow = True
         '
         'tmxOK
         '
@@ -209,12 +209,12 @@ Partial Class frmBFht
         Me.tmxOK.TabIndex = 21
         Me.tmxOK.Text = "Übernehmen"
         Me.tmxOK.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxOK.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.CciMove_None
-        Me.tmxOK.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.CciOkBtn
-        Me.tmxOK.TmxDrawFocusRect = True
-        Me.tmxOK.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.CciClick
-        Me.tmxOK.TmxIsMover = False
-        Me.tmxOK.TmxWithShaddow = True
+        Me.tmxOK.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.CciMove_None
+        Me.tmxOK.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.CciOkBtn
+        Me.tmxOK.QuavitoDrawFocusRect = True
+        Me.tmxOK.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.CciClick
+        Me.tmxOK.QuavitoIsMover = False
+        Me.tmxOK.QuavitoWithShaddow = True
         '
         'cmbZhlg
         '
@@ -335,12 +335,12 @@ Partial Class frmBFht
         Me.tmxDel.TabIndex = 23
         Me.tmxDel.Text = "Entfernen"
         Me.tmxDel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxDel.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.CciMove_None
-        Me.tmxDel.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.CciDeleteBtn
-        Me.tmxDel.TmxDrawFocusRect = True
-        Me.tmxDel.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.CciClick
-        Me.tmxDel.TmxIsMover = False
-        Me.tmxDel.TmxWithShaddow = True
+        Me.tmxDel.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.CciMove_None
+        Me.tmxDel.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.CciDeleteBtn
+        Me.tmxDel.QuavitoDrawFocusRect = True
+        Me.tmxDel.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.CciClick
+        Me.tmxDel.QuavitoIsMover = False
+        Me.tmxDel.QuavitoWithShaddow = True
         '
         'txtTourPrice
         '
@@ -412,26 +412,26 @@ Partial Class frmBFht
     End Sub
     Friend WithEvents tmxTitle As Weltenor.Common.Gui.ccTitleLable
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents txtBuch As Weltenor.Common.Gui.ccTmxTextBox
-    Friend WithEvents txtStart As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents txtBuch As Weltenor.Common.Gui.ccQuavitoTextBox
+    Friend WithEvents txtStart As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents txtZiel As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents txtZiel As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents txtKst As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents txtKst As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents txtBrf As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents txtBrf As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents Label5 As System.Windows.Forms.Label
     Friend WithEvents Label6 As System.Windows.Forms.Label
-    Friend WithEvents txtPrice As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents txtPrice As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents Label7 As System.Windows.Forms.Label
-    Friend WithEvents cmbZhlg As Weltenor.Common.Gui.ccTmxCombo
-    Friend WithEvents tmxOK As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxCancel As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents txtTip As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents cmbZhlg As Weltenor.Common.Gui.ccQuavitoCombo
+    Friend WithEvents tmxOK As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxCancel As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents txtTip As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents Label11 As System.Windows.Forms.Label
-    Friend WithEvents txtLen As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents txtLen As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents lblFhtLen As System.Windows.Forms.Label
-    Friend WithEvents tmxDel As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents txtTourPrice As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents tmxDel As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents txtTourPrice As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents lblFp As System.Windows.Forms.Label
 End Class

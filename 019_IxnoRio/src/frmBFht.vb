@@ -371,7 +371,7 @@ Public Class frmBFht
     ''' Maps the buttons' own event to the same dialog results as their Click handlers.
     ''' </summary>
     Private Sub tmxButton_TmxCtrlEvent(Sender As Object, _
-                                       e As TmxGuiCommonEventArgs) Handles tmxOK.TmxCtrlEvent, tmxCancel.TmxCtrlEvent, tmxDel.TmxCtrlEvent
+                                       e As TmxGuiCommonEventArgs) Handles tmxOK.QuavitoCtrlEvent, tmxCancel.QuavitoCtrlEvent, tmxDel.QuavitoCtrlEvent
 
         Select Case True
 

@@ -33,7 +33,7 @@ Partial Class frmBkAddInfo
         Me.lblPreis = New System.Windows.Forms.Label()
         Me.Label10 = New System.Windows.Forms.Label()
         Me.CcTitleLable1 = New Weltenor.Common.Gui.ccTitleLable()
-        Me.tmxBtnClose = New Weltenor.Common.Gui.ccTmxButton()
+        Me.tmxBtnClose = New Weltenor.Common.Gui.ccQuavitoButton()
         Me.SuspendLayout()
         '
         'Label1
@@ -164,12 +164,12 @@ Partial Class frmBkAddInfo
         Me.tmxBtnClose.TabIndex = 12
         Me.tmxBtnClose.Text = "Schliessen"
         Me.tmxBtnClose.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnClose.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.toNone
-        Me.tmxBtnClose.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.tOK
-        Me.tmxBtnClose.TmxDrawFocusRect = True
-        Me.tmxBtnClose.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.CommonUser
-        Me.tmxBtnClose.TmxIsMover = False
-        Me.tmxBtnClose.TmxWithShaddow = True
+        Me.tmxBtnClose.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.toNone
+        Me.tmxBtnClose.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.tOK
+        Me.tmxBtnClose.QuavitoDrawFocusRect = True
+        Me.tmxBtnClose.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.CommonUser
+        Me.tmxBtnClose.QuavitoIsMover = False
+        Me.tmxBtnClose.QuavitoWithShaddow = True
         '
         'frmBkAddInfo
         '
@@ -212,5 +212,5 @@ Partial Class frmBkAddInfo
     Friend WithEvents lblPreis As System.Windows.Forms.Label
     Friend WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents CcTitleLable1 As Weltenor.Common.Gui.ccTitleLable
-    Friend WithEvents tmxBtnClose As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents tmxBtnClose As Weltenor.Common.Gui.ccQuavitoButton
 End Class

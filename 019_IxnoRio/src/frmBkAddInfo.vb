@@ -2,9 +2,9 @@ Imports System.Windows.Forms
 Imports Weltenor.Common.Gui
 Imports Weltenor.Common.DataAcc
 Partial Friend Class frmBkAddInfo
-    Private _AddFhtData As DataTransportClasses.ShiftTripMovement.TmxBookItemAddDataRelatedTrip
+    Private _AddFhtData As DataTransportClasses.ShiftTripMovement.QuavitoBookItemAddDataRelatedTrip
     Friend Sub SetData(ByVal Data As String)
-        _AddFhtData = New DataTransportClasses.ShiftTripMovement.TmxBookItemAddDataRelatedTrip(Data)
+        _AddFhtData = New DataTransportClasses.ShiftTripMovement.QuavitoBookItemAddDataRelatedTrip(Data)
         With _AddFhtData
             ' A TripID below zero means no related trip, so all value labels stay empty.
             If .TripID > -1 Then
@@ -21,7 +21,7 @@ Partial Friend Class frmBkAddInfo
         ' focus.
         If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Escape Then Me.Close()
     End Sub
-    Private Sub tmxBtnClose_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnClose.TmxCtrlEvent
+    Private Sub tmxBtnClose_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnClose.QuavitoCtrlEvent
         Me.Close()
     End Sub
     Private Sub frmBkAddInfo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -5,6 +5,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
 
 Public Class frmChngDrv
+    Private _GtwAcc As QuavitoGateWayAccess
 
 
 #Region "Classinterne Membervariable"

@@ -8,6 +8,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.Misc
 ''' are answered by the QuavitoNav handlers below.
 ''' </summary>
 Public Class frmEmptKmSht
+    Private _gtwAcc As QuavitoGateWayAccess
     Private _DrawIntern As Boolean = False
     Private _DataList As ArrayList
     ''' <summary>
@@ -614,11 +615,11 @@ Public Class frmEmptKmSht
                 If shmvm.ShiftColl.Count > 0 Then
                     _ColShft = shmvm.ShiftColl
                     Me.FrmShift = New frmShiftInfo_02
-                    Me.FrmShift.QuavitoInitControl(_gtwAcc, Nothing)
+                    Me.FrmShift.TmxInitControl(_gtwAcc, Nothing)
                     Me.FrmShift.FillData(CType(_ColShft(1), QuavitoShiftItem))
                     ' The dialog opens on item 1, the earlier shift, so there is nothing to step
                     ' back to.
-                    Me.FrmShift.quavitoBtnPrev.Enabled = False
+                    Me.FrmShift.tmxBtnPrev.Enabled = False
                     Me.FrmShift.StartPosition = FormStartPosition.CenterParent
                     Me.FrmShift.ShowDialog(Me)
                     ' ShowDialog does not dispose the form when it closes. Resetting the field to
@@ -630,19 +631,19 @@ Public Class frmEmptKmSht
                 Dim smvm As QuavitoTripEmptyKmData = CType(e.Row.Tag, QuavitoTripEmptyKmData)
                 Dim shft As QuavitoShiftItem = GetShift(smvm.SID)
                 Me.FrmShift = New frmShiftInfo_02
-                Me.FrmShift.QuavitoInitControl(_gtwAcc, Nothing)
-                Me.FrmShift.QuavitoSelTripID = smvm.ID
+                Me.FrmShift.TmxInitControl(_gtwAcc, Nothing)
+                Me.FrmShift.TmxSelTripID = smvm.ID
                 Me.FrmShift.FillData(shft)
                 ' Prev and Next follow the selected row's position. With 5 rows, index 0 enables
                 ' only Next and index 4 enables only Prev. With a single row both stay off.
                 If Me.lvwSel.Rows.Count > 1 Then
-                    Me.FrmShift.quavitoBtnPrev.Enabled = False
-                    Me.FrmShift.quavitoBtnNext.Enabled = False
-                    If Me.lvwSel.SelectedIndex > 0 Then Me.FrmShift.quavitoBtnPrev.Enabled = True
-                    If Me.lvwSel.SelectedIndex < Me.lvwSel.Rows.Count - 1 Then Me.FrmShift.quavitoBtnNext.Enabled = True
+                    Me.FrmShift.tmxBtnPrev.Enabled = False
+                    Me.FrmShift.tmxBtnNext.Enabled = False
+                    If Me.lvwSel.SelectedIndex > 0 Then Me.FrmShift.tmxBtnPrev.Enabled = True
+                    If Me.lvwSel.SelectedIndex < Me.lvwSel.Rows.Count - 1 Then Me.FrmShift.tmxBtnNext.Enabled = True
                 Else
-                    Me.FrmShift.quavitoBtnPrev.Enabled = False
-                    Me.FrmShift.quavitoBtnNext.Enabled = False
+                    Me.FrmShift.tmxBtnPrev.Enabled = False
+                    Me.FrmShift.tmxBtnNext.Enabled = False
                 End If
                 Me.FrmShift.StartPosition = FormStartPosition.CenterParent
                 Me.FrmShift.ShowDialog(Me)
@@ -668,7 +669,7 @@ Public Class frmEmptKmSht
     ''' selection and loads that row's shift. The flags in e tell the dialog which buttons to enable
     ''' afterwards.
     ''' </summary>
-    Private Sub FrmShift_QuavitoNavNext(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.QuavitoNavNext
+    Private Sub FrmShift_QuavitoNavNext(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.TmxNavNext
         Try
             If _IsShiftKmCheck Then
                 Me.FrmShift.FillData(CType(_ColShft(2), QuavitoShiftItem))
@@ -683,7 +684,7 @@ Public Class frmEmptKmSht
                     Dim dty As QuavitoTripEmptyKmData = CType(Me.lvwSel.SelectedRow.Tag, QuavitoTripEmptyKmData)
                     ' The trip ID is set before FillData, in the same order as in the double-click
                     ' path.
-                    Me.FrmShift.QuavitoSelTripID = dty.ID
+                    Me.FrmShift.TmxSelTripID = dty.ID
                     Me.FrmShift.FillData(GetShift(dty.SID))
                     dty = Nothing
                 Else
@@ -700,7 +701,7 @@ Public Class frmEmptKmSht
         End Try
     End Sub
 
-    Private Sub FrmShift_QuavitoNavPrev(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.QuavitoNavPrev
+    Private Sub FrmShift_QuavitoNavPrev(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.TmxNavPrev
         Try
             If _IsShiftKmCheck Then
                 ' In shift mode, Prev always returns to item 1, the earlier shift.
@@ -714,7 +715,7 @@ Public Class frmEmptKmSht
                     ' the new row.
                     Me.lvwSel.SelectedIndex -= 1
                     Dim dty As QuavitoTripEmptyKmData = CType(Me.lvwSel.SelectedRow.Tag, QuavitoTripEmptyKmData)
-                    Me.FrmShift.QuavitoSelTripID = dty.ID
+                    Me.FrmShift.TmxSelTripID = dty.ID
                     Me.FrmShift.FillData(GetShift(dty.SID))
                     dty = Nothing
                 Else

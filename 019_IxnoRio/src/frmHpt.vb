@@ -71,7 +71,7 @@ Public Class frmHpt
 
     ' Lookup Lists
     Private _NatList As QuavitoSelectionItemCollection
-    Private _VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol
+    Private _VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol
     Private _CommList As QuavitoSelectionItemCollection
 
     ' used for Updater
@@ -216,7 +216,7 @@ Public Class frmHpt
                 Case 1 ' Case FahrerAbrechung
                     Dim ucFhrAbrechungen As New ucFhrAbr
                     AddCtrlToPanel2(ucFhrAbrechungen)
-                    ucFhrAbrechungen.QuavitoInitControl(_GtwAcc, _NwSets.prmAccountMask)
+                    ucFhrAbrechungen.TmxInitControl(_GtwAcc, _NwSets.prmAccountMask)
                     ucFhrAbrechungen.Focus()
 
                 Case 114 ' Case BordRohn -> Brutto-/ Lohn
@@ -246,7 +246,7 @@ Public Class frmHpt
                 Case 5 ' Case FahrzeugAuswertung
                     Dim ucFzgAuswUmsPrn As New ucFzgAuswUmsPrn
                     AddCtrlToPanel2(ucFzgAuswUmsPrn)
-                    ucFzgAuswUmsPrn.QuavitoInitControl(_GtwAcc)
+                    ucFzgAuswUmsPrn.TmxInitControl(_GtwAcc)
                     ucFzgAuswUmsPrn.Refresh()
                     ucFzgAuswUmsPrn.Focus()
 
@@ -298,7 +298,7 @@ Public Class frmHpt
                     Dim ucPrmSettings As New ucProgSets
                     ' The settings control receives this form's _NwSets before it is added to the
                     ' panel.
-                    ucPrmSettings.QuavitoNwSetts = _NwSets
+                    ucPrmSettings.TmxNwSetts = _NwSets
                     AddCtrlToPanel2(ucPrmSettings)
                     ucPrmSettings.Focus()
 
@@ -317,7 +317,7 @@ Public Class frmHpt
                 Case 108 ' Case Schichtinfosuche
                     Dim ucShiftSrch As New ucShiftInfoSel
                     AddCtrlToPanel2(ucShiftSrch)
-                    ucShiftSrch.QuavitoInitControl(_GtwAcc)
+                    ucShiftSrch.TmxInitControl(_GtwAcc)
                     ucShiftSrch.Refresh()
                     ucShiftSrch.Focus()
 
@@ -468,11 +468,11 @@ Public Class frmHpt
 
 
                 ' disconnect all the base events
-                If Not ContrlVar.GetType.GetInterface("Weltenor.Common.Gui.IQuavitoGuiBaseMember", True) Is Nothing Then
+                If Not ContrlVar.GetType.GetInterface("Weltenor.Common.Gui.ITmxGuiBaseMemberOld", True) Is Nothing Then
                     ' Mirrors the hookup in AddCtrlToPanel2. Both must test the same interface
                     ' name, so every CtrlHandling hookup is removed with its control.
                     Dim tCtr As IQuavitoGuiBaseMemberOld = DirectCast(ContrlVar, IQuavitoGuiBaseMemberOld)
-                    RemoveHandler tCtr.QuavitoCtrlEvent, AddressOf Me.CtrlHandling
+                    RemoveHandler tCtr.TmxCtrlEvent, AddressOf Me.CtrlHandling
                 End If
             Next
 
@@ -503,11 +503,11 @@ Public Class frmHpt
 
             ' if coming from IQuavitoGuiBaseMember then Connect the Events
             ' needs to check for interface otherwise ENC will capture it
-            If Not Ctrl.GetType.GetInterface("Weltenor.Common.Gui.IQuavitoGuiBaseMember", True) Is Nothing Then
+            If Not Ctrl.GetType.GetInterface("Weltenor.Common.Gui.ITmxGuiBaseMemberOld", True) Is Nothing Then
                 ' The interface is looked up by full name, ignoring case. Controls without it get
                 ' no CtrlHandling hookup.
                 Dim tCtr As IQuavitoGuiBaseMemberOld = DirectCast(Ctrl, IQuavitoGuiBaseMemberOld)
-                AddHandler tCtr.QuavitoCtrlEvent, AddressOf Me.CtrlHandling
+                AddHandler tCtr.TmxCtrlEvent, AddressOf Me.CtrlHandling
             End If
 
             ' handles amm loading if applicaple
@@ -608,7 +608,7 @@ Public Class frmHpt
 
 #Region "Progress Handling"
 
-    Private Sub _GtwAcc_QuavitoGtwAccAction(ByVal Sender As Object, ByVal e As QuavitoGatewayAccessActionEventArg) Handles _GtwAcc.QuavitoGtwAccAction
+    Private Sub _GtwAcc_QuavitoGtwAccAction(ByVal Sender As Object, ByVal e As QuavitoGatewayAccessActionEventArg) Handles _GtwAcc.TmxGtwAccAction
 
         tsslCrntAction.Text = e.Action
         If _GtwAcc.ConnectionEstablished Then
@@ -635,7 +635,7 @@ Public Class frmHpt
     ''' checks below find it Nothing and set both lights to NoAction, which is why they test for
     ''' Nothing.
     ''' </summary>
-    Private Sub _GtwAcc_QuavitoGtwDisConOnErr(ByVal Sender As Object, ByVal e As EventArgs) Handles _GtwAcc.QuavitoGtwDisConOnErr
+    Private Sub _GtwAcc_QuavitoGtwDisConOnErr(ByVal Sender As Object, ByVal e As EventArgs) Handles _GtwAcc.TmxGtwDisConOnErr
         ' LogOut before anything else
         LogOutUser()
 

@@ -8,6 +8,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.Personal
 Imports Weltenor.Common.Gui
 
 Public Class frmKommEdit
+    Private _GtwAcc As QuavitoGateWayAccess
     Private _Komm As QuavitoCommItem
 
     Friend Function QuavitoInitCtrl(ByVal GtwAcc As QuavitoGateWayAccess, _

@@ -92,8 +92,8 @@ Public Class frmPFht
     Friend Function QuavitoGetData() As String
 
         Try
-            Dim tmpres As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
-            tmpres = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+            Dim tmpres As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
+            tmpres = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
             'Das Tripstets wir mit den angezeigten Daten überschrieben und wieder zurückgegeben:
             tmpres.BuchText = Me.txtBuch.Text
             tmpres.BRFNr = Me.txtBrf.Text
@@ -215,7 +215,7 @@ Public Class frmPFht
                 If Not String.IsNullOrEmpty(tmp) Then
                     If tmp.ToLower.StartsWith("BkDtaSpecial_v01:".ToLower) Then
                         'Die Daten auswerten...
-                        Dim tmpTrip As New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                        Dim tmpTrip As New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                         Dim bRes = tmpTrip.FromDataLine(tmp)
                         'Den Trip in die Controls übertragen...
                         If bRes Then

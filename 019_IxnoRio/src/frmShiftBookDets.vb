@@ -99,7 +99,7 @@ Public Class frmShiftBookDets
     ''' Fills the list with the shift's extra bookings and totals them. If Data is Nothing or empty,
     ''' only the columns are shown.
     ''' </summary>
-    Friend Sub QuavitoInitControl(ByVal Data As DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol)
+    Friend Sub QuavitoInitControl(ByVal Data As DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol)
         InitList()
 
 

@@ -6,7 +6,8 @@ Imports Weltenor.Common.DataAcc
 ''' on only once.
 ''' </summary>
 Friend Class frmShiftInfo_01
-    Dim _ShiftCol As DataTransportClasses.ShiftTripMovement.QuavitoShiftCol
+    Private _GtwAcc As QuavitoGateWayAccess
+    Dim _ShiftCol As DataTransportClasses.ShiftTripMovement.TmxShiftCol
     Dim _CallControl As Control
 
     Friend WriteOnly Property CallControl() As Control
@@ -14,8 +15,8 @@ Friend Class frmShiftInfo_01
             _CallControl = value
         End Set
     End Property
-    Friend WriteOnly Property QuavitoShiftsActive() As DataTransportClasses.ShiftTripMovement.QuavitoShiftCol
-        Set(ByVal value As DataTransportClasses.ShiftTripMovement.QuavitoShiftCol)
+    Friend WriteOnly Property QuavitoShiftsActive() As DataTransportClasses.ShiftTripMovement.TmxShiftCol
+        Set(ByVal value As DataTransportClasses.ShiftTripMovement.TmxShiftCol)
             _ShiftCol = value
         End Set
     End Property

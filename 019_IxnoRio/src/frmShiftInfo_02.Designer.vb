@@ -54,19 +54,19 @@ Partial Class frmShiftInfo_02
         Me.Label11 = New System.Windows.Forms.Label
         Me.lblSonst = New System.Windows.Forms.Label
         Me.Label15 = New System.Windows.Forms.Label
-        Me.tmxBtnDet = New Weltenor.Common.Gui.ccTmxButton
-        Me.lvwSel = New Weltenor.Common.Gui.ccTmxList
-        Me.tmxBtnNext = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnPrev = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnPrn = New Weltenor.Common.Gui.ccTmxButton
+        Me.tmxBtnDet = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.lvwSel = New Weltenor.Common.Gui.ccQuavitoList
+        Me.tmxBtnNext = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnPrev = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnPrn = New Weltenor.Common.Gui.ccQuavitoButton
         Me.Panel1 = New System.Windows.Forms.Panel
-        Me.btnTmxSetStates = New Weltenor.Common.Gui.ccTmxButton
-        Me.ChkTmWchsl = New Weltenor.Common.Gui.ccTmxCheck
-        Me.chkWrkst = New Weltenor.Common.Gui.ccTmxCheck
-        Me.btnBreakTime = New Weltenor.Common.Gui.ccTmxButton
+        Me.btnTmxSetStates = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.ChkTmWchsl = New Weltenor.Common.Gui.ccQuavitoCheck
+        Me.chkWrkst = New Weltenor.Common.Gui.ccQuavitoCheck
+        Me.btnBreakTime = New Weltenor.Common.Gui.ccQuavitoButton
         Me.lblBorrow = New System.Windows.Forms.Label
-        Me.btnChngeDrv = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnZhl = New Weltenor.Common.Gui.ccTmxButton
+        Me.btnChngeDrv = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnZhl = New Weltenor.Common.Gui.ccQuavitoButton
         Me.Panel1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -408,12 +408,12 @@ Partial Class frmShiftInfo_02
         Me.tmxBtnDet.TabIndex = 51
         Me.tmxBtnDet.Text = "Buchungsdetails"
         Me.tmxBtnDet.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnDet.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnDet.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Std
-        Me.tmxBtnDet.TmxDrawFocusRect = True
-        Me.tmxBtnDet.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.tmxBtnDet.TmxIsMover = False
-        Me.tmxBtnDet.TmxWithShaddow = True
+        Me.tmxBtnDet.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnDet.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Std
+        Me.tmxBtnDet.QuavitoDrawFocusRect = True
+        Me.tmxBtnDet.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.tmxBtnDet.QuavitoIsMover = False
+        Me.tmxBtnDet.QuavitoWithShaddow = True
         '
         'lvwSel
         '
@@ -458,12 +458,12 @@ Partial Class frmShiftInfo_02
         Me.tmxBtnNext.TabIndex = 54
         Me.tmxBtnNext.Text = "Nächste Schicht"
         Me.tmxBtnNext.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.tmxBtnNext.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.Right
-        Me.tmxBtnNext.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Navigate
-        Me.tmxBtnNext.TmxDrawFocusRect = True
-        Me.tmxBtnNext.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.tmxBtnNext.TmxIsMover = False
-        Me.tmxBtnNext.TmxWithShaddow = True
+        Me.tmxBtnNext.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.Right
+        Me.tmxBtnNext.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Navigate
+        Me.tmxBtnNext.QuavitoDrawFocusRect = True
+        Me.tmxBtnNext.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.tmxBtnNext.QuavitoIsMover = False
+        Me.tmxBtnNext.QuavitoWithShaddow = True
         '
         'tmxBtnPrev
         '
@@ -478,12 +478,12 @@ Partial Class frmShiftInfo_02
         Me.tmxBtnPrev.TabIndex = 53
         Me.tmxBtnPrev.Text = "Vorherige Schicht"
         Me.tmxBtnPrev.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.tmxBtnPrev.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.Left
-        Me.tmxBtnPrev.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Navigate
-        Me.tmxBtnPrev.TmxDrawFocusRect = True
-        Me.tmxBtnPrev.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.tmxBtnPrev.TmxIsMover = False
-        Me.tmxBtnPrev.TmxWithShaddow = True
+        Me.tmxBtnPrev.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.Left
+        Me.tmxBtnPrev.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Navigate
+        Me.tmxBtnPrev.QuavitoDrawFocusRect = True
+        Me.tmxBtnPrev.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.tmxBtnPrev.QuavitoIsMover = False
+        Me.tmxBtnPrev.QuavitoWithShaddow = True
         '
         'tmxBtnPrn
         '
@@ -497,12 +497,12 @@ Partial Class frmShiftInfo_02
         Me.tmxBtnPrn.TabIndex = 55
         Me.tmxBtnPrn.Text = "Schichtdaten drucken"
         Me.tmxBtnPrn.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnPrn.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnPrn.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Std
-        Me.tmxBtnPrn.TmxDrawFocusRect = True
-        Me.tmxBtnPrn.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.tmxBtnPrn.TmxIsMover = False
-        Me.tmxBtnPrn.TmxWithShaddow = True
+        Me.tmxBtnPrn.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnPrn.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Std
+        Me.tmxBtnPrn.QuavitoDrawFocusRect = True
+        Me.tmxBtnPrn.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.tmxBtnPrn.QuavitoIsMover = False
+        Me.tmxBtnPrn.QuavitoWithShaddow = True
         '
         'Panel1
         '
@@ -527,12 +527,12 @@ Partial Class frmShiftInfo_02
         Me.btnTmxSetStates.TabIndex = 60
         Me.btnTmxSetStates.Text = "Übernehmen"
         Me.btnTmxSetStates.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnTmxSetStates.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.btnTmxSetStates.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Std
-        Me.btnTmxSetStates.TmxDrawFocusRect = True
-        Me.btnTmxSetStates.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.btnTmxSetStates.TmxIsMover = False
-        Me.btnTmxSetStates.TmxWithShaddow = True
+        Me.btnTmxSetStates.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.btnTmxSetStates.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Std
+        Me.btnTmxSetStates.QuavitoDrawFocusRect = True
+        Me.btnTmxSetStates.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.btnTmxSetStates.QuavitoIsMover = False
+        Me.btnTmxSetStates.QuavitoWithShaddow = True
         '
         'ChkTmWchsl
         '
@@ -574,12 +574,12 @@ Partial Class frmShiftInfo_02
         Me.btnBreakTime.TabIndex = 57
         Me.btnBreakTime.Text = "Pausenzettel ausgeben"
         Me.btnBreakTime.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnBreakTime.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.btnBreakTime.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Std
-        Me.btnBreakTime.TmxDrawFocusRect = True
-        Me.btnBreakTime.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.btnBreakTime.TmxIsMover = False
-        Me.btnBreakTime.TmxWithShaddow = True
+        Me.btnBreakTime.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.btnBreakTime.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Std
+        Me.btnBreakTime.QuavitoDrawFocusRect = True
+        Me.btnBreakTime.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.btnBreakTime.QuavitoIsMover = False
+        Me.btnBreakTime.QuavitoWithShaddow = True
         '
         'lblBorrow
         '
@@ -606,12 +606,12 @@ Partial Class frmShiftInfo_02
         Me.btnChngeDrv.TabIndex = 59
         Me.btnChngeDrv.Text = "Fahrernr. ändern"
         Me.btnChngeDrv.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnChngeDrv.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.btnChngeDrv.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Special1
-        Me.btnChngeDrv.TmxDrawFocusRect = True
-        Me.btnChngeDrv.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.btnChngeDrv.TmxIsMover = False
-        Me.btnChngeDrv.TmxWithShaddow = True
+        Me.btnChngeDrv.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.btnChngeDrv.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Special1
+        Me.btnChngeDrv.QuavitoDrawFocusRect = True
+        Me.btnChngeDrv.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.btnChngeDrv.QuavitoIsMover = False
+        Me.btnChngeDrv.QuavitoWithShaddow = True
         '
         'tmxBtnZhl
         '
@@ -625,12 +625,12 @@ Partial Class frmShiftInfo_02
         Me.tmxBtnZhl.TabIndex = 60
         Me.tmxBtnZhl.Text = "Zählerstände"
         Me.tmxBtnZhl.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnZhl.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnZhl.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.Std
-        Me.tmxBtnZhl.TmxDrawFocusRect = True
-        Me.tmxBtnZhl.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Std_Click
-        Me.tmxBtnZhl.TmxIsMover = False
-        Me.tmxBtnZhl.TmxWithShaddow = True
+        Me.tmxBtnZhl.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnZhl.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Std
+        Me.tmxBtnZhl.QuavitoDrawFocusRect = True
+        Me.tmxBtnZhl.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Std_Click
+        Me.tmxBtnZhl.QuavitoIsMover = False
+        Me.tmxBtnZhl.QuavitoWithShaddow = True
         '
         'frmShiftInfo_02
         '
@@ -719,17 +719,17 @@ Partial Class frmShiftInfo_02
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents lblSonst As System.Windows.Forms.Label
     Friend WithEvents Label15 As System.Windows.Forms.Label
-    Friend WithEvents tmxBtnDet As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccTmxList
-    Friend WithEvents tmxBtnNext As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnPrev As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnPrn As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents tmxBtnDet As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccQuavitoList
+    Friend WithEvents tmxBtnNext As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnPrev As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnPrn As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents btnTmxSetStates As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents ChkTmWchsl As Weltenor.Common.Gui.ccTmxCheck
-    Friend WithEvents chkWrkst As Weltenor.Common.Gui.ccTmxCheck
-    Friend WithEvents btnBreakTime As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents btnTmxSetStates As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents ChkTmWchsl As Weltenor.Common.Gui.ccQuavitoCheck
+    Friend WithEvents chkWrkst As Weltenor.Common.Gui.ccQuavitoCheck
+    Friend WithEvents btnBreakTime As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents lblBorrow As System.Windows.Forms.Label
-    Friend WithEvents btnChngeDrv As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnZhl As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents btnChngeDrv As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnZhl As Weltenor.Common.Gui.ccQuavitoButton
 End Class

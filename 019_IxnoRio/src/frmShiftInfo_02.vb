@@ -12,6 +12,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
 Public Class frmShiftInfo_02
     Inherits System.Windows.Forms.Form
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region " Private Events"
     ''' <summary>
@@ -849,7 +850,7 @@ Public Class frmShiftInfo_02
     ''' Handlers fill the args. Without a returned shift the current one stays, but the button
     ''' states are still taken from the args.
     ''' </summary>
-    Private Sub tmxBtnNext_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles tmxBtnNext.TmxCtrlEvent
+    Private Sub tmxBtnNext_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles tmxBtnNext.QuavitoCtrlEvent
         Dim ArgNext As New ShiftNavEventArgs
 
         RaiseEvent TmxNavNext(Me, ArgNext)
@@ -864,7 +865,7 @@ Public Class frmShiftInfo_02
 
 
 
-    Private Sub tmxBtnPrev_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles tmxBtnPrev.TmxCtrlEvent
+    Private Sub tmxBtnPrev_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles tmxBtnPrev.QuavitoCtrlEvent
         Dim ArgPrev As New ShiftNavEventArgs
 
         RaiseEvent TmxNavPrev(Me, ArgPrev)
@@ -877,17 +878,17 @@ Public Class frmShiftInfo_02
 
     End Sub
 
-    Private Sub tmxBtnDet_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles tmxBtnDet.TmxCtrlEvent
+    Private Sub tmxBtnDet_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles tmxBtnDet.QuavitoCtrlEvent
         ' Booking details need the account right; without it nothing opens.
         If Not _GtwAcc.HandleRight("FtClt\1.0\Drv\Account") Then Exit Sub
 
         Dim FrmTmp As frmShiftBookDets
         FrmTmp = New frmShiftBookDets
-        FrmTmp.TmxInitControl(_ShiftData.BookItemCol)
+        FrmTmp.QuavitoInitControl(_ShiftData.BookItemCol)
         FrmTmp.ShowDialog(Me)
     End Sub
 
-    Private Sub tmxBtnPrn_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles tmxBtnPrn.TmxCtrlEvent
+    Private Sub tmxBtnPrn_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles tmxBtnPrn.QuavitoCtrlEvent
         Dim ReturnDialog As MsgBoxResult
 
         ' Printing the sheet closes the shift for good, so the user confirms first. The export
@@ -997,7 +998,7 @@ Public Class frmShiftInfo_02
     End Sub
 
 
-    Private Sub tmxBtnZhl_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles tmxBtnZhl.TmxCtrlEvent
+    Private Sub tmxBtnZhl_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles tmxBtnZhl.QuavitoCtrlEvent
         If Not (_ShiftData Is Nothing) Then
             Dim FrmTmp As frmShtZhlr
             FrmTmp = Nothing
@@ -1048,7 +1049,7 @@ Public Class frmShiftInfo_02
     End Sub
 
 
-    Private Sub btnTmxSetStates_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles btnTmxSetStates.TmxCtrlEvent
+    Private Sub btnTmxSetStates_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles btnTmxSetStates.QuavitoCtrlEvent
         _GtwAcc.OwnerControl = Me
         If Not _GtwAcc.HandleRight("FtClt\1.0\Shift\HdlSpec") Then Exit Sub
 
@@ -1061,14 +1062,14 @@ Public Class frmShiftInfo_02
 
     End Sub
 
-    Private Sub btnBreakTime_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles btnBreakTime.TmxCtrlEvent
+    Private Sub btnBreakTime_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles btnBreakTime.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Exprt\PDF\BrkPdf") Then Exit Sub
 
         GetBreakPDF()
     End Sub
 
 
-    Private Sub btnChngeDrv_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.TmxGuiCommonEventArgs) Handles btnChngeDrv.TmxCtrlEvent
+    Private Sub btnChngeDrv_TmxCtrlEvent(ByVal Sender As Object, ByVal e As Gui.QuavitoGuiCommonEventArgs) Handles btnChngeDrv.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Shift\ChgeDrv") Then Exit Sub
 
 
@@ -1082,7 +1083,7 @@ Public Class frmShiftInfo_02
             .WindowState = FormWindowState.Normal
             .StartPosition = FormStartPosition.CenterParent
             .ShowInTaskbar = False
-            .TmxInitControl(_GtwAcc, _ShiftData)
+            .QuavitoInitControl(_GtwAcc, _ShiftData)
             RstDiaBtn = .ShowDialog(Me)
             .Dispose()
         End With

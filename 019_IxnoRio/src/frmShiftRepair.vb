@@ -10,6 +10,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 Imports ObleZa.Common.Server.Data
 
 Public Class frmShiftRepair
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Private _FirstCall As Boolean = True
     Private _DrawIntern As Boolean = False               'REMARK: Flag-Zustand, ob after_internal Drawing gerade läuft

@@ -61,7 +61,7 @@ Partial Class frmShtZhlr
         Me.Label19 = New System.Windows.Forms.Label()
         Me.Label20 = New System.Windows.Forms.Label()
         Me.Label21 = New System.Windows.Forms.Label()
-        Me.tmxBtnZhl = New Weltenor.Common.Gui.ccTmxButton()
+        Me.tmxBtnZhl = New Weltenor.Common.Gui.ccQuavitoButton()
         Me.lblUmsG = New System.Windows.Forms.Label()
         Me.SuspendLayout()
         '
@@ -536,12 +536,12 @@ Partial Class frmShtZhlr
         Me.tmxBtnZhl.TabIndex = 77
         Me.tmxBtnZhl.Text = "Schließen"
         Me.tmxBtnZhl.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnZhl.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.[None]
-        Me.tmxBtnZhl.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.StdButton
-        Me.tmxBtnZhl.TmxDrawFocusRect = True
-        Me.tmxBtnZhl.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Click
-        Me.tmxBtnZhl.TmxIsMover = False
-        Me.tmxBtnZhl.TmxWithShaddow = True
+        Me.tmxBtnZhl.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.[None]
+        Me.tmxBtnZhl.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.StdButton
+        Me.tmxBtnZhl.QuavitoDrawFocusRect = True
+        Me.tmxBtnZhl.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Click
+        Me.tmxBtnZhl.QuavitoIsMover = False
+        Me.tmxBtnZhl.QuavitoWithShaddow = True
         '
         'lblUmsG
         '
@@ -646,6 +646,6 @@ Partial Class frmShtZhlr
     Friend WithEvents Label19 As System.Windows.Forms.Label
     Friend WithEvents Label20 As System.Windows.Forms.Label
     Friend WithEvents Label21 As System.Windows.Forms.Label
-    Friend WithEvents tmxBtnZhl As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents tmxBtnZhl As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents lblUmsG As System.Windows.Forms.Label
 End Class

@@ -73,7 +73,7 @@ Public Class frmShtZhlr
         Me.Close()
     End Sub
 
-    Private Sub tmxBtnZhl_TmxCtrlEvent(ByVal Sender As System.Object, ByVal e As Weltenor.Common.Gui.TmxGuiCommonEventArgs) Handles tmxBtnZhl.TmxCtrlEvent
+    Private Sub tmxBtnZhl_TmxCtrlEvent(ByVal Sender As System.Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgs) Handles tmxBtnZhl.QuavitoCtrlEvent
         Me.Close()
     End Sub
 End Class

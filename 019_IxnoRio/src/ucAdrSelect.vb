@@ -4,8 +4,9 @@ Imports Weltenor.Common.DataAcc.DataExchange
 ''' The list stays empty until QuavitoInitControl is called with a person.
 ''' </summary>
 Friend Class ucAdrSelect
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
-    Public Event QuavitoCtrlEvent(ByVal sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld) Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
+    Public Event QuavitoCtrlEvent(ByVal sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld) Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
     Friend Event QuavitoListSelection As QuavitoListSelectEventHandler
     Public Sub New()
         MyBase.New()
@@ -20,7 +21,7 @@ Friend Class ucAdrSelect
     ''' FillListView catches its own exceptions, so a failed address load still returns True. False
     ''' comes only from failures outside that call.
     ''' </summary>
-    Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal PersID As Int32, ByVal LoadData As Boolean) As Boolean Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoInitControl
+    Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal PersID As Int32, ByVal LoadData As Boolean) As Boolean
         Try
             QuavitoInitControl = True
             _GtwAcc = xGtwAcc
@@ -40,7 +41,7 @@ Friend Class ucAdrSelect
         End Get
     End Property
 
-    Friend WriteOnly Property QuavitoGateWayAcc() As QuavitoGateWayAccess Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoGateWayAcc
+    Friend WriteOnly Property QuavitoGateWayAcc() As QuavitoGateWayAccess
         Set(ByVal Value As QuavitoGateWayAccess)
             _GtwAcc = Value
         End Set
@@ -60,13 +61,13 @@ Friend Class ucAdrSelect
             Select Case e.KeyCode
                 Case System.Windows.Forms.Keys.W
                     e.SuppressKeyPress = True
-                    RaiseEvent QuavitoCtrlEvent(Me, New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld(Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.QuavitoCtrlCmdCancel))
+                    RaiseEvent QuavitoCtrlEvent(Me, New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld(Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.QuavitoCtrlCmdCancel))
                 Case System.Windows.Forms.Keys.Z
                     e.SuppressKeyPress = True
-                    RaiseEvent QuavitoCtrlEvent(Me, New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld(Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.QuavitoCtrlCmdOk))
+                    RaiseEvent QuavitoCtrlEvent(Me, New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld(Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.QuavitoCtrlCmdOk))
                 Case System.Windows.Forms.Keys.B
                     e.SuppressKeyPress = True
-                    RaiseEvent QuavitoCtrlEvent(Me, New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld(Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.QuavitoCtrlCmdBack))
+                    RaiseEvent QuavitoCtrlEvent(Me, New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld(Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.QuavitoCtrlCmdBack))
                 Case Else
                     e.SuppressKeyPress = False
             End Select

@@ -6,6 +6,7 @@ Imports Weltenor.Common.Gui
 ''' Switches between creating gross wage statements (tab 1) and outputting them (tab 2).
 ''' </summary>
 Public Class ucBrtLhn
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "Initialisation"
 

@@ -6,6 +6,7 @@ Imports System.Windows.Forms
 Imports Weltenor.Common
 
 Public Class ucChldBL2erst
+    Private _GtwAcc As QuavitoGateWayAccess
     ''' <summary>
     ''' Guard flag, set while the code itself changes check states, so that the row-checked handler
     ''' and the selection loops do not react to those changes.
@@ -17,7 +18,7 @@ Public Class ucChldBL2erst
     ''' 12, shown with whatever WorkYear the gateway reports.
     ''' </summary>
     Private _CrntMonth As Integer = Now.AddMonths(-1).Month
-    Private _CrntItem As BLA.QuavitoBlaPersSelItem = Nothing
+    Private _CrntItem As BLA.TmxBlaPersSelItem = Nothing
     Private _NoFirstCall As Boolean = True
 
     Private _RegHdl As New QuavitoRegHdlAllg
@@ -260,7 +261,7 @@ Public Class ucChldBL2erst
 
             lvwDrvr.Rows.Clear()
             Nme = String.Empty
-            For Each elem As BLA.QuavitoBlaPersSelItem In DataCol
+            For Each elem As BLA.TmxBlaPersSelItem In DataCol
                 Rw = lvwDrvr.Rows.Add
 
                 With Rw
@@ -303,7 +304,7 @@ Public Class ucChldBL2erst
 
             lvwShft.Rows.Clear()
             Dbg = String.Empty
-            For Each elem As BLA.QuavitoBlaShiftItem In DataCol
+            For Each elem As BLA.TmxBlaShiftItem In DataCol
                 Rw = lvwShft.Rows.Add
 
                 With Rw
@@ -463,8 +464,8 @@ Public Class ucChldBL2erst
             ' _IsIntern is raised around every programmatic check change. While it is set, this
             ' handler does nothing, not even the button refresh, so whoever sets it must call
             ' CheckForPrevEnable afterwards.
-            If TypeOf (e.Row.Tag) Is BLA.QuavitoBlaShiftItem And Not _IsIntern Then
-                With DirectCast(e.Row.Tag, BLA.QuavitoBlaShiftItem)
+            If TypeOf (e.Row.Tag) Is BLA.TmxBlaShiftItem And Not _IsIntern Then
+                With DirectCast(e.Row.Tag, BLA.TmxBlaShiftItem)
                     ' Only a check being set is undone; unchecking an unusable shift passes
                     ' through without a message.
                     If .Unvollstdg And e.Row.ListItem(0).Checked Then
@@ -527,8 +528,8 @@ Public Class ucChldBL2erst
             Dim ShftLst As New List(Of Integer)
             For Each elem As QuavitoCcListRow In lvwShft.Rows
                 If elem.ListItem(0).Checked Then
-                    If TypeOf (elem.Tag) Is BLA.QuavitoBlaShiftItem Then
-                        ShftLst.Add(DirectCast(elem.Tag, BLA.QuavitoBlaShiftItem).ID)
+                    If TypeOf (elem.Tag) Is BLA.TmxBlaShiftItem Then
+                        ShftLst.Add(DirectCast(elem.Tag, BLA.TmxBlaShiftItem).ID)
                     End If
                 End If
             Next
@@ -566,8 +567,8 @@ Public Class ucChldBL2erst
                 End With
 
                 Select Case True
-                    Case TypeOf (Rslt) Is QuavitoDbAccResult
-                        With DirectCast(Rslt, QuavitoDbAccResult)
+                    Case TypeOf (Rslt) Is TmxDbAccResult
+                        With DirectCast(Rslt, TmxDbAccResult)
                             If .DbRetVal = 999 And Not .IsError Then
                                 Dim dlg As New frmBLAprev
                                 Dim CRes As DialogResult = Windows.Forms.DialogResult.None
@@ -588,8 +589,8 @@ Public Class ucChldBL2erst
                                     Case Windows.Forms.DialogResult.OK
                                         WithEr = _GtwAcc.BLhnGenAbrDALLAVEL(Data, ShftLst, 10)
                                         If _GtwAcc.HasResult Then
-                                            If TypeOf (_GtwAcc.Result) Is QuavitoDbAccResult Then
-                                                With DirectCast(_GtwAcc.Result, QuavitoDbAccResult)
+                                            If TypeOf (_GtwAcc.Result) Is TmxDbAccResult Then
+                                                With DirectCast(_GtwAcc.Result, TmxDbAccResult)
                                                     If .IsError Then
                                                         Dim Msg As String = "Fehlernummer: " & .DbRetVal.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10) & .DbMessage
                                                         QuavitoMsgBox.ShowHint(Me, Msg, .ErrTitle, ucQuavitoMsg.SymbolMode.eSymbErr)
@@ -606,8 +607,8 @@ Public Class ucChldBL2erst
                                     Case Windows.Forms.DialogResult.Retry
                                         WithEr = _GtwAcc.BLhnGenAbrDALLAVEL(Data, ShftLst, 11)
                                         If _GtwAcc.HasResult Then
-                                            If TypeOf (_GtwAcc.Result) Is QuavitoDbAccResult Then
-                                                With DirectCast(_GtwAcc.Result, QuavitoDbAccResult)
+                                            If TypeOf (_GtwAcc.Result) Is TmxDbAccResult Then
+                                                With DirectCast(_GtwAcc.Result, TmxDbAccResult)
                                                     If .IsError Then
                                                         Dim Msg As String = "Fehlernummer: " & .DbRetVal.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10) & .DbMessage
                                                         QuavitoMsgBox.ShowHint(Me, Msg, .ErrTitle, ucQuavitoMsg.SymbolMode.eSymbErr)
@@ -679,8 +680,8 @@ Public Class ucChldBL2erst
             Select Case True
                 Case .Equals(tsmiAll)
                     For Each elem As QuavitoCcListRow In lvwShft.Rows
-                        If TypeOf (elem.Tag) Is BLA.QuavitoBlaShiftItem And Not _IsIntern Then
-                            With DirectCast(elem.Tag, BLA.QuavitoBlaShiftItem)
+                        If TypeOf (elem.Tag) Is BLA.TmxBlaShiftItem And Not _IsIntern Then
+                            With DirectCast(elem.Tag, BLA.TmxBlaShiftItem)
                                 If .Unvollstdg Or Math.Abs(.Ende.Subtract(.Start).TotalSeconds) > 86399 Then
                                     _IsIntern = True
                                     elem.ListItem(0).Checked = False
@@ -695,8 +696,8 @@ Public Class ucChldBL2erst
                     Next
                 Case .Equals(tsmiInv)
                     For Each elem As QuavitoCcListRow In lvwShft.Rows
-                        If TypeOf (elem.Tag) Is BLA.QuavitoBlaShiftItem And Not _IsIntern Then
-                            With DirectCast(elem.Tag, BLA.QuavitoBlaShiftItem)
+                        If TypeOf (elem.Tag) Is BLA.TmxBlaShiftItem And Not _IsIntern Then
+                            With DirectCast(elem.Tag, BLA.TmxBlaShiftItem)
                                 If .Unvollstdg Or Math.Abs(.Ende.Subtract(.Start).TotalSeconds) > 86399 Then
                                     _IsIntern = True
                                     elem.ListItem(0).Checked = False
@@ -728,17 +729,17 @@ Public Class ucChldBL2erst
     Private Sub HandleSelDrvrRow(ByVal Row As QuavitoCcListRow)
         Try
             If Not Row.Tag Is Nothing Then
-                If TypeOf (Row.Tag) Is BLA.QuavitoBlaPersSelItem Then
-                    With DirectCast(Row.Tag, BLA.QuavitoBlaPersSelItem)
+                If TypeOf (Row.Tag) Is BLA.TmxBlaPersSelItem Then
+                    With DirectCast(Row.Tag, BLA.TmxBlaPersSelItem)
                         lblPers.Text = .Vorname & " " & .Nachname
 
                         Dim NewItem As Boolean = False
                         If _CrntItem Is Nothing Then
-                            _CrntItem = DirectCast(Row.Tag, BLA.QuavitoBlaPersSelItem)
+                            _CrntItem = DirectCast(Row.Tag, BLA.TmxBlaPersSelItem)
                             NewItem = True
                         Else
-                            If Not _CrntItem.Equals(DirectCast(Row.Tag, BLA.QuavitoBlaPersSelItem)) Then
-                                _CrntItem = DirectCast(Row.Tag, BLA.QuavitoBlaPersSelItem)
+                            If Not _CrntItem.Equals(DirectCast(Row.Tag, BLA.TmxBlaPersSelItem)) Then
+                                _CrntItem = DirectCast(Row.Tag, BLA.TmxBlaPersSelItem)
                                 NewItem = True
                             End If
                         End If
@@ -755,12 +756,12 @@ Public Class ucChldBL2erst
                                             End If
                                             ' The period label is updated only after a successful
                                             ' shift query that returned a result.
-                                            SetCalcTimeSpan(DirectCast(Row.Tag, BLA.QuavitoBlaPersSelItem))
+                                            SetCalcTimeSpan(DirectCast(Row.Tag, BLA.TmxBlaPersSelItem))
                                         End If
                                     Else
                                         If .HasResult Then
-                                            If TypeOf (.Result) Is QuavitoDbAccResult Then
-                                                With DirectCast(.Result, QuavitoDbAccResult)
+                                            If TypeOf (.Result) Is TmxDbAccResult Then
+                                                With DirectCast(.Result, TmxDbAccResult)
                                                     If .IsError Then
                                                         Dim Hme As String = "Fehlernummer: " & .DbRetVal.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10) & .DbMessage
                                                         Dim Hti As String = .ErrTitle
@@ -847,7 +848,7 @@ Public Class ucChldBL2erst
     ''' end against the driver's Von and Bis, and the later start and the earlier end are shown. The
     ''' "/" in the format is the culture's date separator, so German settings show "01.03.".
     ''' </summary>
-    Public Sub SetCalcTimeSpan(ByVal X As BLA.QuavitoBlaPersSelItem)
+    Public Sub SetCalcTimeSpan(ByVal X As BLA.TmxBlaPersSelItem)
         Try
             Dim S As New Date(_GtwAcc.WorkYear, _CrntMonth, 1)
             Dim E As Date = S.AddMonths(1).AddSeconds(-1)

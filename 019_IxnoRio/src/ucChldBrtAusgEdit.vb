@@ -162,8 +162,8 @@ Public Class ucChldBrtAusgEdit
                         If .HasResult Then
                             If TypeOf .Result Is Microsoft.VisualBasic.Collection Then
                                 Me.FillList(CType(.Result, Microsoft.VisualBasic.Collection))
-                            ElseIf TypeOf .Result Is QuavitoDbAccResult Then
-                                Dim DbRes As QuavitoDbAccResult = DirectCast(.Result, QuavitoDbAccResult)
+                            ElseIf TypeOf .Result Is TmxDbAccResult Then
+                                Dim DbRes As TmxDbAccResult = DirectCast(.Result, TmxDbAccResult)
                                 If DbRes.IsError Then
                                     Dim Mesg As String = "Fehlernummer: " & DbRes.DbRetVal.ToString() & vbNewLine & vbNewLine & DbRes.DbMessage
                                     Dim Caption As String = DbRes.ErrTitle
@@ -312,8 +312,8 @@ Public Class ucChldBrtAusgEdit
                         End If
                     Else
                         If .HasResult Then
-                            If TypeOf .Result Is QuavitoDbAccResult Then
-                                Dim DbRes As QuavitoDbAccResult = DirectCast(.Result, QuavitoDbAccResult)
+                            If TypeOf .Result Is TmxDbAccResult Then
+                                Dim DbRes As TmxDbAccResult = DirectCast(.Result, TmxDbAccResult)
                                 ' A result with return value 998 shows no message at all. Any
                                 ' other value shows either the error text or the plain server
                                 ' message.
@@ -371,8 +371,8 @@ Public Class ucChldBrtAusgEdit
                         If .HasResult Then
                             If TypeOf .Result Is Microsoft.VisualBasic.Collection Then
                                 Me.FillList(CType(.Result, Microsoft.VisualBasic.Collection))
-                            ElseIf TypeOf .Result Is QuavitoDbAccResult Then
-                                Dim DbRes As QuavitoDbAccResult = DirectCast(.Result, QuavitoDbAccResult)
+                            ElseIf TypeOf .Result Is TmxDbAccResult Then
+                                Dim DbRes As TmxDbAccResult = DirectCast(.Result, TmxDbAccResult)
                                 If DbRes.IsError Then
                                     Mesg = "Fehlernummer: " & DbRes.DbRetVal.ToString() & vbNewLine & vbNewLine & DbRes.DbMessage
                                     Caption = DbRes.ErrTitle
@@ -446,8 +446,8 @@ Public Class ucChldBrtAusgEdit
                         If .HasResult Then
                             If TypeOf .Result Is Microsoft.VisualBasic.Collection Then
                                 Me.FillList(CType(.Result, Microsoft.VisualBasic.Collection))
-                            ElseIf TypeOf .Result Is QuavitoDbAccResult Then
-                                Dim DbRes As QuavitoDbAccResult = DirectCast(.Result, QuavitoDbAccResult)
+                            ElseIf TypeOf .Result Is TmxDbAccResult Then
+                                Dim DbRes As TmxDbAccResult = DirectCast(.Result, TmxDbAccResult)
                                 If DbRes.IsError Then
                                     Mesg = "Fehlernummer: " & DbRes.DbRetVal.ToString() & vbNewLine & vbNewLine & DbRes.DbMessage
                                     Caption = DbRes.ErrTitle
@@ -548,8 +548,8 @@ Public Class ucChldBrtAusgEdit
                             End If
                         Else
                             If .HasResult Then
-                                If TypeOf .Result Is QuavitoDbAccResult Then
-                                    Dim DbRes As QuavitoDbAccResult = DirectCast(.Result, QuavitoDbAccResult)
+                                If TypeOf .Result Is TmxDbAccResult Then
+                                    Dim DbRes As TmxDbAccResult = DirectCast(.Result, TmxDbAccResult)
                                     If (DbRes.DbRetVal <> 998) Then
                                         If DbRes.IsError Then
                                             Mesg = "Fehlernummer: " & DbRes.DbRetVal.ToString() & vbNewLine & vbNewLine & DbRes.DbMessage

@@ -24,10 +24,10 @@ Partial Class ucChldBrtLPrn
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
         Me.lblMonth = New System.Windows.Forms.Label
-        Me.btnMonAuf = New Weltenor.Common.Gui.ccTmxButton
-        Me.btnMonAb = New Weltenor.Common.Gui.ccTmxButton
-        Me.lvwSel = New Weltenor.Common.Gui.ccTmxList
-        Me.btnPrnt = New Weltenor.Common.Gui.ccTmxButton
+        Me.btnMonAuf = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.btnMonAb = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.lvwSel = New Weltenor.Common.Gui.ccQuavitoList
+        Me.btnPrnt = New Weltenor.Common.Gui.ccQuavitoButton
         Me.cmsList = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.tsmiAll = New System.Windows.Forms.ToolStripMenuItem
         Me.tsmiInv = New System.Windows.Forms.ToolStripMenuItem
@@ -61,12 +61,12 @@ Partial Class ucChldBrtLPrn
         Me.btnMonAuf.Size = New System.Drawing.Size(43, 32)
         Me.btnMonAuf.TabIndex = 5
         Me.btnMonAuf.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnMonAuf.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.RightArrow
-        Me.btnMonAuf.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.GraphicalButton
-        Me.btnMonAuf.TmxDrawFocusRect = True
-        Me.btnMonAuf.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.NoEvent
-        Me.btnMonAuf.TmxIsMover = False
-        Me.btnMonAuf.TmxWithShaddow = True
+        Me.btnMonAuf.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.RightArrow
+        Me.btnMonAuf.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.GraphicalButton
+        Me.btnMonAuf.QuavitoDrawFocusRect = True
+        Me.btnMonAuf.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.NoEvent
+        Me.btnMonAuf.QuavitoIsMover = False
+        Me.btnMonAuf.QuavitoWithShaddow = True
         '
         'btnMonAb
         '
@@ -79,12 +79,12 @@ Partial Class ucChldBrtLPrn
         Me.btnMonAb.Size = New System.Drawing.Size(43, 32)
         Me.btnMonAb.TabIndex = 4
         Me.btnMonAb.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnMonAb.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.LeftArrow
-        Me.btnMonAb.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.GraphicalButton
-        Me.btnMonAb.TmxDrawFocusRect = True
-        Me.btnMonAb.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.NoEvent
-        Me.btnMonAb.TmxIsMover = False
-        Me.btnMonAb.TmxWithShaddow = True
+        Me.btnMonAb.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.LeftArrow
+        Me.btnMonAb.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.GraphicalButton
+        Me.btnMonAb.QuavitoDrawFocusRect = True
+        Me.btnMonAb.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.NoEvent
+        Me.btnMonAb.QuavitoIsMover = False
+        Me.btnMonAb.QuavitoWithShaddow = True
         '
         'lvwSel
         '
@@ -125,12 +125,12 @@ Partial Class ucChldBrtLPrn
         Me.btnPrnt.TabIndex = 8
         Me.btnPrnt.Text = "Drucken"
         Me.btnPrnt.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnPrnt.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.NoArrow
-        Me.btnPrnt.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.StandardButton
-        Me.btnPrnt.TmxDrawFocusRect = True
-        Me.btnPrnt.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.NoEvent
-        Me.btnPrnt.TmxIsMover = False
-        Me.btnPrnt.TmxWithShaddow = True
+        Me.btnPrnt.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.NoArrow
+        Me.btnPrnt.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.StandardButton
+        Me.btnPrnt.QuavitoDrawFocusRect = True
+        Me.btnPrnt.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.NoEvent
+        Me.btnPrnt.QuavitoIsMover = False
+        Me.btnPrnt.QuavitoWithShaddow = True
         '
         'cmsList
         '
@@ -195,10 +195,10 @@ Partial Class ucChldBrtLPrn
 
     End Sub
     Friend WithEvents lblMonth As System.Windows.Forms.Label
-    Friend WithEvents btnMonAuf As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents btnMonAb As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccTmxList
-    Friend WithEvents btnPrnt As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents btnMonAuf As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents btnMonAb As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccQuavitoList
+    Friend WithEvents btnPrnt As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents cmsList As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents tsmiAll As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tsmiInv As System.Windows.Forms.ToolStripMenuItem

@@ -1,4 +1,5 @@
 Public Class ucChldBrtLPrn
+    Private _GtwAcc As QuavitoGateWayAccess
   
 #Region "Private Decl"
 
@@ -55,7 +56,7 @@ Public Class ucChldBrtLPrn
   ''' unchecked.
   ''' </summary>
   Private Sub btnMonHdl_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnMonAuf.Click, btnMonAb.Click
-    Dim Sndr As Weltenor.Common.Gui.ccTmxButton = CType(sender, Weltenor.Common.Gui.ccTmxButton)
+    Dim Sndr As Weltenor.Common.Gui.ccQuavitoButton = CType(sender, Weltenor.Common.Gui.ccQuavitoButton)
     Select Case True
       Case Sndr.Equals(btnMonAb)
         _CrntMonth -= 1
@@ -73,7 +74,7 @@ Public Class ucChldBrtLPrn
   End Sub
 
   Private Sub InitList()
-    Dim NeuHead As Weltenor.Common.Gui.TmxCcListColumn
+    Dim NeuHead As Weltenor.Common.Gui.QuavitoCcListColumn
 
     Try
       With Me.lvwSel
@@ -84,13 +85,13 @@ Public Class ucChldBrtLPrn
           .WithMouseHover = False
 
           'Header1
-          NeuHead = New Weltenor.Common.Gui.TmxCcListColumn
+          NeuHead = New Weltenor.Common.Gui.QuavitoCcListColumn
           With NeuHead
             ' Column 0 carries the check box that every menu handler sets through ListItem(0).
             .ColumnChecked = True
             .ColumnWidth = 300
             .ColumnName = "Name"
-            .ColumnDataType = Weltenor.Common.Gui.tmxCciListDataTypes.clStrng
+            .ColumnDataType = Weltenor.Common.Gui.quavitoCciListDataTypes.clStrng
             .HeaderAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .RowAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .HeaderFont = Me.Font
@@ -100,11 +101,11 @@ Public Class ucChldBrtLPrn
           .Headers.Add(NeuHead)
 
           'Header2
-          NeuHead = New Weltenor.Common.Gui.TmxCcListColumn
+          NeuHead = New Weltenor.Common.Gui.QuavitoCcListColumn
           With NeuHead
             .ColumnWidth = 130
             .ColumnName = "von"
-            .ColumnDataType = Weltenor.Common.Gui.tmxCciListDataTypes.clDate
+            .ColumnDataType = Weltenor.Common.Gui.quavitoCciListDataTypes.clDate
             .HeaderAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .RowAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .HeaderFont = Me.Font
@@ -114,11 +115,11 @@ Public Class ucChldBrtLPrn
           .Headers.Add(NeuHead)
 
           'Header3
-          NeuHead = New Weltenor.Common.Gui.TmxCcListColumn
+          NeuHead = New Weltenor.Common.Gui.QuavitoCcListColumn
           With NeuHead
             .ColumnWidth = 130
             .ColumnName = "bis"
-            .ColumnDataType = Weltenor.Common.Gui.tmxCciListDataTypes.clDate
+            .ColumnDataType = Weltenor.Common.Gui.quavitoCciListDataTypes.clDate
             .HeaderAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .RowAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .HeaderFont = Me.Font
@@ -128,13 +129,13 @@ Public Class ucChldBrtLPrn
           .Headers.Add(NeuHead)
 
           'Header4
-          NeuHead = New Weltenor.Common.Gui.TmxCcListColumn
+          NeuHead = New Weltenor.Common.Gui.QuavitoCcListColumn
           With NeuHead
             .ColumnWidth = 100
             ' The Akt menu handlers find this column by the name "state" and compare it with
             ' "aktuell", so the name and the status texts must stay in step.
             .ColumnName = "state"
-            .ColumnDataType = Weltenor.Common.Gui.tmxCciListDataTypes.clStrng
+            .ColumnDataType = Weltenor.Common.Gui.quavitoCciListDataTypes.clStrng
             .HeaderAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .RowAlignment = System.Drawing.ContentAlignment.MiddleLeft
             .HeaderFont = Me.Font
@@ -143,11 +144,11 @@ Public Class ucChldBrtLPrn
           .Headers.Add(NeuHead)
 
           'Header5
-          NeuHead = New Weltenor.Common.Gui.TmxCcListColumn
+          NeuHead = New Weltenor.Common.Gui.QuavitoCcListColumn
           With NeuHead
             .ColumnWidth = 80
             .ColumnName = "Vers"
-            .ColumnDataType = Weltenor.Common.Gui.tmxCciListDataTypes.clIntgr
+            .ColumnDataType = Weltenor.Common.Gui.quavitoCciListDataTypes.clIntgr
             .HeaderAlignment = System.Drawing.ContentAlignment.MiddleRight
             .RowAlignment = System.Drawing.ContentAlignment.MiddleRight
             .HeaderFont = Me.Font
@@ -157,11 +158,11 @@ Public Class ucChldBrtLPrn
           .Headers.Add(NeuHead)
 
           'Header6
-          NeuHead = New Weltenor.Common.Gui.TmxCcListColumn
+          NeuHead = New Weltenor.Common.Gui.QuavitoCcListColumn
           With NeuHead
             .ColumnWidth = 160
             .ColumnName = "BrtLhn"
-            .ColumnDataType = Weltenor.Common.Gui.tmxCciListDataTypes.clIntgr
+            .ColumnDataType = Weltenor.Common.Gui.quavitoCciListDataTypes.clIntgr
             .HeaderAlignment = System.Drawing.ContentAlignment.MiddleRight
             .RowAlignment = System.Drawing.ContentAlignment.MiddleRight
             .HeaderFont = Me.Font
@@ -180,8 +181,8 @@ Public Class ucChldBrtLPrn
   Private Sub FillList()
     Dim strPerson As String
     Dim Vnon, Bis As Date
-    Dim NeuItem As Weltenor.Common.Gui.TmxCcListItem
-    Dim NeuRow As Weltenor.Common.Gui.TmxCcListRow
+    Dim NeuItem As Weltenor.Common.Gui.QuavitoCcListItem
+    Dim NeuRow As Weltenor.Common.Gui.QuavitoCcListRow
     Try
       NeuRow = Nothing
       NeuItem = Nothing
@@ -308,28 +309,28 @@ Public Class ucChldBrtLPrn
   End Function
 
   Private Sub tsmiAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiAll.Click
-    For Each Row As Weltenor.Common.Gui.TmxCcListRow In Me.lvwSel.Rows
+    For Each Row As Weltenor.Common.Gui.QuavitoCcListRow In Me.lvwSel.Rows
       Row.ListItem(0).Checked = True
     Next
     Me.lvwSel.Refresh()
   End Sub
 
   Private Sub tsmiInv_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiInv.Click
-    For Each Row As Weltenor.Common.Gui.TmxCcListRow In Me.lvwSel.Rows
+    For Each Row As Weltenor.Common.Gui.QuavitoCcListRow In Me.lvwSel.Rows
       Row.ListItem(0).Checked = Not Row.ListItem(0).Checked
     Next
     Me.lvwSel.Refresh()
   End Sub
 
   Private Sub tsmiNone_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiNone.Click
-    For Each Row As Weltenor.Common.Gui.TmxCcListRow In Me.lvwSel.Rows
+    For Each Row As Weltenor.Common.Gui.QuavitoCcListRow In Me.lvwSel.Rows
       Row.ListItem(0).Checked = False
     Next
     Me.lvwSel.Refresh()
   End Sub
 
   Private Sub tsmiAktAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiAktAll.Click
-    For Each Row As Weltenor.Common.Gui.TmxCcListRow In Me.lvwSel.Rows
+    For Each Row As Weltenor.Common.Gui.QuavitoCcListRow In Me.lvwSel.Rows
       If CStr(Row.ListItem("state").Value).ToLower.Equals("aktuell") Then
         Row.ListItem(0).Checked = True
       Else
@@ -340,7 +341,7 @@ Public Class ucChldBrtLPrn
   End Sub
 
   Private Sub tsmiAktInv_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiAktInv.Click
-    For Each Row As Weltenor.Common.Gui.TmxCcListRow In Me.lvwSel.Rows
+    For Each Row As Weltenor.Common.Gui.QuavitoCcListRow In Me.lvwSel.Rows
       ' Only current rows are inverted, and all other rows are unchecked.
       If CStr(Row.ListItem("state").Value).ToLower.Equals("aktuell") Then
         Row.ListItem(0).Checked = Not Row.ListItem(0).Checked
@@ -352,7 +353,7 @@ Public Class ucChldBrtLPrn
   End Sub
 
   Private Sub tsmiAktNone_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiAktNone.Click
-    For Each Row As Weltenor.Common.Gui.TmxCcListRow In Me.lvwSel.Rows
+    For Each Row As Weltenor.Common.Gui.QuavitoCcListRow In Me.lvwSel.Rows
       Row.ListItem(0).Checked = False
     Next
     Me.lvwSel.Refresh()

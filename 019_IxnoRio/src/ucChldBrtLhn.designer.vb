@@ -26,41 +26,41 @@ Partial Class ucChldBrtLhn
     Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ucChldBrtLhn))
     Me.Label2 = New System.Windows.Forms.Label()
     Me.Label1 = New System.Windows.Forms.Label()
-    Me.txtDteBis = New Weltenor.Common.Gui.ccTmxTextBoxDate()
-    Me.txtDteVon = New Weltenor.Common.Gui.ccTmxTextBoxDate()
-    Me.LvwSel = New Weltenor.Common.Gui.ccTmxList()
-    Me.tmxSave = New Weltenor.Common.Gui.ccTmxButton()
-    Me.tmxDel = New Weltenor.Common.Gui.ccTmxButton()
+    Me.txtDteBis = New Weltenor.Common.Gui.ccQuavitoTextBoxDate()
+    Me.txtDteVon = New Weltenor.Common.Gui.ccQuavitoTextBoxDate()
+    Me.LvwSel = New Weltenor.Common.Gui.ccQuavitoList()
+    Me.tmxSave = New Weltenor.Common.Gui.ccQuavitoButton()
+    Me.tmxDel = New Weltenor.Common.Gui.ccQuavitoButton()
     Me.pnlGrnd = New System.Windows.Forms.Panel()
-    Me.chkPause15 = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.chkUseMVA = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.txtTmeArbWeg = New Weltenor.Common.Gui.ccTmxTextBoxTime()
+    Me.chkPause15 = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.chkUseMVA = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.txtTmeArbWeg = New Weltenor.Common.Gui.ccQuavitoTextBoxTime()
     Me.lblUseAbrWeg = New System.Windows.Forms.Label()
-    Me.chkUseArbWeg = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.chkProvNtt = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.txtDecProv = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.chkUseArbWeg = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.chkProvNtt = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.txtDecProv = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.lblUseProv = New System.Windows.Forms.Label()
-    Me.chkUseProv = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.txtDecStdLhn = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.chkUseProv = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.txtDecStdLhn = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.lblStd = New System.Windows.Forms.Label()
     Me.lblHdrGrnd = New System.Windows.Forms.Label()
     Me.pnlZul = New System.Windows.Forms.Panel()
-    Me.chkAddZuschl = New Weltenor.Common.Gui.ccTmxCheck()
+    Me.chkAddZuschl = New Weltenor.Common.Gui.ccQuavitoCheck()
     Me.lblHdrZul = New System.Windows.Forms.Label()
-    Me.chkZuMin2 = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.chkNacht2306 = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.txtZuMax = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.chkZuMin2 = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.chkNacht2306 = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.txtZuMax = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.lblUseProzZu = New System.Windows.Forms.Label()
-    Me.chkUseZuBegr = New Weltenor.Common.Gui.ccTmxCheck()
-    Me.txtZuWeihn = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.chkUseZuBegr = New Weltenor.Common.Gui.ccQuavitoCheck()
+    Me.txtZuWeihn = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.Label7 = New System.Windows.Forms.Label()
-    Me.txtZuFeier = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.txtZuFeier = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.Label6 = New System.Windows.Forms.Label()
-    Me.txtZuSonn = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.txtZuSonn = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.Label5 = New System.Windows.Forms.Label()
-    Me.txtZuNachPlus = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.txtZuNachPlus = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.Label4 = New System.Windows.Forms.Label()
-    Me.txtZuNacht = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+    Me.txtZuNacht = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
     Me.Label3 = New System.Windows.Forms.Label()
     Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
     Me.pnlGrnd.SuspendLayout()
@@ -173,12 +173,12 @@ Partial Class ucChldBrtLhn
     Me.tmxSave.TabIndex = 30
     Me.tmxSave.Text = "Lohndaten speichern"
     Me.tmxSave.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-    Me.tmxSave.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-    Me.tmxSave.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.DefaultButton
-    Me.tmxSave.TmxDrawFocusRect = True
-    Me.tmxSave.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.CancelOnClick
-    Me.tmxSave.TmxIsMover = False
-    Me.tmxSave.TmxWithShaddow = True
+    Me.tmxSave.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+    Me.tmxSave.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.DefaultButton
+    Me.tmxSave.QuavitoDrawFocusRect = True
+    Me.tmxSave.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.CancelOnClick
+    Me.tmxSave.QuavitoIsMover = False
+    Me.tmxSave.QuavitoWithShaddow = True
     '
     'tmxDel
     '
@@ -192,12 +192,12 @@ Partial Class ucChldBrtLhn
     Me.tmxDel.TabIndex = 31
     Me.tmxDel.Text = "Lohndaten löschen"
     Me.tmxDel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-    Me.tmxDel.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-    Me.tmxDel.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.DeleteButton
-    Me.tmxDel.TmxDrawFocusRect = True
-    Me.tmxDel.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.CancelOnClick
-    Me.tmxDel.TmxIsMover = False
-    Me.tmxDel.TmxWithShaddow = True
+    Me.tmxDel.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+    Me.tmxDel.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.DeleteButton
+    Me.tmxDel.QuavitoDrawFocusRect = True
+    Me.tmxDel.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.CancelOnClick
+    Me.tmxDel.QuavitoIsMover = False
+    Me.tmxDel.QuavitoWithShaddow = True
     '
     'pnlGrnd
     '
@@ -714,44 +714,44 @@ Partial Class ucChldBrtLhn
     Me.PerformLayout()
 
   End Sub
-  Friend WithEvents LvwSel As Weltenor.Common.Gui.ccTmxList
-  Friend WithEvents txtDteBis As Weltenor.Common.Gui.ccTmxTextBoxDate
+  Friend WithEvents LvwSel As Weltenor.Common.Gui.ccQuavitoList
+  Friend WithEvents txtDteBis As Weltenor.Common.Gui.ccQuavitoTextBoxDate
   Friend WithEvents Label2 As System.Windows.Forms.Label
-  Friend WithEvents txtDteVon As Weltenor.Common.Gui.ccTmxTextBoxDate
+  Friend WithEvents txtDteVon As Weltenor.Common.Gui.ccQuavitoTextBoxDate
   Friend WithEvents Label1 As System.Windows.Forms.Label
-  Friend WithEvents tmxSave As Weltenor.Common.Gui.ccTmxButton
-  Friend WithEvents tmxDel As Weltenor.Common.Gui.ccTmxButton
+  Friend WithEvents tmxSave As Weltenor.Common.Gui.ccQuavitoButton
+  Friend WithEvents tmxDel As Weltenor.Common.Gui.ccQuavitoButton
   Friend WithEvents pnlGrnd As System.Windows.Forms.Panel
-  Friend WithEvents chkUseMVA As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents txtTmeArbWeg As Weltenor.Common.Gui.ccTmxTextBoxTime
+  Friend WithEvents chkUseMVA As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents txtTmeArbWeg As Weltenor.Common.Gui.ccQuavitoTextBoxTime
   Friend WithEvents lblUseAbrWeg As System.Windows.Forms.Label
-  Friend WithEvents chkUseArbWeg As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents chkProvNtt As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents txtDecProv As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents chkUseArbWeg As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents chkProvNtt As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents txtDecProv As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents lblUseProv As System.Windows.Forms.Label
-  Friend WithEvents chkUseProv As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents txtDecStdLhn As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents chkUseProv As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents txtDecStdLhn As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents lblStd As System.Windows.Forms.Label
   Friend WithEvents lblHdrGrnd As System.Windows.Forms.Label
   Friend WithEvents pnlZul As System.Windows.Forms.Panel
-  Friend WithEvents chkZuMin2 As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents chkNacht2306 As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents txtZuMax As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents chkZuMin2 As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents chkNacht2306 As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents txtZuMax As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents lblUseProzZu As System.Windows.Forms.Label
-  Friend WithEvents chkUseZuBegr As Weltenor.Common.Gui.ccTmxCheck
-  Friend WithEvents txtZuWeihn As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents chkUseZuBegr As Weltenor.Common.Gui.ccQuavitoCheck
+  Friend WithEvents txtZuWeihn As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents Label7 As System.Windows.Forms.Label
-  Friend WithEvents txtZuFeier As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents txtZuFeier As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents Label6 As System.Windows.Forms.Label
-  Friend WithEvents txtZuSonn As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents txtZuSonn As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents Label5 As System.Windows.Forms.Label
-  Friend WithEvents txtZuNachPlus As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents txtZuNachPlus As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents Label4 As System.Windows.Forms.Label
-  Friend WithEvents txtZuNacht As Weltenor.Common.Gui.ccTmxTextBoxDec
+  Friend WithEvents txtZuNacht As Weltenor.Common.Gui.ccQuavitoTextBoxDec
   Friend WithEvents Label3 As System.Windows.Forms.Label
   Friend WithEvents lblHdrZul As System.Windows.Forms.Label
-  Friend WithEvents chkAddZuschl As Weltenor.Common.Gui.ccTmxCheck
+  Friend WithEvents chkAddZuschl As Weltenor.Common.Gui.ccQuavitoCheck
   Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
-  Friend WithEvents chkPause15 As Weltenor.Common.Gui.ccTmxCheck
+  Friend WithEvents chkPause15 As Weltenor.Common.Gui.ccQuavitoCheck
 
 End Class

@@ -1,16 +1,17 @@
 Imports Weltenor.Common.Gui
 Imports Weltenor.Common.DataAcc.DataTransportClasses
 Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api
-Imports ucTmxMsg = Weltenor.Common.Gui.ucTmxMsg
+Imports ucTmxMsg = Weltenor.Common.Gui.ucQuavitoMsg
 
 
 Partial Public Class ucChldBrtLhn
+    Private _GtwAcc As QuavitoGateWayAccess
 
   Private _FirstCall As Boolean = True
   Private _IsIntern As Boolean = False
   Private _PersID As Integer = -1
   Private _DrawIntern As Boolean = False
-  Private _CrntItem As BLA.TmxBlaTmplData = Nothing
+  Private _CrntItem As BLA.QuavitoBlaTmplData = Nothing
   Private _RegHdl As TmxRegHdlAllg = New TmxRegHdlAllg()
 
 #Region " Die überschriebenen Standart-Methoden "
@@ -153,9 +154,9 @@ Partial Public Class ucChldBrtLhn
             LvRow.Add("neuer Eintrag")
             LvRow.Add("")
             'Vorhandene Rows abarbeiten
-            Dim BLcT As BLA.TmxBlaTmplData = Nothing
+            Dim BLcT As BLA.QuavitoBlaTmplData = Nothing
             For BLc As Integer = Data.Count To 1 Step -1
-              BLcT = CType(Data(BLc), BLA.TmxBlaTmplData)
+              BLcT = CType(Data(BLc), BLA.QuavitoBlaTmplData)
               '
               LvRow = .Rows.Add
               LvRow.Tag = BLcT
@@ -189,7 +190,7 @@ Partial Public Class ucChldBrtLhn
 
 #Region " Daten in Maske oder in Datentransportobjek übertragen "
 
-  Private Function HndlMaskValues(ByRef Data As BLA.TmxBlaTmplData, ByVal ToMask As Boolean, Optional ByVal CheckData As Boolean = False) As Boolean
+  Private Function HndlMaskValues(ByRef Data As BLA.QuavitoBlaTmplData, ByVal ToMask As Boolean, Optional ByVal CheckData As Boolean = False) As Boolean
     Dim Success As Boolean = True
     With Data
       If ToMask Then
@@ -273,9 +274,9 @@ Partial Public Class ucChldBrtLhn
 #End Region
 
 #Region " Die Methoden zum Hinzufügen, Speichern und Löschen "
-  Private Sub CheckBox_TmxCheckChanged(Sender As Object, e As EventArgs) Handles chkUseArbWeg.TmxCheckChanged,
-                                                                                 chkUseProv.TmxCheckChanged,
-                                                                                 chkUseZuBegr.TmxCheckChanged
+  Private Sub CheckBox_TmxCheckChanged(Sender As Object, e As EventArgs) Handles chkUseArbWeg.QuavitoCheckChanged,
+                                                                                 chkUseProv.QuavitoCheckChanged,
+                                                                                 chkUseZuBegr.QuavitoCheckChanged
     Dim Cf As ccTmxCheck = DirectCast(Sender, ccTmxCheck)
 
 
@@ -307,10 +308,10 @@ Partial Public Class ucChldBrtLhn
   ''' </summary>
   ''' <returns>Referenz auf das initialisierte Daten-Transportobjekt</returns>
   ''' <remarks></remarks>
-  Private Function InitNewItem() As BLA.TmxBlaTmplData
+  Private Function InitNewItem() As BLA.QuavitoBlaTmplData
     Try
-      Dim NewItm As BLA.TmxBlaTmplData = New BLA.TmxBlaTmplData()
-      Dim Template As BLA.TmxBlaTmplData = Nothing
+      Dim NewItm As BLA.QuavitoBlaTmplData = New BLA.QuavitoBlaTmplData()
+      Dim Template As BLA.QuavitoBlaTmplData = Nothing
       NewItm.fkPersID = _PersID
 
       'Neues Objekt initialisieren
@@ -339,11 +340,11 @@ Partial Public Class ucChldBrtLhn
         'es existieren Zeilen in der Liste
         For Each LRow As TmxCcListRow In LvwSel.Rows
           If Not LRow.Tag Is Nothing Then
-            If TypeOf LRow.Tag Is BLA.TmxBlaTmplData Then
-              With CType(LRow.Tag, BLA.TmxBlaTmplData)
+            If TypeOf LRow.Tag Is BLA.QuavitoBlaTmplData Then
+              With CType(LRow.Tag, BLA.QuavitoBlaTmplData)
                 If .Bis > MaxDate Then
                   MaxDate = .Bis
-                  Template = CType(LRow.Tag, BLA.TmxBlaTmplData)
+                  Template = CType(LRow.Tag, BLA.QuavitoBlaTmplData)
                 End If
               End With
             End If
@@ -420,7 +421,7 @@ Partial Public Class ucChldBrtLhn
     Catch ex As Exception
       ' If an exception occurs, an unfilled object is returned instead of Nothing, so callers can
       ' still pass it to HndlMaskValues.
-      Return New BLA.TmxBlaTmplData()
+      Return New BLA.QuavitoBlaTmplData()
     End Try
   End Function
 
@@ -451,7 +452,7 @@ Partial Public Class ucChldBrtLhn
   End Sub
 
 
-  Private Sub LvwSel_TmxRowClicked(Sender As Object, e As TmxCcListEventArgs) Handles LvwSel.TmxRowClicked
+  Private Sub LvwSel_TmxRowClicked(Sender As Object, e As TmxCcListEventArgs) Handles LvwSel.QuavitoRowClicked
     Dim RowIdx As Integer = e.Row.Index
     Select Case True
 
@@ -461,8 +462,8 @@ Partial Public Class ucChldBrtLhn
         HndlMaskValues(_CrntItem, True)
         Me.tmxDel.Enabled = False
 
-      Case TypeOf (e.Row.Tag) Is BLA.TmxBlaTmplData
-        _CrntItem = CType(e.Row.Tag, BLA.TmxBlaTmplData)
+      Case TypeOf (e.Row.Tag) Is BLA.QuavitoBlaTmplData
+        _CrntItem = CType(e.Row.Tag, BLA.QuavitoBlaTmplData)
         HndlMaskValues(_CrntItem, True)
         ' Deleting is allowed only for entries that already have a database ID.
         Me.tmxDel.Enabled = (_CrntItem.ID > 0)
@@ -517,7 +518,7 @@ Partial Public Class ucChldBrtLhn
   End Sub
 
 
-  Private Function WriteToDb(ByVal Item As BLA.TmxBlaTmplData, ByVal Delete As Boolean) As Boolean
+  Private Function WriteToDb(ByVal Item As BLA.QuavitoBlaTmplData, ByVal Delete As Boolean) As Boolean
     Dim Success As Boolean = False
     '
     If Not _GtwAcc.BLhnSaveTmplDALLAVEL(Item, Delete) Then
@@ -585,7 +586,7 @@ Partial Public Class ucChldBrtLhn
   ''' collection in reverse, so that row holds the collection's last item. If row 1 has no
   ''' TmxBlaTmplData tag, nothing is written and False is returned.
   ''' </summary>
-  Private Function CheckLastItem(ByVal ItemToWrite As BLA.TmxBlaTmplData) As Boolean
+  Private Function CheckLastItem(ByVal ItemToWrite As BLA.QuavitoBlaTmplData) As Boolean
     Try
 
       Dim Success As Boolean = False
@@ -596,10 +597,10 @@ Partial Public Class ucChldBrtLhn
 
       Else
         'Der erste Eintrag muß ein TmxBlaTmplData sein
-        Dim FirstItem As BLA.TmxBlaTmplData
+        Dim FirstItem As BLA.QuavitoBlaTmplData
         Dim ChkMsg As String = String.Empty
-        If TypeOf LvwSel.Rows(1).Tag Is BLA.TmxBlaTmplData Then
-          FirstItem = CType(LvwSel.Rows(1).Tag, BLA.TmxBlaTmplData)
+        If TypeOf LvwSel.Rows(1).Tag Is BLA.QuavitoBlaTmplData Then
+          FirstItem = CType(LvwSel.Rows(1).Tag, BLA.QuavitoBlaTmplData)
           ' Matching IDs means the stored record itself is being saved again, so no overlap check
           ' is done.
           If FirstItem.ID = ItemToWrite.ID Then
@@ -669,10 +670,10 @@ Partial Public Class ucChldBrtLhn
   End Sub
 
 
-  Private Sub chkPause15_TmxCheckChanged(Sender As Object, e As EventArgs) Handles chkPause15.TmxCheckChanged
+  Private Sub chkPause15_TmxCheckChanged(Sender As Object, e As EventArgs) Handles chkPause15.QuavitoCheckChanged
     ' The warning appears only for a user check on a visible box and only when ZeigeWarnung
     ' returns True. Afterwards, the current time is stored in BestLHNstd.
-    If Not _IsIntern AndAlso (chkPause15.Checked And chkPause15.Visible) AndAlso _RegHdl.ZeigeWarnung(TmxRegHdlAllg.TmxEnumWarnAusw.Lohnstammdaten) Then
+    If Not _IsIntern AndAlso (chkPause15.Checked And chkPause15.Visible) AndAlso _RegHdl.ZeigeWarnung(TmxRegHdlAllg.QuavitoEnumWarnAusw.Lohnstammdaten) Then
       Dim MsgText As String = "Der Einsatz der Option" & vbCrLf & vbCrLf &
                  "    ""mit kurzen Pausen""" & vbCrLf & vbCrLf &
                  "kann im Wirkbetrieb unter Umständen" & vbCrLf &

@@ -5,6 +5,7 @@ Imports Weltenor.Common
 Imports QuavitoBase02.QuavitoTaxiBase01.QuavitoPersInfo01
 
 Public Class ucChldPersLohn2
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ''' <summary>
     ''' This one flag guards both check-box handler groups against re-entry while they set Checked

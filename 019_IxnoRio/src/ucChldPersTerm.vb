@@ -2,6 +2,7 @@ Imports ObleZa.Common.Server.Data
 Imports Weltenor.Common.Gui
 
 Public Class ucChldPersTerm
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Private _FirstCall As Boolean = True
 

@@ -6,6 +6,7 @@ Imports ObleZa.Common.Server
 Imports ObleZa.Common.Server.Data
 
 Public Class ucChldRFID
+    Private _GtwAcc As QuavitoGateWayAccess
     Private _FirstCall As Boolean = True
     Private _IsIntern As Boolean = False
     Private _PersID As Integer

@@ -4,6 +4,7 @@ Imports Weltenor.Common.DataAcc
 
 Public Class ucChldWebAcc01
     Inherits System.Windows.Forms.UserControl
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ''' <summary>
     ''' True while the code itself fills or clears txtPwd, so txtPwd_TextChanged does not count that
@@ -16,7 +17,7 @@ Public Class ucChldWebAcc01
     ''' </summary>
     Private _NewPwd As Boolean = False
     Private _CrntData As PersListItem
-    Private _CrntAccDta As DataTransportClasses.Personal.QuavitoPersonWebAccess1
+    Private _CrntAccDta As DataTransportClasses.Personal.TmxPersonWebAccess1
 
     ''' <summary>
     ''' Stores the gateway that SetNewPerson and the save handler use, so this must run before
@@ -84,7 +85,7 @@ Public Class ucChldWebAcc01
                                 ' TextChanged and mark a new password.
                                 _IsIntern = True
                                 Try
-                                    _CrntAccDta = New DataTransportClasses.Personal.QuavitoPersonWebAccess1
+                                    _CrntAccDta = New DataTransportClasses.Personal.TmxPersonWebAccess1
                                     _CrntAccDta.FromKsData(dta.Row(1))
                                     txtUsrNme.Text = _CrntAccDta.UserName
                                     ' The stored password is never shown; grey placeholder text

@@ -14,7 +14,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses
 Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
 Public Class ucChld_BFData
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
 
 #Region "Declarations"
 
@@ -28,7 +28,7 @@ Public Class ucChld_BFData
 
 #End Region
 
-    Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 
 
 #Region "Gui-Events"

@@ -25,25 +25,25 @@ Partial Class ucChld_ExpLxwQuavaria
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ucChld_ExpLxwQuavaria))
         Me.tmxLbl = New Weltenor.Common.Gui.ccTitleLable()
         Me.Label1 = New System.Windows.Forms.Label()
-        Me.txtNumKasse = New Weltenor.Common.Gui.ccTmxTextBoxInt32()
-        Me.txtNumUstVoll = New Weltenor.Common.Gui.ccTmxTextBoxInt32()
+        Me.txtNumKasse = New Weltenor.Common.Gui.ccQuavitoTextBoxInt32()
+        Me.txtNumUstVoll = New Weltenor.Common.Gui.ccQuavitoTextBoxInt32()
         Me.Label2 = New System.Windows.Forms.Label()
-        Me.txtNumUstErm = New Weltenor.Common.Gui.ccTmxTextBoxInt32()
+        Me.txtNumUstErm = New Weltenor.Common.Gui.ccQuavitoTextBoxInt32()
         Me.Label3 = New System.Windows.Forms.Label()
-        Me.txtNumUstOhne = New Weltenor.Common.Gui.ccTmxTextBoxInt32()
+        Me.txtNumUstOhne = New Weltenor.Common.Gui.ccQuavitoTextBoxInt32()
         Me.Label4 = New System.Windows.Forms.Label()
-        Me.chkKopfz = New Weltenor.Common.Gui.ccTmxCheck()
+        Me.chkKopfz = New Weltenor.Common.Gui.ccQuavitoCheck()
         Me.Label5 = New System.Windows.Forms.Label()
-        Me.txtBtext = New Weltenor.Common.Gui.ccTmxTextBox()
+        Me.txtBtext = New Weltenor.Common.Gui.ccQuavitoTextBox()
         Me.Label6 = New System.Windows.Forms.Label()
-        Me.txtDteBDat = New Weltenor.Common.Gui.ccTmxTextBoxDate()
-        Me.btnExport = New Weltenor.Common.Gui.ccTmxButton()
-        Me.tmxTxtFile = New Weltenor.Common.Gui.ccTmxTextBox()
+        Me.txtDteBDat = New Weltenor.Common.Gui.ccQuavitoTextBoxDate()
+        Me.btnExport = New Weltenor.Common.Gui.ccQuavitoButton()
+        Me.tmxTxtFile = New Weltenor.Common.Gui.ccQuavitoTextBox()
         Me.Label7 = New System.Windows.Forms.Label()
         Me.ucFleSel = New Weltenor.Common.Gui.ucFileFolderDlg()
         Me.ctrlMonSel = New IxnoRio.ucMonSel()
-        Me.chkDatUeber = New Weltenor.Common.Gui.ccTmxCheck()
-        Me.chkMitKorr = New Weltenor.Common.Gui.ccTmxCheck()
+        Me.chkDatUeber = New Weltenor.Common.Gui.ccQuavitoCheck()
+        Me.chkMitKorr = New Weltenor.Common.Gui.ccQuavitoCheck()
         Me.SuspendLayout()
         '
         'tmxLbl
@@ -250,12 +250,12 @@ Partial Class ucChld_ExpLxwQuavaria
         Me.btnExport.TabIndex = 20
         Me.btnExport.Text = "Daten exportieren"
         Me.btnExport.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.btnExport.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.btnExport.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.tbtPushButton
-        Me.btnExport.TmxDrawFocusRect = True
-        Me.btnExport.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.gceNone
-        Me.btnExport.TmxIsMover = False
-        Me.btnExport.TmxWithShaddow = True
+        Me.btnExport.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.btnExport.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.tbtPushButton
+        Me.btnExport.QuavitoDrawFocusRect = True
+        Me.btnExport.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.gceNone
+        Me.btnExport.QuavitoIsMover = False
+        Me.btnExport.QuavitoWithShaddow = True
         '
         'tmxTxtFile
         '
@@ -288,7 +288,7 @@ Partial Class ucChld_ExpLxwQuavaria
         Me.ucFleSel.DefaultExt = ""
         Me.ucFleSel.Description = "Ordner auswählen"
         Me.ucFleSel.DialogTitle = "Datei öffnen"
-        Me.ucFleSel.DisplayMode = Weltenor.Common.Gui.ucFileFolderDlg.TmxFileFolderDlgMode.GetFile
+        Me.ucFleSel.DisplayMode = Weltenor.Common.Gui.ucFileFolderDlg.QuavitoFileFolderDlgMode.GetFile
         Me.ucFleSel.FileName = ""
         Me.ucFleSel.Filter = ""
         Me.ucFleSel.FilterIndex = 1
@@ -379,24 +379,24 @@ Partial Class ucChld_ExpLxwQuavaria
     End Sub
     Friend WithEvents tmxLbl As Weltenor.Common.Gui.ccTitleLable
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents txtNumKasse As Weltenor.Common.Gui.ccTmxTextBoxInt32
-    Friend WithEvents txtNumUstVoll As Weltenor.Common.Gui.ccTmxTextBoxInt32
+    Friend WithEvents txtNumKasse As Weltenor.Common.Gui.ccQuavitoTextBoxInt32
+    Friend WithEvents txtNumUstVoll As Weltenor.Common.Gui.ccQuavitoTextBoxInt32
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents txtNumUstErm As Weltenor.Common.Gui.ccTmxTextBoxInt32
+    Friend WithEvents txtNumUstErm As Weltenor.Common.Gui.ccQuavitoTextBoxInt32
     Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents txtNumUstOhne As Weltenor.Common.Gui.ccTmxTextBoxInt32
+    Friend WithEvents txtNumUstOhne As Weltenor.Common.Gui.ccQuavitoTextBoxInt32
     Friend WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents chkKopfz As Weltenor.Common.Gui.ccTmxCheck
+    Friend WithEvents chkKopfz As Weltenor.Common.Gui.ccQuavitoCheck
     Friend WithEvents Label5 As System.Windows.Forms.Label
-    Friend WithEvents txtBtext As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents txtBtext As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents Label6 As System.Windows.Forms.Label
-    Friend WithEvents txtDteBDat As Weltenor.Common.Gui.ccTmxTextBoxDate
-    Friend WithEvents btnExport As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents txtDteBDat As Weltenor.Common.Gui.ccQuavitoTextBoxDate
+    Friend WithEvents btnExport As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents ucFleSel As Weltenor.Common.Gui.ucFileFolderDlg
-    Friend WithEvents tmxTxtFile As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents tmxTxtFile As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents ctrlMonSel As IxnoRio.ucMonSel
-    Friend WithEvents chkDatUeber As Weltenor.Common.Gui.ccTmxCheck
-    Friend WithEvents chkMitKorr As Weltenor.Common.Gui.ccTmxCheck
+    Friend WithEvents chkDatUeber As Weltenor.Common.Gui.ccQuavitoCheck
+    Friend WithEvents chkMitKorr As Weltenor.Common.Gui.ccQuavitoCheck
 
 End Class

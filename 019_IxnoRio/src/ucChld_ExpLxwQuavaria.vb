@@ -37,7 +37,7 @@ Public Class ucChld_ExpLxwQuavaria
         ' Code zur Initialisierung des Steuerelements, Logon erfolgreich, Zugriff auf die benötigten Daten ist vorhanden
         Try
             _GtwAcc = GtwAcc : _GtwAcc.OwnerControl = Me
-            ctrlMonSel.TmxOnlyMonth = True
+            ctrlMonSel.QuavitoOnlyMonth = True
 
             With _QuavariaExpReg
                 txtBtext.Text = .BuchText
@@ -80,7 +80,7 @@ Public Class ucChld_ExpLxwQuavaria
         Dim FName As String = String.Empty
 
         With Me.ucFleSel
-            .DisplayMode = Gui.ucFileFolderDlg.TmxFileFolderDlgMode.GetFile
+            .DisplayMode = Gui.ucFileFolderDlg.QuavitoFileFolderDlgMode.GetFile
             ' Both checks are off so that a file which does not exist yet can be named as the
             ' export target.
             .CheckPathExists = False

@@ -24,7 +24,7 @@ Public Class ucChld_PrsData
 
     Public Event QuavitoCtrlEvent( _
             ByVal sender As Object, _
-            ByVal ea As QuavitoGuiCommonEventArgsOld) Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+            ByVal ea As QuavitoGuiCommonEventArgsOld) Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 
     '-----------------------------------------------------------------------------
 
@@ -142,7 +142,7 @@ Public Class ucChld_PrsData
 
     Friend Function QuavitoGetData() As String
         Try
-            Dim rsltObj As New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+            Dim rsltObj As New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
 
             rsltObj.BRFNr = txtBrf.Text
             rsltObj.Kostenstelle = txtKst.Text
@@ -180,7 +180,7 @@ Public Class ucChld_PrsData
                     ' Only lines starting with this prefix are parsed, compared without regard to
                     ' case. Any other lines are skipped.
                     If tmpLine.ToLower.StartsWith("bkdtaspecial_v01:") Then
-                        Dim bkDta As New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                        Dim bkDta As New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                         If bkDta.FromDataLine(tmpLine) Then
                             txtBrf.Text = bkDta.BRFNr
                             txtKst.Text = bkDta.Kostenstelle

@@ -10,7 +10,7 @@ Public Class ucChld_Sonst
 
 #Region "IQuavitoGuiBaseMember"
 
-    Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
     'Relay-Funktionen: "zwingen" die EventHandler der Parents(also eigentlich seine Childs) alle Controls auch im Slave(dieses Control) zu behandeln
     Private Sub KeyDownHandling(ByVal sender As Object, ByVal e As KeyEventArgs) 
         ' Passes key presses from the child controls on as this panel's own KeyDown, so the host

@@ -5,6 +5,7 @@ Imports ObleZa.Common.Server.Data
 Imports Weltenor.Common.Gui
 
 Partial Public Class ucCltComms
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region " Konstanten "
   Private Const cCMMDTAFLDNME As String = "CommData"

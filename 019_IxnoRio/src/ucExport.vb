@@ -2,6 +2,7 @@ Imports Weltenor.Common.DataAcc.DataExchange
 Imports Weltenor.Common.Gui
 Public Class ucExport
     Inherits System.Windows.Forms.UserControl
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "private Constants"
     ''' <summary>
@@ -699,22 +700,22 @@ Public Class ucExport
     ''' whose load fails adds nothing.
     ''' </summary>
     Private Function GetAllData() As QuavitoSelectionItemCollection
-        Dim FzgData As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
-        Dim allItemDat As New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+        Dim FzgData As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
+        Dim allItemDat As New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
         Dim itmTemp As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem
 
         Try
-            FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+            FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
 
             For Each itmTemp In FzgSel.QuavitoGetSelectedItems
 
                 Try
                     FzgData = GetShiftData(MonSel.lvwSel.SelectedIndex, itmTemp.IDint32)
                     If FzgData Is Nothing Then
-                        FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+                        FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
                     End If
                 Catch ex As Exception
-                    FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+                    FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
                 End Try
 
                 Dim itmSt As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem
@@ -726,18 +727,18 @@ Public Class ucExport
             GetAllData = allItemDat
 
         Catch ex As Exception
-            GetAllData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+            GetAllData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
         End Try
     End Function
     Private Function GetAllDataExt() As QuavitoSelectionItemCollection
-        Dim FzgData As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
-        Dim allItemDat As New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+        Dim FzgData As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
+        Dim allItemDat As New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
         Dim itmTemp As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem
         Dim FzgSelStr As String
 
 
         Try
-            FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+            FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
             FzgSelStr = String.Empty
 
             For Each itmTemp In FzgSel.QuavitoGetSelectedItems
@@ -747,10 +748,10 @@ Public Class ucExport
 
                 Try
                     If FzgData Is Nothing Then
-                        FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+                        FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
                     End If
                 Catch ex As Exception
-                    FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+                    FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
                 End Try
 
                 Dim itmSt As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem
@@ -766,7 +767,7 @@ Public Class ucExport
                     Try
                         FzgData = CType(_GtwAcc.Result, QuavitoSelectionItemCollection)
                     Catch ex As Exception
-                        FzgData = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+                        FzgData = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
                     End Try
 
                 End If
@@ -792,7 +793,7 @@ Public Class ucExport
             Return allItemDat
 
         Catch ex As Exception
-            Return New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+            Return New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
         End Try
     End Function
     Private Sub FillList(ByVal Data As QuavitoSelectionItemCollection, ByVal FromPerson As Boolean)

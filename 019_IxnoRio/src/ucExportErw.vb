@@ -5,6 +5,7 @@ Imports Weltenor.Common.Configuration
 Imports QuavitoKdCtrlDtaTransObj01
 
 Public Class ucExportErw
+    Private _GtwAcc As QuavitoGateWayAccess
     'Exports allgemein
 
     Private Const cSEL_QUAVARIA As Integer = 1
@@ -59,7 +60,7 @@ Public Class ucExportErw
             _LastShiftDir = _GtwAcc.DirPdfOutShifts
 
             ' The child export panel gets the same gateway reference.
-            QuavariaExp.QuavitoInitControl(_GtwAcc)
+            QuavariaExp.TmxInitControl(_GtwAcc)
 
             Me.Refresh()
         Catch ex As Exception

@@ -22,7 +22,7 @@ Partial Class ucFhrAbr
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.tmxStep = New Weltenor.Common.Gui.ccTmxTabBar
+        Me.tmxStep = New Weltenor.Common.Gui.ccQuavitoTabBar
         Me.tmxMove = New Weltenor.Common.Gui.ucTmxMover
         Me.SuspendLayout()
         '
@@ -66,5 +66,5 @@ Partial Class ucFhrAbr
 
     End Sub
     Friend WithEvents tmxMove As Weltenor.Common.Gui.ucTmxMover
-    Friend WithEvents tmxStep As Weltenor.Common.Gui.ccTmxTabBar
+    Friend WithEvents tmxStep As Weltenor.Common.Gui.ccQuavitoTabBar
 End Class

@@ -9,6 +9,7 @@ Imports Weltenor.Common.Gui
 
 Public Class ucFhrAbr
     Implements ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Public Sub New()
 
@@ -128,7 +129,7 @@ Public Class ucFhrAbr
                 .Location = _BaseLocation
                 .Width = tmxStep.Width
                 .Height = tmxMove.Top - .Top - 10
-                AddHandler .TmxCtrlEvent, _DelCtrlHdlr
+                AddHandler .QuavitoCtrlEvent, _DelCtrlHdlr
                 .Visible = False
                 .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Top
                 Me.Controls.Add(_AddRedMask)
@@ -139,7 +140,7 @@ Public Class ucFhrAbr
                 .Location = _BaseLocation
                 .Width = tmxStep.Width
                 .Height = tmxMove.Top - .Top - 10
-                AddHandler .TmxCtrlEvent, _DelCtrlHdlr
+                AddHandler .QuavitoCtrlEvent, _DelCtrlHdlr
                 .Visible = False
                 .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Top
                 Me.Controls.Add(_ShtAbrNeu)
@@ -184,7 +185,7 @@ Public Class ucFhrAbr
             End With
 
             'Vorbereitung abgeschlossen. Control erzeugt!
-            Me.tmxStep.TmxSetToFunctionID(1)
+            Me.tmxStep.QuavitoSetToFunctionID(1)
 
         Catch ex As Exception
             TmxInitControl = False
@@ -202,9 +203,9 @@ Public Class ucFhrAbr
 
         Select Case e.CommonGuiEventType
             Case TmxGuiCommonEventTypesOld.TmxGoForward
-                tmxStep.TmxNext()
+                tmxStep.QuavitoNext()
             Case TmxGuiCommonEventTypesOld.tmxGoBackward
-                tmxStep.TmxPrevios()
+                tmxStep.QuavitoPrevios()
             Case TmxGuiCommonEventTypesOld.tmxAccCancel, TmxGuiCommonEventTypesOld.TmxAccSaveSussessful
                 RaiseEvent TmxCtrlEvent(Me, e)
 
@@ -311,24 +312,24 @@ Public Class ucFhrAbr
 
                 ' The person list is set up only once, with two past months, no future months and
                 ' no deleted entries.
-                If Not _PersSel2.TmxIsInitialized Then
-                    _PersSel2.TmxUseDates = True
-                    _PersSel2.TmxPastMonth = 2
-                    _PersSel2.TmxFutureMonth = 0
-                    _PersSel2.TmxWithDeletedItems = False
-                    _PersSel2.TmxInitControl(_GtwAcc, True)
+                If Not _PersSel2.QuavitoIsInitialized Then
+                    _PersSel2.QuavitoUseDates = True
+                    _PersSel2.QuavitoPastMonth = 2
+                    _PersSel2.QuavitoFutureMonth = 0
+                    _PersSel2.QuavitoWithDeletedItems = False
+                    _PersSel2.QuavitoInitControl(_GtwAcc, True)
                 End If
 
                 ' A ValueNumeric of 0 or less counts as no real person, so every later step stays
                 ' locked.
                 If _SelectedPers IsNot Nothing Then
                     If _SelectedPers.ValueNumeric > 0 Then
-                        tmxStep.TmxEnable("2")
+                        tmxStep.QuavitoEnable("2")
                     Else
-                        tmxStep.TmxDisable("2;3;4;5;6;7;8")
+                        tmxStep.QuavitoDisable("2;3;4;5;6;7;8")
                     End If
                 Else
-                    tmxStep.TmxDisable("2;3;4;5;6;7;8")
+                    tmxStep.QuavitoDisable("2;3;4;5;6;7;8")
                 End If
                 _PersSel2.Visible = True
                 _PersSel2.Focus()
@@ -342,17 +343,17 @@ Public Class ucFhrAbr
                 tmxMove.TmxNextVisible = True
                 tmxMove.TmxPrevVisible = True
                 ' Next becomes available only once at least one shift is selected.
-                tmxMove.TmxNextEnabled = _AbrShtSel.TmxSelectedShifts.Count > 0
+                tmxMove.TmxNextEnabled = _AbrShtSel.QuavitoSelectedShifts.Count > 0
                 tmxMove.TmxPrevEnabled = True
 
 
                 With _AbrShtSel
-                    .TmxPersAddDataCol = _PersAddData
+                    .QuavitoPersAddDataCol = _PersAddData
                     .Visible = True
                     .Refresh()
                     ' This depends on step 2 being enabled only after a person was chosen, because
                     ' _SelectedPers is used here without a check.
-                    .TmxInitControl(_GtwAcc, _SelectedPers.ValueNumeric)
+                    .QuavitoInitControl(_GtwAcc, _SelectedPers.ValueNumeric)
                     .Focus()
                 End With
 
@@ -365,21 +366,21 @@ Public Class ucFhrAbr
                 If _AccountMode = 0 Then
                     'Keine neue Abrechnung
                     With _AddRedMask
-                        .TmxBearbJahr = _GtwAcc.WorkYear
-                        .TmxSetListData(_AbrShtSel.TmxSelectedShifts, _GtwAcc.ListOfVAT)
+                        .QuavitoBearbJahr = _GtwAcc.WorkYear
+                        .QuavitoSetListData(_AbrShtSel.QuavitoSelectedShifts, _GtwAcc.ListOfVAT)
                         .Visible = True
                         .Focus()
                     End With
                 ElseIf _AccountMode = 1 Then
-                    tmxStep.TmxDisable("2;5;6")
+                    tmxStep.QuavitoDisable("2;5;6")
                     tmxMove.Visible = True
                     tmxMove.TmxNextVisible = False
                     tmxMove.TmxPrevVisible = False
                     tmxMove.Text = _ShtAbrNeu.KeyShortCuts
                     _ShtAbrNeu.BringToFront()
                     With _ShtAbrNeu
-                        .TmxBearbJahr = _GtwAcc.WorkYear
-                        .TmxSetListData(_AbrShtSel.TmxSelectedShifts, _GtwAcc.ListOfVAT, _PersAddData)
+                        .QuavitoBearbJahr = _GtwAcc.WorkYear
+                        .QuavitoSetListData(_AbrShtSel.QuavitoSelectedShifts, _GtwAcc.ListOfVAT, _PersAddData)
                         .Visible = True
                         .Focus()
                     End With
@@ -397,7 +398,7 @@ Public Class ucFhrAbr
 
                 With _TankSonst
                     .TmxBearbJahr = _GtwAcc.WorkYear
-                    .TmxSetListData(_AbrShtSel.TmxSelectedShifts, _GtwAcc.ListOfVAT)
+                    .TmxSetListData(_AbrShtSel.QuavitoSelectedShifts, _GtwAcc.ListOfVAT)
                     .Visible = True
                     .Focus()
 
@@ -419,12 +420,12 @@ Public Class ucFhrAbr
                 ' and the back button is hidden, so the user can only go forward to 6.
                 If _AccountMode = 1 Then
                     'Abrechnung absbrechen
-                    tmxStep.TmxDisable("2;3")
-                    tmxStep.TmxEnable("5;6")
+                    tmxStep.QuavitoDisable("2;3")
+                    tmxStep.QuavitoEnable("5;6")
                 End If
 
                 With _AbschlLhn
-                    .TmxSetListData(_AbrShtSel.TmxSelectedShifts, _GtwAcc.ListOfVAT, _PersAddData)
+                    .QuavitoSetListData(_AbrShtSel.QuavitoSelectedShifts, _GtwAcc.ListOfVAT, _PersAddData)
                     .Visible = True
                     .Focus()
 
@@ -437,8 +438,8 @@ Public Class ucFhrAbr
 
                 If _AccountMode = 1 Then
                     'Abrechnung absbrechen
-                    tmxStep.TmxDisable("2;3")
-                    tmxStep.TmxEnable("5")
+                    tmxStep.QuavitoDisable("2;3")
+                    tmxStep.QuavitoEnable("5")
                 End If
 
                 If Not tmxMove.Visible Then
@@ -454,7 +455,7 @@ Public Class ucFhrAbr
 
                 With _Summen
                     .TmxOpenOld = _AbrShtSel.AbrSel.TmxOpenOld
-                    .TmxSetData(_GtwAcc, _CurrentAccount, _AbrShtSel.TmxSelectedShifts)
+                    .TmxSetData(_GtwAcc, _CurrentAccount, _AbrShtSel.QuavitoSelectedShifts)
 
 
                     .TmxPersID = _SelectedPers.IDint32
@@ -472,7 +473,7 @@ Public Class ucFhrAbr
 
 #Region "Handlers"
 
-    Private Sub _PersSel_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles _PersSel.TmxListSelection
+    Private Sub _PersSel_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles _PersSel.QuavitoListSelection
 
         If e.SelectedItem IsNot Nothing Then
             If _SelectedPers Is Nothing Then
@@ -480,15 +481,15 @@ Public Class ucFhrAbr
                 _Summen.TmxCtrlReset()
                 tmxStep.Text = "Zur Abrechnung gewählt: " & _SelectedPers.ToString
                 tmxStep.Refresh()
-                tmxStep.TmxEnable("2")
-                tmxStep.TmxSetToFunctionID(2)
+                tmxStep.QuavitoEnable("2")
+                tmxStep.QuavitoSetToFunctionID(2)
             ElseIf _SelectedPers.ValueNumeric = 0 Then
                 _SelectedPers = e.SelectedItem
                 _Summen.TmxCtrlReset()
                 tmxStep.Text = "Zur Abrechnung gewählt: " & _SelectedPers.ToString
                 tmxStep.Refresh()
-                tmxStep.TmxEnable("2")
-                tmxStep.TmxSetToFunctionID(2)
+                tmxStep.QuavitoEnable("2")
+                tmxStep.QuavitoSetToFunctionID(2)
             ElseIf Not (_SelectedPers.ValueNumeric = e.SelectedItem.ValueNumeric) Then
                 Dim MsgStrg As String = "Achtung: Sie haben das zur Abrechnung gewählte Personal gewechselt, ohne die laufende Abrechnung zu speichen. " & _
                                         "Wenn Sie jetzt fortfahren, gehen alle bisherigen Eingaben verloren!" & vbCrLf & vbCrLf & "Wollen Sie fortfahren und alle Eingaben verwerfen?"
@@ -497,16 +498,16 @@ Public Class ucFhrAbr
                     _CurrentAccount = Nothing
                     _SelectedPers = e.SelectedItem
                     _Summen.TmxCtrlReset()
-                    tmxStep.TmxDisable("3;4;5;6;7;8")
+                    tmxStep.QuavitoDisable("3;4;5;6;7;8")
                     tmxStep.Text = "Zur Abrechnung gewählt: " & _SelectedPers.ToString
                     tmxStep.Refresh()
-                    tmxStep.TmxEnable("2")
-                    tmxStep.TmxSetToFunctionID(2)
+                    tmxStep.QuavitoEnable("2")
+                    tmxStep.QuavitoSetToFunctionID(2)
                 End If
             End If
         Else
             tmxStep.Text = "Derzeit kein Fahrpersonal zur Abrechnung gewählt"
-            tmxStep.TmxDisable("2;3;4;5;6;7;8")
+            tmxStep.QuavitoDisable("2;3;4;5;6;7;8")
             _CurrentAccount = Nothing
         End If
     End Sub
@@ -516,22 +517,22 @@ Public Class ucFhrAbr
     ''' Choosing a different person needs a Yes to discard, and No keeps the old selection.
     ''' Re-selecting the same person does nothing.
     ''' </summary>
-    Private Sub _PersSel2_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles _PersSel2.TmxListSelection
+    Private Sub _PersSel2_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles _PersSel2.QuavitoListSelection
         If e.SelectedItem IsNot Nothing Then
             If _SelectedPers Is Nothing Then
                 _SelectedPers = e.SelectedItem
                 _Summen.TmxCtrlReset()
                 tmxStep.Text = "Zur Abrechnung gewählt: " & _SelectedPers.ToString
                 tmxStep.Refresh()
-                tmxStep.TmxEnable("2")
-                tmxStep.TmxSetToFunctionID(2)
+                tmxStep.QuavitoEnable("2")
+                tmxStep.QuavitoSetToFunctionID(2)
             ElseIf _SelectedPers.ValueNumeric = 0 Then
                 _SelectedPers = e.SelectedItem
                 _Summen.TmxCtrlReset()
                 tmxStep.Text = "Zur Abrechnung gewählt: " & _SelectedPers.ToString
                 tmxStep.Refresh()
-                tmxStep.TmxEnable("2")
-                tmxStep.TmxSetToFunctionID(2)
+                tmxStep.QuavitoEnable("2")
+                tmxStep.QuavitoSetToFunctionID(2)
             ElseIf Not (_SelectedPers.ValueNumeric = e.SelectedItem.ValueNumeric) Then
                 Dim MsgStrg As String = "Achtung: Sie haben das zur Abrechnung gewählte Personal gewechselt, ohne die laufende Abrechnung zu speichen. " & _
                                         "Wenn Sie jetzt fortfahren, gehen alle bisherigen Eingaben verloren!" & vbCrLf & vbCrLf & "Wollen Sie fortfahren und alle Eingaben verwerfen?"
@@ -542,18 +543,18 @@ Public Class ucFhrAbr
                     _Summen.TmxCtrlReset()
                     ' Steps 3 to 8 are locked before the jump, so pages filled for the previous
                     ' driver stay closed until shifts are chosen again.
-                    tmxStep.TmxDisable("3;4;5;6;7;8")
+                    tmxStep.QuavitoDisable("3;4;5;6;7;8")
                     tmxStep.Text = "Zur Abrechnung gewählt: " & _SelectedPers.ToString
                     tmxStep.Refresh()
-                    tmxStep.TmxEnable("2")
-                    tmxStep.TmxSetToFunctionID(2)
+                    tmxStep.QuavitoEnable("2")
+                    tmxStep.QuavitoSetToFunctionID(2)
                 End If
             End If
         Else
             ' The person itself stays set here; only the account is dropped and steps 2 to 8 are
             ' locked.
             tmxStep.Text = "Derzeit kein Fahrpersonal zur Abrechnung gewählt"
-            tmxStep.TmxDisable("2;3;4;5;6;7;8")
+            tmxStep.QuavitoDisable("2;3;4;5;6;7;8")
             _CurrentAccount = Nothing
         End If
     End Sub
@@ -566,20 +567,20 @@ Public Class ucFhrAbr
     ''' locks steps 3 to 6 just like zero. A value that cannot be converted locks them through the
     ''' Catch.
     ''' </summary>
-    Private Sub ShiftSelect_TmxSelectionChanged(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles _AbrShtSel.TmxSelectionChanged
+    Private Sub ShiftSelect_TmxSelectionChanged(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles _AbrShtSel.QuavitoSelectionChanged
         Try
             tmxMove.TmxPrevEnabled = True
             Dim i As Integer = CInt(e.EventData)
             If i > 0 Then
-                tmxStep.TmxEnable("3;4;5;6") 'Sichern und Drucken sind außerhalb!
+                tmxStep.QuavitoEnable("3;4;5;6") 'Sichern und Drucken sind außerhalb!
                 tmxMove.TmxNextEnabled = True
             Else
-                tmxStep.TmxDisable("3;4;5;6")
+                tmxStep.QuavitoDisable("3;4;5;6")
                 tmxMove.TmxNextEnabled = False
             End If
 
         Catch ex As Exception
-            tmxStep.TmxDisable("3;4;5;6")
+            tmxStep.QuavitoDisable("3;4;5;6")
             tmxMove.TmxNextEnabled = False
         End Try
 
@@ -589,24 +590,24 @@ Public Class ucFhrAbr
     ''' A locked account keeps steps 3 to 8 closed. Nothing resets only the accounting, keeping the
     ''' person and returning to step 2. Any other payload locks the steps and drops the account.
     ''' </summary>
-    Private Sub EvtHdl_AbrechngEdit(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles _AbrShtSel.TmxAccntToEdit
+    Private Sub EvtHdl_AbrechngEdit(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles _AbrShtSel.QuavitoAccntToEdit
         Try
             If TypeOf e.EventData Is TmxAccountItemExt01 Then
                 _CurrentAccount = CType(e.EventData, TmxAccountItemExt01)
                 If _CurrentAccount.EditLock Then
-                    tmxStep.TmxDisable("3;4;5;6;7;8")
+                    tmxStep.QuavitoDisable("3;4;5;6;7;8")
                 Else
-                    tmxStep.TmxEnable("3;4;5;6")
+                    tmxStep.QuavitoEnable("3;4;5;6")
                 End If
             ElseIf e.EventData Is Nothing Then
                 TmxCtrlReset(True)
             Else
-                tmxStep.TmxDisable("3;4;5;6;7;8")
+                tmxStep.QuavitoDisable("3;4;5;6;7;8")
                 _CurrentAccount = Nothing
             End If
 
         Catch ex As Exception
-            tmxStep.TmxDisable("3;4;5;6;7;8")
+            tmxStep.QuavitoDisable("3;4;5;6;7;8")
         End Try
     End Sub
 
@@ -680,24 +681,24 @@ Public Class ucFhrAbr
         Try
             TmxCtrlReset = True
             If OnlyAccounting Then
-                _AbrShtSel.TmxCtrlReset(False, False, False, True, True)
-                _AddRedMask.TmxCtrlReset()
+                _AbrShtSel.QuavitoCtrlReset(False, False, False, True, True)
+                _AddRedMask.QuavitoCtrlReset()
                 _TankSonst.TmxCtrlReset()
-                _AbschlLhn.TmxCtrlReset()
+                _AbschlLhn.QuavitoCtrlReset()
                 _Summen.TmxCtrlReset()
                 _CurrentAccount = Nothing
-                tmxStep.TmxSelectFunction(2)
+                tmxStep.QuavitoSelectFunction(2)
             Else
-                _AbrShtSel.TmxCtrlReset()
-                _AddRedMask.TmxCtrlReset()
+                _AbrShtSel.QuavitoCtrlReset()
+                _AddRedMask.QuavitoCtrlReset()
                 _TankSonst.TmxCtrlReset()
-                _AbschlLhn.TmxCtrlReset()
+                _AbschlLhn.QuavitoCtrlReset()
                 _Summen.TmxCtrlReset()
-                _PersSel2.TmxClearSelection()
+                _PersSel2.QuavitoClearSelection()
                 _SelectedPers = Nothing
                 _CurrentAccount = Nothing
                 tmxStep.Text = "Kein Personal zur Abrechnung gewählt"
-                tmxStep.TmxSelectFunction(1)
+                tmxStep.QuavitoSelectFunction(1)
             End If
 
         Catch ex As Exception
@@ -707,11 +708,11 @@ Public Class ucFhrAbr
 
     End Function
 
-    Private Sub tmxStep_TmxNewSelection(ByVal Sender As Object, ByVal e As TmxMainSelectEventArgs) Handles tmxStep.TmxNewSelection
+    Private Sub tmxStep_TmxNewSelection(ByVal Sender As Object, ByVal e As TmxMainSelectEventArgs) Handles tmxStep.QuavitoNewSelection
         ' Mode 1 builds no tab 4, so a selection of ID 4 is sent to step 5 both on the tab bar and
         ' in FunctionSelect. This keeps the bar and the shown page in step.
         If e.SelID = 4 And _AccountMode = 1 Then
-            tmxStep.TmxSelectFunction(5)
+            tmxStep.QuavitoSelectFunction(5)
             FunctionSelect(5)
         Else
             FunctionSelect(e.SelID)
@@ -723,9 +724,9 @@ Public Class ucFhrAbr
     ''' forward event is therefore seen by both handlers: this one selects step 3, the other calls
     ''' tmxStep.TmxNext.
     ''' </summary>
-    Private Sub _ShtAbrNeu_TmxCtrlEvent(Sender As Object, e As TmxGuiCommonEventArgsOld) Handles _ShtAbrNeu.TmxCtrlEvent
+    Private Sub _ShtAbrNeu_TmxCtrlEvent(Sender As Object, e As TmxGuiCommonEventArgsOld) Handles _ShtAbrNeu.QuavitoCtrlEvent
         If e.CommonGuiEventType = TmxGuiCommonEventTypesOld.TmxGoForward Then
-            tmxStep.TmxSelectFunction(3)
+            tmxStep.QuavitoSelectFunction(3)
         End If
     End Sub
 

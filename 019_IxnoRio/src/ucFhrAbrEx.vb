@@ -2,13 +2,14 @@ Imports Weltenor.Common.Gui
 
 Public Class ucFhrAbrEx
     Implements IQuavitoGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ''--Basislocaction
     Private _BaseLocation As Point
-    Private _DelCtrlHdlr As New QuavitoGuiCommonEventHandlerOld(AddressOf CtrlHandling)
+    Private _DelCtrlHdlr As New TmxGuiCommonEventHandlerOld(AddressOf CtrlHandling)
     Private _IsInternal As Boolean = False
 
-    Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld
+    Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
 
     Friend WriteOnly Property QuavitoGateWayAcc() As QuavitoGateWayAccess
         Set(ByVal value As QuavitoGateWayAccess)

@@ -5,7 +5,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.General
 Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
 Public Class ucFhrAbrModeSel
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
 
 
 #Region " Das ist schon mal das Ziel!"
@@ -25,15 +25,15 @@ Public Class ucFhrAbrModeSel
     ''' Bound to IQuavitoGuiBaseMemberOld; removing it or changing its handler type breaks that
     ''' interface implementation.
     ''' </summary>
-    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 #End Region
 
 #Region " public Event QuavitoSelectionChanged "
-    Public Event QuavitoSelectionChanged As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld
+    Public Event QuavitoSelectionChanged As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld
 #End Region
 
 #Region " QuavitoAccntToEdit "
-    Public Event QuavitoAccntToEdit As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld
+    Public Event QuavitoAccntToEdit As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld
 #End Region
 
 #End Region

@@ -3,6 +3,7 @@ Imports Weltenor.Common.Gui
 Imports Weltenor.Common.DataAcc.DataExchange
 
 Public Class ucFhrAuswUmsPrn
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Public Sub New()
 

@@ -5,6 +5,7 @@ Imports Weltenor.Common.Gui
 
 Partial Public Class ucFzgAktiv
     Inherits System.Windows.Forms.UserControl
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "Defines and Membervars"
 
@@ -343,9 +344,9 @@ Partial Public Class ucFzgAktiv
                     'Aktive Schichten anfordern
                     If _GtwAcc.GetFzgAktivData(ID) Then
                         If _GtwAcc.HasResult Then
-                            Dim MyCol As DataTransportClasses.ShiftTripMovement.QuavitoShiftCol = Nothing
+                            Dim MyCol As DataTransportClasses.ShiftTripMovement.TmxShiftCol = Nothing
                             Try
-                                MyCol = CType(_GtwAcc.Result, DataTransportClasses.ShiftTripMovement.QuavitoShiftCol)
+                                MyCol = CType(_GtwAcc.Result, DataTransportClasses.ShiftTripMovement.TmxShiftCol)
                             Catch ex As Exception
                                 MyCol = Nothing
                             End Try

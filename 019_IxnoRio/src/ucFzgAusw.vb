@@ -1,12 +1,13 @@
 Public Class ucFzgAusw
 
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
 
-    Private _DelCtrlHdlr As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld = AddressOf CtrlHandling
+    Private _DelCtrlHdlr As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld = AddressOf CtrlHandling
 
 #Region "Events"
-    Public Event QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld) Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld) Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 #End Region
 
     Friend Function QuavitoInitControl(ByVal GtwAcc As QuavitoGateWayAccess) As Boolean
@@ -27,13 +28,13 @@ Public Class ucFzgAusw
 
         Select Case e.CommonGuiEventType
 
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.SelectedDataTyp
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.SelectedDataTyp
 
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.SelcetionKdDta
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.SelcetionKdDta
 
             ' Only the two vehicle selection types reach the hosting screen, with this panel as
             ' sender; all other types stop here.
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.SelectedFahrzeug, Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.FahrzeugSelectet
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.SelectedFahrzeug, Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.FahrzeugSelectet
                 RaiseEvent QuavitoCtrlEvent(Me, e)
 
         End Select

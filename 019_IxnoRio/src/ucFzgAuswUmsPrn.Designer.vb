@@ -23,17 +23,17 @@ Partial Class ucFzgAuswUmsPrn
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.tmxLblTitle = New Weltenor.Common.Gui.ccTitleLable
-        Me.tmxBtnSum = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnDetail = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnTag = New Weltenor.Common.Gui.ccTmxButton
+        Me.tmxBtnSum = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnDetail = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnTag = New Weltenor.Common.Gui.ccQuavitoButton
         Me.grpBxChk = New System.Windows.Forms.GroupBox
-        Me.tmxBtnEmptyKmPDF = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnEmptyKm = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxEmptyMinKm = New Weltenor.Common.Gui.ccTmxTextBoxDec
+        Me.tmxBtnEmptyKmPDF = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnEmptyKm = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxEmptyMinKm = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
         Me.Label2 = New System.Windows.Forms.Label
-        Me.tmxBtnZwShtPDF = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnZwSht = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxZwMinKm = New Weltenor.Common.Gui.ccTmxTextBoxDec
+        Me.tmxBtnZwShtPDF = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnZwSht = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxZwMinKm = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
         Me.Label1 = New System.Windows.Forms.Label
         Me.MonSel = New ucMonSel
         Me.FzgSel = New ucFzgSel
@@ -63,12 +63,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnSum.TabIndex = 3
         Me.tmxBtnSum.Text = "Gesamtumsatz"
         Me.tmxBtnSum.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnSum.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnSum.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnSum.TmxDrawFocusRect = True
-        Me.tmxBtnSum.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnSum.TmxIsMover = False
-        Me.tmxBtnSum.TmxWithShaddow = True
+        Me.tmxBtnSum.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnSum.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnSum.QuavitoDrawFocusRect = True
+        Me.tmxBtnSum.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnSum.QuavitoIsMover = False
+        Me.tmxBtnSum.QuavitoWithShaddow = True
         '
         'tmxBtnDetail
         '
@@ -82,12 +82,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnDetail.TabIndex = 4
         Me.tmxBtnDetail.Text = "Schichtumsatz"
         Me.tmxBtnDetail.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnDetail.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnDetail.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnDetail.TmxDrawFocusRect = True
-        Me.tmxBtnDetail.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnDetail.TmxIsMover = False
-        Me.tmxBtnDetail.TmxWithShaddow = True
+        Me.tmxBtnDetail.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnDetail.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnDetail.QuavitoDrawFocusRect = True
+        Me.tmxBtnDetail.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnDetail.QuavitoIsMover = False
+        Me.tmxBtnDetail.QuavitoWithShaddow = True
         '
         'tmxBtnTag
         '
@@ -101,12 +101,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnTag.TabIndex = 5
         Me.tmxBtnTag.Text = "Tagesumsatz"
         Me.tmxBtnTag.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnTag.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnTag.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnTag.TmxDrawFocusRect = True
-        Me.tmxBtnTag.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnTag.TmxIsMover = False
-        Me.tmxBtnTag.TmxWithShaddow = True
+        Me.tmxBtnTag.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnTag.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnTag.QuavitoDrawFocusRect = True
+        Me.tmxBtnTag.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnTag.QuavitoIsMover = False
+        Me.tmxBtnTag.QuavitoWithShaddow = True
         '
         'grpBxChk
         '
@@ -140,12 +140,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnEmptyKmPDF.TabIndex = 7
         Me.tmxBtnEmptyKmPDF.Text = "Tourenleerkilometer als PDF"
         Me.tmxBtnEmptyKmPDF.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnEmptyKmPDF.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnEmptyKmPDF.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnEmptyKmPDF.TmxDrawFocusRect = True
-        Me.tmxBtnEmptyKmPDF.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnEmptyKmPDF.TmxIsMover = False
-        Me.tmxBtnEmptyKmPDF.TmxWithShaddow = True
+        Me.tmxBtnEmptyKmPDF.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnEmptyKmPDF.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnEmptyKmPDF.QuavitoDrawFocusRect = True
+        Me.tmxBtnEmptyKmPDF.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnEmptyKmPDF.QuavitoIsMover = False
+        Me.tmxBtnEmptyKmPDF.QuavitoWithShaddow = True
         '
         'tmxBtnEmptyKm
         '
@@ -159,12 +159,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnEmptyKm.TabIndex = 6
         Me.tmxBtnEmptyKm.Text = "Tourenleerkilometer online"
         Me.tmxBtnEmptyKm.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnEmptyKm.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnEmptyKm.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnEmptyKm.TmxDrawFocusRect = True
-        Me.tmxBtnEmptyKm.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnEmptyKm.TmxIsMover = False
-        Me.tmxBtnEmptyKm.TmxWithShaddow = True
+        Me.tmxBtnEmptyKm.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnEmptyKm.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnEmptyKm.QuavitoDrawFocusRect = True
+        Me.tmxBtnEmptyKm.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnEmptyKm.QuavitoIsMover = False
+        Me.tmxBtnEmptyKm.QuavitoWithShaddow = True
         '
         'tmxEmptyMinKm
         '
@@ -206,12 +206,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnZwShtPDF.TabIndex = 3
         Me.tmxBtnZwShtPDF.Text = "Zwischenschicht-Kilometer als PDF"
         Me.tmxBtnZwShtPDF.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnZwShtPDF.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnZwShtPDF.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnZwShtPDF.TmxDrawFocusRect = True
-        Me.tmxBtnZwShtPDF.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnZwShtPDF.TmxIsMover = False
-        Me.tmxBtnZwShtPDF.TmxWithShaddow = True
+        Me.tmxBtnZwShtPDF.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnZwShtPDF.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnZwShtPDF.QuavitoDrawFocusRect = True
+        Me.tmxBtnZwShtPDF.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnZwShtPDF.QuavitoIsMover = False
+        Me.tmxBtnZwShtPDF.QuavitoWithShaddow = True
         '
         'tmxBtnZwSht
         '
@@ -225,12 +225,12 @@ Partial Class ucFzgAuswUmsPrn
         Me.tmxBtnZwSht.TabIndex = 2
         Me.tmxBtnZwSht.Text = "Zwischenschicht-Kilometer online"
         Me.tmxBtnZwSht.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnZwSht.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnZwSht.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.PushButton
-        Me.tmxBtnZwSht.TmxDrawFocusRect = True
-        Me.tmxBtnZwSht.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.None
-        Me.tmxBtnZwSht.TmxIsMover = False
-        Me.tmxBtnZwSht.TmxWithShaddow = True
+        Me.tmxBtnZwSht.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnZwSht.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.PushButton
+        Me.tmxBtnZwSht.QuavitoDrawFocusRect = True
+        Me.tmxBtnZwSht.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.None
+        Me.tmxBtnZwSht.QuavitoIsMover = False
+        Me.tmxBtnZwSht.QuavitoWithShaddow = True
         '
         'tmxZwMinKm
         '
@@ -300,17 +300,17 @@ Partial Class ucFzgAuswUmsPrn
     Friend WithEvents tmxLblTitle As Weltenor.Common.Gui.ccTitleLable
     Friend WithEvents FzgSel As ucFzgSel
     Friend WithEvents MonSel As ucMonSel
-    Friend WithEvents tmxBtnSum As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnDetail As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnTag As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents tmxBtnSum As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnDetail As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnTag As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents grpBxChk As System.Windows.Forms.GroupBox
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents tmxEmptyMinKm As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents tmxEmptyMinKm As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents tmxBtnZwShtPDF As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnZwSht As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxZwMinKm As Weltenor.Common.Gui.ccTmxTextBoxDec
-    Friend WithEvents tmxBtnEmptyKmPDF As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnEmptyKm As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents tmxBtnZwShtPDF As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnZwSht As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxZwMinKm As Weltenor.Common.Gui.ccQuavitoTextBoxDec
+    Friend WithEvents tmxBtnEmptyKmPDF As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnEmptyKm As Weltenor.Common.Gui.ccQuavitoButton
 
 End Class

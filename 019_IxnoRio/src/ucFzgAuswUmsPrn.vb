@@ -6,6 +6,7 @@ Imports Weltenor.Common.Gui
 ''' between and within shifts, each check on screen or as PDF.
 ''' </summary>
 Public Class ucFzgAuswUmsPrn
+    Private _GtwAcc As QuavitoGateWayAccess
     Private _DrawIntern As Boolean = False
 
     Public Sub New()
@@ -55,8 +56,8 @@ Public Class ucFzgAuswUmsPrn
             ' get their start state and the function still returns True.
             Try
                 Me.Cursor = Cursors.WaitCursor
-                FzgSel.TmxWithCheckBoxes = True
-                FzgSel.TmxInitControl(_GtwAcc, False, False, False)
+                FzgSel.QuavitoWithCheckBoxes = True
+                FzgSel.QuavitoInitControl(_GtwAcc, False, False, False)
             Catch ex As Exception
             End Try
             Me.Cursor = Cursors.Default
@@ -75,10 +76,10 @@ Public Class ucFzgAuswUmsPrn
         End Try
     End Function
 
-    Private Sub FzgSel_TmxCheckedChanged(ByVal Sender As Object, ByVal e As TmxCcListEventArgs) Handles FzgSel.TmxCheckedChanged
+    Private Sub FzgSel_TmxCheckedChanged(ByVal Sender As Object, ByVal e As TmxCcListEventArgs) Handles FzgSel.QuavitoCheckedChanged
         ' Any checked vehicle enables all six vehicle-based buttons, and unchecking the last one
         ' disables them again. The day button is left on in both cases.
-        Dim cnt As Boolean = FzgSel.TmxGetCheckedCount > 0
+        Dim cnt As Boolean = FzgSel.QuavitoGetCheckedCount > 0
         tmxBtnSum.Enabled = cnt
         tmxBtnDetail.Enabled = cnt
         tmxBtnEmptyKm.Enabled = cnt
@@ -89,7 +90,7 @@ Public Class ucFzgAuswUmsPrn
         tmxBtnTag.Enabled = True
     End Sub
 
-    Private Sub tmxBtnDetail_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnDetail.TmxCtrlEvent
+    Private Sub tmxBtnDetail_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnDetail.QuavitoCtrlEvent
         ' Each button checks its own right before touching the selection; when the right is denied
         ' the handler does nothing more. The four check buttons share the EmpKM right.
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Ctrl\Shift") Then
@@ -116,9 +117,9 @@ Public Class ucFzgAuswUmsPrn
             ' nothing selected the string stays empty, and the Count check keeps Substring from
             ' getting a length of -1.
             Dim fids As String = String.Empty
-            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.TmxGetSelectedItems()
+            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.QuavitoGetSelectedItems()
             If Cars IsNot Nothing AndAlso Cars.Count > 0 Then
-                For Each tmp As DataAcc.DataExchange.TmxSelectionItem In Cars
+                For Each tmp As DataAcc.DataExchange.QuavitoSelectionItem In Cars
                     fids &= tmp.ValueNumeric.ToString & ";"
                 Next
                 fids = fids.Substring(0, fids.Length - 1)
@@ -176,7 +177,7 @@ Public Class ucFzgAuswUmsPrn
 
     End Sub
 
-    Private Sub tmxBtnSum_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnSum.TmxCtrlEvent
+    Private Sub tmxBtnSum_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnSum.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Ctrl\Total") Then
             Exit Sub
         End If
@@ -195,9 +196,9 @@ Public Class ucFzgAuswUmsPrn
             Me.Cursor = Cursors.WaitCursor
 
             Dim fids As String = String.Empty
-            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.TmxGetSelectedItems()
+            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.QuavitoGetSelectedItems()
             If Cars IsNot Nothing AndAlso Cars.Count > 0 Then
-                For Each tmp As DataAcc.DataExchange.TmxSelectionItem In Cars
+                For Each tmp As DataAcc.DataExchange.QuavitoSelectionItem In Cars
                     fids &= tmp.ValueNumeric.ToString & ";"
                 Next
                 fids = fids.Substring(0, fids.Length - 1)
@@ -238,7 +239,7 @@ Public Class ucFzgAuswUmsPrn
         End If
     End Sub
 
-    Private Sub tmxBtnTag_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnTag.TmxCtrlEvent
+    Private Sub tmxBtnTag_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnTag.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Ctrl\TurnOvDay") Then
             Exit Sub
         End If
@@ -292,11 +293,11 @@ Public Class ucFzgAuswUmsPrn
 
     Private Sub ucFzgAuswUmsPrn_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         ' Keeps the month list as tall as the vehicle list after each resize.
-        MonSel.TmxSetListHeight(FzgSel.TmxListHeight)
+        MonSel.QuavitoSetListHeight(FzgSel.QuavitoListHeight)
         Me.Refresh()
     End Sub
 
-    Private Sub tmxBtnZwSht_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnZwSht.TmxCtrlEvent
+    Private Sub tmxBtnZwSht_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnZwSht.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Chck\EmpKM") Then
             Exit Sub
         End If
@@ -318,9 +319,9 @@ Public Class ucFzgAuswUmsPrn
             Dim dtFrom As DateTime
             Dim dtTill As DateTime
 
-            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.TmxGetSelectedItems()
+            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.QuavitoGetSelectedItems()
             If Cars IsNot Nothing AndAlso Cars.Count > 0 Then
-                For Each tmp As DataAcc.DataExchange.TmxSelectionItem In Cars
+                For Each tmp As DataAcc.DataExchange.QuavitoSelectionItem In Cars
                     fids &= tmp.ValueNumeric.ToString & ";"
                 Next
                 fids = fids.Substring(0, fids.Length - 1)
@@ -340,8 +341,8 @@ Public Class ucFzgAuswUmsPrn
                         With dlg
                             ' The same dialog serves both checks. True marks gaps between shifts,
                             ' False empty runs within shifts.
-                            .TmxCheckShifts = True
-                            .TmxGtwAcc = _GtwAcc
+                            .QuavitoCheckShifts = True
+                            .QuavitoGtwAcc = _GtwAcc
                             .FillWithData(_GtwAcc.Result)
                             .StartPosition = FormStartPosition.CenterParent
                             .ShowDialog(Me)
@@ -361,7 +362,7 @@ Public Class ucFzgAuswUmsPrn
     ''' Same request as the on-screen check, but with True it returns a PDF. Unlike the on-screen
     ''' variant, this one checks HasResult first.
     ''' </summary>
-    Private Sub tmxBtnZwShtPDF_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnZwShtPDF.TmxCtrlEvent
+    Private Sub tmxBtnZwShtPDF_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnZwShtPDF.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Chck\EmpKM") Then
             Exit Sub
         End If
@@ -383,9 +384,9 @@ Public Class ucFzgAuswUmsPrn
             Dim dtFrom As DateTime
             Dim dtTill As DateTime
 
-            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.TmxGetSelectedItems()
+            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.QuavitoGetSelectedItems()
             If Cars IsNot Nothing AndAlso Cars.Count > 0 Then
-                For Each tmp As DataAcc.DataExchange.TmxSelectionItem In Cars
+                For Each tmp As DataAcc.DataExchange.QuavitoSelectionItem In Cars
                     fids &= tmp.ValueNumeric.ToString & ";"
                 Next
                 fids = fids.Substring(0, fids.Length - 1)
@@ -422,7 +423,7 @@ Public Class ucFzgAuswUmsPrn
             End Try
         End If
     End Sub
-    Private Sub tmxBtnEmptyKm_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnEmptyKm.TmxCtrlEvent
+    Private Sub tmxBtnEmptyKm_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnEmptyKm.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Chck\EmpKM") Then
             Exit Sub
         End If
@@ -444,9 +445,9 @@ Public Class ucFzgAuswUmsPrn
             Dim dtFrom As DateTime
             Dim dtTill As DateTime
 
-            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.TmxGetSelectedItems()
+            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.QuavitoGetSelectedItems()
             If Cars IsNot Nothing AndAlso Cars.Count > 0 Then
-                For Each tmp As DataAcc.DataExchange.TmxSelectionItem In Cars
+                For Each tmp As DataAcc.DataExchange.QuavitoSelectionItem In Cars
                     fids &= tmp.ValueNumeric.ToString & ";"
                 Next
                 fids = fids.Substring(0, fids.Length - 1)
@@ -460,8 +461,8 @@ Public Class ucFzgAuswUmsPrn
                     If .GetFzgEmptyKmInShifts(fids, dtFrom, dtTill, tmxEmptyMinKm.Value, False) Then
                         Dim dlg As frmEmptKmSht = New frmEmptKmSht()
                         With dlg
-                            .TmxCheckShifts = False
-                            .TmxGtwAcc = _GtwAcc
+                            .QuavitoCheckShifts = False
+                            .QuavitoGtwAcc = _GtwAcc
                             .FillWithData(_GtwAcc.Result)
                             .StartPosition = FormStartPosition.CenterParent
                             .ShowDialog(Me)
@@ -478,7 +479,7 @@ Public Class ucFzgAuswUmsPrn
 
     End Sub
 
-    Private Sub tmxBtnEmptyKmPDF_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnEmptyKmPDF.TmxCtrlEvent
+    Private Sub tmxBtnEmptyKmPDF_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnEmptyKmPDF.QuavitoCtrlEvent
         If Not _GtwAcc.HandleRight("FtClt\1.0\Car\Chck\EmpKM") Then
             Exit Sub
         End If
@@ -500,9 +501,9 @@ Public Class ucFzgAuswUmsPrn
             Dim dtFrom As DateTime
             Dim dtTill As DateTime
 
-            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.TmxGetSelectedItems()
+            Dim Cars As DataAcc.DataExchange.TmxSelectionItemCollection = FzgSel.QuavitoGetSelectedItems()
             If Cars IsNot Nothing AndAlso Cars.Count > 0 Then
-                For Each tmp As DataAcc.DataExchange.TmxSelectionItem In Cars
+                For Each tmp As DataAcc.DataExchange.QuavitoSelectionItem In Cars
                     fids &= tmp.ValueNumeric.ToString & ";"
                 Next
                 fids = fids.Substring(0, fids.Length - 1)

@@ -7,17 +7,18 @@ Imports QuavitoGlobalDTC
 ''' changes to the host.
 ''' </summary>
 Public Class ucFzgList
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "IQuavitoGuiControl methods"
     ''' <summary>
     ''' Raised only when the newly selected row carries a QuavitoSelectionItem, which is passed in
     ''' the event args.
     ''' </summary>
-    Public Event QuavitoSelectionChanged As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld
-    Public Event QuavitoCheckChanged As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld
+    Public Event QuavitoSelectionChanged As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld
+    Public Event QuavitoCheckChanged As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld
 
-    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 
 #End Region
 
@@ -502,7 +503,7 @@ Public Class ucFzgList
             Dim SelItem As ListViewItem = lvwSel.SelectedItems(0)
 
             If TypeOf SelItem.Tag Is QuavitoSelectionItem Then ' This Item can be checked
-                Dim QuavitoArgs As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld = New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld("SelectionChanged", Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.DataChanged_SelectionChanged, SelItem.Tag)
+                Dim QuavitoArgs As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld = New Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld("SelectionChanged", Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.DataChanged_SelectionChanged, SelItem.Tag)
                 RaiseEvent QuavitoSelectionChanged(Me, QuavitoArgs)
             End If
         Catch ex As Exception
@@ -556,7 +557,7 @@ Public Class ucFzgList
                 ' If the call fails or has no result, _SelItemsLst keeps the previous list and the
                 ' rows are rebuilt from it. Before any successful result it is Nothing, the loop
                 ' throws after Items.Clear, and the list stays empty.
-                If .GetFzgList(QuavitoSortOrder) Then
+                If .GetFzgList(QuavitoSortOrder, False) Then
                     If .HasResult Then
                         _SelItemsLst = .Result
                     End If

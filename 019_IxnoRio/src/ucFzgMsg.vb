@@ -3,6 +3,7 @@ Imports Weltenor.Common.Gui
 Imports Weltenor.Common.Entities
 
 Public Class ucFzgMsg
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Private _FirstCall As Boolean = True
     Private _DrawIntern As Boolean = False

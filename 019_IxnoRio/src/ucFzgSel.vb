@@ -2,18 +2,18 @@ Imports Weltenor.Common.Gui
 ''' <summary>
 ''' Used to pass the chosen vehicle's selection item to the host on double-click or Enter.
 ''' </summary>
-Public Delegate Sub QuavitoListSelectEventHandler(ByVal sender As Object, ByVal e As QuavitoListSelectionEventArgs)
+Friend Delegate Sub QuavitoListSelectEventHandler(ByVal sender As Object, ByVal e As QuavitoListSelectionEventArgs)
 
 ''' <summary>
 ''' Vehicle picker. It must be given a gateway through QuavitoInitControl before it lists anything,
 ''' and a reload goes back through the same gateway.
 ''' </summary>
 Public Class ucFzgSel
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
 
-    Friend Event QuavitoCtrlEvent(ByVal sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Friend Event QuavitoCtrlEvent(ByVal sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
     Friend Event QuavitoListSelection As QuavitoListSelectEventHandler
-    Friend Event QuavitoSelectionChanged(ByVal sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Implements IQuavitoGuiBaseMemberOld.QuavitoSelectionChanged
+    Friend Event QuavitoSelectionChanged(ByVal sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld)
     Friend Event QuavitoCheckedChanged As QuavitoCcListRowEventHandler
     Friend Event QuavitoMarkingChanged As QuavitoCcListRowEventHandler
 
@@ -143,7 +143,7 @@ Public Class ucFzgSel
 
 #Region "public properties"
 
-    Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal SortByName As Boolean, ByVal WithNewPers As Boolean, ByVal xWithDel As Boolean) As Boolean Implements IQuavitoGuiBaseMemberOld.QuavitoInitControl
+    Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal SortByName As Boolean, ByVal WithNewPers As Boolean, ByVal xWithDel As Boolean) As Boolean
         Dim Ret As Boolean
         Try
             Ret = True
@@ -162,7 +162,7 @@ Public Class ucFzgSel
         Return Ret
     End Function
 
-    Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal SortByName As Boolean) As Boolean Implements IQuavitoGuiBaseMemberOld.QuavitoInitControl
+    Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal SortByName As Boolean) As Boolean
         Dim Ret As Boolean
         Try
             _IsInternal = True
@@ -188,7 +188,7 @@ Public Class ucFzgSel
         Return Ret
     End Function
 
-    Friend Function QuavitoClearSelection() As Boolean Implements IQuavitoGuiBaseMemberOld.QuavitoClearSelection
+    Friend Function QuavitoClearSelection() As Boolean
         Dim Ret As Boolean
         Try
             lvwSel.ClearSelection()
@@ -199,7 +199,7 @@ Public Class ucFzgSel
         Return Ret
     End Function
 
-    Friend Function QuavitoCtrlReset() As Boolean Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlReset
+    Friend Function QuavitoCtrlReset() As Boolean
         Dim Ret As Boolean
         Try
             Ret = True
@@ -213,7 +213,7 @@ Public Class ucFzgSel
         Return Ret
     End Function
 
-    Friend ReadOnly Property QuavitoIsInitialized() As Boolean Implements IQuavitoGuiBaseMemberOld.QuavitoIsInitialized
+    Friend ReadOnly Property QuavitoIsInitialized() As Boolean
         Get
             Return _IsInitialized
         End Get
@@ -425,13 +425,13 @@ Public Class ucFzgSel
         End Try
     End Function
 
-    Friend Function QuavitoGetSelectedItems() As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
-        Dim ret As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection = Nothing
+    Friend Function QuavitoGetSelectedItems() As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
+        Dim ret As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection = Nothing
         Dim xRow As QuavitoCcListRow
         Try
             Dim tmpSel As FzgListItem
 
-            ret = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+            ret = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
 
             ' With check boxes the result holds every checked displayed row. Without them it holds
             ' at most the one selected row. On error it is an empty collection, never Nothing.
@@ -473,7 +473,7 @@ Public Class ucFzgSel
             End If
 
         Catch ex As Exception
-            ret = New Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection
+            ret = New Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
         Finally
             QuavitoGetSelectedItems = ret
         End Try
@@ -551,7 +551,7 @@ Public Class ucFzgSel
         Dim xItem As FzgListItem
         Dim tmpRow As QuavitoCcListRow
         Dim tmpItem As QuavitoCcListItem
-        Dim tmpSel As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItemCollection = Nothing
+        Dim tmpSel As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection = Nothing
 
         Try
             ' FillListView needs the headers made by InitList. Without Headers(1) this throws, the

@@ -23,11 +23,11 @@
     Private Sub InitializeComponent()
 		Me.CcTitleLable1 = New Weltenor.Common.Gui.ccTitleLable()
 		Me.Label1 = New System.Windows.Forms.Label()
-		Me.tmxTxtDteVon = New Weltenor.Common.Gui.ccTmxTextBoxDate()
-		Me.tmxTxtDteBis = New Weltenor.Common.Gui.ccTmxTextBoxDate()
+		Me.tmxTxtDteVon = New Weltenor.Common.Gui.ccQuavitoTextBoxDate()
+		Me.tmxTxtDteBis = New Weltenor.Common.Gui.ccQuavitoTextBoxDate()
 		Me.Label2 = New System.Windows.Forms.Label()
-		Me.btnOK = New Weltenor.Common.Gui.ccTmxButton()
-		Me.btnDel = New Weltenor.Common.Gui.ccTmxButton()
+		Me.btnOK = New Weltenor.Common.Gui.ccQuavitoButton()
+		Me.btnDel = New Weltenor.Common.Gui.ccQuavitoButton()
 		Me.SuspendLayout()
 		'
 		'CcTitleLable1
@@ -117,12 +117,12 @@
 		Me.btnOK.TabIndex = 5
 		Me.btnOK.Text = "Übernehmen"
 		Me.btnOK.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-		Me.btnOK.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.MoveArrowNone
-		Me.btnOK.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.TmxCciRectangle
-		Me.btnOK.TmxDrawFocusRect = True
-		Me.btnOK.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.TmxCtrlEvent
-		Me.btnOK.TmxIsMover = False
-		Me.btnOK.TmxWithShaddow = True
+		Me.btnOK.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.MoveArrowNone
+		Me.btnOK.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.TmxCciRectangle
+		Me.btnOK.QuavitoDrawFocusRect = True
+		Me.btnOK.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.TmxCtrlEvent
+		Me.btnOK.QuavitoIsMover = False
+		Me.btnOK.QuavitoWithShaddow = True
 		'
 		'btnDel
 		'
@@ -136,12 +136,12 @@
 		Me.btnDel.TabIndex = 6
 		Me.btnDel.Text = "Löschen"
 		Me.btnDel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-		Me.btnDel.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.MoveArrowNone
-		Me.btnDel.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.TmxCciCorner
-		Me.btnDel.TmxDrawFocusRect = True
-		Me.btnDel.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.TmxCtrlEvent
-		Me.btnDel.TmxIsMover = False
-		Me.btnDel.TmxWithShaddow = True
+		Me.btnDel.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.MoveArrowNone
+		Me.btnDel.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.TmxCciCorner
+		Me.btnDel.QuavitoDrawFocusRect = True
+		Me.btnDel.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.TmxCtrlEvent
+		Me.btnDel.QuavitoIsMover = False
+		Me.btnDel.QuavitoWithShaddow = True
 		'
 		'ucFzgStandz
 		'
@@ -162,10 +162,10 @@
 	End Sub
     Friend WithEvents CcTitleLable1 As Weltenor.Common.Gui.ccTitleLable
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents tmxTxtDteVon As Weltenor.Common.Gui.ccTmxTextBoxDate
-    Friend WithEvents tmxTxtDteBis As Weltenor.Common.Gui.ccTmxTextBoxDate
+    Friend WithEvents tmxTxtDteVon As Weltenor.Common.Gui.ccQuavitoTextBoxDate
+    Friend WithEvents tmxTxtDteBis As Weltenor.Common.Gui.ccQuavitoTextBoxDate
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents btnOK As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents btnDel As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents btnOK As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents btnDel As Weltenor.Common.Gui.ccQuavitoButton
 
 End Class

@@ -15,6 +15,7 @@ Imports Weltenor.Common.Log
 #End Region
 
 Public Class ucFzgStandz
+    Private _GtwAcc As QuavitoGateWayAccess
 
     '**************************************************************************************************************************************************************************************************************************************************
     '**************************************************************************************************************************************************************************************************************************************************
@@ -189,7 +190,7 @@ Public Class ucFzgStandz
     ''' Checks the dates in order (past start, span, service period) and stops at the first failure
     ''' with a hint and focus on the field.
     ''' </summary>
-    Private Sub btnOK_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles btnOK.TmxCtrlEvent
+    Private Sub btnOK_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles btnOK.QuavitoCtrlEvent
         Try
             If _Row IsNot Nothing Then
                 ' The past-date rule applies only to new pauses (ID below 1). A stored pause keeps
@@ -273,7 +274,7 @@ Public Class ucFzgStandz
         End Try
     End Sub
 
-    Private Sub btnDel_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles btnDel.TmxCtrlEvent
+    Private Sub btnDel_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles btnDel.QuavitoCtrlEvent
         Try
             If _Row IsNot Nothing Then
                 If _Row.Field("ID").GetInt64 > 0 Then

@@ -23,7 +23,7 @@ Partial Class ucLohn
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.Label1 = New System.Windows.Forms.Label
-        Me.quavitoTabCont = New Weltenor.Common.Gui.ucQuavitoTabContainer
+        Me.quavitoTabCont = New Weltenor.Common.Gui.ucTmxTabContainer
         Me.quavitoBtnCalc = New Weltenor.Common.Gui.ccQuavitoButton
         Me.SuspendLayout()
         '
@@ -88,7 +88,7 @@ Partial Class ucLohn
 
     End Sub
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents quavitoTabCont As Weltenor.Common.Gui.ucQuavitoTabContainer
+    Friend WithEvents quavitoTabCont As Weltenor.Common.Gui.ucTmxTabContainer
     Friend WithEvents quavitoBtnCalc As Weltenor.Common.Gui.ccQuavitoButton
 
 End Class

@@ -6,22 +6,22 @@ Imports Weltenor.Common.Gui
 ''' deduction lives as a book item in its shift's BookItemCol.
 ''' </summary>
 Public Class ucLohn
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
 #Region " delegates/eventhandlers, events, declarations etc."
-    Private _DelCtrlHdl As New Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld(AddressOf CtrlHandling)
+    Private _DelCtrlHdl As New Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld(AddressOf CtrlHandling)
     Private _KeyDownHdl As New System.Windows.Forms.KeyEventHandler(AddressOf KeyDownHandling)
     Private _BaseLocation As Point
     Private _BaseLocPanel As Point
-    Private _ShiftList As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountListExt01
-    Private _VatItemCol As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol
-    Private _PersAddData As New Weltenor.Common.DataAcc.DataTransportClasses.Personal.QuavitoPersonAddData01Col
-    Private WithEvents lvwSel As New Weltenor.Common.Gui.ccQuavitoListEdit
+    Private _ShiftList As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01
+    Private _VatItemCol As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol
+    Private _PersAddData As New Weltenor.Common.DataAcc.DataTransportClasses.Personal.TmxPersonAddData01Col
+    Private WithEvents lvwSel As New Weltenor.Common.Gui.ccQuavitoList
     Private WithEvents LhnInp As New ucChld_LhnInp
     Private _BearbJahr As Integer = Now.Year
     Private _IsInternal As Boolean
 #End Region
 #Region " eventhandling "
-    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 #End Region
 #Region " properties "
     Friend WriteOnly Property QuavitoBearbJahr() As Integer
@@ -29,15 +29,15 @@ Public Class ucLohn
             _BearbJahr = value
         End Set
     End Property
-    Friend Property QuavitoPersAddData() As DataAcc.DataTransportClasses.Personal.QuavitoPersonAddData01Col
+    Friend Property QuavitoPersAddData() As DataAcc.DataTransportClasses.Personal.TmxPersonAddData01Col
         Get
             Return _PersAddData
         End Get
-        Set(ByVal value As DataAcc.DataTransportClasses.Personal.QuavitoPersonAddData01Col)
+        Set(ByVal value As DataAcc.DataTransportClasses.Personal.TmxPersonAddData01Col)
             _PersAddData = value
             ' Keeps _PersAddData from ever being Nothing; QuavitoSetListData calls into it
             ' without a check.
-            If _PersAddData Is Nothing Then _PersAddData = New DataAcc.DataTransportClasses.Personal.QuavitoPersonAddData01Col
+            If _PersAddData Is Nothing Then _PersAddData = New DataAcc.DataTransportClasses.Personal.TmxPersonAddData01Col
         End Set
     End Property
 #End Region
@@ -46,16 +46,16 @@ Public Class ucLohn
     ''' <summary>
     ''' Keeps the previously set person data.
     ''' </summary>
-    Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountListExt01, ByVal VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol) As Boolean
+    Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01, ByVal VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
         Return QuavitoSetListData(SelectedShifts, VatList, Nothing)
     End Function
     ''' <summary>
     ''' Loads the shifts into the list. If none already has a deduction, it presets the input box
     ''' from the person data valid today.
     ''' </summary>
-    Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountListExt01, _
-                                   ByVal VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol, _
-                                   ByVal PersAddData As Weltenor.Common.DataAcc.DataTransportClasses.Personal.QuavitoPersonAddData01Col) As Boolean
+    Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01, _
+                                   ByVal VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol, _
+                                   ByVal PersAddData As Weltenor.Common.DataAcc.DataTransportClasses.Personal.TmxPersonAddData01Col) As Boolean
         _ShiftList = SelectedShifts
         _VatItemCol = VatList
         ' Nothing leaves the previously set data in place.
@@ -160,7 +160,7 @@ Public Class ucLohn
             End Select
         End If
     End Sub
-    Private Sub FillSelList(ByVal Shifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountListExt01, ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol, ByRef FoundPaym As Boolean)
+    Private Sub FillSelList(ByVal Shifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01, ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol, ByRef FoundPaym As Boolean)
         Try
             ' InitList builds tabs and columns only once, so repeated calls add nothing.
             InitList()
@@ -171,7 +171,7 @@ Public Class ucLohn
             ' Column layout per row: 0 start, 1 end, 2 gross turnover, 3 net turnover, 4 percent
             ' of gross, 5 percent of net, 6 deduction amount. The handlers address items 4 to 6 by
             ' these indices.
-            For Each shift As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01 In Shifts
+            For Each shift As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 In Shifts
                 ' Turnover is read right after this, so the shift totals must be current first.
                 shift.RecalcShift()
                 tRow = lvwSel.Rows.Add
@@ -235,12 +235,12 @@ Public Class ucLohn
         Me.BackColor = Weltenor.Common.Gui.quavitoGuiColors.CtrlWindowBackground
         InitList()
     End Sub
-    Private Function SetDataToBookItem(ByVal ItemSel As Integer, ByRef BkItm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem, ByRef Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01, ByRef Trip As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem, ByRef ResultColl As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol, ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol) As Boolean
+    Private Function SetDataToBookItem(ByVal ItemSel As Integer, ByRef BkItm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem, ByRef Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01, ByRef Trip As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem, ByRef ResultColl As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol, ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
         Try
             SetDataToBookItem = True
             ' ResultColl is replaced, not appended to. The result is False only if building the
             ' collection or adding the item throws.
-            ResultColl = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol(Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.HandleWithShiftItemCol)
+            ResultColl = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol(Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol.TmxBookItemColMode.HandleWithShiftItemCol)
             ResultColl.Add(BkItm)
         Catch ex As Exception
             SetDataToBookItem = False
@@ -278,7 +278,7 @@ Public Class ucLohn
                 If ind = lvwSel.Rows.Count - 1 Then
                     ActPrz = PrzRest
                 End If
-                Dim Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01 = lvwSel.Rows(ind).Tag
+                Dim Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 = lvwSel.Rows(ind).Tag
                 Dim iRow As Weltenor.Common.Gui.QuavitoCcListRow = lvwSel.Rows(ind)
                 Dim liBook As System.Windows.Forms.ListViewItem.ListViewSubItem = Nothing
                 Dim bkBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
@@ -326,9 +326,9 @@ Public Class ucLohn
                 LIt = Nothing
                 '... und die shifts adaptieren
                 If ModeEdit And bkBitm.Amount = Decimal.Zero Then
-                    Sht.BookItemCol.QuavitoItemDelete(bkBitm)
+                    Sht.BookItemCol.TmxItemDelete(bkBitm)
                 ElseIf bkBitm.Amount <> Decimal.Zero Then
-                    Sht.BookItemCol.QuavitoItemEdit(bkBitm)
+                    Sht.BookItemCol.TmxItemEdit(bkBitm)
                 End If
             Next
         Catch ex As Exception
@@ -358,7 +358,7 @@ Public Class ucLohn
                 If ind = lvwSel.Rows.Count - 1 Then
                     ActPrz = PrzRest
                 End If
-                Dim Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01 = lvwSel.Rows(ind).Tag
+                Dim Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 = lvwSel.Rows(ind).Tag
                 Dim liBook As System.Windows.Forms.ListViewItem.ListViewSubItem = Nothing
                 Dim bkBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
                 Dim CloneBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
@@ -417,9 +417,9 @@ Public Class ucLohn
                 LIt = Nothing
                 '... und die shifts adaptieren
                 If ModeEdit And bkBitm.Amount = Decimal.Zero Then
-                    Sht.BookItemCol.QuavitoItemDelete(bkBitm)
+                    Sht.BookItemCol.TmxItemDelete(bkBitm)
                 ElseIf bkBitm.Amount <> Decimal.Zero Then
-                    Sht.BookItemCol.QuavitoItemEdit(bkBitm)
+                    Sht.BookItemCol.TmxItemEdit(bkBitm)
                     ' Item 6 shows the amount only when it is nonzero; otherwise it stays 0 from
                     ' above.
                     lvwSel.Rows(ind).ListItem(6).Value = bkBitm.Amount
@@ -491,7 +491,7 @@ Public Class ucLohn
         ' ReCalculate: 0 percentage, 1 flat, 2 individual.
         If quavitoTabCont.Controls.Count = 0 Then
             quavitoTabCont.LabelWidth = 200
-            Dim tTab As Weltenor.Common.Gui.ucQuavitoTabH = New Weltenor.Common.Gui.ucQuavitoTabH
+            Dim tTab As Weltenor.Common.Gui.ucTmxTabH = New Weltenor.Common.Gui.ucTmxTabH
             With tTab
                 .CollapsedHeight = quavitoTabCont.CollapsedHeight
                 .ExpandHeight = quavitoTabCont.ExpandHeight
@@ -501,7 +501,7 @@ Public Class ucLohn
                 .LabelWidth = quavitoTabCont.LabelWidth
             End With
             quavitoTabCont.Controls.Add(tTab)
-            tTab = New Weltenor.Common.Gui.ucQuavitoTabH
+            tTab = New Weltenor.Common.Gui.ucTmxTabH
             With tTab
                 .CollapsedHeight = quavitoTabCont.CollapsedHeight
                 .ExpandHeight = quavitoTabCont.ExpandHeight
@@ -512,7 +512,7 @@ Public Class ucLohn
                 .LabelWidth = quavitoTabCont.LabelWidth
             End With
             quavitoTabCont.Controls.Add(tTab)
-            tTab = New Weltenor.Common.Gui.ucQuavitoTabH
+            tTab = New Weltenor.Common.Gui.ucTmxTabH
             With tTab
                 .CollapsedHeight = quavitoTabCont.CollapsedHeight
                 .ExpandHeight = quavitoTabCont.ExpandHeight
@@ -639,7 +639,7 @@ Public Class ucLohn
             ' ColumnIDX indexes the row items in the same order as the headers.
             Dim tLIt As Weltenor.Common.Gui.QuavitoCcListItem = e.Row.ListItem(e.Column.ColumnIDX)
             Dim vls As Decimal = tLIt.Value
-            Dim sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01 = e.Row.Tag
+            Dim sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 = e.Row.Tag
             Dim bkBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
             Dim CloneBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
             ' The existing item is found in column order 4, 5, 6 and reused whatever its current
@@ -749,12 +749,12 @@ Public Class ucLohn
                     e.Row.ListItem(6).Tag = bkBitm
             End Select
             If Not bkBitm Is Nothing Then
-                Dim tColl As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol = Nothing
+                Dim tColl As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol = Nothing
                 ' A zero amount deletes an existing item and leaves a new one unbooked.
                 If ModeEdit And bkBitm.Amount = Decimal.Zero Then
-                    sht.BookItemCol.QuavitoItemDelete(bkBitm)
+                    sht.BookItemCol.TmxItemDelete(bkBitm)
                 ElseIf bkBitm.Amount <> Decimal.Zero Then
-                    sht.BookItemCol.QuavitoItemEdit(bkBitm)
+                    sht.BookItemCol.TmxItemEdit(bkBitm)
                 End If
             End If
             lvwSel.Redraw()

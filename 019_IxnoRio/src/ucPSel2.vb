@@ -1,6 +1,6 @@
 Friend Class ucPSel2
     Inherits System.Windows.Forms.UserControl
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
 
     Protected _IsInitialized As Boolean = False
 
@@ -27,8 +27,8 @@ Friend Class ucPSel2
     ''' Required by IQuavitoGuiBaseMemberOld; the hosting screen subscribes here to receive control
     ''' events.
     ''' </summary>
-    Friend Event QuavitoCtrlEvent As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld _
-     Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Friend Event QuavitoCtrlEvent As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld _
+     Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 
 #End Region
 

@@ -7,7 +7,7 @@ Imports Weltenor.Common.Gui
 ''' on refresh.
 ''' </summary>
 Public Class ucPSel2a
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
 
 #Region "Member Declarations"
     ''' <summary>
@@ -58,12 +58,12 @@ Public Class ucPSel2a
 
 #End Region
 
-    Friend Event QuavitoCtrlEvent As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Friend Event QuavitoCtrlEvent As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 
 #Region "Select Control"
     Friend Event QuavitoListSelection As QuavitoListSelectEventHandler
 
-    Friend Event QuavitoSelectionChanged As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld
+    Friend Event QuavitoSelectionChanged As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld
 
     Friend Event QuavitoCheckedChanged As Weltenor.Common.Gui.QuavitoCcListRowEventHandler
 

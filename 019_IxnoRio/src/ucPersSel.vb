@@ -8,7 +8,8 @@ Imports Weltenor.Common.DataAcc.DataExchange
 ''' events.
 ''' </summary>
 Friend Class ucPersSel
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ''' <summary>
     ''' indicator that the control was initialized with meaningful values
@@ -66,7 +67,7 @@ Friend Class ucPersSel
     ''' handled by the group control - so the using program can fetch infrequent keys if requested
     ''' </summary>
     ''' <remarks></remarks>
-    Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld
+    Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
 
     ''' <summary>
     ''' event that signals that an Item is double clicked 

@@ -13,7 +13,7 @@ Public Class ucPersWebAcc
     Dim _IsToUpdate As Boolean = False
 
     '*** active data object
-    Dim _CrntData As Weltenor.Common.DataAcc.DataTransportClasses.Personal.QuavitoPersonItem
+    Dim _CrntData As Weltenor.Common.DataAcc.DataTransportClasses.Personal.TmxPersonItem
 
 #End Region
 
@@ -52,7 +52,7 @@ Public Class ucPersWebAcc
             Me.Refresh()
 
             persSel.QuavitoUseDates = False
-            persSel.QuavitoInitControl(_GtwAcc)
+            persSel.QuavitoInitControl(_GtwAcc, True)
 
         Catch ex As Exception
             ' Any failure is only reported as False, never rethrown.

@@ -24,7 +24,7 @@ Partial Class ucProgSets
     Private Sub InitializeComponent()
         Me.tmxTitle = New Weltenor.Common.Gui.ccTitleLable
         Me.tmxMove = New Weltenor.Common.Gui.ucTmxMover
-        Me.tmxStep = New Weltenor.Common.Gui.ccTmxTabBar
+        Me.tmxStep = New Weltenor.Common.Gui.ccQuavitoTabBar
         Me.SuspendLayout()
         '
         'tmxTitle
@@ -80,6 +80,6 @@ Partial Class ucProgSets
     End Sub
     Friend WithEvents tmxTitle As Weltenor.Common.Gui.ccTitleLable
     Friend WithEvents tmxMove As Weltenor.Common.Gui.ucTmxMover
-    Friend WithEvents tmxStep As Weltenor.Common.Gui.ccTmxTabBar
+    Friend WithEvents tmxStep As Weltenor.Common.Gui.ccQuavitoTabBar
 
 End Class

@@ -56,9 +56,9 @@ Public Class ucProgSets
             .Visible = False
             ' The overview reads the two live child panels rather than copies, so it reflects
             ' unsaved edits.
-            .TmxNwSets = _ucNwSets
+            .QuavitoNwSets = _ucNwSets
 
-            .TmxPrgSets = _ucPrgSets
+            .QuavitoPrgSets = _ucPrgSets
             .BackColor = Me.BackColor
         End With
         Me.Controls.Add(_ucOvrVw)
@@ -106,7 +106,7 @@ Public Class ucProgSets
 
                     Me._ucPrgSets.chkAutoUpd.Checked = .prmAutoUpdate
                     Me._ucPrgSets.chkTipOfDay.Checked = .prmShowTips
-                    Me._ucPrgSets.TmxBaseDir = .BaseOutDir
+                    Me._ucPrgSets.QuavitoBaseDir = .BaseOutDir
                     ' Zero selects the old layout and any other value selects the new one. Saving
                     ' writes back only 0 or 1.
                     If .prmAccountMask = 0 Then
@@ -126,7 +126,7 @@ Public Class ucProgSets
     End Property
 
     Private Sub ucProgSets_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.tmxStep.TmxSelectFunction(1)
+        Me.tmxStep.QuavitoSelectFunction(1)
     End Sub
 
     Private Sub ucProgSets_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
@@ -147,8 +147,8 @@ Public Class ucProgSets
 
 
     Private Sub tmxStep_TmxNewSelection(ByVal Sender As Object, _
-                                        ByVal e As Gui.TmxMainSelectEventArgs) _
-                                        Handles tmxStep.TmxNewSelection
+                                        ByVal e As Gui.QuavitoMainSelectEventArgs) _
+                                        Handles tmxStep.QuavitoNewSelection
 
         ' All panels are hidden first so that only the selected step's panel is visible.
         Me._ucNwSets.Visible = False
@@ -184,9 +184,9 @@ Public Class ucProgSets
 
 
     Private Sub tmxMove_TmxCtrlEvent(ByVal Sender As System.Object, _
-                                     ByVal e As Gui.TmxGuiCommonEventArgsOld) Handles tmxMove.TmxCtrlEvent
+                                     ByVal e As Gui.QuavitoGuiCommonEventArgsOld) Handles tmxMove.TmxCtrlEvent
 
-        Dim newPos As Integer = Me.tmxStep.TmxCurrentFunctionID
+        Dim newPos As Integer = Me.tmxStep.QuavitoCurrentFunctionID
 
         Select Case e.CommonGuiEventType
             Case TmxGuiCommonEventTypesOld.REQUEST_MOVE_NEXT
@@ -204,7 +204,7 @@ Public Class ucProgSets
                 newPos = 3
         End Select
 
-        Me.tmxStep.TmxSelectFunction(newPos)
+        Me.tmxStep.QuavitoSelectFunction(newPos)
 
     End Sub
 
@@ -212,8 +212,8 @@ Public Class ucProgSets
     ''' This one handler serves all three child panels. Only an accept request is acted on.
     ''' </summary>
     Private Sub _ucOvrVw_TmxCtrlEvent(ByVal Sender As System.Object, _
-                                     ByVal e As Gui.TmxGuiCommonEventArgsOld) _
-                                    Handles _ucOvrVw.TmxCtrlEvent, _ucNwSets.TmxCtrlEvent, _ucPrgSets.TmxCtrlEvent
+                                     ByVal e As Gui.QuavitoGuiCommonEventArgsOld) _
+                                    Handles _ucOvrVw.QuavitoCtrlEvent, _ucNwSets.QuavitoCtrlEvent, _ucPrgSets.QuavitoCtrlEvent
         Select Case e.CommonGuiEventType
             Case TmxGuiCommonEventTypesOld.REQUEST_ACCEPT_PARAMS
                 ' Requires TmxNwSetts to have been set. The handler writes straight into that
@@ -229,7 +229,7 @@ Public Class ucProgSets
                     Me._NwSetts.prmAutoUpdate = Me._ucPrgSets.chkAutoUpd.Checked
                     Me._NwSetts.prmShowTips = Me._ucPrgSets.chkTipOfDay.Checked
 
-                    Me._NwSetts.BaseOutDir = Me._ucPrgSets.TmxBaseDir
+                    Me._NwSetts.BaseOutDir = Me._ucPrgSets.QuavitoBaseDir
 
                     If Me._ucPrgSets.optAbrNew.Checked Then
                         Me._NwSetts.prmAccountMask = 1 'new params

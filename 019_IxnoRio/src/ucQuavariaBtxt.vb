@@ -6,9 +6,10 @@ Imports Weltenor.Common.Gui
 ''' account lookup and saving all go through the gateway it stores.
 ''' </summary>
 Public Class ucQuavariaBtxt
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region " property"
-    Private _CnrtBtxt As New Weltenor.Common.DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItem
+    Private _CnrtBtxt As New Weltenor.Common.DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItem
 
 #End Region
 #Region " internal properties "
@@ -107,10 +108,10 @@ Public Class ucQuavariaBtxt
     End Sub
 
     Private Sub FillList()
-        Dim oColl As DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItemCol
+        Dim oColl As DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItemCol
         Dim ni As QuavitoCcListItem
         Dim ir As QuavitoCcListRow
-        Dim cSr As DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItem
+        Dim cSr As DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItem
         With lvwSel
             ir = Nothing
             ni = Nothing
@@ -122,10 +123,10 @@ Public Class ucQuavariaBtxt
                 If _GtwAcc.HasResult Then
                     oColl = _GtwAcc.Result
                 Else
-                    oColl = New DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItemCol
+                    oColl = New DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItemCol
                 End If
             Else
-                oColl = New DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItemCol
+                oColl = New DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItemCol
             End If
             For Each cSr In oColl
                 ir = lvwSel.Rows.Add
@@ -167,14 +168,14 @@ Public Class ucQuavariaBtxt
             End If
         Next
         _IsIntern = False
-        _CnrtBtxt = New DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItem
+        _CnrtBtxt = New DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItem
         txtNr.Focus()
 
     End Sub
 
     Private Sub lvwSel_QuavitoRowDoubleClicked(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoCcListEventArgs) Handles lvwSel.QuavitoRowDoubleClicked
         Try
-            Dim ktoItem As DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaKonto
+            Dim ktoItem As DataAcc.DataTransportClasses.Kasse.TmxQuavariaKonto
             Dim ctl As Control
             If Not e.Row.Tag Is Nothing Then
                 ' The row's Tag item becomes the current preset, so a later Save writes to the
@@ -263,7 +264,7 @@ Public Class ucQuavariaBtxt
     End Sub
 
     Private Sub txtKto_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtKto.Validated
-        Dim ktItem As DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaKonto = Nothing
+        Dim ktItem As DataAcc.DataTransportClasses.Kasse.TmxQuavariaKonto = Nothing
         Dim ownForm As FrmKtoSel
         Dim ownForm2 As FrmKtoSel
         ' A positive number is looked up directly. Only when it is unknown does the selection
@@ -305,10 +306,10 @@ Public Class ucQuavariaBtxt
     End Sub
 
     Private Sub btnQuavitoDel_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgs) Handles btnQuavitoOk.QuavitoCtrlEvent, btnQuavitoDel.QuavitoCtrlEvent
-        Dim ktoItem As DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaKonto
+        Dim ktoItem As DataAcc.DataTransportClasses.Kasse.TmxQuavariaKonto
         ' Without a loaded row, Save creates a new preset and Delete sends a fresh, unsaved item
         ' marked for deletion.
-        If _CnrtBtxt Is Nothing Then _CnrtBtxt = New DataAcc.DataTransportClasses.Kasse.QuavitoQuavariaBtxtItem
+        If _CnrtBtxt Is Nothing Then _CnrtBtxt = New DataAcc.DataTransportClasses.Kasse.TmxQuavariaBtxtItem
         If Sender.Equals(btnQuavitoOk) Then
             With _CnrtBtxt
                 .ID = txtNr.Value

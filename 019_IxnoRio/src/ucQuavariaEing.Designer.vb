@@ -112,8 +112,8 @@ Partial Class ucQuavariaEing
         Me.quavitoBtnAbschl.Size = New System.Drawing.Size(161, 71)
         Me.quavitoBtnAbschl.TabIndex = 3
         Me.quavitoBtnAbschl.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.quavitoBtnAbschl.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.ButtonType_Text
-        Me.quavitoBtnAbschl.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.Display_Image
+        Me.quavitoBtnAbschl.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.ButtonType_Text
+        Me.quavitoBtnAbschl.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Display_Image
         Me.quavitoBtnAbschl.QuavitoFunctionDescription = ""
         Me.quavitoBtnAbschl.QuavitoFunctionID = -1
         Me.quavitoBtnAbschl.QuavitoImageAction = CType(resources.GetObject("quavitoBtnAbschl.QuavitoImageAction"), System.Drawing.Image)
@@ -132,8 +132,8 @@ Partial Class ucQuavariaEing
         Me.quavitoBtnImp.Size = New System.Drawing.Size(199, 71)
         Me.quavitoBtnImp.TabIndex = 2
         Me.quavitoBtnImp.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.quavitoBtnImp.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.ButtonType_Text
-        Me.quavitoBtnImp.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.Display_Image
+        Me.quavitoBtnImp.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.ButtonType_Text
+        Me.quavitoBtnImp.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Display_Image
         Me.quavitoBtnImp.QuavitoFunctionDescription = ""
         Me.quavitoBtnImp.QuavitoFunctionID = -1
         Me.quavitoBtnImp.QuavitoImageAction = CType(resources.GetObject("quavitoBtnImp.QuavitoImageAction"), System.Drawing.Image)

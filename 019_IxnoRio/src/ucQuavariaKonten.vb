@@ -20,7 +20,7 @@ Partial Public Class ucQuavariaKonten
     ''' Returns False if any step throws. The gateway must be stored before FillList, because
     ''' ReadActlAccounts reads through _GtwAcc.
     ''' </summary>
-    Friend Function QuavitoInitControl(ByVal GtwAcc As DataAcc.QuavitoGateWayAccess) As Boolean
+    Friend Function QuavitoInitControl(ByVal GtwAcc As QuavitoGateWayAccess) As Boolean
         Try
             QuavitoInitControl = True
             _GtwAcc = GtwAcc

@@ -1,4 +1,5 @@
 Partial Public Class ucQuavariaMain
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region " Internal Declarations "
 

@@ -23,22 +23,22 @@ Partial Class ucQuavariaManEing
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.lblDte = New System.Windows.Forms.Label
-        Me.tmxTxtDte = New Weltenor.Common.Gui.ccTmxTextBoxDate
+        Me.tmxTxtDte = New Weltenor.Common.Gui.ccQuavitoTextBoxDate
         Me.Label1 = New System.Windows.Forms.Label
-        Me.tmxTxtBlg = New Weltenor.Common.Gui.ccTmxTextBox
-        Me.tmxTxtBTxt = New Weltenor.Common.Gui.ccTmxTextBox
+        Me.tmxTxtBlg = New Weltenor.Common.Gui.ccQuavitoTextBox
+        Me.tmxTxtBTxt = New Weltenor.Common.Gui.ccQuavitoTextBox
         Me.lblBtxt = New System.Windows.Forms.Label
         Me.lblEin = New System.Windows.Forms.Label
-        Me.tmxDecEin = New Weltenor.Common.Gui.ccTmxTextBoxDec
-        Me.tmxDecAus = New Weltenor.Common.Gui.ccTmxTextBoxDec
+        Me.tmxDecEin = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
+        Me.tmxDecAus = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
         Me.lblAusg = New System.Windows.Forms.Label
-        Me.tmxDecMwst = New Weltenor.Common.Gui.ccTmxTextBoxDec
+        Me.tmxDecMwst = New Weltenor.Common.Gui.ccQuavitoTextBoxDec
         Me.lblMwst = New System.Windows.Forms.Label
         Me.lblGKTO = New System.Windows.Forms.Label
-        Me.tmxIntGKTO = New Weltenor.Common.Gui.ccTmxTextBoxInt32
+        Me.tmxIntGKTO = New Weltenor.Common.Gui.ccQuavitoTextBoxInt32
         Me.lblKtoInfo = New System.Windows.Forms.Label
-        Me.tmxBtnOK = New Weltenor.Common.Gui.ccTmxButton
-        Me.tmxBtnStrn = New Weltenor.Common.Gui.ccTmxButton
+        Me.tmxBtnOK = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnStrn = New Weltenor.Common.Gui.ccQuavitoButton
         Me.SuspendLayout()
         '
         'lblDte
@@ -259,12 +259,12 @@ Partial Class ucQuavariaManEing
         Me.tmxBtnOK.TabIndex = 15
         Me.tmxBtnOK.Text = "Speichern"
         Me.tmxBtnOK.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnOK.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.NONE
-        Me.tmxBtnOK.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.TmxOkButton
-        Me.tmxBtnOK.TmxDrawFocusRect = True
-        Me.tmxBtnOK.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.TmxNoEvents
-        Me.tmxBtnOK.TmxIsMover = False
-        Me.tmxBtnOK.TmxWithShaddow = True
+        Me.tmxBtnOK.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.NONE
+        Me.tmxBtnOK.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.TmxOkButton
+        Me.tmxBtnOK.QuavitoDrawFocusRect = True
+        Me.tmxBtnOK.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.TmxNoEvents
+        Me.tmxBtnOK.QuavitoIsMover = False
+        Me.tmxBtnOK.QuavitoWithShaddow = True
         '
         'tmxBtnStrn
         '
@@ -278,12 +278,12 @@ Partial Class ucQuavariaManEing
         Me.tmxBtnStrn.TabIndex = 16
         Me.tmxBtnStrn.Text = "Stornieren"
         Me.tmxBtnStrn.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnStrn.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.NONE
-        Me.tmxBtnStrn.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.TmxCloseButton
-        Me.tmxBtnStrn.TmxDrawFocusRect = True
-        Me.tmxBtnStrn.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.TmxNoEvents
-        Me.tmxBtnStrn.TmxIsMover = False
-        Me.tmxBtnStrn.TmxWithShaddow = True
+        Me.tmxBtnStrn.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.NONE
+        Me.tmxBtnStrn.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.TmxCloseButton
+        Me.tmxBtnStrn.QuavitoDrawFocusRect = True
+        Me.tmxBtnStrn.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.TmxNoEvents
+        Me.tmxBtnStrn.QuavitoIsMover = False
+        Me.tmxBtnStrn.QuavitoWithShaddow = True
         '
         'ucQuavariaManEing
         '
@@ -313,21 +313,21 @@ Partial Class ucQuavariaManEing
 
     End Sub
     Friend WithEvents lblDte As System.Windows.Forms.Label
-    Friend WithEvents tmxTxtDte As Weltenor.Common.Gui.ccTmxTextBoxDate
+    Friend WithEvents tmxTxtDte As Weltenor.Common.Gui.ccQuavitoTextBoxDate
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents tmxTxtBlg As Weltenor.Common.Gui.ccTmxTextBox
-    Friend WithEvents tmxTxtBTxt As Weltenor.Common.Gui.ccTmxTextBox
+    Friend WithEvents tmxTxtBlg As Weltenor.Common.Gui.ccQuavitoTextBox
+    Friend WithEvents tmxTxtBTxt As Weltenor.Common.Gui.ccQuavitoTextBox
     Friend WithEvents lblBtxt As System.Windows.Forms.Label
     Friend WithEvents lblEin As System.Windows.Forms.Label
-    Friend WithEvents tmxDecEin As Weltenor.Common.Gui.ccTmxTextBoxDec
-    Friend WithEvents tmxDecAus As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents tmxDecEin As Weltenor.Common.Gui.ccQuavitoTextBoxDec
+    Friend WithEvents tmxDecAus As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents lblAusg As System.Windows.Forms.Label
-    Friend WithEvents tmxDecMwst As Weltenor.Common.Gui.ccTmxTextBoxDec
+    Friend WithEvents tmxDecMwst As Weltenor.Common.Gui.ccQuavitoTextBoxDec
     Friend WithEvents lblMwst As System.Windows.Forms.Label
     Friend WithEvents lblGKTO As System.Windows.Forms.Label
-    Friend WithEvents tmxIntGKTO As Weltenor.Common.Gui.ccTmxTextBoxInt32
+    Friend WithEvents tmxIntGKTO As Weltenor.Common.Gui.ccQuavitoTextBoxInt32
     Friend WithEvents lblKtoInfo As System.Windows.Forms.Label
-    Friend WithEvents tmxBtnOK As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnStrn As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents tmxBtnOK As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnStrn As Weltenor.Common.Gui.ccQuavitoButton
 
 End Class

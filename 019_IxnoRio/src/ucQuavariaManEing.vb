@@ -5,6 +5,7 @@ Public Class ucQuavariaManEing
 #Region "initialisation"
     Inherits UserControl
     Implements ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
     Private _FirstCall As Boolean = False
     Private _IsIntern As Boolean = False
@@ -291,7 +292,7 @@ Public Class ucQuavariaManEing
     ''' The button's own event, a click and Enter each raise the same OK or cancel event and then
     ''' clear the panel.
     ''' </summary>
-    Private Sub tmxBtnOK_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnOK.TmxCtrlEvent, tmxBtnStrn.TmxCtrlEvent
+    Private Sub tmxBtnOK_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnOK.QuavitoCtrlEvent, tmxBtnStrn.QuavitoCtrlEvent
         If Sender.Equals(tmxBtnOK) Then
             RaiseEvent TmxCtrlEvent(Me, New TmxGuiCommonEventArgsOld(TmxGuiCommonEventTypesOld.TmxOK))
         Else
@@ -300,7 +301,7 @@ Public Class ucQuavariaManEing
         TmxClear()
     End Sub
 
-    Private Sub tmxBtn_TmxEnterPressed(ByVal Sender As Object, ByRef e As System.Windows.Forms.KeyEventArgs) Handles tmxBtnOK.TmxEnterPressed, tmxBtnStrn.TmxEnterPressed
+    Private Sub tmxBtn_TmxEnterPressed(ByVal Sender As Object, ByRef e As System.Windows.Forms.KeyEventArgs) Handles tmxBtnOK.QuavitoEnterPressed, tmxBtnStrn.QuavitoEnterPressed
         If Sender.Equals(tmxBtnOK) Then
             RaiseEvent TmxCtrlEvent(Me, New TmxGuiCommonEventArgsOld(TmxGuiCommonEventTypesOld.TmxOK))
         Else
@@ -314,11 +315,11 @@ Public Class ucQuavariaManEing
         If e.KeyCode = Keys.Return Or e.KeyCode = Keys.Execute Then
             If tmxBtnOK.Focused Then
                 e.SuppressKeyPress = True
-                tmxBtnOK.TmxClickExtern()
+                tmxBtnOK.QuavitoClickExtern()
             End If
             If tmxBtnStrn.Focused Then
                 e.SuppressKeyPress = True
-                tmxBtnStrn.TmxClickExtern()
+                tmxBtnStrn.QuavitoClickExtern()
             End If
         End If
     End Sub
@@ -337,11 +338,11 @@ Public Class ucQuavariaManEing
             If ktSel Is Nothing Then
                 'keine Kontonummer gefunden: Auswahl-Drop-Down
                 Dim frmVal As New FrmKtoSel
-                frmVal.TmxShowDialog(Me, _GtwAcc.ListCashAccnts, tmxIntGKTO.Value)
+                frmVal.QuavitoShowDialog(Me, _GtwAcc.ListCashAccnts, tmxIntGKTO.Value)
                 If frmVal.DialogResult = Windows.Forms.DialogResult.OK Then
-                    tmxIntGKTO.Value = frmVal.TmxKtoResult.KtoNr
-                    tmxIntGKTO.Tag = frmVal.TmxKtoResult
-                    lblKtoInfo.Text = frmVal.TmxKtoResult.KtoBez
+                    tmxIntGKTO.Value = frmVal.QuavitoKtoResult.KtoNr
+                    tmxIntGKTO.Tag = frmVal.QuavitoKtoResult
+                    lblKtoInfo.Text = frmVal.QuavitoKtoResult.KtoBez
                     tmxBtnOK.Focus()
                 Else
                     tmxIntGKTO.Value = 0
@@ -355,11 +356,11 @@ Public Class ucQuavariaManEing
             End If
         Else
             Dim frmVal As New FrmKtoSel
-            frmVal.TmxShowDialog(Me, _GtwAcc.ListCashAccnts, tmxIntGKTO.Value)
+            frmVal.QuavitoShowDialog(Me, _GtwAcc.ListCashAccnts, tmxIntGKTO.Value)
             If frmVal.DialogResult = Windows.Forms.DialogResult.OK Then
-                tmxIntGKTO.Value = frmVal.TmxKtoResult.KtoNr
-                tmxIntGKTO.Tag = frmVal.TmxKtoResult
-                lblKtoInfo.Text = frmVal.TmxKtoResult.KtoBez
+                tmxIntGKTO.Value = frmVal.QuavitoKtoResult.KtoNr
+                tmxIntGKTO.Tag = frmVal.QuavitoKtoResult
+                lblKtoInfo.Text = frmVal.QuavitoKtoResult.KtoBez
                 tmxBtnOK.Focus()
             Else
                 tmxIntGKTO.Value = 0

@@ -60,7 +60,7 @@ Partial Class ucQuavariaManKmpl
         Me.ucManInpt.Name = "ucManInpt"
         Me.ucManInpt.Size = New System.Drawing.Size(980, 190)
         Me.ucManInpt.TabIndex = 0
-        Me.ucManInpt.QuavitoCrntKto = Nothing
+        Me.ucManInpt.TmxCrntKto = Nothing
         '
         'ucQuavariaManKmpl
         '

@@ -3,6 +3,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.Kasse
 Imports Weltenor.Common.DataAcc.DataTransportClasses.Misc
 
 Public Class ucQuavariaManKmpl
+    Private _GtwAcc As QuavitoGateWayAccess
 
 
 #Region "Deklarationen allgemein"
@@ -376,7 +377,7 @@ Public Class ucQuavariaManKmpl
 
 #Region "Event-Handling"
 
-    Private Sub ucManInpt_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Handles ucManInpt.QuavitoCtrlEvent
+    Private Sub ucManInpt_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Handles ucManInpt.TmxCtrlEvent
         Dim KmplBookData As QuavitoQuavariaBookItem
         Dim DBorgComp As QuavitoDbAccResult
         Dim RetMsg As MsgBoxResult
@@ -384,7 +385,7 @@ Public Class ucQuavariaManKmpl
 
         ' Wir erwarten hier, daß die Buchung incl. SplitInfos geliefert werden
         If e.CommonGuiEventType = QuavitoGuiCommonEventTypesOld.Speichern Then
-            KmplBookData = ucManInpt.QuavitoGetData
+            KmplBookData = ucManInpt.TmxGetData
             If KmplBookData Is Nothing Then
                 MsgBox("Es wurden keine Buchungsdaten übergeben", MsgBoxStyle.Information, "Fehler bei der Datenübernahme!")
                 ' Leaving here skips the reload below, so the list stays as it was.
@@ -433,7 +434,7 @@ Public Class ucQuavariaManKmpl
 
         ElseIf e.CommonGuiEventType = QuavitoGuiCommonEventTypesOld.LöschenItem Then
             'löschen
-            KmplBookData = ucManInpt.QuavitoGetData
+            KmplBookData = ucManInpt.TmxGetData
             If KmplBookData Is Nothing Then
                 MsgBox("Es wurden keine Buchungsdaten übergeben", MsgBoxStyle.Information, "Fehler bei der Datenübernahme!")
                 Exit Sub
@@ -590,7 +591,7 @@ Public Class ucQuavariaManKmpl
 
             ' Nur reine Buchungssätze sind zu übergeben
             If _BkBuch.SatzArt = 0 Then
-                ucManInpt.QuavitoSetData(_BkBuch)
+                ucManInpt.TmxSetData(_BkBuch)
                 ucManInpt.Focus()
             End If
 

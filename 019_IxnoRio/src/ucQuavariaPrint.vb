@@ -8,6 +8,7 @@ Imports Weltenor.Common
 ''' fetches the cash book as a PDF, saves it and opens it.
 ''' </summary>
 Public Class ucQuavariaPrint
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "Declarations"
     ''' <summary>

@@ -23,10 +23,10 @@ Partial Class ucQuavariaStd
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ucQuavariaStd))
-        Me.quavitoStpp = New Weltenor.Common.Gui.ucQuavitoStepper
-        Me.UcQuavitoCheck2 = New Weltenor.Common.Gui.ucQuavitoCheck
-        Me.UcQuavitoCheck1 = New Weltenor.Common.Gui.ucQuavitoCheck
-        Me.uxQuavitoChkGrp = New Weltenor.Common.Gui.ucQuavitoCheck
+        Me.quavitoStpp = New Weltenor.Common.Gui.ucTmxStepper
+        Me.UcQuavitoCheck2 = New Weltenor.Common.Gui.ucTmxCheck
+        Me.UcQuavitoCheck1 = New Weltenor.Common.Gui.ucTmxCheck
+        Me.uxQuavitoChkGrp = New Weltenor.Common.Gui.ucTmxCheck
         Me.quavitoStpp.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -53,17 +53,17 @@ Partial Class ucQuavariaStd
         Me.UcQuavitoCheck2.TabIndex = 2
         Me.UcQuavitoCheck2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck2.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck2.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck2.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck2.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck2.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextLeftOfImage
-        Me.UcQuavitoCheck2.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck2.QuavitoFunctionID = 3
-        Me.UcQuavitoCheck2.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck2.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck2.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck2.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck2.QuavitoText = "Buchungstexte"
+        Me.UcQuavitoCheck2.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck2.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck2.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck2.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextLeftOfImage
+        Me.UcQuavitoCheck2.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck2.TmxFunctionID = 3
+        Me.UcQuavitoCheck2.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck2.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck2.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck2.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxIsOptionBox = True
+        Me.UcQuavitoCheck2.TmxText = "Buchungstexte"
         '
         'UcQuavitoCheck1
         '
@@ -77,17 +77,17 @@ Partial Class ucQuavariaStd
         Me.UcQuavitoCheck1.TabIndex = 1
         Me.UcQuavitoCheck1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck1.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck1.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck1.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck1.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck1.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextLeftOfImage
-        Me.UcQuavitoCheck1.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck1.QuavitoFunctionID = 2
-        Me.UcQuavitoCheck1.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck1.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck1.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck1.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck1.QuavitoText = "Konten"
+        Me.UcQuavitoCheck1.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck1.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck1.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck1.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextLeftOfImage
+        Me.UcQuavitoCheck1.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck1.TmxFunctionID = 2
+        Me.UcQuavitoCheck1.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck1.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck1.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck1.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxIsOptionBox = True
+        Me.UcQuavitoCheck1.TmxText = "Konten"
         '
         'uxQuavitoChkGrp
         '
@@ -101,17 +101,17 @@ Partial Class ucQuavariaStd
         Me.uxQuavitoChkGrp.TabIndex = 0
         Me.uxQuavitoChkGrp.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.uxQuavitoChkGrp.TextColor = System.Drawing.Color.Silver
-        Me.uxQuavitoChkGrp.QuavitoCheckedImageAction = CType(resources.GetObject("uxQuavitoChkGrp.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.uxQuavitoChkGrp.QuavitoCheckedImageHoover = CType(resources.GetObject("uxQuavitoChkGrp.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.uxQuavitoChkGrp.QuavitoCheckedImageNormal = CType(resources.GetObject("uxQuavitoChkGrp.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.uxQuavitoChkGrp.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextLeftOfImage
-        Me.uxQuavitoChkGrp.QuavitoFunctionDescription = ""
-        Me.uxQuavitoChkGrp.QuavitoFunctionID = 1
-        Me.uxQuavitoChkGrp.QuavitoImageAction = CType(resources.GetObject("uxQuavitoChkGrp.QuavitoImageAction"), System.Drawing.Image)
-        Me.uxQuavitoChkGrp.QuavitoImageHoover = CType(resources.GetObject("uxQuavitoChkGrp.QuavitoImageHoover"), System.Drawing.Image)
-        Me.uxQuavitoChkGrp.QuavitoImageNormal = CType(resources.GetObject("uxQuavitoChkGrp.QuavitoImageNormal"), System.Drawing.Image)
-        Me.uxQuavitoChkGrp.QuavitoIsOptionBox = True
-        Me.uxQuavitoChkGrp.QuavitoText = "Kontogruppen"
+        Me.uxQuavitoChkGrp.TmxCheckedImageAction = CType(resources.GetObject("uxQuavitoChkGrp.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.uxQuavitoChkGrp.TmxCheckedImageHoover = CType(resources.GetObject("uxQuavitoChkGrp.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.uxQuavitoChkGrp.TmxCheckedImageNormal = CType(resources.GetObject("uxQuavitoChkGrp.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.uxQuavitoChkGrp.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextLeftOfImage
+        Me.uxQuavitoChkGrp.TmxFunctionDescription = ""
+        Me.uxQuavitoChkGrp.TmxFunctionID = 1
+        Me.uxQuavitoChkGrp.TmxImageAction = CType(resources.GetObject("uxQuavitoChkGrp.TmxImageAction"), System.Drawing.Image)
+        Me.uxQuavitoChkGrp.TmxImageHoover = CType(resources.GetObject("uxQuavitoChkGrp.TmxImageHoover"), System.Drawing.Image)
+        Me.uxQuavitoChkGrp.TmxImageNormal = CType(resources.GetObject("uxQuavitoChkGrp.TmxImageNormal"), System.Drawing.Image)
+        Me.uxQuavitoChkGrp.TmxIsOptionBox = True
+        Me.uxQuavitoChkGrp.TmxText = "Kontogruppen"
         '
         'ucQuavariaStd
         '
@@ -125,8 +125,8 @@ Partial Class ucQuavariaStd
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents quavitoStpp As Weltenor.Common.Gui.ucQuavitoStepper
-    Friend WithEvents UcQuavitoCheck2 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck1 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents uxQuavitoChkGrp As Weltenor.Common.Gui.ucQuavitoCheck
+    Friend WithEvents quavitoStpp As Weltenor.Common.Gui.ucTmxStepper
+    Friend WithEvents UcQuavitoCheck2 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck1 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents uxQuavitoChkGrp As Weltenor.Common.Gui.ucTmxCheck
 End Class

@@ -1,4 +1,5 @@
 Partial Public Class ucQuavariaStd
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ' Operational Variables
     Private WithEvents _uxQuavariaGrp As ucQuavariaStdChldGrp
@@ -51,7 +52,7 @@ Partial Public Class ucQuavariaStd
             End With
 
             ' set stepper to default value
-            Me.quavitoStpp.QuavitoSetToFunctionID(1)
+            Me.quavitoStpp.TmxSetToFunctionID(1)
 
         Catch ex As Exception
             ' Views added before the failure stay in Controls.
@@ -59,15 +60,15 @@ Partial Public Class ucQuavariaStd
         End Try
     End Function
 
-    Private Sub UcQuavitoStepper1_QuavitoFunctionChanged(ByVal Sender As Object, ByVal E As Weltenor.Common.Gui.QuavitoStepperFunctionEventArgs) Handles quavitoStpp.QuavitoFunctionChanged
+    Private Sub UcQuavitoStepper1_QuavitoFunctionChanged(ByVal Sender As Object, ByVal E As Weltenor.Common.Gui.TmxStepperFunctionEventArgs) Handles quavitoStpp.TmxFunctionChanged
 
         Try
             ' Verberge alle Formulare
             For Each CurrentControl As Control In Controls
                 Select Case True
-                    Case TypeOf CurrentControl Is Weltenor.Common.Gui.ucQuavitoMover
+                    Case TypeOf CurrentControl Is Weltenor.Common.Gui.ucTmxMover
                         ' dont handle
-                    Case TypeOf CurrentControl Is Weltenor.Common.Gui.ucQuavitoStepper
+                    Case TypeOf CurrentControl Is Weltenor.Common.Gui.ucTmxStepper
                         ' dont handle
                     Case TypeOf CurrentControl Is Label
                         ' dont handle

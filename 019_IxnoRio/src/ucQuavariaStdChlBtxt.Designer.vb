@@ -176,8 +176,8 @@ Partial Class ucQuavariaStdChlBtxt
         Me.UcQuavitoButton1.Size = New System.Drawing.Size(161, 61)
         Me.UcQuavitoButton1.TabIndex = 14
         Me.UcQuavitoButton1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcQuavitoButton1.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.ButtonsForInitialAndActivity
-        Me.UcQuavitoButton1.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.NoCheck
+        Me.UcQuavitoButton1.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.ButtonsForInitialAndActivity
+        Me.UcQuavitoButton1.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.NoCheck
         Me.UcQuavitoButton1.QuavitoFunctionDescription = ""
         Me.UcQuavitoButton1.QuavitoFunctionID = -1
         Me.UcQuavitoButton1.QuavitoImageAction = CType(resources.GetObject("UcQuavitoButton1.QuavitoImageAction"), System.Drawing.Image)
@@ -195,8 +195,8 @@ Partial Class ucQuavariaStdChlBtxt
         Me.UcQuavitoButton2.Size = New System.Drawing.Size(161, 61)
         Me.UcQuavitoButton2.TabIndex = 15
         Me.UcQuavitoButton2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcQuavitoButton2.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.ButtonsForInitialAndActivity
-        Me.UcQuavitoButton2.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.NoCheck
+        Me.UcQuavitoButton2.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.ButtonsForInitialAndActivity
+        Me.UcQuavitoButton2.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.NoCheck
         Me.UcQuavitoButton2.QuavitoFunctionDescription = ""
         Me.UcQuavitoButton2.QuavitoFunctionID = -1
         Me.UcQuavitoButton2.QuavitoImageAction = CType(resources.GetObject("UcQuavitoButton2.QuavitoImageAction"), System.Drawing.Image)

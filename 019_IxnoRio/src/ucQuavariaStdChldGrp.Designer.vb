@@ -28,8 +28,8 @@ Partial Class ucQuavariaStdChldGrp
         Me.ListView1 = New System.Windows.Forms.ListView
         Me.GrpNr = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.GrpBex = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
-        Me.UcTmxButton2 = New Weltenor.Common.Gui.ucTmxButton
-        Me.UcTmxButton1 = New Weltenor.Common.Gui.ucTmxButton
+        Me.UcTmxButton2 = New Weltenor.Common.Gui.ucQuavitoButton
+        Me.UcTmxButton1 = New Weltenor.Common.Gui.ucQuavitoButton
         Me.SuspendLayout()
         '
         'Label1
@@ -88,15 +88,15 @@ Partial Class ucQuavariaStdChldGrp
         Me.UcTmxButton2.Size = New System.Drawing.Size(161, 54)
         Me.UcTmxButton2.TabIndex = 4
         Me.UcTmxButton2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcTmxButton2.TmxButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.Menu
-        Me.UcTmxButton2.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Text
-        Me.UcTmxButton2.TmxFunctionDescription = ""
-        Me.UcTmxButton2.TmxFunctionID = -1
-        Me.UcTmxButton2.TmxImageAction = CType(resources.GetObject("UcTmxButton2.TmxImageAction"), System.Drawing.Image)
-        Me.UcTmxButton2.TmxImageHoover = CType(resources.GetObject("UcTmxButton2.TmxImageHoover"), System.Drawing.Image)
-        Me.UcTmxButton2.TmxImageNormal = CType(resources.GetObject("UcTmxButton2.TmxImageNormal"), System.Drawing.Image)
-        Me.UcTmxButton2.TmxIsDefault = False
-        Me.UcTmxButton2.TmxText = "Löschen"
+        Me.UcTmxButton2.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.Menu
+        Me.UcTmxButton2.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Text
+        Me.UcTmxButton2.QuavitoFunctionDescription = ""
+        Me.UcTmxButton2.QuavitoFunctionID = -1
+        Me.UcTmxButton2.QuavitoImageAction = CType(resources.GetObject("UcTmxButton2.QuavitoImageAction"), System.Drawing.Image)
+        Me.UcTmxButton2.QuavitoImageHoover = CType(resources.GetObject("UcTmxButton2.QuavitoImageHoover"), System.Drawing.Image)
+        Me.UcTmxButton2.QuavitoImageNormal = CType(resources.GetObject("UcTmxButton2.QuavitoImageNormal"), System.Drawing.Image)
+        Me.UcTmxButton2.QuavitoIsDefault = False
+        Me.UcTmxButton2.QuavitoText = "Löschen"
         '
         'UcTmxButton1
         '
@@ -108,15 +108,15 @@ Partial Class ucQuavariaStdChldGrp
         Me.UcTmxButton1.Size = New System.Drawing.Size(161, 54)
         Me.UcTmxButton1.TabIndex = 3
         Me.UcTmxButton1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcTmxButton1.TmxButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.Menu
-        Me.UcTmxButton1.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Text
-        Me.UcTmxButton1.TmxFunctionDescription = ""
-        Me.UcTmxButton1.TmxFunctionID = -1
-        Me.UcTmxButton1.TmxImageAction = CType(resources.GetObject("UcTmxButton1.TmxImageAction"), System.Drawing.Image)
-        Me.UcTmxButton1.TmxImageHoover = CType(resources.GetObject("UcTmxButton1.TmxImageHoover"), System.Drawing.Image)
-        Me.UcTmxButton1.TmxImageNormal = CType(resources.GetObject("UcTmxButton1.TmxImageNormal"), System.Drawing.Image)
-        Me.UcTmxButton1.TmxIsDefault = False
-        Me.UcTmxButton1.TmxText = "Speichern"
+        Me.UcTmxButton1.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.Menu
+        Me.UcTmxButton1.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Text
+        Me.UcTmxButton1.QuavitoFunctionDescription = ""
+        Me.UcTmxButton1.QuavitoFunctionID = -1
+        Me.UcTmxButton1.QuavitoImageAction = CType(resources.GetObject("UcTmxButton1.QuavitoImageAction"), System.Drawing.Image)
+        Me.UcTmxButton1.QuavitoImageHoover = CType(resources.GetObject("UcTmxButton1.QuavitoImageHoover"), System.Drawing.Image)
+        Me.UcTmxButton1.QuavitoImageNormal = CType(resources.GetObject("UcTmxButton1.QuavitoImageNormal"), System.Drawing.Image)
+        Me.UcTmxButton1.QuavitoIsDefault = False
+        Me.UcTmxButton1.QuavitoText = "Speichern"
         '
         'ucQuavariaStdChldGrp
         '
@@ -138,7 +138,7 @@ Partial Class ucQuavariaStdChldGrp
     Friend WithEvents ListView1 As System.Windows.Forms.ListView
     Friend WithEvents GrpNr As System.Windows.Forms.ColumnHeader
     Friend WithEvents GrpBex As System.Windows.Forms.ColumnHeader
-    Friend WithEvents UcTmxButton1 As Weltenor.Common.Gui.ucTmxButton
-    Friend WithEvents UcTmxButton2 As Weltenor.Common.Gui.ucTmxButton
+    Friend WithEvents UcTmxButton1 As Weltenor.Common.Gui.ucQuavitoButton
+    Friend WithEvents UcTmxButton2 As Weltenor.Common.Gui.ucQuavitoButton
 
 End Class

@@ -364,8 +364,8 @@ Partial Class ucQuavariaStdChldKto
         Me.UcQuavitoButton2.Size = New System.Drawing.Size(161, 61)
         Me.UcQuavitoButton2.TabIndex = 16
         Me.UcQuavitoButton2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcQuavitoButton2.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.CheckBox
-        Me.UcQuavitoButton2.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.Standard
+        Me.UcQuavitoButton2.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.CheckBox
+        Me.UcQuavitoButton2.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Standard
         Me.UcQuavitoButton2.QuavitoFunctionDescription = ""
         Me.UcQuavitoButton2.QuavitoFunctionID = -1
         Me.UcQuavitoButton2.QuavitoImageAction = CType(resources.GetObject("UcQuavitoButton2.QuavitoImageAction"), System.Drawing.Image)
@@ -383,8 +383,8 @@ Partial Class ucQuavariaStdChldKto
         Me.UcQuavitoButton1.Size = New System.Drawing.Size(161, 61)
         Me.UcQuavitoButton1.TabIndex = 15
         Me.UcQuavitoButton1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcQuavitoButton1.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.CheckBox
-        Me.UcQuavitoButton1.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.Standard
+        Me.UcQuavitoButton1.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.CheckBox
+        Me.UcQuavitoButton1.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.Standard
         Me.UcQuavitoButton1.QuavitoFunctionDescription = ""
         Me.UcQuavitoButton1.QuavitoFunctionID = -1
         Me.UcQuavitoButton1.QuavitoImageAction = CType(resources.GetObject("UcQuavitoButton1.QuavitoImageAction"), System.Drawing.Image)

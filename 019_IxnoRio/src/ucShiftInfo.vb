@@ -3,6 +3,7 @@ Imports Weltenor.Common.DataAcc
 Imports Weltenor.Common.Gui
 
 Partial Public Class ucShiftInfo
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ''' <summary>
     ''' This is the index into _ShiftData of the shown shift; -1 means none.

@@ -23,7 +23,7 @@ Partial Class ucShiftInfoSel
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
-        Me.tmxTab = New Weltenor.Common.Gui.ccTmxTabBar
+        Me.tmxTab = New Weltenor.Common.Gui.ccQuavitoTabBar
         Me.cmsList = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.tsmiWerkst = New System.Windows.Forms.ToolStripMenuItem
         Me.tsmiTmWechsel = New System.Windows.Forms.ToolStripMenuItem
@@ -111,7 +111,7 @@ Partial Class ucShiftInfoSel
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents tmxTab As Weltenor.Common.Gui.ccTmxTabBar
+    Friend WithEvents tmxTab As Weltenor.Common.Gui.ccQuavitoTabBar
     Friend WithEvents cmsList As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents tsmiWerkst As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tsmiTmWechsel As System.Windows.Forms.ToolStripMenuItem

@@ -2,6 +2,7 @@ Imports Weltenor.Common.Gui
 
 
 Partial Public Class ucShiftInfoSel
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "Declarations"
     Private _BaseLocation As Point
@@ -290,14 +291,14 @@ Partial Public Class ucShiftInfoSel
             ' nothing.
             Me.InitList()
             If _GtwAcc.WorkYear = Now.Year Then
-                Me.PersSel.TmxPastMonth = Now.Month
+                Me.PersSel.QuavitoPastMonth = Now.Month
             Else
-                Me.PersSel.TmxReferenceDate = New DateTime(_GtwAcc.WorkYear, 12, 31, 23, 59, 59)
-                Me.PersSel.TmxPastMonth = 12
-                Me.PersSel.TmxFutureMonth = 0
+                Me.PersSel.QuavitoReferenceDate = New DateTime(_GtwAcc.WorkYear, 12, 31, 23, 59, 59)
+                Me.PersSel.QuavitoPastMonth = 12
+                Me.PersSel.QuavitoFutureMonth = 0
             End If
-            Me.PersSel.TmxInitControl(_GtwAcc, False, False, False)
-            Me.FzgSel.TmxInitControl(_GtwAcc, False, False, False)
+            Me.PersSel.QuavitoInitControl(_GtwAcc, False, False, False)
+            Me.FzgSel.QuavitoInitControl(_GtwAcc, False, False, False)
         Catch ex As Exception
             TmxInitControl = False
         End Try
@@ -330,9 +331,9 @@ Partial Public Class ucShiftInfoSel
             .Location = New Point(3, Me.tmxTab.Top + Me.tmxTab.Height + 10)
             .Height = Me.ClientRectangle.Height - .Top - 20
             .Width = 400
-            .TmxWithCheckBoxes = False
-            .TmxWithDeletedItems = False
-            .TmxWithHoverEffect = False
+            .QuavitoWithCheckBoxes = False
+            .QuavitoWithDeletedItems = False
+            .QuavitoWithHoverEffect = False
             .Visible = True
             .Anchor = AnchorStyles.Left Or AnchorStyles.Top Or AnchorStyles.Bottom
         End With
@@ -343,9 +344,9 @@ Partial Public Class ucShiftInfoSel
             .Height = Me.ClientRectangle.Height - .Top - 20
             ' The width is taken from PersSel, so PersSel must be set up first.
             .Width = Me.PersSel.Width
-            .TmxWithCheckBoxes = False
-            .TmxWithDeletedItems = False
-            .TmxWithHoverEffect = False
+            .QuavitoWithCheckBoxes = False
+            .QuavitoWithDeletedItems = False
+            .QuavitoWithHoverEffect = False
             .Visible = False
             .Anchor = AnchorStyles.Left Or AnchorStyles.Top Or AnchorStyles.Bottom
         End With
@@ -371,7 +372,7 @@ Partial Public Class ucShiftInfoSel
         Me.Controls.Add(Me.MonSel)
         Me.Controls.Add(Me.ShiftDisp)
         ' Starts on the driver tab.
-        Me.tmxTab.TmxSetToFunctionID(1)
+        Me.tmxTab.QuavitoSetToFunctionID(1)
     End Sub
 
     Private Sub ucShiftInfoSel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
@@ -399,7 +400,7 @@ Partial Public Class ucShiftInfoSel
     ''' Tabs 1 and 2 show the driver or vehicle selector next to MonSel. Tab 3 always clears the
     ''' list and reloads it from the current selection.
     ''' </summary>
-    Private Sub tmxTab_TmxNewSelection(ByVal Sender As Object, ByVal e As TmxMainSelectEventArgs) Handles tmxTab.TmxNewSelection
+    Private Sub tmxTab_TmxNewSelection(ByVal Sender As Object, ByVal e As TmxMainSelectEventArgs) Handles tmxTab.QuavitoNewSelection
         Select Case e.SelID
             Case 1
                 Me.FzgSel.Visible = False
@@ -434,24 +435,24 @@ Partial Public Class ucShiftInfoSel
         End Select
     End Sub
 
-    Private Sub MonSel_TmxMarkingChanged(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.TmxCcListEventArgs) Handles MonSel.TmxMarkingChanged
+    Private Sub MonSel_TmxMarkingChanged(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoCcListEventArgs) Handles MonSel.QuavitoMarkingChanged
         Me.SetSelectText()
     End Sub
 
-    Private Sub FzgSel_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles FzgSel.TmxListSelection
+    Private Sub FzgSel_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles FzgSel.QuavitoListSelection
         Me.SetSelectText()
     End Sub
-    Private Sub FzgSel_TmxMarkingChanged(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.TmxCcListEventArgs) Handles FzgSel.TmxMarkingChanged
+    Private Sub FzgSel_TmxMarkingChanged(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoCcListEventArgs) Handles FzgSel.QuavitoMarkingChanged
         Me.SetSelectText()
     End Sub
-    Private Sub PersSel_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles PersSel.TmxListSelection
+    Private Sub PersSel_TmxListSelection(ByVal Sender As Object, ByVal e As TmxListSelectionEventArgs) Handles PersSel.QuavitoListSelection
         Me.SetSelectText()
     End Sub
-    Private Sub PersSel_TmxMarkingChanged(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.TmxCcListEventArgs) Handles PersSel.TmxMarkingChanged
+    Private Sub PersSel_TmxMarkingChanged(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoCcListEventArgs) Handles PersSel.QuavitoMarkingChanged
         Me.SetSelectText()
     End Sub
 
-    Private Sub PersSel_TmxSelectionChanged(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles PersSel.TmxSelectionChanged
+    Private Sub PersSel_TmxSelectionChanged(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles PersSel.QuavitoSelectionChanged
     End Sub
     ''' <summary>
     ''' Loads the shifts of one vehicle (IsFzg) or one driver for the period picked in MonSel and
@@ -556,7 +557,7 @@ Partial Public Class ucShiftInfoSel
                 ListRow.Add("")
                 ListRow.Add("Keine Daten!")
             Else
-                Dim CrntD As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItem
+                Dim CrntD As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem
                 Dim ShiftParts As String()
                 Dim IsLeihe As Boolean = False
                 Dim TypName As String = String.Empty
@@ -889,14 +890,14 @@ Partial Public Class ucShiftInfoSel
     ''' The two conditions are exact opposites for the loaded data, so one dialog opens per
     ''' double-click.
     ''' </summary>
-    Private Sub ShiftDisp_TmxRowDoubleClicked(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.TmxCcListEventArgs) Handles ShiftDisp.TmxRowDoubleClicked
+    Private Sub ShiftDisp_TmxRowDoubleClicked(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoCcListEventArgs) Handles ShiftDisp.QuavitoRowDoubleClicked
         'Schichteditor starten
         Try
             ' Remembered so the dialogs' previous and next navigation can step on from this row.
             Me._CrntSel = Me.ShiftDisp.SelectedIndex
             Dim Sel As ObleZa.Common.Server.Data.KsDataRow = CType(e.Row.Tag, ObleZa.Common.Server.Data.KsDataRow)
 
-            Dim ShiftData As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem = Me.GetShift(Sel.Field("ShiftID").GetInt32)
+            Dim ShiftData As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem = Me.GetShift(Sel.Field("ShiftID").GetInt32)
             If ShiftData IsNot Nothing Then
                 If ShiftData.fkRDStart > 0 And ShiftData.fkRDEnd > 0 Then
                     Me.FrmShift = New frmShiftInfo_02
@@ -907,8 +908,8 @@ Partial Public Class ucShiftInfoSel
                 End If
                 If ShiftData.fkRDEnd < 1 Or ShiftData.fkRDStart < 1 Then
                     Me.FrmRep = New frmShiftRepair
-                    Me.FrmRep.TmxInitControl(Me._GtwAcc)
-                    Me.FrmRep.TmxShift = ShiftData
+                    Me.FrmRep.QuavitoInitControl(Me._GtwAcc)
+                    Me.FrmRep.QuavitoShift = ShiftData
                     Me.FrmRep.StartPosition = FormStartPosition.CenterParent
                     Me.FrmRep.ShowDialog(Me.Parent)
                 End If
@@ -942,22 +943,22 @@ Partial Public Class ucShiftInfoSel
     ''' Returns Nothing when the request fails, has no result, reports a non-zero RetCode (shown to
     ''' the user), or throws. Callers then open nothing.
     ''' </summary>
-    Private Function GetShift(ByVal ID As Int32) As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem
+    Private Function GetShift(ByVal ID As Int32) As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem
         Try
-            Dim ShiftItm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem = Nothing
+            Dim ShiftItm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem = Nothing
             With Me._GtwAcc
                 If .GetSingleShiftInfoData(ID, True, True) Then
                     If .HasResult Then
                         Dim RetVal As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult = CType(.Result, Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxDbAccResult)
-                        Dim Shift As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem = Nothing
+                        Dim Shift As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem = Nothing
                         If RetVal.RetCode = 0 Then
-                            ShiftItm = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem.Deserial(RetVal.DataStr)
+                            ShiftItm = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem.Deserial(RetVal.DataStr)
                         Else
-                            Weltenor.Common.Gui.TmxMsgBox.ShowHint(Me, "Fehlernummer: " & RetVal.RetCode.ToString & vbNewLine & vbNewLine & RetVal.RetMsg, _
+                            Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(Me, "Fehlernummer: " & RetVal.RetCode.ToString & vbNewLine & vbNewLine & RetVal.RetMsg, _
                                                                   "Datenbank-Fehler", ucTmxMsg.SymbolMode.ResError)
                         End If
                     Else
-                        Weltenor.Common.Gui.TmxMsgBox.ShowHint(Me, "Die angeforderte Schicht konnte nicht geladen werden!", _
+                        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(Me, "Die angeforderte Schicht konnte nicht geladen werden!", _
                                                               "Unerwartetes Abfrageergebnis", ucTmxMsg.SymbolMode.ResError)
                     End If
                 End If
@@ -973,7 +974,7 @@ Partial Public Class ucShiftInfoSel
     ''' with 5 rows, moving from index 3 to 4 turns it off. With fewer than 2 rows both directions
     ''' are off.
     ''' </summary>
-    Private Sub FrmShift_TmxNavNext(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.TmxNavNext, FrmRep.TmxNavNext
+    Private Sub FrmShift_TmxNavNext(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.TmxNavNext, FrmRep.QuavitoNavNext
         With Me.ShiftDisp
             'Navigation setzen
             If .DisplayedRows.Count < 2 Then
@@ -991,7 +992,7 @@ Partial Public Class ucShiftInfoSel
             Try
                 Dim Sel As ObleZa.Common.Server.Data.KsDataRow = CType(.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow)
 
-                Dim ShiftData As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem = Me.GetShift(Sel.Field("ShiftID").GetInt32)
+                Dim ShiftData As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem = Me.GetShift(Sel.Field("ShiftID").GetInt32)
                 If ShiftData IsNot Nothing Then
                     ' If the next shift needs the other dialog, the current one is closed and the
                     ' replacement is shown with ShowDialog from inside this handler. This call
@@ -1004,8 +1005,8 @@ Partial Public Class ucShiftInfoSel
                             Me.FrmShift.Dispose()
                             Me.FrmShift = Nothing
                             Me.FrmRep = New frmShiftRepair
-                            Me.FrmRep.TmxInitControl(Me._GtwAcc)
-                            Me.FrmRep.TmxShift = ShiftData
+                            Me.FrmRep.QuavitoInitControl(Me._GtwAcc)
+                            Me.FrmRep.QuavitoShift = ShiftData
                             Me.FrmRep.StartPosition = FormStartPosition.CenterParent
                             Me.FrmRep.ShowDialog(Me.Parent)
                         End If
@@ -1014,7 +1015,7 @@ Partial Public Class ucShiftInfoSel
                     ' FrmRep, and only one of the two branches acts.
                     If Sender.Equals(Me.FrmRep) Then
                         If ShiftData.fkRDEnd < 1 Or ShiftData.fkRDStart < 1 Then
-                            Me.FrmRep.TmxShift = ShiftData
+                            Me.FrmRep.QuavitoShift = ShiftData
                         Else
                             Me.FrmRep.Close()
                             Me.FrmRep.Dispose()
@@ -1039,7 +1040,7 @@ Partial Public Class ucShiftInfoSel
     ''' Mirror of TmxNavNext. Prev is disabled once the index falls below 1, i.e. on the first row
     ''' (index 0).
     ''' </summary>
-    Private Sub FrmShift_TmxNavPrev(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.TmxNavPrev, FrmRep.TmxNavPrev
+    Private Sub FrmShift_TmxNavPrev(ByVal Sender As Object, ByRef e As ShiftNavEventArgs) Handles FrmShift.TmxNavPrev, FrmRep.QuavitoNavPrev
         With Me.ShiftDisp
             'Navigation setzen
             If .DisplayedRows.Count < 2 Then
@@ -1057,7 +1058,7 @@ Partial Public Class ucShiftInfoSel
             Try
                 Dim Sel As ObleZa.Common.Server.Data.KsDataRow = CType(.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow)
 
-                Dim ShiftData As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem = Me.GetShift(Sel.Field("ShiftID").GetInt32)
+                Dim ShiftData As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem = Me.GetShift(Sel.Field("ShiftID").GetInt32)
                 If ShiftData IsNot Nothing Then
                     If Sender.Equals(Me.FrmShift) Then
                         If ShiftData.fkRDStart > 0 And ShiftData.fkRDEnd > 0 Then
@@ -1067,15 +1068,15 @@ Partial Public Class ucShiftInfoSel
                             Me.FrmShift.Dispose()
                             Me.FrmShift = Nothing
                             Me.FrmRep = New frmShiftRepair
-                            Me.FrmRep.TmxInitControl(Me._GtwAcc)
-                            Me.FrmRep.TmxShift = ShiftData
+                            Me.FrmRep.QuavitoInitControl(Me._GtwAcc)
+                            Me.FrmRep.QuavitoShift = ShiftData
                             Me.FrmRep.StartPosition = FormStartPosition.CenterParent
                             Me.FrmRep.ShowDialog(Me.Parent)
                         End If
                     End If
                     If Sender.Equals(Me.FrmRep) Then
                         If ShiftData.fkRDEnd < 1 Or ShiftData.fkRDStart < 1 Then
-                            Me.FrmRep.TmxShift = ShiftData
+                            Me.FrmRep.QuavitoShift = ShiftData
                         Else
                             Me.FrmRep.Close()
                             Me.FrmRep.Dispose()
@@ -1098,7 +1099,7 @@ Partial Public Class ucShiftInfoSel
     ''' Reloads the list before closing the form that reported the change, so the list already shows
     ''' the saved state once the dialog is gone.
     ''' </summary>
-    Private Sub FrmShift_TmxShiftStateChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles FrmShift.TmxShiftStateChanged, FrmRep.TmxShiftStateChanged
+    Private Sub FrmShift_TmxShiftStateChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles FrmShift.TmxShiftStateChanged, FrmRep.QuavitoShiftStateChanged
         Try
             ' The vehicle selection wins when both a vehicle and a driver ID are set. With neither
             ' set the list is left as it is.
@@ -1206,7 +1207,7 @@ Partial Public Class ucShiftInfoSel
             If Not Me._GtwAcc.HandleRight("FtClt\1.0\Shift\ChgeDrv") Then Exit Sub
             Try
                 Dim ListRow As ObleZa.Common.Server.Data.KsDataRow = CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow)
-                Dim Shift As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftItem = Me.GetShift(ListRow.Field("ShiftID").GetInt32)
+                Dim Shift As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftItem = Me.GetShift(ListRow.Field("ShiftID").GetInt32)
                 If Shift IsNot Nothing Then
                     Dim SetDrv As frmChngDrv = New frmChngDrv()
                     Dim Exitmode As DialogResult
@@ -1215,7 +1216,7 @@ Partial Public Class ucShiftInfoSel
                         .WindowState = FormWindowState.Normal
                         .StartPosition = FormStartPosition.CenterParent
                         .ShowInTaskbar = False
-                        .TmxInitControl(Me._GtwAcc, Shift)
+                        .QuavitoInitControl(Me._GtwAcc, Shift)
                         Exitmode = .ShowDialog(Me)
                         ' Disposed before the reload; only the DialogResult is needed afterwards.
                         .Dispose()
@@ -1314,7 +1315,7 @@ Partial Public Class ucShiftInfoSel
     ''' uses the same W-before-T order as FillList2. SelItm is changed in place, so later menu
     ''' openings and the PDF export see the new flags.
     ''' </summary>
-    Private Sub SetNewData2(ByVal LstRow As Weltenor.Common.Gui.TmxCcListRow, ByRef SelItm As ObleZa.Common.Server.Data.KsDataRow, ByVal Werkst As Boolean, ByVal TmWechsel As Boolean)
+    Private Sub SetNewData2(ByVal LstRow As Weltenor.Common.Gui.QuavitoCcListRow, ByRef SelItm As ObleZa.Common.Server.Data.KsDataRow, ByVal Werkst As Boolean, ByVal TmWechsel As Boolean)
         Dim NewText As String = String.Empty
         Select Case True
             Case (Werkst And TmWechsel)

@@ -33,6 +33,7 @@ Imports Weltenor.Common.Gui.ucQuavitoMsg
 ''' </summary>
 Public Class ucShtAbrSel
     Implements IQuavitoGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "Member"
 
@@ -45,7 +46,7 @@ Public Class ucShtAbrSel
 
 #Region "Properties"
 
-    Friend WriteOnly Property QuavitoGateWayAcc() As QuavitoGateWayAccess Implements IQuavitoGuiBaseMemberOld.QuavitoGateWayAcc
+    Friend WriteOnly Property QuavitoGateWayAcc() As QuavitoGateWayAccess
         Set(ByVal value As QuavitoGateWayAccess)
             _GtwAcc = value
         End Set
@@ -143,9 +144,9 @@ Public Class ucShtAbrSel
 
 #Region "Definitions"
 
-    Private Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
-    Public Event QuavitoSelectionChanged As QuavitoGuiCommonEventHandlerOld
-    Public Event QuavitoAccntToEdit As QuavitoGuiCommonEventHandlerOld
+    Private Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
+    Public Event QuavitoSelectionChanged As TmxGuiCommonEventHandlerOld
+    Public Event QuavitoAccntToEdit As TmxGuiCommonEventHandlerOld
 
 #End Region
 

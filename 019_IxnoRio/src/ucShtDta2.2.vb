@@ -328,7 +328,7 @@ Partial Public Class ucShtDta2
                     For Each AddRecord As QuavitoShiftAddBookItem In CrntTripBookCol
                         ' Each record is tied to the current shift, whatever the helper set.
                         AddRecord.fkShiftID = _ShiftCrnt.IDint32
-                        _ShiftCrnt.BookItemCol.QuavitoItemEdit(AddRecord)
+                        _ShiftCrnt.BookItemCol.TmxItemEdit(AddRecord)
                     Next 'AddRecord
                 Else
                     QuavitoMsgBox.ShowHint(Me, "Bei der Übernahme der Daten traten Fehler auf!", "Eingabeproblem", ucQuavitoMsg.SymbolMode.Error_)
@@ -373,7 +373,7 @@ Partial Public Class ucShtDta2
                 If SetCostDataToBookItem(SelKstRowNbr, KstRow, CrntCostBook, _ShiftCrnt, Nothing, CrntCostBookCol, _VatItemCol) Then
                     For Each AddRecord As QuavitoShiftAddBookItem In CrntCostBookCol
                         AddRecord.fkShiftID = _ShiftCrnt.IDint32
-                        _ShiftCrnt.BookItemCol.QuavitoItemEdit(AddRecord)
+                        _ShiftCrnt.BookItemCol.TmxItemEdit(AddRecord)
                     Next 'AddRecord
                 Else
                     QuavitoMsgBox.ShowHint(Me, "Bei der Übernahme der Daten tragen Fehler auf!", "Eingabeproblem", ucQuavitoMsg.SymbolMode.Error_)

@@ -18,10 +18,10 @@ Partial Public Class ucShtDta2
     Private Function SetCostDataToBookItem(ByVal ArtID As Integer, _
                                            ByVal Row As QuavitoCcListRow, _
                                            ByRef BkItm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem, _
-                                           ByRef Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01, _
+                                           ByRef Sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01, _
                                            ByRef Trip As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem, _
-                                           ByRef ResultColl As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol, _
-                                           ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol) As Boolean
+                                           ByRef ResultColl As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol, _
+                                           ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
 
         Dim stornoOPP As String
 
@@ -99,7 +99,7 @@ Partial Public Class ucShtDta2
 
             ' The caller's collection is replaced, not appended to. On success it holds BkItm as
             ' its only entry.
-            ResultColl = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol(Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.IsMinTmp)
+            ResultColl = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol(Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol.TmxBookItemColMode.IsMinTmp)
 
             If ArtID > -2 Then
                 With BkItm
@@ -168,7 +168,7 @@ Partial Public Class ucShtDta2
         'first try for special book line (storno)
         '
         Dim BookTypeID As Integer = -1
-        Dim bkSpecDta As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+        Dim bkSpecDta As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
         bkSpecDta = Nothing
         If TypeOf Row.ListItem("ADD").Tag Is String Then
 
@@ -183,7 +183,7 @@ Partial Public Class ucShtDta2
                     ' Both sides are lowercased, so the prefix match ignores case. If several
                     ' lines carry the prefix, the last one wins.
                     If dataline.ToLower.StartsWith("BkDtaSpecial_v01:".ToLower) Then
-                        bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                        bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                         bkSpecDta.FromDataLine(dataline)
                     End If
                 End If
@@ -247,7 +247,7 @@ Partial Public Class ucShtDta2
             If Row.ListItem("B19").Checked Then
                 'mitwagenfahrt
                 BookTypeID = 1
-                bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                 With bkSpecDta
                     .ArtIDx = 1
                     .BuchText = "Botenfahrt lt. Taxameter"
@@ -268,7 +268,7 @@ Partial Public Class ucShtDta2
                 If Row.ListItem("M00").Checked Then
                     'Behindertenfahrt
                     BookTypeID = 11
-                    bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                    bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                     With bkSpecDta
                         .ArtIDx = 11
                         .BuchText = "Behindertenfahrt lt. Taxameter"
@@ -289,7 +289,7 @@ Partial Public Class ucShtDta2
                         'personenfahrt
                         If Not TripDta.VatIDX = 1 Then
                             BookTypeID = 52
-                            bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                            bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                             With bkSpecDta
                                 .ArtIDx = 52
                                 .BuchText = "Personenfahrt lt. Taxameter volle MwSt."
@@ -303,7 +303,7 @@ Partial Public Class ucShtDta2
 
                         Else
                             BookTypeID = 5
-                            bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                            bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                             With bkSpecDta
                                 .ArtIDx = 5
                                 .BuchText = "Personenfahrt lt. Taxameter volle MwSt."
@@ -321,7 +321,7 @@ Partial Public Class ucShtDta2
                     If Row.ListItem("M07").Checked And Row.ListItem("UB").Checked Then
 
                         BookTypeID = 3
-                        bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                        bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                         With bkSpecDta
                             .ArtIDx = 3
                             .BuchText = "Personenfahrt lt. Taxameter unbar"
@@ -337,7 +337,7 @@ Partial Public Class ucShtDta2
                     ' even though ArtIDx is set to 3.
                     If Row.ListItem("M07").Checked And Not TripDta.VatIDX = 2 Then
                         BookTypeID = 50
-                        bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData
+                        bkSpecDta = New Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData
                         With bkSpecDta
                             .ArtIDx = 3
                             .BuchText = "Personenfahrt lt. Taxameter"
@@ -363,12 +363,12 @@ Partial Public Class ucShtDta2
         Try
             If TypeOf _ShiftList.Item(ShtNr) Is _
                         Weltenor.Common.DataAcc.DataTransportClasses. _
-                        ShiftTripMovement.QuavitoShiftAccountItemExt01 Then
+                        ShiftTripMovement.TmxShiftAccountItemExt01 Then
 
                 _ShiftCrnt = DirectCast( _
                  _ShiftList.Item(ShtNr), _
                  Weltenor.Common.DataAcc.DataTransportClasses. _
-                 ShiftTripMovement.QuavitoShiftAccountItemExt01)
+                 ShiftTripMovement.TmxShiftAccountItemExt01)
 
             Else
                 _ShiftCrnt = Nothing
@@ -469,7 +469,7 @@ Partial Public Class ucShtDta2
 
             If TypeOf _ShiftCrnt Is _
                       Weltenor.Common.DataAcc.DataTransportClasses. _
-                      ShiftTripMovement.QuavitoShiftAccountItemExt01 Then
+                      ShiftTripMovement.TmxShiftAccountItemExt01 Then
                 Dim RowCount As Integer = 0
 
 

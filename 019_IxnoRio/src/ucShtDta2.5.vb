@@ -26,11 +26,11 @@ Partial Public Class ucShtDta2
                 Dim frm As New frmBFht
                 Dim _newItm As QuavitoCcListItem = Nothing
                 With frm
-                    .QuavitoDvrIsChief = _DrvIsChief
-                    .QuavitoTrip = Nothing
-                    .quavitoTitle.Text = "Botenfahrt ohne Taxameter buchen"
+                    .TmxDvrIsChief = _DrvIsChief
+                    .TmxTrip = Nothing
+                    .tmxTitle.Text = "Botenfahrt ohne Taxameter buchen"
                     .txtBuch.Text = "Botenfahrt ohne Taxameter"
-                    .QuavitoZhlgArt = ZahlArten.BarZahlung
+                    .TmxZhlgArt = ZahlArten.BarZahlung
                     .StartPosition = FormStartPosition.CenterParent
                     Select Case .ShowDialog(Me)
                         Case DialogResult.OK
@@ -49,10 +49,10 @@ Partial Public Class ucShtDta2
                             _newRow.Add(String.Empty, True)
                             ' The last checkbox marks non-cash payment. Any ZahlArten value above
                             ' BarZahlung counts, so the order of the enum matters.
-                            _newRow.Add(String.Empty, .QuavitoZhlgArt > ZahlArten.BarZahlung)
+                            _newRow.Add(String.Empty, .TmxZhlgArt > ZahlArten.BarZahlung)
                             ' The dialog's data is kept in this Tag. A double-click reloads the
                             ' dialog from it only when the Tag is a String.
-                            _newRow.Add("vorhanden").Tag = .QuavitoGetData
+                            _newRow.Add("vorhanden").Tag = .TmxGetData
                             ' The view starts eight rows above the new row so that the new row
                             ' comes into sight.
                             lvwSelFare.DisplayFromIndex = _newRow.Index - 8
@@ -472,13 +472,13 @@ Partial Public Class ucShtDta2
             If e.Row.ListItem("B19").Checked Then
                 Dim frm As New frmBFht
                 With frm
-                    .QuavitoTrip = _trp
-                    .QuavitoDvrIsChief = _DrvIsChief
+                    .TmxTrip = _trp
+                    .TmxDvrIsChief = _DrvIsChief
                     If Not _trp Is Nothing Then
-                        .quavitoTitle.Text = "Botenfahrt laut Taxameter buchen"
+                        .tmxTitle.Text = "Botenfahrt laut Taxameter buchen"
                         .txtBuch.Text = "Botenfahrt laut Taxameter"
                     Else
-                        .quavitoTitle.Text = "Botenfahrt ohne Taxameter buchen"
+                        .tmxTitle.Text = "Botenfahrt ohne Taxameter buchen"
                         .txtBuch.Text = "Botenfahrt ohne Taxameter"
                         ' Rows without a trip have no meter amount, so the dialog starts from the
                         ' amount shown. A non-numeric value ends in the Catch below.
@@ -487,25 +487,25 @@ Partial Public Class ucShtDta2
                     ' Earlier dialog input stored as a String takes precedence. Only without it is
                     ' the transfer mark carried over.
                     If TypeOf e.Row.ListItem("ADD").Tag Is String Then
-                        .QuavitoSetData(CStr(e.Row.ListItem("ADD").Tag))
+                        .TmxSetData(CStr(e.Row.ListItem("ADD").Tag))
                     Else
                         If e.Row.ListItem("UB").Checked Then
-                            .QuavitoZhlgArt = ZahlArten.Ueberweisung
+                            .TmxZhlgArt = ZahlArten.Ueberweisung
                         End If
                     End If
                     .StartPosition = FormStartPosition.CenterParent
-                    .quavitoOK.Enabled = False
+                    .tmxOK.Enabled = False
                     Select Case .ShowDialog(Me)
                         Case DialogResult.OK
                             ' Confirming a Boten row always books it at 19 %.
-                            e.Row.ListItem("UB").Checked = .QuavitoZhlgArt > ZahlArten.BarZahlung
+                            e.Row.ListItem("UB").Checked = .TmxZhlgArt > ZahlArten.BarZahlung
                             e.Row.ListItem("M00").Checked = False
                             e.Row.ListItem("M07").Checked = False
                             e.Row.ListItem("M19").Checked = True
                             Dim _txt As String = String.Empty
 
                             'ADD-Zeile updaten
-                            e.Row.ListItem("ADD").Tag = .QuavitoGetData
+                            e.Row.ListItem("ADD").Tag = .TmxGetData
                             e.Row.ListItem("ADD").Value = "Vorhanden" 'Value = Herkunft = GPRS,User...
                             ' For rows with amount data in the failure tag, Sum, Tip and Price are
                             ' written back and the column shows Sum. Other rows show the dialog

@@ -263,7 +263,7 @@ Partial Public Class ucShtDta2
     ''' both.
     ''' </summary>
     Private Sub SetFareListEdtData(ByVal lvwRow As tgg.QuavitoCcListRow, ByVal BkItm As tgd.ShiftTripMovement.QuavitoShiftAddBookItem)
-        Dim bkDta As tgd.ShiftTripMovement.QuavitoSpecialBookData
+        Dim bkDta As tgd.ShiftTripMovement.TmxSpecialBookData
         Dim bkTrip As tgd.ShiftTripMovement.QuavitoBookItemAddDataRelatedTrip
         Dim lstItm As tgg.QuavitoCcListItem = Nothing
         bkDta = GetAddBkData(BkItm.AddData)

@@ -313,7 +313,7 @@ Partial Public Class ucShtDta2
                                 ' saved line through fkStornoID.
                                 LookRelId.IDint32 = CrntShift.BookItemCol.GetNewTempIndex
                                 LookRelId.fkStornoID = RemBk.IDint32
-                                LookRelId.RowAction = CType(0, DataExchange.QuavitoRowAction)
+                                LookRelId.RowAction = CType(0, DataExchange.TmxRowAction)
                                 LookRelId.Amount = LookRelId.Amount * -1
                                 CrntShift.BookItemCol.Add(LookRelId)
                                 ''' Dazusetzen des neuen QuavitoShiftAddBookItem in diese Liste geschieht 
@@ -321,7 +321,7 @@ Partial Public Class ucShtDta2
                                 ''' Änderung von RemBk Änderung
                                 Dim orgItem As QuavitoShiftAddBookItem = CrntShift.BookItemCol.GetItemByBookItemIdx(RemBk.IDint32)
                                 RemBk.IsStorno = True
-                                RemBk.RowAction = DataExchange.QuavitoRowAction.UpdateValuesInDb
+                                RemBk.RowAction = DataExchange.TmxRowAction.UpdateValuesInDb
                                 ' If the original is not found in the shift collection by its
                                 ' index, it is added back so its reversed flag and update action
                                 ' get written.
@@ -430,14 +430,14 @@ Partial Public Class ucShtDta2
                     LookRelId = Kv.MyClone
                     LookRelId.IDint32 = Me._ShiftCrnt.BookItemCol.GetNewTempIndex
                     LookRelId.fkStornoID = Kv.IDint32
-                    LookRelId.RowAction = DataExchange.QuavitoRowAction.AppendNewInDb
+                    LookRelId.RowAction = DataExchange.TmxRowAction.AppendNewInDb
                     ' The reversal carries the negated amount, e.g. 12.50 becomes -12.50, so the
                     ' original and its reversal sum to zero.
                     LookRelId.Amount = LookRelId.Amount * -1
                     Me._ShiftCrnt.BookItemCol.Add(LookRelId)
                     ''' Ergibt neuen eintrag - der zweite QuavitoShiftAddBookItem wird als Storno Für dden ersten gekennzeichnet
                     Kv.IsStorno = True
-                    Kv.RowAction = DataExchange.QuavitoRowAction.UpdateValuesInDb
+                    Kv.RowAction = DataExchange.TmxRowAction.UpdateValuesInDb
                 Else
                     lNKey.Add(Kv, vbNullString)
                 End If

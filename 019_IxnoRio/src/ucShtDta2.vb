@@ -202,27 +202,27 @@ Partial Public Class ucShtDta2
     ''' </summary>
     Private _BearbJahr As Integer = Now.Year
 
-    Private _VatItemCol As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol
+    Private _VatItemCol As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol
 
     'Die Daten, die angezeigt werden. 
-    Private _ShiftList As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountListExt01
+    Private _ShiftList As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01
 
     ''' <summary>
     ''' Zero-based index of the shown shift in _ShiftList.
     ''' </summary>
     Private _ShiftNbr As Integer = 0
 
-    Private _ShiftCrnt As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountItemExt01
+    Private _ShiftCrnt As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01
 
     'die Daten, die Stornierungen hinzugefügt werden!
-    Private _StornoCol As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItemCol = New QuavitoShiftAddBookItemCol()
+    Private _StornoCol As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol = New QuavitoShiftAddBookItemCol()
     Private _DrvIsChief As Boolean = False
     ''' <summary>
     ''' -1 means no person is set.
     ''' </summary>
     Private _PersID As Integer = -1
 
-    Private _PersAddData As Personal.QuavitoPersonAddData01Col = New Personal.QuavitoPersonAddData01Col
+    Private _PersAddData As Personal.TmxPersonAddData01Col = New Personal.TmxPersonAddData01Col
 
 
     Friend Property QuavitoDrvIsChief() As Boolean
@@ -243,16 +243,16 @@ Partial Public Class ucShtDta2
         End Set
     End Property
 
-    Friend Property QuavitoPersAddData() As Personal.QuavitoPersonAddData01Col
+    Friend Property QuavitoPersAddData() As Personal.TmxPersonAddData01Col
         Get
             Return _PersAddData
         End Get
-        Set(value As Personal.QuavitoPersonAddData01Col)
+        Set(value As Personal.TmxPersonAddData01Col)
             _PersAddData = value
             ' A Nothing value is replaced by an empty collection, so the getter never returns
             ' Nothing.
             If _PersAddData Is Nothing Then
-                _PersAddData = New Personal.QuavitoPersonAddData01Col
+                _PersAddData = New Personal.TmxPersonAddData01Col
             End If
         End Set
     End Property
@@ -289,7 +289,7 @@ Partial Public Class ucShtDta2
     Private _LastEditCostRow As Integer = -1
 
 
-    Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol, ByVal PersAddData As Personal.QuavitoPersonAddData01Col) As Boolean
+    Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol, ByVal PersAddData As Personal.TmxPersonAddData01Col) As Boolean
         InitLists()
 
         _VatItemCol = VATList
@@ -297,7 +297,7 @@ Partial Public Class ucShtDta2
         _PersAddData = PersAddData
         ' Same rule as the property setter: a missing collection becomes an empty one, so later
         ' reads need no Nothing check.
-        If _PersAddData Is Nothing Then _PersAddData = New Personal.QuavitoPersonAddData01Col
+        If _PersAddData Is Nothing Then _PersAddData = New Personal.TmxPersonAddData01Col
 
         _ShiftList = SelectedShifts
 
@@ -308,5 +308,5 @@ Partial Public Class ucShtDta2
         quavitoNavNext.Enabled = _ShiftList.Count > 0
     End Function
 
-    Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
 End Class

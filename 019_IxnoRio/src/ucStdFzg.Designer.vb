@@ -23,7 +23,7 @@ Partial Class ucStdFzg
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.quavitoTab = New Weltenor.Common.Gui.ccQuavitoTabBar()
-        Me.quavitoMover = New Weltenor.Common.Gui.ucQuavitoMover()
+        Me.quavitoMover = New Weltenor.Common.Gui.ucTmxMover()
         Me.FzgBreak = New IxnoRio.ucFzgStandz()
         Me.FzgSel = New IxnoRio.ucFzgSel()
         Me.FzgMsg1 = New IxnoRio.ucFzgMsg()
@@ -52,10 +52,10 @@ Partial Class ucStdFzg
         Me.quavitoMover.Name = "quavitoMover"
         Me.quavitoMover.Size = New System.Drawing.Size(996, 62)
         Me.quavitoMover.TabIndex = 1
-        Me.quavitoMover.QuavitoNextEnabled = True
-        Me.quavitoMover.QuavitoNextVisible = True
-        Me.quavitoMover.QuavitoPrevEnabled = True
-        Me.quavitoMover.QuavitoPrevVisible = True
+        Me.quavitoMover.TmxNextEnabled = True
+        Me.quavitoMover.TmxNextVisible = True
+        Me.quavitoMover.TmxPrevEnabled = True
+        Me.quavitoMover.TmxPrevVisible = True
         '
         'FzgBreak
         '
@@ -130,7 +130,7 @@ Partial Class ucStdFzg
     End Sub
 
     Friend WithEvents quavitoTab As Weltenor.Common.Gui.ccQuavitoTabBar
-    Friend WithEvents quavitoMover As Weltenor.Common.Gui.ucQuavitoMover
+    Friend WithEvents quavitoMover As Weltenor.Common.Gui.ucTmxMover
     Friend WithEvents FzgSel As ucFzgSel
     Friend WithEvents FzgBreak As ucFzgStandz
     Friend WithEvents FzgMsg1 As ucFzgMsg

@@ -8,6 +8,7 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.Licences
 Imports ObleZa.Common.Server.Data
 
 Public Class ucStdFzg
+    Private _GtwAcc As QuavitoGateWayAccess
 
     ''' <summary>
     ''' These are the names of the row sets read from the result of GetFzgMsgLists.
@@ -50,8 +51,8 @@ Public Class ucStdFzg
             _GtwAcc = GtwAcc
             Me.quavitoTab.QuavitoDisable("2")
             Me.quavitoTab.QuavitoSelectFunction(1)
-            Me.quavitoMover.QuavitoPrevEnabled = False
-            Me.quavitoMover.QuavitoNextEnabled = False
+            Me.quavitoMover.TmxPrevEnabled = False
+            Me.quavitoMover.TmxNextEnabled = False
 
             Me.Refresh()
             FzgSel.QuavitoInitControl(_GtwAcc, True, False, False)
@@ -63,7 +64,7 @@ Public Class ucStdFzg
         End Try
     End Function
 
-    Private Sub quavitoMover_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Handles quavitoMover.QuavitoCtrlEvent
+    Private Sub quavitoMover_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As QuavitoGuiCommonEventArgsOld) Handles quavitoMover.TmxCtrlEvent
         If e.CommonGuiEventType = QuavitoGuiCommonEventTypesOld.tcNextRequest Then
             Me.quavitoTab.QuavitoNext()
         ElseIf e.CommonGuiEventType = QuavitoGuiCommonEventTypesOld.tcPrevRequest Then
@@ -78,11 +79,11 @@ Public Class ucStdFzg
                 FzgSel.Visible = True
                 With quavitoMover
                     If _FzgDbID > 0 Then
-                        .QuavitoNextEnabled = True
+                        .TmxNextEnabled = True
                     Else
-                        .QuavitoNextEnabled = False
+                        .TmxNextEnabled = False
                     End If
-                    .QuavitoPrevEnabled = False
+                    .TmxPrevEnabled = False
                 End With
                 Me.Refresh()
                 ' The vehicle list is reloaded only when the update flag is set.
@@ -101,8 +102,8 @@ Public Class ucStdFzg
             Case 2 'Allgemeine Daten
                 pnlMsg.Visible = False
                 With quavitoMover
-                    .QuavitoNextEnabled = Me.quavitoTab.QuavitoFctnIsEnable(3)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = Me.quavitoTab.QuavitoFctnIsEnable(3)
+                    .TmxPrevEnabled = True
                 End With
                 ' Without loaded data the selection list stays visible and the info control is not
                 ' shown.
@@ -116,18 +117,18 @@ Public Class ucStdFzg
                 End If
             Case 3
                 With quavitoMover
-                    .QuavitoNextEnabled = Me.quavitoTab.QuavitoFctnIsEnable(4)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = Me.quavitoTab.QuavitoFctnIsEnable(4)
+                    .TmxPrevEnabled = True
                 End With
             Case 4
                 With quavitoMover
-                    .QuavitoNextEnabled = Me.quavitoTab.QuavitoFctnIsEnable(5)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = Me.quavitoTab.QuavitoFctnIsEnable(5)
+                    .TmxPrevEnabled = True
                 End With
             Case 5
                 With quavitoMover
-                    .QuavitoNextEnabled = False
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = False
+                    .TmxPrevEnabled = True
                 End With
         End Select
 
@@ -178,8 +179,8 @@ Public Class ucStdFzg
         End Try
         If SelItem Is Nothing Then
             _FzgDbID = -2
-            Me.quavitoMover.QuavitoNextEnabled = False
-            Me.quavitoMover.QuavitoPrevEnabled = False
+            Me.quavitoMover.TmxNextEnabled = False
+            Me.quavitoMover.TmxPrevEnabled = False
             Me.quavitoTab.QuavitoDisable("2")
             Me.quavitoTab.Text = "Kein Fahrzeug zur Bearbeitung gewählt"
             Exit Sub
@@ -190,8 +191,8 @@ Public Class ucStdFzg
             Case Is = 0
                 Call QuavitoMsgBox.ShowHint(Me, "Dieses Fahrzeug kann nicht bearbeitet werden!", "Hinweis zur Verarbeitung", ucQuavitoMsg.SymbolMode.Information)
                 _FzgDbID = -2
-                Me.quavitoMover.QuavitoNextEnabled = False
-                Me.quavitoMover.QuavitoPrevEnabled = False
+                Me.quavitoMover.TmxNextEnabled = False
+                Me.quavitoMover.TmxPrevEnabled = False
                 Me.quavitoTab.QuavitoDisable("2")
                 Me.quavitoTab.Text = "Kein Fahrzeug zur Bearbeitung gewählt"
             Case Is = -1
@@ -199,15 +200,15 @@ Public Class ucStdFzg
                 Me.quavitoTab.Text = "Fahrzeugneuanlage"
                 Me.quavitoTab.QuavitoDisable("2")
                 Me.quavitoTab.QuavitoEnable("1;2")
-                Me.quavitoMover.QuavitoNextEnabled = True
-                Me.quavitoMover.QuavitoPrevEnabled = False
+                Me.quavitoMover.TmxNextEnabled = True
+                Me.quavitoMover.TmxPrevEnabled = False
                 Me.quavitoTab.QuavitoSetToFunctionID(2)
             Case Is > 0
                 _FzgDbID = SelItem.IDint32
                 Me.quavitoTab.Text = "Zur Bearbeitung gewählt: " & SelItem.ListLabel
                 Me.quavitoTab.QuavitoEnable("1;2")
-                Me.quavitoMover.QuavitoNextEnabled = True
-                Me.quavitoMover.QuavitoPrevEnabled = False
+                Me.quavitoMover.TmxNextEnabled = True
+                Me.quavitoMover.TmxPrevEnabled = False
                 If _GtwAcc.GetFzgData(_FzgDbID) Then
                     If _GtwAcc.HasResult Then
                         _CrntData = _GtwAcc.Result
@@ -299,7 +300,7 @@ Public Class ucStdFzg
             If FzgId < 1 Then
                 FzgBreak.Visible = False
             Else
-                FzgBreak.QuavitoInitControl(_GtwAcc)
+                FzgBreak.TmxInitControl(_GtwAcc)
                 FzgBreak.Visible = True
                 ' If the vehicle has no downtime row, R stays Nothing and SetData receives
                 ' Nothing.
@@ -380,7 +381,7 @@ Public Class ucStdFzg
     ''' Any save in the downtime or message panels reloads all lists, so the list flags and the
     ''' panels reflect the stored data.
     ''' </summary>
-    Private Sub FzgBreak_QuavitoDataWritten(ByVal sender As Object, ByVal e As System.EventArgs) Handles FzgBreak.QuavitoDataWritten, FzgMsg2.QuavitoDataWritten, FzgMsg1.QuavitoDataWritten
+    Private Sub FzgBreak_QuavitoDataWritten(ByVal sender As Object, ByVal e As System.EventArgs) Handles FzgBreak.TmxDataWritten, FzgMsg2.QuavitoDataWritten, FzgMsg1.QuavitoDataWritten
         Try
             Dim Coll As Collection = Nothing
             ReadFzgMsgs(Coll)

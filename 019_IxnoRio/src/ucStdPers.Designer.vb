@@ -23,15 +23,15 @@ Partial Class ucStdPers
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ucStdPers))
-        Me.QuavitoStep = New Weltenor.Common.Gui.ucQuavitoStepper()
-        Me.UcQuavitoCheck7 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.UcQuavitoCheck6 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.UcQuavitoCheck5 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.UcQuavitoCheck4 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.UcQuavitoCheck3 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.UcQuavitoCheck2 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.UcQuavitoCheck1 = New Weltenor.Common.Gui.ucQuavitoCheck()
-        Me.QuavitoMove = New Weltenor.Common.Gui.ucQuavitoMover()
+        Me.QuavitoStep = New Weltenor.Common.Gui.ucTmxStepper()
+        Me.UcQuavitoCheck7 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.UcQuavitoCheck6 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.UcQuavitoCheck5 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.UcQuavitoCheck4 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.UcQuavitoCheck3 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.UcQuavitoCheck2 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.UcQuavitoCheck1 = New Weltenor.Common.Gui.ucTmxCheck()
+        Me.QuavitoMove = New Weltenor.Common.Gui.ucTmxMover()
         Me.quavitoPNew = New Weltenor.Common.Gui.ucQuavitoButton()
         Me.QuavitoPSave = New Weltenor.Common.Gui.ucQuavitoButton()
         Me.UcQuavitoButton3 = New Weltenor.Common.Gui.ucQuavitoButton()
@@ -66,17 +66,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck7.TabIndex = 6
         Me.UcQuavitoCheck7.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck7.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck7.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck7.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck7.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck7.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck7.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck7.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck7.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck7.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck7.QuavitoFunctionID = 7
-        Me.UcQuavitoCheck7.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck7.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck7.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck7.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck7.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck7.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck7.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck7.QuavitoText = "Noch nicht verw."
+        Me.UcQuavitoCheck7.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck7.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck7.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck7.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck7.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck7.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck7.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck7.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck7.TmxFunctionID = 7
+        Me.UcQuavitoCheck7.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck7.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck7.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck7.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck7.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck7.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck7.TmxIsOptionBox = True
+        Me.UcQuavitoCheck7.TmxText = "Noch nicht verw."
         '
         'UcQuavitoCheck6
         '
@@ -90,17 +90,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck6.TabIndex = 5
         Me.UcQuavitoCheck6.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck6.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck6.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck6.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck6.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck6.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck6.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck6.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck6.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck6.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck6.QuavitoFunctionID = 6
-        Me.UcQuavitoCheck6.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck6.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck6.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck6.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck6.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck6.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck6.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck6.QuavitoText = "Noch nicht verw."
+        Me.UcQuavitoCheck6.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck6.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck6.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck6.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck6.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck6.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck6.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck6.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck6.TmxFunctionID = 6
+        Me.UcQuavitoCheck6.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck6.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck6.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck6.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck6.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck6.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck6.TmxIsOptionBox = True
+        Me.UcQuavitoCheck6.TmxText = "Noch nicht verw."
         '
         'UcQuavitoCheck5
         '
@@ -114,17 +114,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck5.TabIndex = 4
         Me.UcQuavitoCheck5.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck5.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck5.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck5.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck5.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck5.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck5.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck5.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck5.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck5.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck5.QuavitoFunctionID = 5
-        Me.UcQuavitoCheck5.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck5.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck5.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck5.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck5.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck5.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck5.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck5.QuavitoText = "Lohndaten"
+        Me.UcQuavitoCheck5.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck5.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck5.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck5.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck5.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck5.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck5.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck5.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck5.TmxFunctionID = 5
+        Me.UcQuavitoCheck5.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck5.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck5.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck5.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck5.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck5.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck5.TmxIsOptionBox = True
+        Me.UcQuavitoCheck5.TmxText = "Lohndaten"
         '
         'UcQuavitoCheck4
         '
@@ -138,17 +138,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck4.TabIndex = 3
         Me.UcQuavitoCheck4.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck4.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck4.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck4.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck4.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck4.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck4.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck4.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck4.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck4.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck4.QuavitoFunctionID = 4
-        Me.UcQuavitoCheck4.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck4.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck4.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck4.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck4.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck4.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck4.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck4.QuavitoText = "Betriebsdaten"
+        Me.UcQuavitoCheck4.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck4.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck4.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck4.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck4.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck4.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck4.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck4.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck4.TmxFunctionID = 4
+        Me.UcQuavitoCheck4.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck4.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck4.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck4.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck4.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck4.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck4.TmxIsOptionBox = True
+        Me.UcQuavitoCheck4.TmxText = "Betriebsdaten"
         '
         'UcQuavitoCheck3
         '
@@ -162,17 +162,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck3.TabIndex = 2
         Me.UcQuavitoCheck3.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck3.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck3.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck3.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck3.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck3.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck3.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck3.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck3.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck3.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck3.QuavitoFunctionID = 3
-        Me.UcQuavitoCheck3.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck3.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck3.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck3.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck3.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck3.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck3.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck3.QuavitoText = "Kontaktdaten"
+        Me.UcQuavitoCheck3.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck3.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck3.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck3.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck3.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck3.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck3.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck3.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck3.TmxFunctionID = 3
+        Me.UcQuavitoCheck3.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck3.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck3.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck3.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck3.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck3.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck3.TmxIsOptionBox = True
+        Me.UcQuavitoCheck3.TmxText = "Kontaktdaten"
         '
         'UcQuavitoCheck2
         '
@@ -186,17 +186,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck2.TabIndex = 1
         Me.UcQuavitoCheck2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck2.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck2.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck2.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck2.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck2.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck2.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck2.QuavitoFunctionID = 2
-        Me.UcQuavitoCheck2.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck2.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck2.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck2.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck2.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck2.QuavitoText = "Personendaten"
+        Me.UcQuavitoCheck2.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck2.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck2.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck2.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck2.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck2.TmxFunctionID = 2
+        Me.UcQuavitoCheck2.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck2.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck2.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck2.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck2.TmxIsOptionBox = True
+        Me.UcQuavitoCheck2.TmxText = "Personendaten"
         '
         'UcQuavitoCheck1
         '
@@ -210,17 +210,17 @@ Partial Class ucStdPers
         Me.UcQuavitoCheck1.TabIndex = 0
         Me.UcQuavitoCheck1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.UcQuavitoCheck1.TextColor = System.Drawing.Color.Silver
-        Me.UcQuavitoCheck1.QuavitoCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck1.QuavitoCheckedImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck1.QuavitoCheckedImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck1.QuavitoCheckedImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.TextOnly
-        Me.UcQuavitoCheck1.QuavitoFunctionDescription = ""
-        Me.UcQuavitoCheck1.QuavitoFunctionID = 1
-        Me.UcQuavitoCheck1.QuavitoImageAction = CType(resources.GetObject("UcQuavitoCheck1.QuavitoImageAction"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoImageHoover = CType(resources.GetObject("UcQuavitoCheck1.QuavitoImageHoover"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoImageNormal = CType(resources.GetObject("UcQuavitoCheck1.QuavitoImageNormal"), System.Drawing.Image)
-        Me.UcQuavitoCheck1.QuavitoIsOptionBox = True
-        Me.UcQuavitoCheck1.QuavitoText = "Personal wählen"
+        Me.UcQuavitoCheck1.TmxCheckedImageAction = CType(resources.GetObject("UcQuavitoCheck1.TmxCheckedImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxCheckedImageHoover = CType(resources.GetObject("UcQuavitoCheck1.TmxCheckedImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxCheckedImageNormal = CType(resources.GetObject("UcQuavitoCheck1.TmxCheckedImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.TextOnly
+        Me.UcQuavitoCheck1.TmxFunctionDescription = ""
+        Me.UcQuavitoCheck1.TmxFunctionID = 1
+        Me.UcQuavitoCheck1.TmxImageAction = CType(resources.GetObject("UcQuavitoCheck1.TmxImageAction"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxImageHoover = CType(resources.GetObject("UcQuavitoCheck1.TmxImageHoover"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxImageNormal = CType(resources.GetObject("UcQuavitoCheck1.TmxImageNormal"), System.Drawing.Image)
+        Me.UcQuavitoCheck1.TmxIsOptionBox = True
+        Me.UcQuavitoCheck1.TmxText = "Personal wählen"
         '
         'QuavitoMove
         '
@@ -230,8 +230,8 @@ Partial Class ucStdPers
         Me.QuavitoMove.Controls.Add(Me.UcQuavitoButton3)
         Me.QuavitoMove.Location = New System.Drawing.Point(3, 733)
         Me.QuavitoMove.Name = "QuavitoMove"
-        Me.QuavitoMove.QuavitoNextVisible = True
-        Me.QuavitoMove.QuavitoPrevVisible = True
+        Me.QuavitoMove.TmxNextVisible = True
+        Me.QuavitoMove.TmxPrevVisible = True
         Me.QuavitoMove.Size = New System.Drawing.Size(997, 64)
         Me.QuavitoMove.TabIndex = 1
         '
@@ -246,8 +246,8 @@ Partial Class ucStdPers
         Me.quavitoPNew.Size = New System.Drawing.Size(161, 40)
         Me.quavitoPNew.TabIndex = 3
         Me.quavitoPNew.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.quavitoPNew.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.Set2Default
-        Me.quavitoPNew.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.ImageAndText
+        Me.quavitoPNew.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.Set2Default
+        Me.quavitoPNew.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.ImageAndText
         Me.quavitoPNew.QuavitoFunctionDescription = ""
         Me.quavitoPNew.QuavitoFunctionID = 1
         Me.quavitoPNew.QuavitoImageAction = CType(resources.GetObject("quavitoPNew.QuavitoImageAction"), System.Drawing.Image)
@@ -267,8 +267,8 @@ Partial Class ucStdPers
         Me.QuavitoPSave.Size = New System.Drawing.Size(161, 40)
         Me.QuavitoPSave.TabIndex = 2
         Me.QuavitoPSave.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.QuavitoPSave.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.IsSaver
-        Me.QuavitoPSave.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.ImageAndText
+        Me.QuavitoPSave.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.IsSaver
+        Me.QuavitoPSave.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.ImageAndText
         Me.QuavitoPSave.QuavitoFunctionDescription = ""
         Me.QuavitoPSave.QuavitoFunctionID = -1
         Me.QuavitoPSave.QuavitoImageAction = CType(resources.GetObject("QuavitoPSave.QuavitoImageAction"), System.Drawing.Image)
@@ -288,8 +288,8 @@ Partial Class ucStdPers
         Me.UcQuavitoButton3.Size = New System.Drawing.Size(161, 40)
         Me.UcQuavitoButton3.TabIndex = 4
         Me.UcQuavitoButton3.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.UcQuavitoButton3.QuavitoButtonTypeMode = Weltenor.Common.Gui.QuavitoBtnTypeModes.IsCancel
-        Me.UcQuavitoButton3.QuavitoDisplayMode = Weltenor.Common.Gui.QuavitoBtnChkDisplayModes.ImageAndText
+        Me.UcQuavitoButton3.QuavitoButtonTypeMode = Weltenor.Common.Gui.TmxBtnTypeModes.IsCancel
+        Me.UcQuavitoButton3.QuavitoDisplayMode = Weltenor.Common.Gui.TmxBtnChkDisplayModes.ImageAndText
         Me.UcQuavitoButton3.QuavitoFunctionDescription = ""
         Me.UcQuavitoButton3.QuavitoFunctionID = -1
         Me.UcQuavitoButton3.QuavitoImageAction = CType(resources.GetObject("UcQuavitoButton3.QuavitoImageAction"), System.Drawing.Image)
@@ -327,15 +327,15 @@ Partial Class ucStdPers
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents QuavitoStep As Weltenor.Common.Gui.ucQuavitoStepper
-    Friend WithEvents UcQuavitoCheck1 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck7 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck6 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck5 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck4 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck3 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents UcQuavitoCheck2 As Weltenor.Common.Gui.ucQuavitoCheck
-    Friend WithEvents QuavitoMove As Weltenor.Common.Gui.ucQuavitoMover
+    Friend WithEvents QuavitoStep As Weltenor.Common.Gui.ucTmxStepper
+    Friend WithEvents UcQuavitoCheck1 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck7 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck6 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck5 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck4 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck3 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents UcQuavitoCheck2 As Weltenor.Common.Gui.ucTmxCheck
+    Friend WithEvents QuavitoMove As Weltenor.Common.Gui.ucTmxMover
     Friend WithEvents QuavitoPSave As Weltenor.Common.Gui.ucQuavitoButton
     Friend WithEvents lblFhr As System.Windows.Forms.Label
     Friend WithEvents quavitoPNew As Weltenor.Common.Gui.ucQuavitoButton

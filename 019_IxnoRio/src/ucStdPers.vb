@@ -8,7 +8,8 @@ Imports Weltenor.Common.Gui
 #End Region ' libs
 
 Partial Public Class ucStdPers
-    Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld
+    Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region " m_vars m_props "
 
@@ -21,18 +22,18 @@ Partial Public Class ucStdPers
     ''' Keeping these delegates in fields hands the same instance to every StepHandlerControling
     ''' call.
     ''' </summary>
-    Private _DelCtrlHdl As QuavitoGuiCommonEventHandlerOld = AddressOf CtrlHandling
+    Private _DelCtrlHdl As TmxGuiCommonEventHandlerOld = AddressOf CtrlHandling
     Private _KeyDownHdl As KeyEventHandler = AddressOf KeyDownHandling
     Private _BaseLocation As Point
 
-    Private _PersDtaItem As Weltenor.Common.DataAcc.DataTransportClasses.Personal.QuavitoPersonItem
+    Private _PersDtaItem As Weltenor.Common.DataAcc.DataTransportClasses.Personal.TmxPersonItem
     Private _SelectedPers As Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem
 
 #End Region ' p/m vars
 
 #Region " event  m_methods"
 
-    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.QuavitoGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As Weltenor.Common.Gui.TmxGuiCommonEventHandlerOld Implements Weltenor.Common.Gui.ITmxGuiBaseMemberOld.TmxCtrlEvent
 
 
 #End Region ' event m_methods
@@ -107,7 +108,7 @@ Partial Public Class ucStdPers
 
             ' Step IDs match the QuavitoFunctionID values of the stepper's check controls;
             ' step 1 is the selection list.
-            Me.QuavitoStep.QuavitoSetToFunctionID(1)    ' Personal-Auswahl
+            Me.QuavitoStep.TmxSetToFunctionID(1)    ' Personal-Auswahl
         Catch ex As Exception
             bRet = False
         End Try
@@ -121,17 +122,17 @@ Partial Public Class ucStdPers
     ''' </summary>
     Private Sub CtrlHandling(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld)
         Select Case e.CommonGuiEventType
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.Save, Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.Close
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.Save, Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.Close
                 RaiseEvent QuavitoCtrlEvent(Me, e)
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.NextControl
-                Me.QuavitoStep.QuavitoNext()
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.PrevControl
-                Me.QuavitoStep.QuavitoPrevios()
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.EventRised
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.NextControl
+                Me.QuavitoStep.TmxNext()
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.PrevControl
+                Me.QuavitoStep.TmxPrevios()
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.EventRised
                 If Sender.Equals(Me.QuavitoMove) Then
                     '' save
                 End If
-            Case Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.Cancel
+            Case Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.Cancel
                 If Sender.Equals(Me.QuavitoMove) Then
                     ' cancel
                 End If
@@ -176,7 +177,7 @@ Partial Public Class ucStdPers
                 ' Select Case True takes the first matching TypeOf. lblFhr is a Label, so the
                 ' header stays visible.
                 Select Case True
-                    Case TypeOf Ctrl Is Weltenor.Common.Gui.ucQuavitoMover, TypeOf Ctrl Is Weltenor.Common.Gui.ucQuavitoStepper, TypeOf Ctrl Is Label
+                    Case TypeOf Ctrl Is Weltenor.Common.Gui.ucTmxMover, TypeOf Ctrl Is Weltenor.Common.Gui.ucTmxStepper, TypeOf Ctrl Is Label
                         ' das sind alles Control, die immer angezeigt sein sollen
                     Case Else
                         Ctrl.Visible = False
@@ -193,12 +194,12 @@ Partial Public Class ucStdPers
                     ' ValueNumeric > 0 marks an existing record; only then are steps 2 to 7
                     ' offered. The string is a semicolon-separated list of function IDs.
                     If _SelectedPers.ValueNumeric > 0 Then
-                        Me.QuavitoStep.QuavitoSetVisible("2;3;4;5;6;7")
+                        Me.QuavitoStep.TmxSetVisible("2;3;4;5;6;7")
                     Else
-                        Me.QuavitoStep.QuavitoSetUnVisible("2;3;4;5;6;7")
+                        Me.QuavitoStep.TmxSetUnVisible("2;3;4;5;6;7")
                     End If
                 Else
-                    Me.QuavitoStep.QuavitoSetUnVisible("2;3;4;5;6;7")
+                    Me.QuavitoStep.TmxSetUnVisible("2;3;4;5;6;7")
                 End If
                 _PersSel.Visible = True
                 _PersSel.Focus()
@@ -285,22 +286,22 @@ Partial Public Class ucStdPers
                 ' _SelectedPers is set before loading, so after a failed load it stays set and
                 ' the next selection goes through the ElseIf branches.
                 If LoadPersDataCompl(_SelectedPers.IDint32) Then
-                    Me.QuavitoStep.QuavitoSetVisible("2;3;4;5;6;7")
-                    Me.QuavitoStep.QuavitoSetToFunctionID(2)
+                    Me.QuavitoStep.TmxSetVisible("2;3;4;5;6;7")
+                    Me.QuavitoStep.TmxSetToFunctionID(2)
                     strFhr = String.Concat("Zur Bearbeitung gewählt: ", _SelectedPers.ToString)
                 Else
-                    Me.QuavitoStep.QuavitoSetUnVisible("2;3;4;5;6;7")
-                    Me.QuavitoStep.QuavitoSetToFunctionID(1)
+                    Me.QuavitoStep.TmxSetUnVisible("2;3;4;5;6;7")
+                    Me.QuavitoStep.TmxSetToFunctionID(1)
                 End If
             ElseIf _SelectedPers.ValueNumeric <= 0 Then
                 If QuavitoMsgBox.ShowYesNo(Me, "Möchten Sie ein neues Personal anlegen?", "Nachfrage...", ucQuavitoMsg.SymbolMode.Question) = MsgBoxResult.Yes Then
                     SetNewPersonal()
-                    Me.QuavitoStep.QuavitoSetVisible("2;3;4;5;6;7")
-                    Me.QuavitoStep.QuavitoSetToFunctionID(2)
+                    Me.QuavitoStep.TmxSetVisible("2;3;4;5;6;7")
+                    Me.QuavitoStep.TmxSetToFunctionID(2)
                     strFhr = "Zur Bearbeitung gewählt: Personal-Neuanlage"
                 Else
-                    Me.QuavitoStep.QuavitoSetUnVisible("2;3;4;5;6;7")
-                    Me.QuavitoStep.QuavitoSetToFunctionID(1)
+                    Me.QuavitoStep.TmxSetUnVisible("2;3;4;5;6;7")
+                    Me.QuavitoStep.TmxSetToFunctionID(1)
                 End If
             ElseIf _SelectedPers.ValueNumeric <> e.SelectedItem.ValueNumeric Then
                 strMsg = "Achtung: Sie haben das zur Bearbeitung gewählte Personal gewechselt, ohne die aktuellen Daten zu speichen. " + _
@@ -312,17 +313,17 @@ Partial Public Class ucStdPers
                     ' are then hidden.
                     _SelectedPers = e.SelectedItem
                     If LoadPersDataCompl(_SelectedPers.IDint32) Then
-                        Me.QuavitoStep.QuavitoSetVisible("2;3;4;5;6;7")
-                        Me.QuavitoStep.QuavitoSetToFunctionID(2)
+                        Me.QuavitoStep.TmxSetVisible("2;3;4;5;6;7")
+                        Me.QuavitoStep.TmxSetToFunctionID(2)
                         strFhr = String.Concat("Zur Bearbeitung gewählt: ", _SelectedPers.ToString)
                     Else
-                        Me.QuavitoStep.QuavitoSetUnVisible("2;3;4;5;6;7")
-                        Me.QuavitoStep.QuavitoSetToFunctionID(1)
+                        Me.QuavitoStep.TmxSetUnVisible("2;3;4;5;6;7")
+                        Me.QuavitoStep.TmxSetToFunctionID(1)
                     End If
                 End If
             End If
         Else
-            Me.QuavitoStep.QuavitoSetUnVisible("2;3;4;5;6;7")
+            Me.QuavitoStep.TmxSetUnVisible("2;3;4;5;6;7")
         End If
         lblFhr.Text = strFhr
     End Sub
@@ -330,34 +331,34 @@ Partial Public Class ucStdPers
 #End Region ' m_method _PersSel_QuavitoListSelection()
 
 #Region "    m_method quavitoStep_QuavitoFunctionChanged() QuavitoStepper"
-    Private Sub quavitoStep_QuavitoFunctionChanged(ByVal Sender As Object, ByVal E As Weltenor.Common.Gui.QuavitoStepperFunctionEventArgs) Handles QuavitoStep.QuavitoFunctionChanged
+    Private Sub quavitoStep_QuavitoFunctionChanged(ByVal Sender As Object, ByVal E As Weltenor.Common.Gui.TmxStepperFunctionEventArgs) Handles QuavitoStep.TmxFunctionChanged
         FunctionSelect(E.FunctionID)
     End Sub
 #End Region ' m_method quavitoStep_QuavitoFunctionChanged() QuavitoStepper
 
-#Region "    m_method QuavitoMove_QuavitoSave(Sender As Object, E As Weltenor.Common.Gui.QuavitoMoverClickEventArgs) QuavitoMove"
-    Private Sub QuavitoMove_QuavitoSave(Sender As Object, E As Weltenor.Common.Gui.QuavitoMoverClickEventArgs) Handles QuavitoMove.QuavitoSave
+#Region "    m_method QuavitoMove_QuavitoSave(Sender As Object, E As Weltenor.Common.Gui.TmxMoverClickEventArgs) QuavitoMove"
+    Private Sub QuavitoMove_QuavitoSave(Sender As Object, E As Weltenor.Common.Gui.TmxMoverClickEventArgs) Handles QuavitoMove.TmxSave
         With _GtwAcc
         End With
         ' The list is reinitialized before returning to step 1, so it reflects the gateway
         ' state.
         _PersSel.QuavitoInitControl(_GtwAcc, True, True, True)
-        QuavitoStep.QuavitoSetToFunctionID(1)
+        QuavitoStep.TmxSetToFunctionID(1)
     End Sub
 
-#End Region ' m_method QuavitoMove_QuavitoSave(Sender As Object, E As Weltenor.Common.Gui.QuavitoMoverClickEventArgs) QuavitoMove
+#End Region ' m_method QuavitoMove_QuavitoSave(Sender As Object, E As Weltenor.Common.Gui.TmxMoverClickEventArgs) QuavitoMove
 
 #Region "    m_method _PersDta_QuavitoDataCtrlEvent() _PersDta"
 
     Private Sub _PersDta_QuavitoDataCtrlEvent(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgsOld) Handles _PersDta.QuavitoDataCtrlEvent
-        If e.CommonGuiEventType = Weltenor.Common.Gui.QuavitoGuiCommonEventTypesOld.EventRised Then
+        If e.CommonGuiEventType = Weltenor.Common.Gui.TmxGuiCommonEventTypesOld.EventRised Then
             ' After a successful store, the cached item is cleared and the list is reloaded so
             ' it shows the saved data. If storing fails, nothing changes and the user stays on
             ' the page.
             If _GtwAcc.SetPersData(e.EventData) Then
                 _PersDtaItem = Nothing
                 _PersSel.QuavitoInitControl(_GtwAcc, True, True, True)
-                QuavitoStep.QuavitoSetToFunctionID(1)
+                QuavitoStep.TmxSetToFunctionID(1)
             End If
         End If
     End Sub

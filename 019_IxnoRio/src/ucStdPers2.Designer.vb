@@ -23,7 +23,7 @@ Partial Class ucStdPers2
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.quavitoTab = New Weltenor.Common.Gui.ccQuavitoTabBar()
-        Me.quavitoMover = New Weltenor.Common.Gui.ucQuavitoMover()
+        Me.quavitoMover = New Weltenor.Common.Gui.ucTmxMover()
         Me.persSel = New IxnoRio.ucPSel2a()
         Me.SuspendLayout()
         '
@@ -46,10 +46,10 @@ Partial Class ucStdPers2
         Me.quavitoMover.Name = "quavitoMover"
         Me.quavitoMover.Size = New System.Drawing.Size(990, 62)
         Me.quavitoMover.TabIndex = 1
-        Me.quavitoMover.QuavitoNextEnabled = True
-        Me.quavitoMover.QuavitoNextVisible = True
-        Me.quavitoMover.QuavitoPrevEnabled = True
-        Me.quavitoMover.QuavitoPrevVisible = True
+        Me.quavitoMover.TmxNextEnabled = True
+        Me.quavitoMover.TmxNextVisible = True
+        Me.quavitoMover.TmxPrevEnabled = True
+        Me.quavitoMover.TmxPrevVisible = True
         '
         'persSel
         '
@@ -72,7 +72,7 @@ Partial Class ucStdPers2
 
     End Sub
     Friend WithEvents quavitoTab As Weltenor.Common.Gui.ccQuavitoTabBar
-    Friend WithEvents quavitoMover As Weltenor.Common.Gui.ucQuavitoMover
+    Friend WithEvents quavitoMover As Weltenor.Common.Gui.ucTmxMover
     Friend WithEvents persSel As IxnoRio.ucPSel2a
 
 End Class

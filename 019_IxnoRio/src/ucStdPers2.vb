@@ -4,6 +4,7 @@ Imports Weltenor.Common.Gui
 #End Region
 
 Public Class ucStdPers2
+    Private _GtwAcc As QuavitoGateWayAccess
 
 #Region "property / variable area"
 
@@ -23,7 +24,7 @@ Public Class ucStdPers2
     Private _IsToUpdate As Boolean = False
 
     '--- current person data (get for every page) ---
-    Private _CrntData As DataAcc.DataTransportClasses.Personal.QuavitoPersonItem
+    Private _CrntData As DataAcc.DataTransportClasses.Personal.TmxPersonItem
 
     '--- user controls for the tab items ---
 #Region ""
@@ -62,8 +63,8 @@ Public Class ucStdPers2
             ' Starts on the selector page with both mover buttons off until a driver is chosen.
             Me.quavitoTab.QuavitoSelectFunction(1)
             '--- init the mover ---
-            quavitoMover.QuavitoPrevEnabled = False
-            quavitoMover.QuavitoNextEnabled = False
+            quavitoMover.TmxPrevEnabled = False
+            quavitoMover.TmxNextEnabled = False
             '--- refresh ---
             Me.Refresh()
             '--- init the select ctrl ---
@@ -174,8 +175,8 @@ Public Class ucStdPers2
         ' With no selection the key returns to -2 and both mover buttons are disabled.
         If NewSel Is Nothing Then
             _PersDbID = -2
-            quavitoMover.QuavitoNextEnabled = False
-            quavitoMover.QuavitoPrevEnabled = False
+            quavitoMover.TmxNextEnabled = False
+            quavitoMover.TmxPrevEnabled = False
 
             quavitoTab.QuavitoDisable("2;3;4;5")
             quavitoTab.Text = "Kein Fahrer zur Bearbeitung gewählt"
@@ -188,8 +189,8 @@ Public Class ucStdPers2
                 Case 0  '--- no db access - or problems at db-access
                     QuavitoMsgBox.ShowHint(Me, "Diese Personalnummer kann nicht bearbeitet werden!", "Hinweis zur Verarbeitung", ucQuavitoMsg.SymbolMode.Hint)
                     _PersDbID = -2
-                    quavitoMover.QuavitoNextEnabled = False
-                    quavitoMover.QuavitoPrevEnabled = False
+                    quavitoMover.TmxNextEnabled = False
+                    quavitoMover.TmxPrevEnabled = False
 
                     quavitoTab.QuavitoDisable("2;3;4;5;6")
                     quavitoTab.Text = "Kein Fahrer zur Bearbeitung gewählt"
@@ -201,8 +202,8 @@ Public Class ucStdPers2
                     ' offered.
                     quavitoTab.QuavitoDisable("3;4;5;6")
                     quavitoTab.QuavitoEnable("1;2")
-                    quavitoMover.QuavitoNextEnabled = True
-                    quavitoMover.QuavitoPrevEnabled = False
+                    quavitoMover.TmxNextEnabled = True
+                    quavitoMover.TmxPrevEnabled = False
                     '--- select first page ---
                     quavitoTab.QuavitoSelectFunction(2)
 
@@ -210,8 +211,8 @@ Public Class ucStdPers2
                     _PersDbID = NewSel.IDint32
                     quavitoTab.Text = "Zur Bearbeitung gewählt: " & NewSel.ListLabel
                     quavitoTab.QuavitoEnable("1;2;3;4;5;6")
-                    quavitoMover.QuavitoNextEnabled = True
-                    quavitoMover.QuavitoPrevEnabled = False
+                    quavitoMover.TmxNextEnabled = True
+                    quavitoMover.TmxPrevEnabled = False
                     '--- select first page ---
                     quavitoTab.QuavitoSelectFunction(2)
             End Select
@@ -234,11 +235,11 @@ Public Class ucStdPers2
                     ' Next is allowed for a new driver (-1) or an existing one, but not while
                     ' nothing is chosen (-2).
                     If _PersDbID > -2 Then
-                        .QuavitoNextEnabled = True
+                        .TmxNextEnabled = True
                     Else
-                        .QuavitoNextEnabled = False
+                        .TmxNextEnabled = False
                     End If
-                    .QuavitoPrevEnabled = False
+                    .TmxPrevEnabled = False
                 End With
                 Me.Refresh()
                 ' Reloading the list can take time, so the wait cursor is shown; errors are
@@ -258,8 +259,8 @@ Public Class ucStdPers2
                 With quavitoMover
                     ' Next follows whether the following tab is enabled, so for a new driver it is
                     ' off on this page.
-                    .QuavitoNextEnabled = quavitoTab.QuavitoFctnIsEnable(3)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = quavitoTab.QuavitoFctnIsEnable(3)
+                    .TmxPrevEnabled = True
                 End With
                 If _CrntData Is Nothing Then
                     _CrntData = GetNewPersData(_PersDbID)
@@ -298,8 +299,8 @@ Public Class ucStdPers2
 
             Case 3  '--- Lohn Data Page ---
                 With quavitoMover
-                    .QuavitoNextEnabled = quavitoTab.QuavitoFctnIsEnable(4)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = quavitoTab.QuavitoFctnIsEnable(4)
+                    .TmxPrevEnabled = True
                 End With
                 If Not _CrntData Is Nothing Then
                     persSel.Visible = False
@@ -317,8 +318,8 @@ Public Class ucStdPers2
 
             Case 4  '--- Brutto-Lohn-Data-Page ---
                 With quavitoMover
-                    .QuavitoNextEnabled = quavitoTab.QuavitoFctnIsEnable(5)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = quavitoTab.QuavitoFctnIsEnable(5)
+                    .TmxPrevEnabled = True
                 End With
                 If Not _CrntData Is Nothing Then
                     persSel.Visible = False
@@ -330,15 +331,15 @@ Public Class ucStdPers2
                     PersBLhnData.Visible = True
                     ' Pages 4 to 6 receive only the driver key, while pages 2 and 3 receive the
                     ' whole person item.
-                    PersBLhnData.QuavitoInitCtrl(_GtwAcc, _CrntData.IDint32)
+                    PersBLhnData.TmxInitCtrl(_GtwAcc, _CrntData.IDint32)
                     Me.Refresh()
                     PersBLhnData.Focus()
                 End If
 
             Case 5  '--- Terminplanung / Dispo ---
                 With quavitoMover
-                    .QuavitoNextEnabled = quavitoTab.QuavitoFctnIsEnable(5)
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = quavitoTab.QuavitoFctnIsEnable(5)
+                    .TmxPrevEnabled = True
                 End With
                 If Not _CrntData Is Nothing Then
                     persSel.Visible = False
@@ -355,8 +356,8 @@ Public Class ucStdPers2
 
             Case 6  '--- RFID ---
                 With quavitoMover
-                    .QuavitoNextEnabled = False
-                    .QuavitoPrevEnabled = True
+                    .TmxNextEnabled = False
+                    .TmxPrevEnabled = True
                 End With
                 If Not _CrntData Is Nothing Then
                     persSel.Visible = False
@@ -374,11 +375,11 @@ Public Class ucStdPers2
         End Select
     End Sub
 
-    Private Sub quavitoMover_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As weltenor.common.Gui.QuavitoGuiCommonEventArgsOld) Handles quavitoMover.QuavitoCtrlEvent
+    Private Sub quavitoMover_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As weltenor.common.Gui.QuavitoGuiCommonEventArgsOld) Handles quavitoMover.TmxCtrlEvent
         ' Press1 moves to the next tab, Press2 to the previous one; other event types are ignored.
-        If e.CommonGuiEventType = weltenor.common.Gui.QuavitoGuiCommonEventTypesOld.quavitoPress1 Then
+        If e.CommonGuiEventType = weltenor.common.Gui.TmxGuiCommonEventTypesOld.quavitoPress1 Then
             quavitoTab.QuavitoNext()
-        ElseIf e.CommonGuiEventType = weltenor.common.Gui.QuavitoGuiCommonEventTypesOld.quavitoPress2 Then
+        ElseIf e.CommonGuiEventType = weltenor.common.Gui.TmxGuiCommonEventTypesOld.quavitoPress2 Then
             quavitoTab.QuavitoPrevios()
         End If
     End Sub
@@ -415,14 +416,14 @@ Public Class ucStdPers2
     ''' -1 yields a fresh empty item without touching the database. Every other ID, including -2, is
     ''' read through the gateway; a failed call, an empty result or an exception all give Nothing.
     ''' </summary>
-    Private Function GetNewPersData(ByVal PersID As Integer) As DataAcc.DataTransportClasses.Personal.QuavitoPersonItem
+    Private Function GetNewPersData(ByVal PersID As Integer) As DataAcc.DataTransportClasses.Personal.TmxPersonItem
         '--- var ---
-        Dim CrntItem As DataAcc.DataTransportClasses.Personal.QuavitoPersonItem = Nothing
+        Dim CrntItem As DataAcc.DataTransportClasses.Personal.TmxPersonItem = Nothing
 
         '--- code ---
         If PersID = -1 Then
             '--- new creation ---
-            CrntItem = New DataAcc.DataTransportClasses.Personal.QuavitoPersonItem
+            CrntItem = New DataAcc.DataTransportClasses.Personal.TmxPersonItem
 
         Else
             '--- read from data-base ---
@@ -430,7 +431,7 @@ Public Class ucStdPers2
                 With _GtwAcc
                     If _GtwAcc.GetPersData(PersID) Then
                         If _GtwAcc.HasResult Then
-                            CrntItem = CType(_GtwAcc.Result, DataAcc.DataTransportClasses.Personal.QuavitoPersonItem)
+                            CrntItem = CType(_GtwAcc.Result, DataAcc.DataTransportClasses.Personal.TmxPersonItem)
                         Else
                             CrntItem = Nothing
                         End If
@@ -451,7 +452,7 @@ Public Class ucStdPers2
     ''' After any save the screen falls back to the new-driver state: the key becomes -1, loaded
     ''' data is dropped, pages 3 to 6 are locked and page 1 is shown with the reloaded list.
     ''' </summary>
-    Private Sub PersMainData_QuavitoDataSaved(ByVal Sender As Object, ByVal SavedItem As DataAcc.DataTransportClasses.Personal.QuavitoPersonItem) Handles PersMainData.QuavitoDataSaved
+    Private Sub PersMainData_QuavitoDataSaved(ByVal Sender As Object, ByVal SavedItem As DataAcc.DataTransportClasses.Personal.TmxPersonItem) Handles PersMainData.QuavitoDataSaved
         '--- new input or save an changed input? ---
         _PersDbID = -1
         _CrntData = Nothing

@@ -23,14 +23,14 @@ Partial Class ucTnkSonst
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.PnlMain = New System.Windows.Forms.Panel()
-        Me.tmxBtnDel = New Weltenor.Common.Gui.ccTmxButton()
-        Me.tmxBtnSave = New Weltenor.Common.Gui.ccTmxButton()
-        Me.txtBetr = New Weltenor.Common.Gui.ccTmxTextBoxDec()
-        Me.cmbArt = New Weltenor.Common.Gui.ccTmxCombo()
-        Me.cmbZuord = New Weltenor.Common.Gui.ccTmxCombo()
+        Me.tmxBtnDel = New Weltenor.Common.Gui.ccQuavitoButton()
+        Me.tmxBtnSave = New Weltenor.Common.Gui.ccQuavitoButton()
+        Me.txtBetr = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
+        Me.cmbArt = New Weltenor.Common.Gui.ccQuavitoCombo()
+        Me.cmbZuord = New Weltenor.Common.Gui.ccQuavitoCombo()
         Me.pnlTnk = New System.Windows.Forms.Panel()
-        Me.txtLiter = New Weltenor.Common.Gui.ccTmxTextBoxDec()
-        Me.txtKm = New Weltenor.Common.Gui.ccTmxTextBoxDec()
+        Me.txtLiter = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
+        Me.txtKm = New Weltenor.Common.Gui.ccQuavitoTextBoxDec()
         Me.Label7 = New System.Windows.Forms.Label()
         Me.lblEpL = New System.Windows.Forms.Label()
         Me.Label6 = New System.Windows.Forms.Label()
@@ -38,7 +38,7 @@ Partial Class ucTnkSonst
         Me.Label4 = New System.Windows.Forms.Label()
         Me.Label3 = New System.Windows.Forms.Label()
         Me.Label2 = New System.Windows.Forms.Label()
-        Me.lvwSel = New Weltenor.Common.Gui.ccTmxList()
+        Me.lvwSel = New Weltenor.Common.Gui.ccQuavitoList()
         Me.PnlMain.SuspendLayout()
         Me.pnlTnk.SuspendLayout()
         Me.SuspendLayout()
@@ -74,12 +74,12 @@ Partial Class ucTnkSonst
         Me.tmxBtnDel.TabIndex = 9
         Me.tmxBtnDel.Text = "Löschen"
         Me.tmxBtnDel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnDel.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnDel.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.TmxDeleteButton1
-        Me.tmxBtnDel.TmxDrawFocusRect = True
-        Me.tmxBtnDel.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Unspecified
-        Me.tmxBtnDel.TmxIsMover = False
-        Me.tmxBtnDel.TmxWithShaddow = True
+        Me.tmxBtnDel.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnDel.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.TmxDeleteButton1
+        Me.tmxBtnDel.QuavitoDrawFocusRect = True
+        Me.tmxBtnDel.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Unspecified
+        Me.tmxBtnDel.QuavitoIsMover = False
+        Me.tmxBtnDel.QuavitoWithShaddow = True
         '
         'tmxBtnSave
         '
@@ -93,12 +93,12 @@ Partial Class ucTnkSonst
         Me.tmxBtnSave.TabIndex = 8
         Me.tmxBtnSave.Text = "Übernehmen"
         Me.tmxBtnSave.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.tmxBtnSave.TmxArrowMode = Weltenor.Common.Gui.ccTmxButton.TmxCciMoveArrow.None
-        Me.tmxBtnSave.TmxButtonType = Weltenor.Common.Gui.TmxCciButtonTypes.TmxSaveButton1
-        Me.tmxBtnSave.TmxDrawFocusRect = True
-        Me.tmxBtnSave.TmxEventOnClick = Weltenor.Common.Gui.TmxGuiCommonEventTypes.Unspecified
-        Me.tmxBtnSave.TmxIsMover = False
-        Me.tmxBtnSave.TmxWithShaddow = True
+        Me.tmxBtnSave.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.None
+        Me.tmxBtnSave.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.TmxSaveButton1
+        Me.tmxBtnSave.QuavitoDrawFocusRect = True
+        Me.tmxBtnSave.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Unspecified
+        Me.tmxBtnSave.QuavitoIsMover = False
+        Me.tmxBtnSave.QuavitoWithShaddow = True
         '
         'txtBetr
         '
@@ -344,12 +344,12 @@ Partial Class ucTnkSonst
     Friend WithEvents Label6 As System.Windows.Forms.Label
     Friend WithEvents Label5 As System.Windows.Forms.Label
     Friend WithEvents Label7 As System.Windows.Forms.Label
-    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccTmxList
-    Friend WithEvents txtBetr As Weltenor.Common.Gui.ccTmxTextBoxDec
-    Friend WithEvents cmbArt As Weltenor.Common.Gui.ccTmxCombo
-    Friend WithEvents cmbZuord As Weltenor.Common.Gui.ccTmxCombo
-    Friend WithEvents txtLiter As Weltenor.Common.Gui.ccTmxTextBoxDec
-    Friend WithEvents txtKm As Weltenor.Common.Gui.ccTmxTextBoxDec
-    Friend WithEvents tmxBtnDel As Weltenor.Common.Gui.ccTmxButton
-    Friend WithEvents tmxBtnSave As Weltenor.Common.Gui.ccTmxButton
+    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccQuavitoList
+    Friend WithEvents txtBetr As Weltenor.Common.Gui.ccQuavitoTextBoxDec
+    Friend WithEvents cmbArt As Weltenor.Common.Gui.ccQuavitoCombo
+    Friend WithEvents cmbZuord As Weltenor.Common.Gui.ccQuavitoCombo
+    Friend WithEvents txtLiter As Weltenor.Common.Gui.ccQuavitoTextBoxDec
+    Friend WithEvents txtKm As Weltenor.Common.Gui.ccQuavitoTextBoxDec
+    Friend WithEvents tmxBtnDel As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnSave As Weltenor.Common.Gui.ccQuavitoButton
 End Class

@@ -23,7 +23,7 @@ Public Class ucTnkSonst
     Private _BearbJahr As Integer = Now.Year
     Private _IsInternal As Boolean
     Private _FirstEntered As Boolean = True
-    Private _CrntBookItem As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem
+    Private _CrntBookItem As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem
 
     Public Sub New()
         InitializeComponent()
@@ -128,7 +128,7 @@ Public Class ucTnkSonst
     ''' <summary>
     ''' Reicht die Steuerung für Nicht-Accounting-Ereignisse zur Anwendung nach außen weiter
     ''' </summary>
-    Private Sub CtrlHandling(ByVal Sender As Object, ByVal e As Common.Gui.TmxGuiCommonEventArgsOld)
+    Private Sub CtrlHandling(ByVal Sender As Object, ByVal e As Common.Gui.QuavitoGuiCommonEventArgsOld)
         ' Events whose sender is this control are not passed on. The listed types are raised again
         ' unchanged with this control as sender.
         If Not Sender.Equals(Me) Then
@@ -163,7 +163,7 @@ Public Class ucTnkSonst
 
             For Each sheet As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 In SelShifts
 
-                For Each bkItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem In sheet.BookItemCol
+                For Each bkItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem In sheet.BookItemCol
                     Select Case bkItm.fkDataTypeID
 
                         ' Only tips (1120 to 1122), fuel receipts (1200) and other expenses (1600)
@@ -209,7 +209,7 @@ Public Class ucTnkSonst
                 rw = Nothing
                 For Each rRow In Me.lvwSel.Rows
                     Try
-                        If DirectCast(rRow.Tag, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem).IDint32 = id Then
+                        If DirectCast(rRow.Tag, Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem).IDint32 = id Then
                             rw = rRow
                             Exit For
                         End If
@@ -441,9 +441,9 @@ Public Class ucTnkSonst
     ''' no VAT set exists for the shift date or any step throws.
     ''' </summary>
     Private Function SetDataToBookItem(ByVal ItemSel As Integer _
-                                        , ByRef BkItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem _
+                                        , ByRef BkItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem _
                                         , ByRef Sht As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 _
-                                        , ByRef Trip As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem _
+                                        , ByRef Trip As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem _
                                         , ByRef ResultColl As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol _
                                         , ByVal VATs As Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
         Dim _ok As Boolean
@@ -451,7 +451,7 @@ Public Class ucTnkSonst
             _ok = True
 
             'Mwst Satz ermitteln
-            Dim vat As Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItem = VATs.GetVatItemForDate(Sht.StartDate)
+            Dim vat As Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItem = VATs.GetVatItemForDate(Sht.StartDate)
             ' The VAT set is chosen by the shift's start date. Without one, no booking is built
             ' and False is returned.
             If vat Is Nothing Then
@@ -460,8 +460,8 @@ Public Class ucTnkSonst
             End If
 
             Dim _relID As String = System.Guid.NewGuid.ToString()
-            Dim _bItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem = Nothing
-            Dim _bBackItm As New Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem
+            Dim _bItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
+            Dim _bBackItm As New Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem
 
             Dim _directSave As Boolean = False
             If ItemSel > -2 Then
@@ -471,7 +471,7 @@ Public Class ucTnkSonst
                 BkItm.Amount = Decimal.Parse(txtBetr.Text)
 
                 'AddData handeln
-                Dim _adData As New Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxBookItemAddDataRelatedShift(Sht)
+                Dim _adData As New Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoBookItemAddDataRelatedShift(Sht)
                 ' AddData keeps a reference to the shift. FillData reads its DbID back to reselect
                 ' the shift when the booking is reopened.
                 BkItm.AddData = _adData.ToDataLine(True)
@@ -683,13 +683,13 @@ rueck:
         End Try
     End Sub
 
-    Private Sub lvwSel_TmxRowClicked(ByVal Sender As Object, ByVal e As TmxCcListEventArgs) Handles lvwSel.TmxRowClicked
+    Private Sub lvwSel_TmxRowClicked(ByVal Sender As Object, ByVal e As TmxCcListEventArgs) Handles lvwSel.QuavitoRowClicked
         Dim _SelRow As TmxCcListRow = Me.lvwSel.SelectedRow
 
         If _SelRow IsNot Nothing Then
-            If TypeOf _SelRow.Tag Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem Then
+            If TypeOf _SelRow.Tag Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem Then
 
-                _CrntBookItem = DirectCast(_SelRow.Tag, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem)
+                _CrntBookItem = DirectCast(_SelRow.Tag, Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem)
                 If _CrntBookItem IsNot Nothing Then
                     ' Negative IDs mark unsaved bookings, and only those are loaded into the
                     ' fields for editing. Saved ones only enable the delete button.
@@ -705,13 +705,13 @@ rueck:
         End If
     End Sub
 
-    Private Sub lvwSel_TmxRowDoubleClicked(ByVal Sender As Object, ByVal e As TmxCcListEventArgs) Handles lvwSel.TmxRowDoubleClicked
+    Private Sub lvwSel_TmxRowDoubleClicked(ByVal Sender As Object, ByVal e As TmxCcListEventArgs) Handles lvwSel.QuavitoRowDoubleClicked
         Dim _SelRow As TmxCcListRow = Me.lvwSel.SelectedRow
 
         If _SelRow IsNot Nothing Then
-            If TypeOf _SelRow.Tag Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem Then
+            If TypeOf _SelRow.Tag Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem Then
 
-                _CrntBookItem = DirectCast(_SelRow.Tag, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem)
+                _CrntBookItem = DirectCast(_SelRow.Tag, Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem)
                 If _CrntBookItem IsNot Nothing Then
                     If _CrntBookItem.IDint32 < 0 Then
                         Me.tmxBtnDel.Text = "Löschen"
@@ -725,16 +725,16 @@ rueck:
         End If
     End Sub
 
-    Private Sub tmxBtnDel_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnDel.TmxCtrlEvent
+    Private Sub tmxBtnDel_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnDel.QuavitoCtrlEvent
         'Reihe in der Liste als gelöscht kennzeichnen (als Storno generieren)
         Try
             Dim _sht As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 = Nothing
-            Dim _trp As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem = Nothing
+            Dim _trp As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem = Nothing
 
             Dim _result As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol = Nothing
             Select Case True
-                Case TypeOf Me.cmbZuord.SelectedRow.ListItem(0).Value Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem
-                    _trp = DirectCast(Me.cmbZuord.SelectedRow.ListItem(0).Value, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem)
+                Case TypeOf Me.cmbZuord.SelectedRow.ListItem(0).Value Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem
+                    _trp = DirectCast(Me.cmbZuord.SelectedRow.ListItem(0).Value, Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem)
                     _sht = _ShiftList.FindByID(_trp.fkIdShift)
                 Case TypeOf Me.cmbZuord.SelectedRow.ListItem(0).Value Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01
                     _sht = DirectCast(Me.cmbZuord.SelectedRow.ListItem(0).Value, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01)
@@ -747,7 +747,7 @@ rueck:
                 ' VAT set exists for the shift date and returns the booking as the single entry of
                 ' _result.
                 If SetDataToBookItem(-2, _CrntBookItem, _sht, _trp, _result, _VatItemCol) Then
-                    Dim _Bk As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem
+                    Dim _Bk As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem
 
                     _Bk = _result(0)
                     'Shiftbookingitem
@@ -755,7 +755,7 @@ rueck:
                     ' All bookings sharing the selected one's RelationID are cancelled together.
                     ' With an empty RelationID only the selected booking is handled.
                     If _Bk.RelationID.Length > 0 Then
-                        For Each bk1 As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem In _sht.BookItemCol
+                        For Each bk1 As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem In _sht.BookItemCol
                             If bk1.RelationID = _Bk.RelationID Then
                                 SubBks.Add(bk1)
                             End If
@@ -767,13 +767,13 @@ rueck:
                     'Backbookingitem
                     If _Bk.IDint32 < 0 Then
                         'Der letzte Eintrag wurde noch nicht gespeichert, somit ist es ausreichend, die zugehörige Positionszeile aus der Sammlung zu entfernen
-                        For Each bk As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem In SubBks
+                        For Each bk As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem In SubBks
                             ' Negative IDs are temporary indexes of bookings not yet saved.
                             ' Dropping them from the shift's collection is enough, and no
                             ' cancellation record is built.
                             If bk.RelationID = _Bk.RelationID Then
                                 Try
-                                    Dim _idx As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem
+                                    Dim _idx As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem
 
                                     _idx = _sht.BookItemCol.GetItemByBookItemIdx(bk.IDint32)
                                     If _idx IsNot Nothing Then
@@ -788,13 +788,13 @@ rueck:
                         Next
                     Else
                         'Ein gespeicherter Satz muss als Storno in die Sammlung aufgenommen werden
-                        Dim _bItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem = Nothing
+                        Dim _bItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
                         ' A saved booking is never removed. A clone is added with a fresh
                         ' temporary index, fkStornoID pointing at the original, and the amount
                         ' negated. For example, original 17 over 50.00 gives a new record
                         ' cancelling 17 over -50.00. FillSelList then hides both the clone and the
                         ' original.
-                        For Each bk As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem In SubBks
+                        For Each bk As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem In SubBks
                             If bk.RelationID = _Bk.RelationID Then
                                 Try
                                     _bItm = bk.MyClone
@@ -805,7 +805,7 @@ rueck:
                                     _sht.BookItemCol.Add(_bItm)
 
                                     'ori als storniert kennzeichnen und in details als Status geändert aufnehmen
-                                    Dim _sBookItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem
+                                    Dim _sBookItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem
 
                                     ' bk may be a different instance from the one the collection
                                     ' holds under that index, so the cancel flags are copied onto
@@ -843,9 +843,9 @@ rueck:
 
     End Sub
 
-    Private Sub tmxBtnSave_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnSave.TmxCtrlEvent
+    Private Sub tmxBtnSave_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnSave.QuavitoCtrlEvent
         Dim _sht As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 = Nothing
-        Dim _trp As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem = Nothing
+        Dim _trp As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem = Nothing
 
         Dim _result As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItemCol = Nothing
 
@@ -859,8 +859,8 @@ rueck:
         Select Case True
             ' A trip row is resolved to its shift by fkIdShift, and a shift row is used directly.
             ' Anything else leaves _sht empty and nothing is saved.
-            Case TypeOf Me.cmbZuord.SelectedRow.ListItem(0).Value Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem
-                _trp = DirectCast(Me.cmbZuord.SelectedRow.ListItem(0).Value, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxTripItem)
+            Case TypeOf Me.cmbZuord.SelectedRow.ListItem(0).Value Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem
+                _trp = DirectCast(Me.cmbZuord.SelectedRow.ListItem(0).Value, Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoTripItem)
                 _sht = _ShiftList.FindByID(_trp.fkIdShift)
             Case TypeOf Me.cmbZuord.SelectedRow.ListItem(0).Value Is Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01
                 _sht = DirectCast(Me.cmbZuord.SelectedRow.ListItem(0).Value, Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01)
@@ -870,11 +870,11 @@ rueck:
 
         ' With no booking selected a new one is created; otherwise the selected booking is changed
         ' in place.
-        If _CrntBookItem Is Nothing Then _CrntBookItem = New Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem
+        If _CrntBookItem Is Nothing Then _CrntBookItem = New Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem
 
         If _sht IsNot Nothing Then
             If SetDataToBookItem(cmbArt.SelectedIndex, _CrntBookItem, _sht, _trp, _result, _VatItemCol) Then
-                For Each bookItem As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAddBookItem In _result
+                For Each bookItem As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem In _result
                     ' Each result item is tied to the shift by ID before it is handed to the
                     ' shift's collection.
                     bookItem.fkShiftID = _sht.IDint32
@@ -912,8 +912,8 @@ rueck:
     Private Sub FillData()
         If _CrntBookItem Is Nothing Then Return
 
-        Dim _bitm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxBookItemAddDataRelatedShift
-        _bitm = New Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxBookItemAddDataRelatedShift(Me._CrntBookItem.AddData)
+        Dim _bitm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoBookItemAddDataRelatedShift
+        _bitm = New Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoBookItemAddDataRelatedShift(Me._CrntBookItem.AddData)
 
         'Zuordnungszeile finden
         Dim i As Integer

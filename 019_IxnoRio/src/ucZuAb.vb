@@ -8,7 +8,7 @@ Partial Public Class ucZuAb
     Inherits System.Windows.Forms.UserControl
     Implements IQuavitoGuiBaseMemberOld
     Private _TestData As String = String.Empty
-    Private _DelCtrlHdl As New QuavitoGuiCommonEventHandlerOld(AddressOf CtrlHandling)
+    Private _DelCtrlHdl As New TmxGuiCommonEventHandlerOld(AddressOf CtrlHandling)
     Private _KeyDownHdl As New KeyEventHandler(AddressOf KeyDownHandling)
     Private _BaseLocation As Point
     Private _BaseLocPanel As Point
@@ -28,7 +28,7 @@ Partial Public Class ucZuAb
     ''' </summary>
     Private _CrntBookItem As QuavitoShiftAddBookItem
     Private WithEvents _frmList As New frmList
-    Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+    Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
 
     Public Sub New()
         InitializeComponent()
@@ -46,7 +46,7 @@ Partial Public Class ucZuAb
     ''' keyed by "dd/MM/yyyy" so that days shared by overlapping shifts appear once. The date field
     ''' starts on the first of those days, or on today when there is none.
     ''' </summary>
-    Friend Function QuavitoSetListData(ByVal SelectedShifts As QuavitoShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol) As Boolean
+    Friend Function QuavitoSetListData(ByVal SelectedShifts As QuavitoShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
         InitLists()
         _ShiftList = SelectedShifts
         _VatItemCol = VATList
@@ -719,7 +719,7 @@ Partial Public Class ucZuAb
                 If SetDataToBookItem(cmbArt.SelectedIndex, _CrntBookItem, sht, fht, NewItems, _VatItemCol) Then
                     For Each bk As QuavitoShiftAddBookItem In NewItems
                         bk.fkShiftID = sht.IDint32
-                        sht.BookItemCol.QuavitoItemEdit(bk)
+                        sht.BookItemCol.TmxItemEdit(bk)
                     Next
                     FillSelList(_ShiftList)
                     Clear()
@@ -919,7 +919,7 @@ Partial Public Class ucZuAb
     ''' </summary>
     Private Function SetDataToBookItem(ByVal ItemSel As Integer, ByRef BkItm As QuavitoShiftAddBookItem, ByRef Sht As QuavitoShiftAccountItemExt01, _
                                        ByRef Trip As QuavitoTripItem, ByRef ResultColl As QuavitoShiftAddBookItemCol, _
-                                       ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItemCol) As Boolean
+                                       ByVal VATs As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
         Dim Res As Boolean = True
         Try
             Dim VatR As Weltenor.Common.DataAcc.DataTransportClasses.Misc.QuavitoVatDataItem
@@ -1262,7 +1262,7 @@ Partial Public Class ucZuAb
 
             End Select
 
-            ResultColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.QuavitoCci_SBC_Trips)
+            ResultColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.TmxBookItemColMode.QuavitoCci_SBC_Trips)
             If (ItemSel > -2) Then
                 If Not BkItmBar Is Nothing Then
                     With BkItmBar
@@ -1303,7 +1303,7 @@ Partial Public Class ucZuAb
     ''' before the fields are copied. Wartezeit is read as seconds. A Nothing argument makes the
     ''' panel access throw, and the method then returns False.
     ''' </summary>
-    Private Function FillAdditionalData(ByVal AddDataClass As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoSpecialBookData) As Boolean
+    Private Function FillAdditionalData(ByVal AddDataClass As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxSpecialBookData) As Boolean
         Dim Ok As Boolean = False
         Try
             If Not AddDataClass Is Nothing Then

@@ -1,0 +1,66 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ucAbrSelect
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.lvwSel = New Weltenor.Common.Gui.ccQuavitoList()
+        Me.btnNew = New Weltenor.Common.Gui.ccQuavitoButton()
+        Me.SuspendLayout()
+        '
+        'lvwSel
+        '
+        Me.lvwSel.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lvwSel.DataFont = New System.Drawing.Font("Arial", 10.0!)
+        Me.lvwSel.Font = New System.Drawing.Font("Arial", 10.0!, System.Drawing.FontStyle.Bold)
+        Me.lvwSel.HeaderFont = New System.Drawing.Font("Arial", 10.0!, System.Drawing.FontStyle.Bold)
+        Me.lvwSel.ItemHeight = 24
+        Me.lvwSel.Location = New System.Drawing.Point(3, 3)
+        Me.lvwSel.Name = "lvwSel"
+        Me.lvwSel.Size = New System.Drawing.Size(430, 530)
+        Me.lvwSel.TabIndex = 0
+        Me.lvwSel.Text = "Abrechnungen"
+        Me.lvwSel.UseFooter = False
+        Me.lvwSel.UseHeader = True
+        Me.lvwSel.UseTitle = True
+        '
+        'btnNew
+        '
+        Me.btnNew.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnNew.Location = New System.Drawing.Point(263, 540)
+        Me.btnNew.Name = "btnNew"
+        Me.btnNew.Size = New System.Drawing.Size(170, 32)
+        Me.btnNew.TabIndex = 1
+        Me.btnNew.Text = "Neue Abrechnung"
+        '
+        'ucAbrSelect
+        '
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
+        Me.Controls.Add(Me.lvwSel)
+        Me.Controls.Add(Me.btnNew)
+        Me.Name = "ucAbrSelect"
+        Me.Size = New System.Drawing.Size(436, 577)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents lvwSel As Weltenor.Common.Gui.ccQuavitoList
+    Friend WithEvents btnNew As Weltenor.Common.Gui.ccQuavitoButton
+
+End Class
