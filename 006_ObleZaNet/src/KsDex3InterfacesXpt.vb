@@ -92,6 +92,12 @@ Public Interface IKsTcpTrnsmReceiver
     ''' Ruft die UTC-Zeit der letzten Daten-Sendung ab, oder legt diese fest.
     ''' </summary>
     Property RecLastTimeUTC() As Date
+
+    WriteOnly Property ConnectionClosed() As Boolean
+
+    ReadOnly Property WaitForCompelte As Boolean
+
+    ReadOnly Property CloseConnection() As Boolean
 End Interface
 
 ''' <summary>
@@ -154,6 +160,8 @@ Public Interface IKsTcpTrnsmSender
     ''' Legt die UTC-Zeit der letzten Daten-Sendung fest.
     ''' </summary>
     WriteOnly Property LastSendUTC() As Date
+
+    WriteOnly Property ConnectionClosed() As Boolean
 
     ''' <summary>
     ''' Legt die Insgesamt über den Kanal gesendeten Bytes fest, oder gibt diese ab.

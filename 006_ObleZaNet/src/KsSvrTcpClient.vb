@@ -1,8 +1,6 @@
 Imports ObleZa.Common20.Diagnostics
 Imports ObleZa.Common20.Logging
 Imports ObleZa.Common20.Logging.Server
-Imports ObleZa.Net.IKsTcpTrnsmSender
-Imports ObleZa.Net.IKsTcpTrnsmReceiver
 
 ''' <summary>
 ''' Client for one outgoing TCP connection, with optional TLS. A background thread takes data from

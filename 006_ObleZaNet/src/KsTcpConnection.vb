@@ -241,6 +241,7 @@ Partial Public Class KsTcpConnection : Implements IDisposable
             ElseIf value > 60000 Then
                 value = 60000
             End If
+            _ConnTimeOut = value
         End Set
     End Property
 

@@ -368,7 +368,7 @@ Namespace ProgAcc
          End Try
       End Function
 
-      Public Function GetPayLoadLen() As Integer
+      Public Function GetPayLoadLen() As Integer Implements Common20.BinData.IKsBinSerial.GetPayLoadLen
          Try
             Dim iRet As Integer = 0
             iRet += 24
@@ -386,7 +386,7 @@ Namespace ProgAcc
          End Try
       End Function
 
-      Public Function GetTotalLen() As Integer
+      Public Function GetTotalLen() As Integer Implements Common20.BinData.IKsBinSerial.GetTotalLen
          Return GetPayLoadLen() + 4
       End Function
 

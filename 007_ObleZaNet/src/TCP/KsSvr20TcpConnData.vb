@@ -176,7 +176,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property ConnDuration() As Integer
+    Public Property ConnDuration() As Integer Implements IKsTcpConnData.ConnDuration
       Get
         Return _CnnDura
       End Get
@@ -186,7 +186,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property Host() As String
+    Public Property Host() As String Implements IKsTcpConnData.Host
       Get
         Return _Host
       End Get
@@ -196,7 +196,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public ReadOnly Property PingAuto() As Boolean
+    Public ReadOnly Property PingAuto() As Boolean Implements IKsTcpConnData.PingAuto
       Get
         Return _PingInterv > 0
       End Get
@@ -212,7 +212,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property Port() As Integer
+    Public Property Port() As Integer Implements IKsTcpConnData.Port
       Get
         Return _Port
       End Get
@@ -223,7 +223,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property UseSSL() As Boolean
+    Public Property UseSSL() As Boolean Implements IKsTcpConnData.UseSSL
       Get
         Return _UseSSl
       End Get
@@ -232,7 +232,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property TimeOutConnect() As Integer
+    Public Property TimeOutConnect() As Integer Implements IKsTcpConnData.TimeOutConnect
       Get
         Return _CnnTO
       End Get
@@ -242,7 +242,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property TimeOutSend() As Integer
+    Public Property TimeOutSend() As Integer Implements IKsTcpConnData.TimeOutSend
       Get
         Return _SndTO
       End Get
@@ -252,7 +252,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property TimeOutReceive() As Integer
+    Public Property TimeOutReceive() As Integer Implements IKsTcpConnData.TimeOutReceive
       Get
         Return _RecTO
       End Get
@@ -262,7 +262,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property TimeOutReceiveData() As Integer
+    Public Property TimeOutReceiveData() As Integer Implements IKsTcpConnData.TimeOutReceiveData
       Get
         Return _RecDTO
       End Get
@@ -282,7 +282,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property TimeoutAction() As Integer
+    Public Property TimeoutAction() As Integer Implements IKsTcpConnData.TimeoutAction
       Get
         Return _ActnTO
       End Get
@@ -302,7 +302,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property TimeOutPingReceive() As Integer
+    Public Property TimeOutPingReceive() As Integer Implements IKsTcpConnData.TimeOutPingReceive
       Get
         Return _RecPingTO
       End Get
@@ -332,7 +332,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property LingerTime() As Integer
+    Public Property LingerTime() As Integer Implements IKsTcpConnData.LingerTime
       Get
         Return _Linger
       End Get
@@ -342,7 +342,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property AutoReconn() As Boolean
+    Public Property AutoReconn() As Boolean Implements IKsTcpConnData.AutoReconn
       Get
         Return _Reconn
       End Get
@@ -407,7 +407,7 @@ Namespace TCP
       End Set
     End Property
     '
-    Public Property SizeSendBuffer() As Integer
+    Public Property SizeSendBuffer() As Integer Implements IKsTcpConnData.SizeSendBuffer
       Get
         Return _BffSizeSnd
       End Get

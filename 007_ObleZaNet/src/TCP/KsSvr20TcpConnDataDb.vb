@@ -118,7 +118,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property ConnDuration As Int32
+        Public Property ConnDuration As Int32 Implements IKsTcpConnData.ConnDuration
             Get
                 Return _CnnDura
             End Get
@@ -128,7 +128,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property Host As String
+        Public Property Host As String Implements IKsTcpConnData.Host
             Get
                 Return _Host
             End Get
@@ -137,7 +137,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public ReadOnly Property PingAuto As Boolean
+        Public ReadOnly Property PingAuto As Boolean Implements IKsTcpConnData.PingAuto
             Get
                 Return (_PingInterv > 0)
             End Get
@@ -153,7 +153,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property Port As Int32
+        Public Property Port As Int32 Implements IKsTcpConnData.Port
             Get
                 Return _Port
             End Get
@@ -167,7 +167,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property UseSSL As Boolean
+        Public Property UseSSL As Boolean Implements IKsTcpConnData.UseSSL
             Get
                 Return _UseSSl
             End Get
@@ -176,7 +176,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property TimeOutConnect As Int32
+        Public Property TimeOutConnect As Int32 Implements IKsTcpConnData.TimeOutConnect
             Get
                 Return _CnnTO
             End Get
@@ -186,7 +186,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property TimeOutSend As Int32
+        Public Property TimeOutSend As Int32 Implements IKsTcpConnData.TimeOutSend
             Get
                 Return _SndTO
             End Get
@@ -196,7 +196,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property TimeOutReceive As Int32
+        Public Property TimeOutReceive As Int32 Implements IKsTcpConnData.TimeOutReceive
             Get
                 Return _RecTO
             End Get
@@ -206,7 +206,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property TimeOutReceiveData As Int32
+        Public Property TimeOutReceiveData As Int32 Implements IKsTcpConnData.TimeOutReceiveData
             Get
                 Return _RecDTO
             End Get
@@ -225,7 +225,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property TimeoutAction As Int32
+        Public Property TimeoutAction As Int32 Implements IKsTcpConnData.TimeoutAction
             Get
                 Return _ActnTO
             End Get
@@ -244,7 +244,7 @@ Namespace TCP
                 _SndPingTO = value
             End Set
         End Property
-        Public Property TimeOutPingReceive As Int32
+        Public Property TimeOutPingReceive As Int32 Implements IKsTcpConnData.TimeOutPingReceive
             Get
                 Return _RecPingTO
             End Get
@@ -272,7 +272,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property LingerTime As Int32
+        Public Property LingerTime As Int32 Implements IKsTcpConnData.LingerTime
             Get
                 Return _Linger
             End Get
@@ -282,7 +282,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property AutoReconn As Boolean
+        Public Property AutoReconn As Boolean Implements IKsTcpConnData.AutoReconn
             Get
                 Return _Reconn
             End Get
@@ -343,7 +343,7 @@ Namespace TCP
             End Set
         End Property
 
-        Public Property SizeSendBuffer As Int32
+        Public Property SizeSendBuffer As Int32 Implements IKsTcpConnData.SizeSendBuffer
             Get
                 Return _BffSizeSnd
             End Get
@@ -428,7 +428,7 @@ Namespace TCP
         End Function
 
 
-        Public Function FileSave(ByVal File As System.IO.FileInfo, ByVal AsBase64 As Boolean) As Boolean Implements ObleZa.Common20.Data.IKsSerialString.FileSave
+        Public Function FileSave(ByVal File As System.IO.FileInfo, ByVal AsBase64 As Boolean) As Boolean
             Dim ret As Boolean
             Dim sw As IO.StreamWriter = Nothing
 
@@ -464,7 +464,7 @@ Namespace TCP
             Return ret
         End Function
 
-        Public Function FileRead(ByVal FI As System.IO.FileInfo, ByVal AsBase64 As Boolean) As Boolean Implements ObleZa.Common20.Data.IKsSerialString.FileRead
+        Public Function FileRead(ByVal FI As System.IO.FileInfo, ByVal AsBase64 As Boolean) As Boolean
             Dim ret As Boolean
             Dim sr As IO.StreamReader = Nothing
 

@@ -112,7 +112,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "ConnDuration"
 
-  Public Property ConnDuration() As Int32
+  Public Property ConnDuration() As Int32 Implements IKsTcpConnData.ConnDuration
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmCnnDura, 0)
     End Get
@@ -127,7 +127,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "Host"
 
-  Public Property Host() As String
+  Public Property Host() As String Implements IKsTcpConnData.Host
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmHost, "")
     End Get
@@ -140,7 +140,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "PingAuto"
 
-  Public ReadOnly Property PingAuto() As Boolean
+  Public ReadOnly Property PingAuto() As Boolean Implements IKsTcpConnData.PingAuto
     Get
       ' An interval of 0, which is also what negative values are clamped to, means no automatic
       ' ping.
@@ -166,7 +166,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "Port"
 
-  Public Property Port() As Int32
+  Public Property Port() As Int32 Implements IKsTcpConnData.Port
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmPort, 0)
     End Get
@@ -182,7 +182,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "UseSSL"
 
-  Public Property UseSSL() As Boolean
+  Public Property UseSSL() As Boolean Implements IKsTcpConnData.UseSSL
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmUseSSL, True)
     End Get
@@ -195,7 +195,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "TimeOut Connect"
 
-  Public Property TimeOutConnect() As Int32
+  Public Property TimeOutConnect() As Int32 Implements IKsTcpConnData.TimeOutConnect
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmCnnTO, 4000)
     End Get
@@ -209,7 +209,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "TimeOut Send"
 
-  Public Property TimeOutSend() As Int32
+  Public Property TimeOutSend() As Int32 Implements IKsTcpConnData.TimeOutSend
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmSndTO, 4000)
     End Get
@@ -223,7 +223,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "TimeOut Receive"
 
-  Public Property TimeOutReceive() As Int32
+  Public Property TimeOutReceive() As Int32 Implements IKsTcpConnData.TimeOutReceive
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmRecTO, 4000)
     End Get
@@ -237,7 +237,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "TimeOut ReceiveData"
 
-  Public Property TimeOutReceiveData() As Int32
+  Public Property TimeOutReceiveData() As Int32 Implements IKsTcpConnData.TimeOutReceiveData
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmRecDTO, 250)
     End Get
@@ -267,7 +267,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "TimeOut ActionTimeout"
 
-  Public Property TimeoutAction() As Int32
+  Public Property TimeoutAction() As Int32 Implements IKsTcpConnData.TimeoutAction
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmActnTO, 30000)
     End Get
@@ -296,7 +296,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "TcpConnPingTimeOutReceive"
 
-  Public Property TimeOutPingReceive() As Int32
+  Public Property TimeOutPingReceive() As Int32 Implements IKsTcpConnData.TimeOutPingReceive
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmRecPingTO, 1000)
     End Get
@@ -339,7 +339,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "LingerTime"
 
-  Public Property LingerTime() As Int32
+  Public Property LingerTime() As Int32 Implements IKsTcpConnData.LingerTime
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmLinger, 4000)
     End Get
@@ -353,7 +353,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "AutoReconn"
 
-  Public Property AutoReconn() As Boolean
+  Public Property AutoReconn() As Boolean Implements IKsTcpConnData.AutoReconn
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmReconn, True)
     End Get
@@ -451,7 +451,7 @@ Public Class KsSvr20TcpConnDataReg
 
 #Region "SizeSendBuffer"
 
-  Public Property SizeSendBuffer() As Int32
+  Public Property SizeSendBuffer() As Int32 Implements IKsTcpConnData.SizeSendBuffer
     Get
       Return _RegHld.ReadKey(_IsUsr, _MyBaseDir, cPrmPrgSndBffSize, 10240)
     End Get

@@ -15,6 +15,14 @@ Namespace Data.Dex3
         OK = 0
         Complete = 2
         Aborted = 3
+        ' The names the DEX3 client reads these results by: a socket failure, a format or length
+        ' failure, an internal failure and a full package. EndTrnspOK ends a read that found no
+        ' further data before the package was complete.
+        EndTrnspError = SocketErr
+        EndTrnspFmtLenErr = FormatErr
+        EndTrnspFrmtErr = [Error]
+        HasFullPackage = Complete
+        EndTrnspOK = 4
 
     End Enum
 

@@ -93,6 +93,14 @@ Namespace Data.Dex3
             Me._txtHlp = New Common20.BinData.KsBinConvertHelper
         End Sub
 
+        ''' <summary>
+        ''' Builds the connect response from a received base package.
+        ''' </summary>
+        Public Sub New(ByVal SourcePackage As KsDx3PackageBase)
+            Me.New()
+            MyBase.SetDataFromBaseClass(SourcePackage)
+        End Sub
+
 #End Region ' Konstruktoren
 
 #Region " Public-Eigenschaften "

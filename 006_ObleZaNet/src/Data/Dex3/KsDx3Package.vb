@@ -540,10 +540,13 @@ Namespace Data.Dex3
                 End Select
             End Set
         End Property
-        Public ReadOnly Property ProcessIdent() As Guid
+        Public Property ProcessIdent() As Guid
             Get
                 Return _Guid
             End Get
+            Set(ByVal value As Guid)
+                _Guid = value
+            End Set
         End Property
         Public Property ProcessCounter() As Int32
             Get

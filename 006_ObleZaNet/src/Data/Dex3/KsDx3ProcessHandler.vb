@@ -239,10 +239,13 @@ Namespace Data.Dex3
         ''' <summary>
         ''' Liefert den Identifier dieser ImportHandler-ProcessID
         ''' </summary>
-        Public ReadOnly Property ProcessIdent() As Guid
+        Public Property ProcessIdent() As Guid
             Get
                 Return _ProcessID
             End Get
+            Set(ByVal value As Guid)
+                _ProcessID = value
+            End Set
         End Property
 
         ''' <summary>

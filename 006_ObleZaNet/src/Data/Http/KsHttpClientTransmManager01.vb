@@ -81,7 +81,7 @@ Namespace Data.Http
 
     ' Die Eigenschaften wurden im Bezug zum Sender benamt. Hier liegen Sie aus Sicht des Receivers vor
 
-    Public ReadOnly Property CloseConnection() As Boolean
+    Public ReadOnly Property CloseConnection() As Boolean Implements IKsTcpTrnsmReceiver.CloseConnection
       Get
         ' Before the response is complete, only SetCloseConn closes the connection. Afterwards, a
         ' response without keep-alive also closes it.
@@ -96,7 +96,7 @@ Namespace Data.Http
     ' Diese Property hat aus Sicht der Verbindung zwei Bedeutungen. Hier liegt sie aus den SND-Blickwinkel vor.
     ' Aus Sicht des RCV-Objektes ist die Logik umgekehrt.
 
-    Public WriteOnly Property ConnectionClosed() As Boolean
+    Public WriteOnly Property ConnectionClosed() As Boolean Implements IKsTcpTrnsmReceiver.ConnectionClosed, IKsTcpTrnsmSender.ConnectionClosed
       Set(ByVal value As Boolean)
         ' Written by the connection side; read back through ConnLost.
         _NoConn = value
@@ -286,7 +286,7 @@ Namespace Data.Http
       End Get
     End Property
 
-    Public ReadOnly Property WaitForCompelte() As Boolean Implements IKsTcpTrnsmSender.WaitForCompelte
+    Public ReadOnly Property WaitForCompelte() As Boolean Implements IKsTcpTrnsmSender.WaitForCompelte, IKsTcpTrnsmReceiver.WaitForCompelte
       Get
         ' Always True.
         Return True

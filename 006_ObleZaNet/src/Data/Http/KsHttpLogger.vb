@@ -93,7 +93,7 @@ Namespace Data.Http
 
       'set defaults
       _Logger = New KsCombinedLogWrapper
-      _FileInterv = KsLogFileChangeInverv.OneADay
+      _FileInterv = KsLogFileChangeInverv.Daily
       _LogName = String.Empty
       _DI = Nothing
       _FI = Nothing
@@ -1579,36 +1579,36 @@ Namespace Data.Http
 
         'get dateinterval in string
         Select Case Interval
-          Case KsLogFileChangeInverv.OneADay
+          Case KsLogFileChangeInverv.Daily
             ' The name is built from the base name, the UTC date, a slot and a fixed marker, then
             ' the extension. Base "http_" with ".TXT" gives "http_yyyy_MM_dd_00x00.TXT". The
             ' backslash makes "_" a literal.
             cut = dta.ToString("yyyy\_MM\_dd") & "_00x00"
-          Case KsLogFileChangeInverv.TwiceADay1
+          Case KsLogFileChangeInverv.Hour12
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & ((Now.Hour \ 2).ToString("00")) & "x01"
-          Case KsLogFileChangeInverv.TwiceADay2
+          Case KsLogFileChangeInverv.Hour08
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & ((Now.Hour \ 2).ToString("00")) & "x02"
-          Case KsLogFileChangeInverv.TwiceADay3
+          Case KsLogFileChangeInverv.Hour06
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & ((Now.Hour \ 2).ToString("00")) & "x03"
-          Case KsLogFileChangeInverv.TreeTimesInADay1
+          Case KsLogFileChangeInverv.Hour04
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & ((Now.Hour \ 2).ToString("00")) & "x05"
-          Case KsLogFileChangeInverv.TreeTimesInADay2
+          Case KsLogFileChangeInverv.Hour03
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & ((Now.Hour \ 2).ToString("00")) & "x07"
-          Case KsLogFileChangeInverv.Every2Hours
+          Case KsLogFileChangeInverv.Hour02
             ' Integer division gives the slot: hour 13 becomes 13 \ 2 = 6, giving "_06x11".
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & ((Now.Hour \ 2).ToString("00")) & "x11"
-          Case KsLogFileChangeInverv.OneEveryHour
+          Case KsLogFileChangeInverv.Hour01
             cut = dta.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour).ToString("00") & "x23"
-          Case KsLogFileChangeInverv.Every30Minutes
+          Case KsLogFileChangeInverv.HalfHour
             ' Minute 45 becomes 45 \ 30 = 1, giving "_01x47"; here the hour is part of the date
             ' text.
             cut = dta.ToString("yyyy\_MM\_dd\_HH") & "_" & ((Now.Minute \ 30).ToString("00")) & "x47"
-          Case KsLogFileChangeInverv.Every15Minutes
+          Case KsLogFileChangeInverv.Quarter
             ' Minute 45 becomes 45 \ 15 = 3, giving "_03x95".
             cut = dta.ToString("yyyy\_MM\_dd\_HH") & "_" & ((Now.Minute \ 15).ToString("00")) & "x95"
           ' With no time part, every write and every run append to the same file. Interval values
           ' not listed here also leave cut empty and behave the same way.
-          Case KsLogFileChangeInverv.OneOnInit
+          Case KsLogFileChangeInverv.NoChange
             cut = String.Empty 'empty, the log file exists only once in the lifetime and will never changed
         End Select
 

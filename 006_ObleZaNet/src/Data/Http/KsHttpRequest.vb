@@ -15,7 +15,7 @@ Namespace Data.Http
 ''' </remarks>
 Public Class KsHttpRequest
 	Inherits KsHttpMessageBase
-	Implements KS.Cmn.Data.IKsTcpDataObj
+	Implements IKsTcpDataObj
 	''' <summary>
 	''' Separate from the base class's _DataComplete. DataComplete reports this flag, which AddData,
 	''' GetData and GenerateRawData each set in their own way.
@@ -329,7 +329,9 @@ Public Class KsHttpRequest
             ' character in URI or header values with '?'.
             sBuild.AppendLine("")
             'Fill the header into raw data buffer
-            Dim buff() As Byte = (New ASCIIEncoding).GetBytes(sBuild.ToString)
+            ' AppendLine ends lines with Environment.NewLine, which is a bare LF under Mono; HTTP
+            ' needs CrLf.
+            Dim buff() As Byte = (New ASCIIEncoding).GetBytes(sBuild.ToString.Replace(Environment.NewLine, vbCrLf))
             'Add generated header to Stream
             If OnlyHeader Then
                 ' The body is not added, so the stream holds only the header. Position and
@@ -366,7 +368,7 @@ Public Class KsHttpRequest
             ' read returns short.
             _ReqDataComplete = False
         Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.GenerateRawData")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.GenerateRawData")
             rtc = False
         End Try
         Return rtc
@@ -495,10 +497,10 @@ Public Class KsHttpRequest
 
             'Send end of header line
             sbReqB.AppendLine("")
-            databytes = (New ASCIIEncoding).GetBytes(sbReqB.ToString)
+            databytes = (New ASCIIEncoding).GetBytes(sbReqB.ToString.Replace(Environment.NewLine, vbCrLf))
 
         Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.GetHeaderData")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.GetHeaderData")
             databytes = New Byte() {}
         End Try
         Return databytes
@@ -516,7 +518,7 @@ Public Class KsHttpRequest
     ''' <param name="DataCount"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-	Public Overloads Function AddData(ByVal Data() As Byte, ByVal DataCount As Integer) As Boolean Implements KS.Cmn.Data.IKsTcpDataObj.AddData
+	Public Overloads Function AddData(ByVal Data() As Byte, ByVal DataCount As Integer) As Boolean Implements IKsTcpDataObj.AddData
 		Dim rtc As Boolean
 
 		Try
@@ -535,7 +537,7 @@ Public Class KsHttpRequest
                 End If
             End If
 		Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.AddData(1)")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.AddData(1)")
 			rtc = False
 		End Try
 		Return rtc
@@ -548,7 +550,7 @@ Public Class KsHttpRequest
 	''' <param name="SurplusCount"></param>
 	''' <returns></returns>
 	''' <remarks></remarks>
-    Public Overloads Function AddData(ByVal Data() As Byte, ByVal DataCount As Integer, ByRef SurplusCount As Integer) As Boolean Implements KS.Cmn.Data.IKsTcpDataObj.AddData
+    Public Overloads Function AddData(ByVal Data() As Byte, ByVal DataCount As Integer, ByRef SurplusCount As Integer) As Boolean Implements IKsTcpDataObj.AddData
 		Dim rtc As Boolean
 
 		Try
@@ -563,7 +565,7 @@ Public Class KsHttpRequest
                 End If
             End If
 		Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.AddData(2)")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.AddData(2)")
 			rtc = False
 		End Try
 		Return rtc
@@ -574,7 +576,7 @@ Public Class KsHttpRequest
 	''' <value></value>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public ReadOnly Property DataComplete() As Boolean Implements KS.Cmn.Data.IKsTcpDataObj.DataComplete
+	Public ReadOnly Property DataComplete() As Boolean Implements IKsTcpDataObj.DataComplete
 		Get
 			' Reflects the last AddData, GetData(1) or GenerateRawData call, whichever ran most
 			' recently.
@@ -590,7 +592,7 @@ Public Class KsHttpRequest
 	''' <param name="Read">count read</param>
 	''' <returns>true = no exception occurred</returns>
 	''' <remarks></remarks>
-	Public Overloads Function GetData(ByVal Data() As Byte, ByVal Offset As Long, ByVal Count As Integer, ByRef Read As Integer) As Boolean Implements KS.Cmn.Data.IKsTcpDataObj.GetData
+	Public Overloads Function GetData(ByVal Data() As Byte, ByVal Offset As Long, ByVal Count As Integer, ByRef Read As Integer) As Boolean Implements IKsTcpDataObj.GetData
 		Dim rtc As Boolean = True
 
 		Try
@@ -612,7 +614,7 @@ Public Class KsHttpRequest
             ' length is an exact multiple of Count ends with a 0-byte read.
             _ReqDataComplete = (Read < Count)
 		Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.GetData(1)")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.GetData(1)")
 			rtc = False
 		End Try
 		Return rtc
@@ -623,7 +625,7 @@ Public Class KsHttpRequest
     ''' <param name="Result">string that receives the base64 encoded raw data</param>
     ''' <returns>True if successful, false if exception was thrown.</returns>
     ''' <remarks></remarks>
-    Public Overloads Function GetData(ByRef Result As String) As Boolean Implements KS.Cmn.Data.IKsTcpDataObj.GetData
+    Public Overloads Function GetData(ByRef Result As String) As Boolean Implements IKsTcpDataObj.GetData
         Dim rtc As Boolean = True
         Dim pos As Long = -1
 
@@ -654,7 +656,7 @@ Public Class KsHttpRequest
 			End If
 			
 		Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.GetData(2)")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.GetData(2)")
 			rtc = False
 		End Try
 		Return rtc
@@ -665,7 +667,7 @@ Public Class KsHttpRequest
     ''' <param name="Result">byte array that receives the raw data</param>
     ''' <returns>false in case of an exception, else true</returns>
     ''' <remarks></remarks>
-    Public Overloads Function GetData(ByRef Result() As Byte) As Boolean Implements KS.Cmn.Data.IKsTcpDataObj.GetData
+    Public Overloads Function GetData(ByRef Result() As Byte) As Boolean Implements IKsTcpDataObj.GetData
         Dim rtc As Boolean = True
         Dim pos As Long = -1
 
@@ -696,7 +698,7 @@ Public Class KsHttpRequest
                 End If
             End If
         Catch ex As Exception
-            _LastErr = New KS.Cmn.Data.KsDataClassError(ex, "KsHttpRequest.GetData(3)")
+            _LastErr = New KsDataClassError(ex, "KsHttpRequest.GetData(3)")
             Result = New Byte() {}
             rtc = False
         End Try

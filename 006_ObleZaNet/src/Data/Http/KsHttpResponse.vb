@@ -200,7 +200,9 @@ Namespace Data.Http
         HdrBfr.AppendLine("")     ' terminate header with blank line
         ' ASCIIEncoding turns every non-ASCII character into '?', so header values must be plain
         ' ASCII.
-        NetDta = (New ASCIIEncoding).GetBytes(HdrBfr.ToString())
+        ' AppendLine ends lines with Environment.NewLine, which is a bare LF under Mono; HTTP needs
+        ' CrLf.
+        NetDta = (New ASCIIEncoding).GetBytes(HdrBfr.ToString().Replace(Environment.NewLine, vbCrLf))
         If OnlyHeader = True Then ' Ready if onlyHeader
           res = AddToRawStream(NetDta, NetDta.Count)
           Return res
@@ -322,7 +324,7 @@ Namespace Data.Http
         Next
         '
         HdrBfr.AppendLine("")     ' terminate header with blank line
-        Return (New ASCIIEncoding).GetBytes(HdrBfr.ToString())
+        Return (New ASCIIEncoding).GetBytes(HdrBfr.ToString().Replace(Environment.NewLine, vbCrLf))
       Catch ex As Exception
         _LastErr = New KsDataClassError(ex, "KsHttpResponse.GetHeaderData")
         Return New Byte(-1) {}
