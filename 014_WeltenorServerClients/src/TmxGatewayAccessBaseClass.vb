@@ -20,7 +20,7 @@ Public MustInherit Class TmxGatewayAccessBaseClass
     Protected prtInnerResult As Object = Nothing
     Protected prtLogFile As String = String.Empty
     ''' <summary>Dieser Event wird mit verschiedenen Action-Texten ausgelöst, bevor eine Verbindung zum Server aufgebaut wird (True wird am Ende gesendet)</summary>
-    Public Event TmxGtwAccAction As TmxGatewayAccessActionEventHandler
+    Public Event TmxGtwAccAction As QuavitoGatewayAccessActionEventHandler
 
     ''' <summary>Wird ausgelöst, wenn es einen unerwarteten Fehler gab.</summary>
     Public Event TmxGtwDisConOnErr(ByVal Sender As Object, ByVal e As EventArgs)

@@ -16,6 +16,8 @@ Public Enum KsLogFileChangeInverv
     Hour08 = 3
     Hour12 = 2
     Daily = 1
+    ' one file per month, fewer than one a day (TmxDallavel's connection log)
+    Monthly = -1
 
 End Enum
 End Namespace

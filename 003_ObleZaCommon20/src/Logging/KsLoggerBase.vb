@@ -338,6 +338,9 @@ Namespace Logging
           loc_Time = Now()
         End If
         Select Case Interval
+          Case KsLogFileChangeInverv.Monthly
+            ' first to last day of the month
+            loc_IntPart = loc_Time.ToString("yyyy\_MM") & "_00x00"
           Case KsLogFileChangeInverv.Daily
             ' 00:00 --> 23:59
             loc_IntPart = loc_Time.ToString("yyyy\_MM\_dd") & "_00x00"

@@ -105,7 +105,7 @@ Namespace DEX
             End Set
         End Property
 
-        ''' <summary>Which form the data was last set in: "ISO-8859-1", "UTF-16" or "Binary".</summary>
+        ''' <summary>Which form the data was last set in: "ISO-8859-1", "UTF-8", "UTF-16" or "Binary".</summary>
         Public ReadOnly Property DataEncoding() As String
             Get
                 Return _DataEncoding
@@ -168,6 +168,16 @@ Namespace DEX
             Set(ByVal value As String)
                 _RawDataB64 = Convert.ToBase64String(_UniEnc.GetBytes(String.Empty & value))
                 _DataEncoding = "UTF-16"
+            End Set
+        End Property
+
+        Public Property DataUTF8() As String
+            Get
+                Return Encoding.UTF8.GetString(DataBinary)
+            End Get
+            Set(ByVal value As String)
+                _RawDataB64 = Convert.ToBase64String(Encoding.UTF8.GetBytes(String.Empty & value))
+                _DataEncoding = "UTF-8"
             End Set
         End Property
 
@@ -406,6 +416,10 @@ Namespace DEX
 
         Private _ReturnCode As Integer = 0
         Private _ReturnMessage As String = String.Empty
+        ' Part of a longer result that this response carries; -1 where the server sends no range.
+        Private _RangeFrom As Long = -1
+        Private _RangeTo As Long = -1
+        Private _RangeTotal As Long = -1
 
         Protected Overrides ReadOnly Property MsgTag() As String
             Get
@@ -431,15 +445,48 @@ Namespace DEX
             End Set
         End Property
 
+        Public Property RangeFrom() As Long
+            Get
+                Return _RangeFrom
+            End Get
+            Set(ByVal value As Long)
+                _RangeFrom = value
+            End Set
+        End Property
+
+        Public Property RangeTo() As Long
+            Get
+                Return _RangeTo
+            End Get
+            Set(ByVal value As Long)
+                _RangeTo = value
+            End Set
+        End Property
+
+        Public Property RangeTotal() As Long
+            Get
+                Return _RangeTotal
+            End Get
+            Set(ByVal value As Long)
+                _RangeTotal = value
+            End Set
+        End Property
+
         Protected Overrides Sub AddOwnFields(ByVal Fields As List(Of KeyValuePair(Of String, String)))
             Fields.Add(New KeyValuePair(Of String, String)("ReturnCode", _ReturnCode.ToString))
             Fields.Add(New KeyValuePair(Of String, String)("ReturnMessage", _ReturnMessage))
+            Fields.Add(New KeyValuePair(Of String, String)("RangeFrom", _RangeFrom.ToString))
+            Fields.Add(New KeyValuePair(Of String, String)("RangeTo", _RangeTo.ToString))
+            Fields.Add(New KeyValuePair(Of String, String)("RangeTotal", _RangeTotal.ToString))
         End Sub
 
         Protected Overrides Function SetOwnField(ByVal Key As String, ByVal Value As String) As Boolean
             Select Case Key.ToLower
                 Case "returncode" : Integer.TryParse(Value, _ReturnCode)
                 Case "returnmessage" : _ReturnMessage = Value
+                Case "rangefrom" : Long.TryParse(Value, _RangeFrom)
+                Case "rangeto" : Long.TryParse(Value, _RangeTo)
+                Case "rangetotal" : Long.TryParse(Value, _RangeTotal)
                 Case Else : Return False
             End Select
             Return True

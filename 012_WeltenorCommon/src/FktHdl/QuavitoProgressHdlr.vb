@@ -649,6 +649,8 @@ Namespace FktHdl
       dtnTextU8 = UTF8String
       dtnTextU16 = UniCodeString
       dtnBlob = BLOB
+      ' the stream that DecodeProgressData writes into its blob file part by part
+      dtnBlobFile = DBSTRMUNPACKED
     End Enum
 
 
