@@ -15,33 +15,33 @@ Public Class QuavitoBaseEventBlubbler
     ''' <summary>
     ''' Allgemeines Event
     ''' </summary>
-    Public Event QuavitoDataAccBaseEvent As General.QuavitoDataAccBaseEventHandler
+    Public Event QuavitoDataAccBaseEvent As General.TmxDataAccBaseEventHandler
 
     ''' <summary>
     ''' Rückmeldung des AckTimeOut-Wertes (hier: long-time-wait).
     ''' </summary>
-    Public Event QuavitoDataAccProgressEvent As General.QuavitoDataAccProgressEventHandler
+    Public Event QuavitoDataAccProgressEvent As General.TmxDataAccProgressEventHandler
 
     ''' <summary>
     ''' Allgemeines Message-Event (hier: für die normale Anwenderabfage).
     ''' </summary>
-    Public Event QuavitoDataAccMessageEvent As General.QuavitoDataAccMessageEventHandler
+    Public Event QuavitoDataAccMessageEvent As General.TmxDataAccMessageEventHandler
 
     ''' <summary>
     ''' Allgemeines Message-Box-Event (hier: für exklusiv champirete Anwenderabfragen).
     ''' </summary>
-    Public Event QuavitoDataAccMsgBoxEvent As General.QuavitoDataAccMsgBoxEventHandler
+    Public Event QuavitoDataAccMsgBoxEvent As General.TmxDataAccMsgBoxEventHandler
 
     ''' <summary>
     ''' Allgemeines Exception-Event (automatische Information des Clientes bei auftretenden Ausnahmen 
     ''' auf der Server-Seite).
     ''' </summary>
-    Public Event QuavitoDataAccExceptionEvent As General.QuavitoDataAccEcceptionEventHandler
+    Public Event QuavitoDataAccExceptionEvent As General.TmxDataAccEcceptionEventHandler
 
     ''' <summary>
     ''' Allgemeines Datenbank-Connection Status Event
     ''' </summary>
-    Public Event QuavitoDataAccConnStateChangeEvent As General.QuavitoDataAccConnStateChangeEventHandler
+    Public Event QuavitoDataAccConnStateChangeEvent As General.TmxDataAccConnStateChangeEventHandler
 
 #End Region ' " Die Datenelemente und Events " '
 

@@ -13,7 +13,7 @@ Public Class QuavitoBasicFunctionHandler
    Private _FctnInfos As QuavitoFctnInfoDict
    Private _CommonLog As LogMashine
    Private _ExceptLog As LogMashine
-   Private _QuavitoDbConn As Weltenor.Common.DataAcc.General.QuavitoDataConnection
+   Private _QuavitoDbConn As Weltenor.Common.DataAcc.General.TmxDataConnection
    Private _QuavitoBubbler As QuavitoBaseEventBlubbler
    Private _QuavitoThrdNotifier As QuavitoThreadNotifyEventClass
    Private _DataBaseConnection As Dictionary(Of String, Object)
@@ -31,13 +31,13 @@ Public Class QuavitoBasicFunctionHandler
    End Sub
 
    Public Sub New(ByVal FctnInfos As QuavitoFctnInfoDict, _
-                  ByVal QuavitoDbConn As Weltenor.Common.DataAcc.General.QuavitoDataConnection)
+                  ByVal QuavitoDbConn As Weltenor.Common.DataAcc.General.TmxDataConnection)
       _FctnInfos = FctnInfos
       _QuavitoDbConn = QuavitoDbConn
    End Sub
 
    Public Sub New(ByVal FctnInfos As QuavitoFctnInfoDict, _
-                  ByVal QuavitoDbConn As Weltenor.Common.DataAcc.General.QuavitoDataConnection, _
+                  ByVal QuavitoDbConn As Weltenor.Common.DataAcc.General.TmxDataConnection, _
                   ByVal BubblerObj As QuavitoBaseEventBlubbler)
       _FctnInfos = FctnInfos
       _QuavitoDbConn = QuavitoDbConn
@@ -46,7 +46,7 @@ Public Class QuavitoBasicFunctionHandler
 
    Public Sub New(ByVal FctnInfos As QuavitoFctnInfoDict, _
                   ByVal DbConn As Dictionary(Of String, Object), _
-                  ByVal QuavitoDbConn As Weltenor.Common.DataAcc.General.QuavitoDataConnection, _
+                  ByVal QuavitoDbConn As Weltenor.Common.DataAcc.General.TmxDataConnection, _
                   ByVal ThreadNotifier As QuavitoThreadNotifyEventClass, _
                   ByVal BubblerObj As QuavitoBaseEventBlubbler, _
                   ByVal CommonLog As LogMashine, _
@@ -141,7 +141,7 @@ Public Class QuavitoBasicFunctionHandler
             thrdnfp2.ThreadName = System.Threading.Thread.CurrentThread.Name
             If thrdnfp2.FireEvent Then
                FctnParams(p.Position) = thrdnfp2.ObjectOfThread
-               If Not Weltenor.Common.Tools.Misc.QuavitoSerialiser.BytesToObjectEx(cltprm.GetValueAsBinary, FctnParams(p.Position)) Then
+               If Not Weltenor.Common.Tools.Misc.TmxSerialiser.BytesToObjectEx(cltprm.GetValueAsBinary, FctnParams(p.Position)) Then
                End If
             End If
             thrdnfp2 = Nothing
@@ -292,7 +292,7 @@ Public Class QuavitoBasicFunctionHandler
                   thrdnfp1.ThreadName = System.Threading.Thread.CurrentThread.Name
                   If thrdnfp1.FireEvent Then
                      FctnParams(fctnindex) = thrdnfp1.ObjectOfThread
-                     If Not Weltenor.Common.Tools.Misc.QuavitoSerialiser.BytesToObjectEx(Data, FctnParams(fctnindex)) Then
+                     If Not Weltenor.Common.Tools.Misc.TmxSerialiser.BytesToObjectEx(Data, FctnParams(fctnindex)) Then
                      End If
                   End If
                   thrdnfp1 = Nothing
@@ -359,9 +359,9 @@ Public Class QuavitoBasicFunctionHandler
                      .ExceptLog = _ExceptLog
                   End If
                End If
-               If .NeedsQuavitoDbConn Then
-                  If Not .HasQuavitoDbConn Then
-                     .QuavitoDbConn = _QuavitoDbConn
+               If .NeedsTmxDbConn Then
+                  If Not .HasTmxDbConn Then
+                     .TmxDbConn = _QuavitoDbConn
                   End If
                End If
 

@@ -85,10 +85,10 @@ End Class
 ''' </summary>
 <Serializable(), QuavitoCodeInfoAttribute("Jan Beispiel", "2009-11-26", "0.9.0")> _
 Public Class QuavitoFctnHdlWorkMethodNotFoundExeption
-    Inherits Exceptions.QuavitoBaseFctnException
+    Inherits Exceptions.TmxBaseFctnException
     ''' <summary>
     ''' Same layout as the other exceptions here. It inherits through
-    ''' Exceptions.QuavitoBaseFctnException, the same base named without the namespace prefix
+    ''' Exceptions.TmxBaseFctnException, the same base named without the namespace prefix
     ''' in the classes above.
     ''' </summary>
     Private _RemoteFunction As String = String.Empty
@@ -119,7 +119,7 @@ End Class
 ''' </summary>
 <Serializable(), QuavitoCodeInfoAttribute("Jan Beispiel", "2009-11-26", "0.9.0")> _
 Public Class QuavitoFctnHdlWorkObjectNotFoundExeption
-    Inherits Exceptions.QuavitoBaseFctnException
+    Inherits Exceptions.TmxBaseFctnException
     ''' <summary>
     ''' Same layout and RemoteFunction normalisation as the other exception classes in this
     ''' file.
@@ -152,7 +152,7 @@ End Class
 ''' </summary>
 <Serializable(), QuavitoCodeInfoAttribute("Jan Beispiel", "2009-11-26", "0.9.0")> _
 Public Class QuavitoFctnHdlUnknownFunctionExeption
-    Inherits Exceptions.QuavitoBaseFctnException
+    Inherits Exceptions.TmxBaseFctnException
     ''' <summary>
     ''' Same layout and RemoteFunction normalisation as the other exception classes in this
     ''' file.

@@ -1,7 +1,6 @@
 ''' <summary> Boolean-Module </summary>
-''' <remarks>Structure ist nötig, da sonst
-''' [this.]-Probleme mit dem Compiler auftreten!</remarks>
-Public Structure FlgBoolean
+''' <remarks>Klasse, damit BoolVal in With New FlgBoolean(...)-Blöcken gesetzt werden kann</remarks>
+Public Class FlgBoolean
     ''' <summary> Boolean-Item </summary>
     ''' <remarks></remarks>
     Private _BoolVal As Boolean
@@ -31,4 +30,14 @@ Public Structure FlgBoolean
     ''' <summary> Wert nur emulieren, wenn True DirektSet ist True </summary>
     ''' <remarks></remarks>
     Public TriggerTrue As Boolean
-End Structure
+
+    ''' <summary> Boolean-Wert (wie BoolVal) </summary>
+    Public Property Value() As Boolean
+        Get
+            Return BoolVal
+        End Get
+        Set(ByVal value As Boolean)
+            BoolVal = value
+        End Set
+    End Property
+End Class

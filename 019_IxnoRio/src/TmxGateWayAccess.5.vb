@@ -401,7 +401,7 @@ Partial Friend Class QuavitoGateWayAccess
       ElseIf _OwnerForm IsNot Nothing Then
         Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(_OwnerForm, MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
       Else
-        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(MsgItm.Message, MsgItm.Title, MsgItm.Symbol)
+        Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(MsgItm.Message, MsgItm.Title, CType(MsgItm.Symbol, Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode))
       End If
 
       ' The server message decides what the calling request method returns.

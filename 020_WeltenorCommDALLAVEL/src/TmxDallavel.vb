@@ -1996,7 +1996,7 @@ _GetEmplGrossPymList_Exit:
       With xRequest
         .KeepAlive = True
         .Method = ObleZa.Net.Data.Http.KsHttpMethods.Post
-        .HeaderValue(ObleZa.Net.Data.Http.KsHttpHeaderFields.UsrAgnt) = _UsrAgnt
+        .HeaderValue(ObleZa.Net.Data.Http.KsHttpHeaderFields.UserAgent) = _UsrAgnt
         .AddPayLoadAsUTF8(JsnVals, True)
         .ContentType = cContTypeJsn
         .TotalURI = Me._BaseURI
@@ -2374,7 +2374,7 @@ _IsAvailOld_Exit:
       With xRequest
         .KeepAlive = True
         .Method = ObleZa.Net.Data.Http.KsHttpMethods.Get
-        .HeaderValue(ObleZa.Net.Data.Http.KsHttpHeaderFields.UsrAgnt) = _UsrAgnt
+        .HeaderValue(ObleZa.Net.Data.Http.KsHttpHeaderFields.UserAgent) = _UsrAgnt
         If String.IsNullOrEmpty(Me._AvailURI) Then
           ' A throwaway request only parses BaseURI into host and port. It is disposed once the
           ' address is built.

@@ -1,7 +1,6 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Convert
-Imports System.Text.ASCIIEncoding
 Imports System.Text
 ''' <summary>
 ''' QuavitoTimData

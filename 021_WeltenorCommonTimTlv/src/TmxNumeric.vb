@@ -205,7 +205,7 @@ Public Structure TmxNumeric
 
   Public Overloads Function ToString(ByVal ValName As String, _
                                      ByVal Format As String, _
-                                     ByVal AsMoney As Boolean) As String
+                                     Optional ByVal AsMoney As Boolean = False) As String
     If Me._IsValid Then
       ValName = (String.Empty & ValName).Trim
       If ValName.Length > 0 Then

@@ -171,13 +171,13 @@ Public Class QuavitoHistoDataResult
                         Case &H30F00
                             HdRowBin = New QuavitoHistoDataRowBinary
                             If (HdRowBin.FromTlv(BD) = True) Then
-                                _RowCollect.Add(BD)
+                                _RowCollect.Add(HdRowBin)
                             End If
 
                         Case &H31000
                             HdRowTxt = New QuavitoHistoDataRowText
                             If (HdRowTxt.FromTlv(BD) = True) Then
-                                _RowCollect.Add(BD)
+                                _RowCollect.Add(HdRowTxt)
                             End If
 
                         Case Else

@@ -46,6 +46,18 @@ Namespace DataExchange
         ''' <remarks></remarks>
         ReservateClr
 
+        ''' <summary>
+        ''' Dieser Datensatz ist neu und wird in der Datenbank angelegt
+        ''' </summary>
+        Add
+
+        ' the names the callers (015, 019) give these actions
+        AppendNewInDb = Add
+        Update = Edit
+        Modified = Edit
+        UpdateValuesInDb = Edit
+        UnSpecified = None
+
     End Enum
 
 End Namespace

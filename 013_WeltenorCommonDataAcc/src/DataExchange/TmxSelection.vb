@@ -147,7 +147,7 @@ Namespace DataExchange
 				mIntTagId = BitConverter.ToInt32(buffer, 0)
 				mIntTagId = mIntTagId And 16777215				'only the lower 24 Bits represent the real TagID
 
-				If mIntTagId <> cTAGID Then Throw New TlvHandling.TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mIntTagId, cTAGID)
+				If mIntTagId <> cTAGID Then Throw New TlvHandling.QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mIntTagId, cTAGID)
 				ms.Read(buffer, 0, 4)							'Länge des Laufzeit-Wertes
 				mLngValueLen = BitConverter.ToUInt32(buffer, 0) ' Eventuell benötigen wir diese Information noch, um zusätzliche Array-Bytes nach dem eigentlichen _Value
 				'In mLngValueLen ist auch noch das für die weitere Analyse völlig irrelevante TypeCode-Byte enthalten (es sei denn es wurden mehrere Values geschrieben)
@@ -160,7 +160,7 @@ Namespace DataExchange
 				Dim mClsFact As New KsTlvBinNativeTypeFactory(buffer)		'zur interen Datenanalyse nutzen wir einen MemberSatz der TypeFactory
 				Dim mBlnRes As Boolean
 				Dim mClnSubItems As KsGenericCollection(Of KsTlvBinInfoEx) = mClsFact.AnalyseData(mBlnRes)
-				If mBlnRes = False Then Throw New TlvHandling.TmxTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmcConntextionDict.FromTLV")
+				If mBlnRes = False Then Throw New TlvHandling.QuavitoTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmcConntextionDict.FromTLV")
 
 				For Each mIbi As KsTlvBinInfoEx In mClnSubItems
 					Select Case mIbi.TagID								'Für die korrekte Eigenschaften-Zuweisung der KsTlvBin-Strukturen 
@@ -422,7 +422,7 @@ Namespace DataExchange
 				mIntTagId = mIntTagId And 16777215				'only the lower 24 Bits represent the real TagID
 
 				If _CollectionTag <> 0 Then
-					If mIntTagId <> _CollectionTag Then Throw New TlvHandling.TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mIntTagId, _CollectionTag)
+					If mIntTagId <> _CollectionTag Then Throw New TlvHandling.QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mIntTagId, _CollectionTag)
 				End If
 
 				ms.Read(buffer, 0, 4)							'Länge des Laufzeit-Wertes
@@ -437,7 +437,7 @@ Namespace DataExchange
 				Dim mClsFact As New KsTlvBinNativeTypeFactory(buffer)		'zur interen Datenanalyse nutzen wir einen MemberSatz der TypeFactory
 				Dim mBlnRes As Boolean
 				Dim mClnSubItems As KsGenericCollection(Of KsTlvBinInfoEx) = mClsFact.AnalyseData(mBlnRes)
-				If mBlnRes = False Then Throw New TlvHandling.TmxTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmxDataCollection.FromTLV")
+				If mBlnRes = False Then Throw New TlvHandling.QuavitoTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmxDataCollection.FromTLV")
 
 				mTyp = _ItemProtoType.GetType
 				For Each mIbi As KsTlvBinInfoEx In mClnSubItems

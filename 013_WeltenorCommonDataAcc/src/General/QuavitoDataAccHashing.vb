@@ -26,6 +26,11 @@ Namespace General
         End Function
 
 
+        ''' <summary>GetQuavitoHashB64 unter dem Namen, mit dem die Tmx-Klassen sie aufrufen.</summary>
+        Public Shared Function GetTmxHashB64(ByVal DataObj As Object, ByVal HashType As QuavitoHashTypes) As String
+            Return GetQuavitoHashB64(DataObj, HashType)
+        End Function
+
         <QuavitoCodeInfo("Jan Beispiel", "2009-12-22", "0.1.6", LastChangeDesc:="Kode gestrafft")> _
         Public Shared Function GetQuavitoHashA(ByVal DataObj As Object, ByVal HashType As QuavitoHashTypes) As Byte()
 
@@ -41,7 +46,7 @@ Namespace General
                 ' other type goes through the attribute search below.
                 Select Case Type.GetTypeCode(objType)
                     Case TypeCode.Boolean, TypeCode.Byte, TypeCode.Char, TypeCode.DateTime, TypeCode.Decimal, TypeCode.Double, TypeCode.Int16, TypeCode.Int32, TypeCode.Int64, TypeCode.SByte, TypeCode.String, TypeCode.UInt16, TypeCode.UInt32, TypeCode.UInt64
-                        HashCodes.DataToHashByteA = Common.Tools.Misc.QuavitoSerialiser.ObjectToBytesEx(DataObj)
+                        HashCodes.DataToHashByteA = Common.Tools.Misc.TmxSerialiser.ObjectToBytesEx(DataObj)
                     Case Else
                         Dim HashObjectFound As Boolean = False
                         Dim rReturn As Byte() = Nothing
@@ -177,6 +182,8 @@ Namespace General
                         HashCodes.ComputeMD5()
                     Case QuavitoHashTypes.SHA1
                         HashCodes.ComputeSHA1()
+                    Case QuavitoHashTypes.SHA256
+                        HashCodes.ComputeSHA256()
                     Case QuavitoHashTypes.SHA384
                         HashCodes.ComputeSHA384()
                     Case QuavitoHashTypes.SHA512
@@ -210,10 +217,10 @@ Namespace General
                 ElseIf mTyp.GetCustomAttributes(GetType(QuavitoHandleTlvAttribute), True).Length > 0 Then
                     Return QuavitoTlvHandler.ToTlv(Data, CType(New Boolean, Boolean))
                 Else
-                    Return Common.Tools.Misc.QuavitoSerialiser.ObjectToBytesEx(Data)
+                    Return Common.Tools.Misc.TmxSerialiser.ObjectToBytesEx(Data)
                 End If
             Else
-                Return Common.Tools.Misc.QuavitoSerialiser.ObjectToBytesEx(Data)
+                Return Common.Tools.Misc.TmxSerialiser.ObjectToBytesEx(Data)
             End If
 
         End Function

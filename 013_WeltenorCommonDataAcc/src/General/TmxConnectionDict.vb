@@ -114,7 +114,7 @@ Namespace General
                   'Wenn der alte Schlüssel Passwort verwendet wurde, den jetzt verwenden
                   .UseMainUserID = True
                   .UserName = Me._MainUserName
-                  .PwdKey = TmxCrytography.MakeKeyTmx(Me._MainUserName)
+                  .PwdKey = TmxCrytography.MakeKeyQuavito(Me._MainUserName)
                   .PassWord = Me._MainPwd
                Else 'Anderes Passwort verwenden
                   .UseMainUserID = False
@@ -149,7 +149,7 @@ Namespace General
             If Me._MainPwd.Length = 0 Then
                _PwdKey = New Byte() {}
             Else
-               Me._PwdKey = TmxCrytography.MakeKeyTmx(Me._MainPwd)
+               Me._PwdKey = TmxCrytography.MakeKeyQuavito(Me._MainPwd)
             End If
          End Set
       End Property

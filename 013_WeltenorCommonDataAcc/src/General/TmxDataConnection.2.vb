@@ -110,6 +110,20 @@ Namespace General
 
         SHA512
 
+        SHA256
+
+        HashSHA256 = SHA256
+
+        ' the names the data rows of WelteNor (018) give their row hash
+        GenHash = SHA1
+        ActiveEntries = SHA1
+        TmxHtCrc32 = SHA1
+        ' the names the data transport classes (015) give their row hash
+        THT_01 = MD5
+        NoLCaseMD5 = MD5
+        zzSHA1 = SHA1
+        CRC64 = SHA1
+
     End Enum
 
 End Namespace

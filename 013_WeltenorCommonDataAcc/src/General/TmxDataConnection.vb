@@ -404,7 +404,7 @@ Namespace General
     ''' <returns>Base64-kodierte Prüfsumme</returns>
     Public Function GetCheckVal(ByVal FromUserName As Boolean) As String
       ' The whole computation holds the lock, so password, user name and session ID come from one
-      ' consistent state. The key comes from the password via TmxCrytography.MakeKeyTmx, so
+      ' consistent state. The key comes from the password via TmxCrytography.MakeKeyQuavito, so
       ' changing the password changes every check value.
       SyncLock _lckObj
         Dim objHashCode As New TmxHashCodes
@@ -416,7 +416,7 @@ Namespace General
         Dim intTemp As Integer
 
         'Kryto-Key korrekt konvertieren
-        bteCryptoKey = TmxCrytography.MakeKeyTmx(_StrPassWord)
+        bteCryptoKey = TmxCrytography.MakeKeyQuavito(_StrPassWord)
 
         'Kryto-Key als String korrekt konvertieren
         strB64Key = Convert.ToBase64String(bteCryptoKey)

@@ -21,7 +21,7 @@ Namespace Interfaces
     <Serializable(), QuavitoCodeInfo("Jan Beispiel", "2009-12-28", "0.1.0", LastChangeDesc:="")> _
     Public Class QuavitoDtaAccUCDataEventArgs : Inherits EventArgs
         Private Dim _DbAccFct As cFunction
-        Private Dim _ReqAction As QuavitoUiCtrlActions = QuavitoUiCtrlActions.None
+        Private Dim _ReqAction As QuavitoUiCtrlActions = QuavitoUiCtrlActions.NoAction
 
         Private Dim _UcParentResult As QuavitoUiCtrlParentAnswer
         Private Dim _UcDataResult As SystemRequestedData

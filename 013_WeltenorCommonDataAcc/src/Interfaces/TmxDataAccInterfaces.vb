@@ -25,7 +25,7 @@ Namespace Interfaces
     <TmxCodeInfo("Max Mustermann", "2009-12-28", "0.1.0", _
     LastChangeDesc:="")> _
     Public Interface ITmxDtaAccUcInterf
-        Inherits Weltenor.Common.Interfaces.ITmxUiControl
+        Inherits Weltenor.Common.Interfaces.IQuavitoUiControl
 
         ''' <summary>
         ''' Der Event, welcher von der UC zum Weiterleiten der Datenzugriffsinformationen ausgelöst wird

@@ -38,7 +38,7 @@ Namespace TlvHandling
 
 
 #Region "Events"
-        Public Event ReadProgress As QuavitoDataAccProgressEventHandler
+        Public Event ReadProgress As TmxDataAccProgressEventHandler
 #End Region
 
 #Region "Destructores"
@@ -427,7 +427,7 @@ Namespace TlvHandling
                             iFS = New FileStream(_FilePathName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
                             intTries = 0
                         Catch exIOStrm As Exception
-                            Threading.Thread.Sleep(50)
+                            System.Threading.Thread.Sleep(50)
                             intTries -= 1
                             If intTries = 0 Then
                                 Throw exIOStrm
@@ -546,7 +546,7 @@ Namespace TlvHandling
                             iFS = New FileStream(_FilePathName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
                             intTries = 0
                         Catch exIOStrm As Exception
-                            Threading.Thread.Sleep(50)
+                            System.Threading.Thread.Sleep(50)
                             intTries -= 1
                             If intTries = 0 Then
                                 Throw exIOStrm
@@ -638,7 +638,7 @@ Namespace TlvHandling
                             intTries = 0
                             '
                         Catch exIOStrm As Exception
-                            Threading.Thread.Sleep(50)
+                            System.Threading.Thread.Sleep(50)
                             intTries -= 1
                             If intTries = 0 Then
                                 Throw exIOStrm

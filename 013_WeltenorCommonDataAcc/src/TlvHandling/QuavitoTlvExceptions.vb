@@ -5,7 +5,7 @@ Namespace TlvHandling
     <QuavitoCodeInfo("Jan Beispiel", "2009-11-12", "1.0.0")> _
     <Serializable()> _
     Public Class QuavitoTlvGeneralException
-        Inherits Exceptions.QuavitoBaseFctnException
+        Inherits Exceptions.TmxBaseFctnException
 
 
         ''' <summary>Initialisiert eine neue Instanz der von QuavitoTlvGeneralException abgeleiteten Klasse </summary>
@@ -104,7 +104,7 @@ Namespace TlvHandling
     <QuavitoCodeInfo("Jan Beispiel", "2009-11-12", "1.0.0")> _
     <Serializable()> _
     Public Class QuavitoTlvInvalidTypeException
-        Inherits Exceptions.QuavitoBaseFctnException
+        Inherits Exceptions.TmxBaseFctnException
 
         ''' <summary>
         ''' Holds the trimmed type name; stays empty when a constructor without TypeDesc is used.
@@ -165,7 +165,7 @@ Namespace TlvHandling
     <QuavitoCodeInfo("Jan Beispiel", "2009-11-16", "1.0.0")> _
     <Serializable()> _
     Public Class QuavitoTlvInvalidTagIDException
-        Inherits Exceptions.QuavitoBaseFctnException
+        Inherits Exceptions.TmxBaseFctnException
 
         ''' <summary>
         ''' Two slots: index 0 holds the single or input tag ID, index 1 the expected one. A value

@@ -669,7 +669,7 @@ Namespace TlvHandling
                         IsOk = False
                         Return New Byte() {}
                     End If
-                    I = 0
+                    I = 10
                     Do While I > 0
                         Try
                             fs = New FileStream(_FilePathName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
@@ -713,6 +713,7 @@ Namespace TlvHandling
                         Dim iReadSum As Long = 0
                         Do While iReadNow = 0
                             iReadNow = fs.Read(aryBlock, 0, aryBlock.Length)
+                            If iReadNow = 0 Then Exit Do
                             iReadSum += iReadNow
                             If (iReadNow - aryBlock.Length = 0) Then
                                 iReadNow = 0
@@ -823,7 +824,7 @@ Namespace TlvHandling
                             fiFile.Directory.Create()
                         End If
                     End If
-                    I = 0
+                    I = 10
                     Do While I > 0
                         Try
                             If fiFile.Exists Then

@@ -467,40 +467,40 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' Builds the server command that stores this template. Returns Nothing if building fails, so
   ''' callers must check before sending.
   ''' </summary>
-  Public Function GetDallavelCmd(ByVal Delete As Boolean, ByVal IgnoreDates As Boolean, ByVal IgnoreChges As Boolean) As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelCommand
-    Dim DallavelCmd As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelCommand
+  Public Function GetDallavelCmd(ByVal Delete As Boolean, ByVal IgnoreDates As Boolean, ByVal IgnoreChges As Boolean) As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelCommand
+    Dim DallavelCmd As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelCommand
 
     Try
-      DallavelCmd = New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelCommand
+      DallavelCmd = New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelCommand
       With DallavelCmd
         ' The command name must match the name the server expects.
         .Command = "SetEmplGPTData"                           ' name of DALLAVEL command
         ' Parameter names reuse the JSON name constants, so renaming a constant also renames the
         ' server parameter.
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeID, CObj(_ID)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmefkPersID, CObj(_fkPersID)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeEntryType, CObj(_EntryType)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeFrom, CObj(_From)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeUpTo, CObj(_UpTo)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeDataTime, CObj(_DataTime)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmePaymPerHour, CObj(_PaymPerHour)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeFeePercent, CObj(_FeePercent)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeIsFeePaym, CObj(_IsFeePaym)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddNight, CObj(_AddNight)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddNightPlus, CObj(_AddNightPlus)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddSunday, CObj(_AddSunday)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddHoliday, CObj(_AddHoliday)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddXmas, CObj(_AddXmas)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddPrcSum, CObj(_AddPrcSum)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeUseMVA, CObj(_UseMVA)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAmountMVA08, CObj(_AmountMVA08)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAmountMVA14, CObj(_AmountMVA14)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmePercentUse, CObj(_PercentUse)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddNight2306, CObj(_AddNight2306)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeAddNightMin2, CObj(_AddNightMin2)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeCalcDutyStroke, CObj(_CalcDutyStroke)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmeDutyStrokeSec, CObj(_DutyStrokeSec)))
-        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.QuavitoDallavelParameter(cNmePrcAddition, CObj(_PrcAddition)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeID, CObj(_ID)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmefkPersID, CObj(_fkPersID)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeEntryType, CObj(_EntryType)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeFrom, CObj(_From)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeUpTo, CObj(_UpTo)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeDataTime, CObj(_DataTime)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmePaymPerHour, CObj(_PaymPerHour)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeFeePercent, CObj(_FeePercent)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeIsFeePaym, CObj(_IsFeePaym)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddNight, CObj(_AddNight)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddNightPlus, CObj(_AddNightPlus)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddSunday, CObj(_AddSunday)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddHoliday, CObj(_AddHoliday)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddXmas, CObj(_AddXmas)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddPrcSum, CObj(_AddPrcSum)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeUseMVA, CObj(_UseMVA)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAmountMVA08, CObj(_AmountMVA08)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAmountMVA14, CObj(_AmountMVA14)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmePercentUse, CObj(_PercentUse)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddNight2306, CObj(_AddNight2306)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddNightMin2, CObj(_AddNightMin2)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeCalcDutyStroke, CObj(_CalcDutyStroke)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeDutyStrokeSec, CObj(_DutyStrokeSec)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmePrcAddition, CObj(_PrcAddition)))
       End With
       Return DallavelCmd
     Catch ex As Exception
@@ -511,7 +511,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' <summary>
   ''' False if the text does not parse or if any field cannot be read.
   ''' </summary>
-  Public Function FromJsonText(ByVal JsnText As String) As Boolean
+  Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
     Dim ooJsnObj As KsJsnObject
 
     Try
@@ -539,7 +539,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' Fills this instance from a parsed JSON object. Fields read before a failure keep their new
   ''' values, so a False result can leave the instance partly updated.
   ''' </summary>
-  Public Function SetItemDataFromJsnObj(ByVal JsnObj As IKsJsnConvert) As Boolean
+  Public Function SetItemDataFromJsnObj(ByVal JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetItemDataFromJsnObj
     Dim bRes As Boolean
     Dim ooCnv As KsJsnObjHandler
     Dim bFlg As KsBoolFlag
@@ -608,7 +608,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' JsnObj receives the new object only when the whole write succeeds; on any failure it is set to
   ''' Nothing.
   ''' </summary>
-  Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean
+  Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetJsnObjFromItemData
     Dim bRes As Boolean
     Dim ooCnv As KsJsnObjHandler
     Dim bFlg As KsBoolFlag
@@ -678,7 +678,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' JsnText is cleared only when an exception occurs. On a plain False from building the object,
   ''' the caller's string is left as it was.
   ''' </summary>
-  Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean
+  Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements IKsJsnItem.ToJsonText
     Dim ooJsnObj As IKsJsnConvert = Nothing
 
     Try
@@ -712,7 +712,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' <summary>
   ''' Always 0; assigned values are discarded.
   ''' </summary>
-  Public Property Intent() As Integer Implements IKsJsnItem.Intent
+  Public Property Intent() As Integer Implements IKsJsnConvert.Intent
     Get
       Return 0
     End Get
@@ -723,7 +723,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   ''' <summary>
   ''' Always 0; assigned values are discarded.
   ''' </summary>
-  Public Property Level() As Integer Implements IKsJsnItem.Level
+  Public Property Level() As Integer Implements IKsJsnConvert.Level
     Get
       Return 0
     End Get

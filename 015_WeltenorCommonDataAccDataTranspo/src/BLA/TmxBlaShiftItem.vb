@@ -226,7 +226,7 @@ Namespace BLA
         ''' True, and gets Nothing otherwise or on an exception. This method is not part of
         ''' IKsJsnItem.
         ''' </summary>
-        Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean
+        Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetJsnObjFromItemData
             Try
                 Dim JsnHand As KsJsnObjHandler
                 Dim BoolRet As KsBoolFlag

@@ -204,23 +204,21 @@ Public Class TmxDallavelVehicleItem
       Dim myTmxJsnObj = New TmxJsonObjHandler
       With New FlgBoolean(True)
         .TriggerTrue = False
-        With myTmxJsnObj
-          .BoolVal = .GetValOfObjInt32(myJsnObj, cNmeVhclIdx, _FID)
-          .BoolVal = .GetValOfObjDate(myJsnObj, cNmeVhclFrom, cDteFmt, _Fvon)
-          .BoolVal = .GetValOfObjDate(myJsnObj, cNmeVhclUpTo, cDteFmt, _Fbis)
-          .BoolVal = .GetValOfObjString(myJsnObj, cNmeVhclLcnc, _Kennz)
-          .BoolVal = .GetValOfObjBool(myJsnObj, cNmeVhclDelt, _Deleted)
-          .BoolVal = .GetValOfObjInt32(myJsnObj, cNmeTimID, _TID)
-          .BoolVal = .GetValOfObjString(myJsnObj, cNmeTimTpId, _TpID)
-          .BoolVal = .GetValOfObjInt32(myJsnObj, cNmeTimTpNr, _TpIdNr)
-          .BoolVal = .GetValOfObjDate(myJsnObj, cNmeTimFrom, cDteFmt, _Tvon)
-          .BoolVal = .GetValOfObjDate(myJsnObj, cNmeTimUpTo, cDteFmt, _Tbis)
-          .BoolVal = .GetValOfObjInt32(myJsnObj, cNmeLceID, _KID)
-          .BoolVal = .GetValOfObjString(myJsnObj, cNmeLceText, _KonzID)
-          .BoolVal = .GetValOfObjInt32(myJsnObj, cNmeLceNmbr, _KonzNr)
-          .BoolVal = .GetValOfObjDate(myJsnObj, cNmeLceFrom, cDteFmt, _Kvon)
-          .BoolVal = .GetValOfObjDate(myJsnObj, cNmeLceUpTo, cDteFmt, _Kbis)
-        End With
+          .BoolVal = myTmxJsnObj.GetValOfObjInt32(myJsnObj, cNmeVhclIdx, _FID)
+          .BoolVal = myTmxJsnObj.GetValOfObjDate(myJsnObj, cNmeVhclFrom, cDteFmt, _Fvon)
+          .BoolVal = myTmxJsnObj.GetValOfObjDate(myJsnObj, cNmeVhclUpTo, cDteFmt, _Fbis)
+          .BoolVal = myTmxJsnObj.GetValOfObjString(myJsnObj, cNmeVhclLcnc, _Kennz)
+          .BoolVal = myTmxJsnObj.GetValOfObjBool(myJsnObj, cNmeVhclDelt, _Deleted)
+          .BoolVal = myTmxJsnObj.GetValOfObjInt32(myJsnObj, cNmeTimID, _TID)
+          .BoolVal = myTmxJsnObj.GetValOfObjString(myJsnObj, cNmeTimTpId, _TpID)
+          .BoolVal = myTmxJsnObj.GetValOfObjInt32(myJsnObj, cNmeTimTpNr, _TpIdNr)
+          .BoolVal = myTmxJsnObj.GetValOfObjDate(myJsnObj, cNmeTimFrom, cDteFmt, _Tvon)
+          .BoolVal = myTmxJsnObj.GetValOfObjDate(myJsnObj, cNmeTimUpTo, cDteFmt, _Tbis)
+          .BoolVal = myTmxJsnObj.GetValOfObjInt32(myJsnObj, cNmeLceID, _KID)
+          .BoolVal = myTmxJsnObj.GetValOfObjString(myJsnObj, cNmeLceText, _KonzID)
+          .BoolVal = myTmxJsnObj.GetValOfObjInt32(myJsnObj, cNmeLceNmbr, _KonzNr)
+          .BoolVal = myTmxJsnObj.GetValOfObjDate(myJsnObj, cNmeLceFrom, cDteFmt, _Kvon)
+          .BoolVal = myTmxJsnObj.GetValOfObjDate(myJsnObj, cNmeLceUpTo, cDteFmt, _Kbis)
         myRet = .BoolVal
       End With
     Catch ex As Exception
@@ -237,23 +235,21 @@ Public Class TmxDallavelVehicleItem
       Dim TmxObjHnl As New TmxJsonObjHandler
       With New FlgBoolean(True)
         .TriggerTrue = False
-        With TmxObjHnl
-          .BoolVal = .SetValOfObjInt32(TmxKsObj, cNmeVhclIdx, _FID)
-          .BoolVal = .SetValOfObjDate(TmxKsObj, cNmeVhclFrom, cDteFmt, _Fvon)
-          .BoolVal = .SetValOfObjDate(TmxKsObj, cNmeVhclUpTo, cDteFmt, _Fbis)
-          .BoolVal = .SetValOfObjString(TmxKsObj, cNmeVhclLcnc, _Kennz)
-          .BoolVal = .SetValOfObjBool(TmxKsObj, cNmeVhclDelt, _Deleted)
-          .BoolVal = .SetValOfObjInt32(TmxKsObj, cNmeTimID, _TID)
-          .BoolVal = .SetValOfObjString(TmxKsObj, cNmeTimTpId, _TpID)
-          .BoolVal = .SetValOfObjInt32(TmxKsObj, cNmeTimTpNr, _TpIdNr)
-          .BoolVal = .SetValOfObjDate(TmxKsObj, cNmeTimFrom, cDteFmt, _Tvon)
-          .BoolVal = .SetValOfObjDate(TmxKsObj, cNmeTimUpTo, cDteFmt, _Tbis)
-          .BoolVal = .SetValOfObjInt32(TmxKsObj, cNmeLceID, _KID)
-          .BoolVal = .SetValOfObjString(TmxKsObj, cNmeLceText, _KonzID)
-          .BoolVal = .SetValOfObjInt32(TmxKsObj, cNmeLceNmbr, _KonzNr)
-          .BoolVal = .SetValOfObjDate(TmxKsObj, cNmeLceFrom, cDteFmt, _Kvon)
-          .BoolVal = .SetValOfObjDate(TmxKsObj, cNmeLceUpTo, cDteFmt, _Kbis)
-        End With
+          .BoolVal = TmxObjHnl.SetValOfObjInt32(TmxKsObj, cNmeVhclIdx, _FID)
+          .BoolVal = TmxObjHnl.SetValOfObjDate(TmxKsObj, cNmeVhclFrom, cDteFmt, _Fvon)
+          .BoolVal = TmxObjHnl.SetValOfObjDate(TmxKsObj, cNmeVhclUpTo, cDteFmt, _Fbis)
+          .BoolVal = TmxObjHnl.SetValOfObjString(TmxKsObj, cNmeVhclLcnc, _Kennz)
+          .BoolVal = TmxObjHnl.SetValOfObjBool(TmxKsObj, cNmeVhclDelt, _Deleted)
+          .BoolVal = TmxObjHnl.SetValOfObjInt32(TmxKsObj, cNmeTimID, _TID)
+          .BoolVal = TmxObjHnl.SetValOfObjString(TmxKsObj, cNmeTimTpId, _TpID)
+          .BoolVal = TmxObjHnl.SetValOfObjInt32(TmxKsObj, cNmeTimTpNr, _TpIdNr)
+          .BoolVal = TmxObjHnl.SetValOfObjDate(TmxKsObj, cNmeTimFrom, cDteFmt, _Tvon)
+          .BoolVal = TmxObjHnl.SetValOfObjDate(TmxKsObj, cNmeTimUpTo, cDteFmt, _Tbis)
+          .BoolVal = TmxObjHnl.SetValOfObjInt32(TmxKsObj, cNmeLceID, _KID)
+          .BoolVal = TmxObjHnl.SetValOfObjString(TmxKsObj, cNmeLceText, _KonzID)
+          .BoolVal = TmxObjHnl.SetValOfObjInt32(TmxKsObj, cNmeLceNmbr, _KonzNr)
+          .BoolVal = TmxObjHnl.SetValOfObjDate(TmxKsObj, cNmeLceFrom, cDteFmt, _Kvon)
+          .BoolVal = TmxObjHnl.SetValOfObjDate(TmxKsObj, cNmeLceUpTo, cDteFmt, _Kbis)
 
         If .BoolVal Then
           JsnObj = TmxKsObj

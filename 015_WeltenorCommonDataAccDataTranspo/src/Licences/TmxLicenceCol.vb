@@ -133,7 +133,7 @@ Namespace Licences
                 mTagID = mTagID And &HFFFFFF
                 ' Stimmt die TagID?
                 If mTagID <> TmxLicenceCol.cTAGID Then
-                    Throw New TlvHandling.TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mTagID, TmxLicenceCol.cTAGID)
+                    Throw New TlvHandling.QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mTagID, TmxLicenceCol.cTAGID)
                 End If
                 ' Die Datenlänge einlesen
                 Call MS.Read(mBuff32, 0, 4) : mDataLen = BitConverter.ToUInt32(mBuff32, 0)
@@ -147,7 +147,7 @@ Namespace Licences
                 ' TLV-Daten analysieren
                 Dim mTlvFact As New ObleZa.Common.DAP.TlvBinary.KsTlvBinNativeTypeFactory(mBuff32)
                 mItemCol = mTlvFact.AnalyseData(mIsOk)
-                If Not mIsOk Then Throw New TlvHandling.TmxTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmxCommItemCol.FromTLV")
+                If Not mIsOk Then Throw New TlvHandling.QuavitoTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmxCommItemCol.FromTLV")
                 ' In der Item-Col befinden sich die einzelnen Banddaten
                 ' - Licence (=198656)
                 For Each mInfClass In mItemCol

@@ -7,10 +7,10 @@ Imports Weltenor.Common.Tools.Misc.TmxTools
 
 Namespace Licences
 <Serializable()> _
-<TmxHandleTlv(&H31300&, CType(-113, KsTlvBinDataTypes))> _
+<TmxHandleTlv(&H31300&, KsTlvBinDataTypes.cContainerIsTagedItems)> _
 <TmxCodeInfo("Alex Sample", "200.2.2010", "0.1.2", LastChangeDesc:="Änderungen am Hash, IconKey implementiert")> _
 Public Class TmxLicenceItem
-  Inherits DataExchange.TmxDbAccBase
+  Inherits DataExchange.QuavitoDbAccBase
 
 #Region "Felder"
   Dim _thrdObj As Object = New Object

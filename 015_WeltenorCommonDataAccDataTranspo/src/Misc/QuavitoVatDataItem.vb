@@ -12,13 +12,13 @@ Namespace Misc
   ''' </summary>
   <Serializable()> _
   Public Class QuavitoVatDataItem
-    Implements Interfaces.IQuavitoTTLVHandler
+    Implements IQuavitoTTLVHandler
     Implements ObleZa.Common.Server.Data.IKsDataAccess
 
 #Region "Tag ID"
     Private Const cDEXTYPE As String = "QuavitoVatDataItemQuavitoTlv"
     Private Const cNUMTAG As Integer = &H32D00
-    Public ReadOnly Property DexDataType As String Implements Interfaces.IQuavitoTTLVHandler.DexDataType
+    Public ReadOnly Property DexDataType As String Implements IQuavitoTTLVHandler.DexDataType
       Get
         Return cDEXTYPE
       End Get
@@ -27,7 +27,7 @@ Namespace Misc
     ''' Backing fields are written directly, so the setters' trimming, date conditioning and
     ''' negative-rate check do not apply. On an exception the fields read so far stay assigned.
     ''' </summary>
-    Public Function LoadFromTranspData(Data As String) As Boolean Implements Interfaces.IQuavitoTTLVHandler.LoadFromTranspData
+    Public Function LoadFromTranspData(Data As String) As Boolean Implements IQuavitoTTLVHandler.LoadFromTranspData
       Try
         LoadFromTranspData = True
         With New QuavitoParameters(Data)
@@ -48,7 +48,7 @@ Namespace Misc
         Return False
       End Try
     End Function
-    Public Function MakeTransportData() As String Implements Interfaces.IQuavitoTTLVHandler.MakeTransportData
+    Public Function MakeTransportData() As String Implements IQuavitoTTLVHandler.MakeTransportData
       Try
         With New QuavitoParameters
           .DataType = cDEXTYPE
@@ -68,7 +68,7 @@ Namespace Misc
         Return String.Empty
       End Try
     End Function
-    Public ReadOnly Property TagNumeric As Integer Implements Interfaces.IQuavitoTTLVHandler.TagNumeric
+    Public ReadOnly Property TagNumeric As Integer Implements IQuavitoTTLVHandler.TagNumeric
       Get
         Return cNUMTAG
       End Get

@@ -119,10 +119,10 @@ Namespace Misc
             Try
                 Dim tParams As New Common.FktHdl.TmxParameters()
 
-                tParams.Add(New Common.FktHdl.TmxParamItem("RetCode", _RetCode))
-                tParams.Add(New Common.FktHdl.TmxParamItem("RetMsg", _RetMsg, Common.FktHdl.TmxParamDataTypes.tString))
-                tParams.Add(New Common.FktHdl.TmxParamItem("DataStr", _DataStr, Common.FktHdl.TmxParamDataTypes.tStringASC))
-                tParams.Add(New Common.FktHdl.TmxParamItem("DataType", _DataType, Common.FktHdl.TmxParamDataTypes.tString))
+                tParams.Add(New Common.FktHdl.QuavitoParamItem("RetCode", _RetCode))
+                tParams.Add(New Common.FktHdl.QuavitoParamItem("RetMsg", _RetMsg, Common.FktHdl.QuavitoParamDataTypes.tString))
+                tParams.Add(New Common.FktHdl.QuavitoParamItem("DataStr", _DataStr, Common.FktHdl.QuavitoParamDataTypes.tStringASC))
+                tParams.Add(New Common.FktHdl.QuavitoParamItem("DataType", _DataType, Common.FktHdl.QuavitoParamDataTypes.tString))
 
                 Return tParams.ToString()
             Catch ex As Exception
@@ -229,24 +229,24 @@ Namespace Misc
         End Sub
 
         Sub New(ByVal Msg As String)
-            _TmxSymbol = CType(-1, Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode)
+            _TmxSymbol = CType(-1, Integer)
             Me.Message = Msg
         End Sub
 
 
         Sub New(ByVal Msg As String, ByVal Title As String)
-            _TmxSymbol = CType(-1, Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode)
+            _TmxSymbol = CType(-1, Integer)
             Me.Message = Msg
             Me.Title = Title
         End Sub
 
-        Sub New(ByVal Msg As String, ByVal Title As String, ByVal Symbol As Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode)
+        Sub New(ByVal Msg As String, ByVal Title As String, ByVal Symbol As Integer)
             _TmxSymbol = Symbol
             Me.Message = Msg
             Me.Title = Title
         End Sub
 
-        Sub New(ByVal Msg As String, ByVal Title As String, ByVal Symbol As Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode, ByVal FctnRet As Boolean)
+        Sub New(ByVal Msg As String, ByVal Title As String, ByVal Symbol As Integer, ByVal FctnRet As Boolean)
             _TmxSymbol = Symbol
             Me.Message = Msg
             Me.Title = Title
@@ -297,13 +297,13 @@ Namespace Misc
         ''' Symbol zur Auswahl
         ''' </summary>
         ''' <remarks></remarks>
-        Private _TmxSymbol As Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode = CType(-1, Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode)
+        Private _TmxSymbol As Integer = CType(-1, Integer)
 
-        Public Property Symbol() As Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode
+        Public Property Symbol() As Integer
             Get
                 Return _TmxSymbol
             End Get
-            Set(ByVal Value As Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode)
+            Set(ByVal Value As Integer)
                 _TmxSymbol = Value
             End Set
         End Property
@@ -390,7 +390,7 @@ Namespace Misc
                 Dim SR As New System.IO.StringReader(Data)
 
 
-                Me.Symbol = CType(Integer.Parse(SR.ReadLine()), Global.Weltenor.Common.Gui.ucTmxMsg.SymbolMode)
+                Me.Symbol = CType(Integer.Parse(SR.ReadLine()), Integer)
                 Me.FunctionReturn = SR.ReadLine.Equals("1")
                 _MsgAsBase64 = SR.ReadLine.Equals("1")
                 Me.Title = CType(SR.ReadLine(), String)

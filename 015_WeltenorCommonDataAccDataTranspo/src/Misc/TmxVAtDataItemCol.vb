@@ -63,7 +63,7 @@ Namespace Misc
         End Function
         Public Function GetVatRateForDate(ByVal VatIdx As Integer, ByVal [Date] As Date) As Decimal
             Try
-                Return GetVatItemForDate([Date]).VAT(VatIdx)
+                Return GetVatItemForDate([Date]).VatRates(VatIdx)
             Catch ex As Exception
                 Return 0
             End Try
@@ -274,13 +274,13 @@ Namespace Misc
         End Function
 #Region " Interface: ITmxTTLVHandler "
 
-        ReadOnly Property DexDataType() As String Implements Interfaces.ITmxTTLVHandler.DexDataType
+        ReadOnly Property DexDataType() As String Implements ITmxTTLVHandler.DexDataType
             Get
                 Return cDEXTYPE
             End Get
         End Property
 
-        Public Function LoadFromTranspData(ByVal Data As String) As Boolean Implements Interfaces.ITmxTTLVHandler.LoadFromTranspData
+        Public Function LoadFromTranspData(ByVal Data As String) As Boolean Implements ITmxTTLVHandler.LoadFromTranspData
             Try
                 LoadFromTranspData = True
                 Dim tParams As New Common.FktHdl.TmxParameters(Data)
@@ -302,7 +302,7 @@ Namespace Misc
             End Try
         End Function
 
-        Public Function MakeTransportData() As String Implements Interfaces.ITmxTTLVHandler.MakeTransportData
+        Public Function MakeTransportData() As String Implements ITmxTTLVHandler.MakeTransportData
             Try
                 Dim tParams As New Common.FktHdl.TmxParameters
                 tParams.DataType = cDEXTYPE
@@ -310,7 +310,7 @@ Namespace Misc
                 Dim CurVat As TmxVatDataItem
                 For Each CurVat In Me
                     idx += 1
-                    tParams.Add(New Common.FktHdl.TmxParamItem(idx.ToString(), CurVat.MakeTransportData(), Common.FktHdl.TmxParamDataTypes.tStringUTF8))
+                    tParams.Add(New Common.FktHdl.QuavitoParamItem(idx.ToString(), CurVat.MakeTransportData(), Common.FktHdl.QuavitoParamDataTypes.tStringUTF8))
                 Next
                 Return tParams.ToString()
             Catch ex As Exception
@@ -318,7 +318,7 @@ Namespace Misc
             End Try
         End Function
 
-        ReadOnly Property TagNumeric() As Integer Implements Interfaces.ITmxTTLVHandler.TagNumeric
+        ReadOnly Property TagNumeric() As Integer Implements ITmxTTLVHandler.TagNumeric
             Get
                 Return cNUMTAG
             End Get

@@ -512,7 +512,7 @@ Namespace Personal
       End Try
     End Function
     '----------------------------------------------------------------------------------------------------------------------------
-    Public Function FromJsonText(JsnText As String) As Boolean Implements IKsJsnConvert.FromJsonText
+    Public Function FromJsonText(JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
       Try
         Dim clsJsnObj As New ObleZa.Common.Json.KsJsnObject
         If clsJsnObj.FromJson(JsnText) Then
@@ -604,7 +604,7 @@ Namespace Personal
     '- Encapsulations around Json:
 
     '----------------------------------------------------------------------------------------------------------------------------
-    Function ToJsonText(ByRef JsnText As String, WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.ToJsonText
+    Function ToJsonText(ByRef JsnText As String, WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.ToJsonText
       Try
         Dim JsnObj As IKsJsnConvert = Nothing
         If SetJsnObjFromItemData(JsnObj) Then Return JsnObj.ToJson(JsnText, WithFormat) Else Return False

@@ -241,7 +241,7 @@ Namespace Personal
             End Try
         End Function
 
-        Public Function SetItemDataFromJsnObj(ByVal JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnConvert.SetItemDataFromJsnObj
+        Public Function SetItemDataFromJsnObj(ByVal JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetItemDataFromJsnObj
             Try
                 ' Every getter below runs even when an earlier one reports failure. The result is
                 ' the flag's BoolVal after the last field.
@@ -278,7 +278,7 @@ Namespace Personal
             End Try
         End Function
 
-        Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnConvert.SetJsnObjFromItemData
+        Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetJsnObjFromItemData
             Try
                 SetJsnObjFromItemData = True 'assume all will be ok
                 Dim ldJsnObj = CType(JsnObj, KsJsnObject)

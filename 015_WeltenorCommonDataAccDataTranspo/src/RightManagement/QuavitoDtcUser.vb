@@ -207,7 +207,7 @@ Public Class QuavitoDtcUser : Inherits QuavitoDbAccBase
     ' SwapDates receives the backing fields rather than the properties. It runs before the hash is
     ' built from Me, so the hash reflects the date order after this call.
     QuavitoTools.SwapDates(_ValidFrom,_ValidUpTo)
-    GetRowHashCode = QuavitoDataAccHashing.GetQuavitoHashB64(Me)
+    GetRowHashCode = QuavitoDataAccHashing.GetQuavitoHashB64(Me, QuavitoHashTypes.SHA1)
   End Function
 
   Public Overrides Function HasDataChanged() As Boolean

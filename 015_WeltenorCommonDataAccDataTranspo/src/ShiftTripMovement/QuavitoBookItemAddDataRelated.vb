@@ -120,7 +120,7 @@ Namespace ShiftTripMovement
 					KsTlvSubInfo = bli2
 					CmdCode2 = KsTlvSubInfo.TagID
 					Select Case CmdCode2
-						Case 198656
+						Case 203008
 							NI = New QuavitoTripItem
 							QuavitoTlvHandler.FromTlv(ByVar, KsTlvSubInfo, NI)
 							Me.Add(NI)

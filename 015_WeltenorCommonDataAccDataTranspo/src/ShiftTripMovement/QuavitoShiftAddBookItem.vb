@@ -10,7 +10,7 @@ Namespace ShiftTripMovement
     ''' Table contains Entry of special Book Data aka Additional
     ''' </summary>
     ''' <remarks></remarks>
-    <QuavitoHandleTlv(204544, CType(-113, KsTlvBinDataTypes))> _
+    <QuavitoHandleTlv(204544, KsTlvBinDataTypes.cContainerIsTagedItems)> _
     <QuavitoCodeInfo("John Sample", "2010-09-13", "0.2.0", LastChangeDesc:="")> _
     <Serializable()> _
     Public Class QuavitoShiftAddBookItem

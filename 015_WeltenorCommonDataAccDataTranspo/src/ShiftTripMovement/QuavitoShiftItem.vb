@@ -48,7 +48,7 @@ Namespace ShiftTripMovement
         Private _FzgInfo As String = String.Empty
 
         Private _TripColl As QuavitoTripCol = New QuavitoTripCol
-        Private _BookItemColl As QuavitoShiftAddBookItemCol = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.OnlyOneShift)
+        Private _BookItemColl As QuavitoShiftAddBookItemCol = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift)
 
         Private _TmpCosts As Decimal = 0D
 
@@ -211,7 +211,7 @@ Namespace ShiftTripMovement
                 Return _KorrDataFmt
             End Get
             Set(ByVal Value As String)
-                _KorrDataFmt = Common.Tools.Misc.QuavitoTools.StringTrim(Value, 64)
+                _KorrDataFmt = Common.Tools.Misc.TmxTools.StringTrim(Value, 64)
             End Set
         End Property
         Public Property IsService() As Boolean
@@ -304,10 +304,10 @@ Namespace ShiftTripMovement
             End Get
             Set(ByVal Value As QuavitoShiftAddBookItemCol)
                 If Value Is Nothing Then
-                    _BookItemColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.OnlyOneShift, IDint32)
+                    _BookItemColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift, IDint32)
                 Else
-                    If _BookItemColl.CollectionMode <> QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.OnlyOneShift Or (_BookItemColl.ParentID > 0 And _BookItemColl.ParentID <> IDint32) Then
-                        _BookItemColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.QuavitoBookItemColMode.OnlyOneShift, IDint32)
+                    If _BookItemColl.CollectionMode <> QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift Or (_BookItemColl.ParentID > 0 And _BookItemColl.ParentID <> IDint32) Then
+                        _BookItemColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift, IDint32)
                     Else
                         _BookItemColl = Value
                         _BookItemColl.ParentID = IDint32
@@ -621,7 +621,7 @@ Namespace ShiftTripMovement
         End Function
 
         Public Overrides Function GetRowHashCode() As String
-            Return General.QuavitoDataAccHashing.GetQuavitoHashB64(Me, Weltenor.Common.DataAcc.General.QuavitoHashTypes.SHA1)
+            Return General.QuavitoDataAccHashing.GetQuavitoHashB64(Me, Weltenor.Common.DataAcc.General.TmxHashTypes.SHA1)
         End Function
 
         Public Overrides Function HasDataChanged() As Boolean

@@ -179,7 +179,7 @@ Namespace ShiftTripMovement
                 Return Me._pdfFile
             End Get
             Set(value As String)
-                Me._pdfFile = Misc.TmxTools.StringTrim(value, 256)
+                Me._pdfFile = Common.Tools.Misc.TmxTools.StringTrim(value, 256)
             End Set
         End Property
 

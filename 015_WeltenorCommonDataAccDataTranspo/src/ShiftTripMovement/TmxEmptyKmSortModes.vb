@@ -10,6 +10,13 @@ Public Enum TmxEmptyKmSortModes
     DriverNbrDepAndDate = 6
     DriverNameDepAndDate = 7
     EmptyKm = 8
+    KonzIDAndDate = CarLicenceAndDate
+    KennzAndDate = CarTrfcLicAndDate
+    PersNrAndDate = DriverNbrAndDate
+    PersNameAndDate = DriverNameAndDate
+    PersNrAndDateStart = DriverNbrDepAndDate
+    PersNameAndDateStart = DriverNameDepAndDate
+    KmAsc = EmptyKm
 End Enum
 
 End Namespace

@@ -415,7 +415,7 @@ Namespace ShiftTripMovement
       Return False
     End Function
 
-    Public ReadOnly Property TypeTokken() As String Implements ObleZa.Common.Server.Data.IKsDataAccess.TypeTokken
+    Public ReadOnly Property TypeTokken() As String
       Get
         Return cDtIdTokken
       End Get
@@ -717,7 +717,7 @@ Namespace ShiftTripMovement
       Return False
     End Function
 
-    Public ReadOnly Property TypeTokken() As String Implements ObleZa.Common.Server.Data.IKsDataAccess.TypeTokken
+    Public ReadOnly Property TypeTokken() As String
       Get
         Return cDtIdTokken
       End Get

@@ -9,6 +9,17 @@ Public Enum TmxShiftTipModeEnm
     TipOwnerTotCash = 11
     TipOwnerRedCash = 12
     TipOwnerFullCash = 13
+    TipOwnerVatReduced = TipOwnerRed
+    TipOwnerVatNormal = TipOwnerFull
+    TipOwnerVatTotCash = TipOwnerTotCash
+    TipOwnerVatReducedCash = TipOwnerRedCash
+    TipOwnerVatNormalCash = TipOwnerFullCash
+    TipOwnerVatTot = 5
+    TipOwnerOnlyCash = 6
+    TipTriver = 7
+    TipTriverCash = 8
+    TipTriverCCard = 9
+    TipTriverOther = 10
 End Enum
 
 End Namespace

@@ -11,7 +11,7 @@ Namespace TimMonitoring
   <TmxCodeInfo("John Sample", "2010-10-07", "0.2.0",
                LastChangeDesc:="")>
   <Serializable()>
-  <TmxHandleTlv(cNUMTAG, KsTlvBinDataTypes.Complex)>
+  <TmxHandleTlv(TmxTimMonitorItem.cNUMTAG, KsTlvBinDataTypes.Complex)>
   Public Class TmxTimMonitorItem
     Implements ITmxTTLVHandler
 
@@ -21,7 +21,7 @@ Namespace TimMonitoring
     ''' (3&lt;&lt;16)|(47&lt;&lt;8)|0 = 0x032F00 = 208640. The TmxHandleTlv attribute and TagNumeric
     ''' both use this constant, so they stay in step.
     ''' </summary>
-    Private Const cNUMTAG As Int32 = ((3 << 16) Or _
+    Friend Const cNUMTAG As Int32 = ((3 << 16) Or _
                                       (47 << 8) Or _
                                       (0))
     ''' <summary>

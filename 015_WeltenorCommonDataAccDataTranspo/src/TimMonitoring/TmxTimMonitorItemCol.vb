@@ -14,7 +14,7 @@ Namespace TimMonitoring
     <Serializable()>
     Public Class TmxTimMonitorItemCol
         Inherits CollectionBase
-        Implements Interfaces.ITmxTTLVHandler
+        Implements ITmxTTLVHandler
 
         Private Const cDEXTYPE As String = "TmxTimMonitorItemColTmxTLV"
         Private Const cNUMTAG As Int32 = &H33300
@@ -87,7 +87,7 @@ Namespace TimMonitoring
 
 
         <TmxInternalToTlv()>
-        Private Function ToTlv(ByRef IsOk As Boolean) As Byte() Implements Interfaces.ITmxTTLVHandler.ToTlv
+        Private Function ToTlv(ByRef IsOk As Boolean) As Byte()
 
             Dim MyData As MemoryStream = Nothing
             Dim ReturnData As Byte()
@@ -136,7 +136,7 @@ Namespace TimMonitoring
 
 
         <TmxInternalFromTlv()>
-        Private Function FromTlv(ByVal Data As Byte()) As Boolean Implements Interfaces.ITmxTTLVHandler.FromTlv
+        Private Function FromTlv(ByVal Data As Byte()) As Boolean
 
             Dim MyData As MemoryStream = Nothing
             Dim MyDataLength As UInt32
@@ -279,13 +279,13 @@ Namespace TimMonitoring
 
         End Function
 
-        Public ReadOnly Property DexDataType As String Implements Interfaces.ITmxTDexBase64Handler.DexDataType
+        Public ReadOnly Property DexDataType As String Implements ITmxTTLVHandler.DexDataType
             Get
                 Return cDEXTYPE
             End Get
         End Property
 
-        Public Function LoadFromTranspData(ByVal Data As String) As Boolean Implements Interfaces.ITmxTDexBase64Handler.LoadFromTranspData
+        Public Function LoadFromTranspData(ByVal Data As String) As Boolean Implements ITmxTTLVHandler.LoadFromTranspData
 
             Dim myparams As TmxParameters
             Dim myitem As TmxTimMonitorItem
@@ -314,7 +314,7 @@ Namespace TimMonitoring
 
         End Function
 
-        Public Function MakeTransportData() As String Implements Interfaces.ITmxTDexBase64Handler.MakeTransportData
+        Public Function MakeTransportData() As String Implements ITmxTTLVHandler.MakeTransportData
 
             Dim myparams As TmxParameters
             Dim myIndex As Int32
@@ -340,7 +340,7 @@ Namespace TimMonitoring
 
         End Function
 
-        Public ReadOnly Property TagNumeric As Integer Implements Interfaces.ITmxTTLVHandler.TagNumeric
+        Public ReadOnly Property TagNumeric As Integer Implements ITmxTTLVHandler.TagNumeric
             Get
                 Return cTAGID
             End Get
@@ -403,14 +403,14 @@ Namespace TimMonitoring
         End Sub
 
 
-        Public ReadOnly Property Key() As String Implements ITmxSvrLstHdlrItemTypes.Key
+        Public ReadOnly Property Key() As String
             Get
                 Return _TimTpID & "/" & _TimTpIdNr.ToString
             End Get
         End Property
 
         Private _ID As Int32
-        Public Property ID() As Int32 Implements ITmxSvrLstHdlrItemTypes.ID
+        Public Property ID() As Int32
 
             Set(ByVal value As Integer)
                 _ID = value

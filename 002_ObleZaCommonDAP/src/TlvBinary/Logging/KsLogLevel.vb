@@ -124,6 +124,10 @@ Namespace TlvBinary.Logging
 		''' logge nur Fehler
 		''' </summary>
 		Errors = 10
+
+		''' <summary>Meldung der Stufe 0 (None) bzw. 10 (Errors), wie die Aufrufer sie nennen</summary>
+		mess00 = 0
+		mess10 = 10
 	End Enum
 
 End Namespace

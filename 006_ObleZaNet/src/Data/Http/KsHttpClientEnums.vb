@@ -64,8 +64,6 @@ Namespace Data.Http
         Referer = 25
         TE = 26
         UserAgent = 27
-        ' the name TmxDallavel (020) gives the User-Agent field
-        UsrAgnt = UserAgent
         AcceptRanges = 28
         Age = 29
         ETag = 30

@@ -9,7 +9,7 @@ Namespace JSON.Api
 ''' name.
 ''' </summary>
 Public Class TmxDallavelCmdIntern
-    Implements ObleZa.Common.Json.IKsJsnItem
+    Implements ObleZa.Common.Json.IKsJsnItem, ObleZa.Common.Json.IKsJsnConvert
 
     Private Const cNmeCmmnd As String = "Cmd"
     Private Const cNmeServer As String = "RemSvr"
@@ -34,7 +34,7 @@ Public Class TmxDallavelCmdIntern
 
 #Region "Properties"
     Private _Intent As Integer = 4
-    Public Property Intent As Integer Implements IKsJsnItem.Intent
+    Public Property Intent As Integer Implements IKsJsnConvert.Intent
         Get
             Return _Intent
         End Get
@@ -46,7 +46,7 @@ Public Class TmxDallavelCmdIntern
     End Property
 
     Private _Level As Integer = 0
-    Public Property Level As Integer Implements IKsJsnItem.Level
+    Public Property Level As Integer Implements IKsJsnConvert.Level
         Get
             Return _Level
         End Get
@@ -162,7 +162,7 @@ Public Class TmxDallavelCmdIntern
 #Region "Public Methods"
 
 #Region "IKsJsnConvert"
-    Public Function FromJsonText(JsnText As String) As Boolean Implements IKsJsnConvert.FromJsonText
+    Public Function FromJsonText(JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
 
         Try
 
@@ -185,7 +185,7 @@ Public Class TmxDallavelCmdIntern
     ''' Server and program are read before the command. If the command part is missing or fails,
     ''' they stay updated while False is returned.
     ''' </summary>
-    Public Function SetItemDataFromJsnObj(JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnConvert.SetItemDataFromJsnObj
+    Public Function SetItemDataFromJsnObj(JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetItemDataFromJsnObj
 
         Try
 
@@ -237,7 +237,7 @@ Public Class TmxDallavelCmdIntern
     ''' If there is no command, or if the command conversion fails, the early return leaves JsnObj
     ''' as the caller passed it.
     ''' </summary>
-    Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnConvert.SetJsnObjFromItemData
+    Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetJsnObjFromItemData
 
         Try
 
@@ -287,7 +287,7 @@ Public Class TmxDallavelCmdIntern
 
     End Function
 
-    Public Function ToJsonText(ByRef JsnText As String, WithFormat As Boolean) As Boolean Implements IKsJsnConvert.ToJsonText
+    Public Function ToJsonText(ByRef JsnText As String, WithFormat As Boolean) As Boolean Implements IKsJsnItem.ToJsonText
 
         Try
 

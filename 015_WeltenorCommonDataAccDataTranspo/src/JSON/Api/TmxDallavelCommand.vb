@@ -8,7 +8,7 @@ Namespace JSON.Api
 ''' parsing it again.
 ''' </summary>
 Public Class TmxDallavelCommand
-    Implements ObleZa.Common.Json.IKsJsnItem
+    Implements ObleZa.Common.Json.IKsJsnItem, ObleZa.Common.Json.IKsJsnConvert
 
     ''' <summary>
     ''' These keys are used both when writing and when reading, so renaming one makes text written
@@ -30,7 +30,7 @@ Public Class TmxDallavelCommand
     ''' Intent 4 give 8. Either setter recomputes it.
     ''' </summary>
     Private _Intent As Integer = 4
-    Public Property Intent As Integer Implements IKsJsnItem.Intent
+    Public Property Intent As Integer Implements IKsJsnConvert.Intent
         Get
             Return _Intent
         End Get
@@ -42,7 +42,7 @@ Public Class TmxDallavelCommand
     End Property
 
     Private _Level As Integer = 0
-    Public Property Level As Integer Implements IKsJsnItem.Level
+    Public Property Level As Integer Implements IKsJsnConvert.Level
         Get
             Return _Level
         End Get
@@ -384,7 +384,7 @@ Public Class TmxDallavelCommand
     ''' <summary>
     ''' Text that fails to parse leaves every field untouched.
     ''' </summary>
-    Public Function FromJsonText(JsnText As String) As Boolean Implements IKsJsnConvert.FromJsonText
+    Public Function FromJsonText(JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
 
         Try
 
@@ -408,7 +408,7 @@ Public Class TmxDallavelCommand
     ''' filled one after another, so an exception partway leaves the earlier ones already
     ''' overwritten.
     ''' </summary>
-    Public Function SetItemDataFromJsnObj(JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnConvert.SetItemDataFromJsnObj
+    Public Function SetItemDataFromJsnObj(JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetItemDataFromJsnObj
 
         Try
 
@@ -441,7 +441,7 @@ Public Class TmxDallavelCommand
     ''' <summary>
     ''' On failure JsnObj is set to Nothing, so a caller never receives a partly filled object.
     ''' </summary>
-    Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnConvert.SetJsnObjFromItemData
+    Public Function SetJsnObjFromItemData(ByRef JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetJsnObjFromItemData
 
         Try
 
@@ -478,7 +478,7 @@ Public Class TmxDallavelCommand
     ''' <summary>
     ''' A conversion failure leaves JsnText unchanged. Only an exception clears it.
     ''' </summary>
-    Public Function ToJsonText(ByRef JsnText As String, WithFormat As Boolean) As Boolean Implements IKsJsnConvert.ToJsonText
+    Public Function ToJsonText(ByRef JsnText As String, WithFormat As Boolean) As Boolean Implements IKsJsnItem.ToJsonText
 
         Try
 

@@ -219,7 +219,7 @@ Namespace JSON.Api
 
                 ' The value is wrapped under the key "Resp", the same key that
                 ' SetItemDataFromJsnObj reads back.
-                Dim aJsnElem As New KsJsnElement("Resp", _Value)
+                Dim aJsnElem As New KsJsnElement("Resp", _Value, "")
                 aFlgBool.BoolVal = aKsJsnObj.Add(aJsnElem)
 
                 If aFlgBool.BoolVal Then
@@ -237,7 +237,7 @@ Namespace JSON.Api
         End Function
 
         ' IKsJsnConv:
-        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean
+        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements IKsJsnItem.ToJsonText
             Try
                 Dim aDtaTrnspObj As IKsJsnConvert = Nothing
                 If SetJsnObjFromItemData(aDtaTrnspObj) Then

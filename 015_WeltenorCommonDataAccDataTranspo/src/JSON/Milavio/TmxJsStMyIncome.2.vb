@@ -386,7 +386,7 @@ Namespace JSON.Milavio
       '
     End Function
     '
-    Public Function FromJsonText(ByVal JsnText As String) As Boolean
+    Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
       '
       Dim xErg As Boolean
       '
@@ -871,7 +871,7 @@ Namespace JSON.Milavio
       End Set
     End Property
     '
-    Public Function FromJsonText(ByVal JsnText As String) As Boolean
+    Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
       Return False
     End Function
     Public Function SetItemDataFromJsnObj(ByVal JsnObj As IKsJsnConvert) As Boolean Implements IKsJsnItem.SetItemDataFromJsnObj
@@ -895,9 +895,9 @@ Namespace JSON.Milavio
           .Intent = 4
           .Level = 0
           '
-          .Add(New KsJsnElement("cmd", "Error"))
+          .Add(New KsJsnElement("cmd", "Error", ""))
           '
-          .Add(New KsJsnElement("errorMsg", ErrMessage))
+          .Add(New KsJsnElement("errorMsg", ErrMessage, ""))
           '
         End With
         '

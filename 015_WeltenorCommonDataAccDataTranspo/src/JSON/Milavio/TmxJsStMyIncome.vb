@@ -257,7 +257,7 @@ Namespace JSON.Milavio
 			End Try
 		End Function
 
-		Public Function FromJsonText(ByVal JsnText As String) As Boolean
+		Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
 			Try
 				Dim tmpJsnObj As New KsJsnObject
 				If tmpJsnObj.FromJson(JsnText) Then

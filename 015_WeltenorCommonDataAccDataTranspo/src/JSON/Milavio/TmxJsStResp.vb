@@ -86,7 +86,7 @@ Namespace JSON.Milavio
         ''' <param name="JsnText">Json-Text</param>
         ''' <returns>TRUE bei Erfolg</returns>
         ''' <remarks></remarks>
-        Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.FromJsonText
+        Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.FromJsonText
             Try
                 Dim mObj As New ObleZa.Common.Json.KsJsnObject
                 If mObj.FromJson(JsnText) Then Return Me.SetItemDataFromJsnObj(mObj)
@@ -103,7 +103,7 @@ Namespace JSON.Milavio
         ''' <returns>bei Erfolg TRUE</returns>
         ''' <remarks></remarks>
         Public Function SetItemDataFromJsnObj(ByVal JsnObj As ObleZa.Common.Json.IKsJsnConvert) _
-                As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.SetItemDataFromJsnObj
+                As Boolean Implements ObleZa.Common.Json.IKsJsnItem.SetItemDataFromJsnObj
             Try
                 Dim KsJsn As ObleZa.Common.Json.KsJsnObject = CType(JsnObj, ObleZa.Common.Json.KsJsnObject)
                 Dim JsHdl As New Weltenor.Common.JSON.TmxJsonObjHandler
@@ -125,20 +125,20 @@ Namespace JSON.Milavio
         ''' <returns>bei Erfolg TRUE</returns>
         ''' <remarks></remarks>
         Public Function SetJsnObjFromItemData(ByRef JsnObj As ObleZa.Common.Json.IKsJsnConvert) _
-                As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.SetJsnObjFromItemData
+                As Boolean Implements ObleZa.Common.Json.IKsJsnItem.SetJsnObjFromItemData
 
         End Function
 
         ''' <summary> Die gefüllten Objektdaten als Text bereitstellen (Serialisieren) </summary>
         ''' <returns>bei Erfolg TRUE</returns>
         ''' <remarks></remarks>
-        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnConvert.ToJsonText
+        Public Function ToJsonText(ByRef JsnText As String, ByVal WithFormat As Boolean) As Boolean Implements ObleZa.Common.Json.IKsJsnItem.ToJsonText
 
         End Function
 
         ''' <summary> Als Objekt hinzufügen? </summary>
         ''' <remarks></remarks>
-        Public Property AddAsObj() As Boolean Implements ObleZa.Common.Json.IKsJsnItem.AddAsObj
+        Public Property AddAsObj() As Boolean
             Get
                 Return Me._AddAsObj
             End Get
@@ -149,7 +149,7 @@ Namespace JSON.Milavio
 
         ''' <summary> ObjektCommand </summary>
         ''' <remarks></remarks>
-        Public ReadOnly Property CmdType() As String Implements ObleZa.Common.Json.IKsJsnItem.CmdType
+        Public ReadOnly Property CmdType() As String
             Get
                 Return Me._Cmd
             End Get

@@ -108,7 +108,7 @@ Namespace JSON.Milavio
 			End Try
 		End Sub
 
-		Public Function FromJsonText(ByVal JsnText As String) As Boolean
+		Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
 			Try
 				Dim tmpJsnObj As New KsJsnObject
 				If tmpJsnObj.FromJson(JsnText) Then
@@ -287,7 +287,7 @@ Namespace JSON.Milavio
 			End Try
 		End Sub
 
-		Public Function FromJsonText(ByVal JsnText As String) As Boolean
+		Public Function FromJsonText(ByVal JsnText As String) As Boolean Implements IKsJsnItem.FromJsonText
 			Try
 				Dim tmpJsnObj As New KsJsnObject
 				If tmpJsnObj.FromJson(JsnText) Then

@@ -82,7 +82,7 @@ Public Class TmxSvrCtrlParam
                 _ParamName = parts(0).Trim()
                 ' A type field that Byte.Parse rejects throws here and ends in the Catch, which
                 ' returns False.
-                _DataType = Byte.Parse(parts(1).Trim())
+                _DataType = Byte.Parse(parts(1).Trim(), Globalization.NumberStyles.HexNumber)
                 If parts.Length > 2 Then
                     _ParamVal = parts(2).Trim()
                 Else

@@ -134,7 +134,7 @@ Namespace Server.DataClasses.Config
 
         '============================================================================
         '============================================================================
-        Public Function ToFileString(ByRef IsOk As Boolean) As String
+        Public Function ToFileString(Optional ByRef IsOk As Boolean = False) As String
             Try
                 Dim O As String = String.Empty
                 ' The exception only routes an empty name into the catch, where IsOk becomes False

@@ -15,7 +15,7 @@ Namespace TControling.QuavitoKdCtrl.DataTransfObj
 
 #Region "QuavitoFzgCtrlItem"
     <Serializable()> _
- <QuavitoHandleTlvAttribute(&H1010F, CType(-113, KsTlvBinDataTypes))> _
+ <QuavitoHandleTlvAttribute(&H1010F, KsTlvBinDataTypes.TLVstruct)> _
      <QuavitoCodeInfoAttribute("Jan Beispiel", "01.09.2010", "0.1.0", LastChangeDesc:="")> _
  Public Class QuavitoFzgCtrlItem
         Inherits QuavitoDbAccBase

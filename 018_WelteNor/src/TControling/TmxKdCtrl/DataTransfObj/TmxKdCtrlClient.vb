@@ -15,7 +15,7 @@ Imports Weltenor.Common.Tools.Misc
 
 
 Namespace TControling.TmxKdCtrl.DataTransfObj
-<Serializable, TmxHandleTlv(&H10104, CType(-113, KsTlvBinDataTypes))>
+<Serializable, TmxHandleTlv(&H10104, KsTlvBinDataTypes.TLVstruct)>
 Public Class TmxKdCtrlClient
 	Inherits TmxDbAccBase
 	Implements ITmxSvrLstHdlrItemTypes

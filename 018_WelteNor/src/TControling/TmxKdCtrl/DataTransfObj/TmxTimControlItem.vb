@@ -294,7 +294,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
     ''' <summary>
     ''' Gibt den Primärschlüssel der für das Item in der Datenbank verwendet wird zurück.
     ''' </summary>
-    Public Function getKey() As String
+    Public Function getKey() As String Implements ITmxSvrLstHdlrItemTypes.getKey
       Return _TimTpID & "/" & _TimTpIdNr.ToString
     End Function
 
@@ -302,7 +302,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
     ''' Überträgt Daten aus der übergebenen Data-Line (directory, Base64 codiert) in das Objekt
     ''' </summary>
     Public Function FromKsDataRow(ByVal DataLine As String, ByVal IsBase64 As Boolean, _
-                                    ByRef HasError As Boolean) As Boolean Implements ITmxSvrLstHdlrItemTypes.FromKsDataRow
+                                    ByRef HasError As Boolean) As Boolean
       Try
         Dim DataRow As New ObleZa.Common.Server.Data.KsDataRow
         If DataRow.FromDataLine(DataLine, IsBase64, HasError) Then
@@ -316,7 +316,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
     ''' <summary>
     ''' Überträgt Daten aus der DatenStzruktur in das Objekt
     ''' </summary>
-    Public Function FromKsDataRow(ByVal KsRow As ObleZa.Common.Server.Data.KsDataRow) As Boolean Implements ITmxSvrLstHdlrItemTypes.FromKsDataRow
+    Public Function FromKsDataRow(ByVal KsRow As ObleZa.Common.Server.Data.KsDataRow) As Boolean
       Try
         With KsRow
           If .Field("$TDID").GetString.ToLower <> "TmxTimCtrlData".ToLower Then Return False

@@ -1,0 +1,73 @@
+Imports Xunit
+Imports Weltenor.Common.DataAcc.TlvHandling
+Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
+Imports Weltenor.Common.DataAcc.DataTransportClasses.Personal
+
+Namespace P015_DataTransport
+
+    Public Class TlvRoundTripTests
+
+        Private Shared Function RoundTrip(ByVal Item As Object, ByVal Fresh As Object) As Object
+            Dim tOk As Boolean
+            Dim tTlv() As Byte = TmxTlvHandler.ToTlv(Item, tOk)
+            Assert.True(tOk)
+            Assert.True(TmxTlvHandler.FromTlv(tTlv, Fresh))
+            Return Fresh
+        End Function
+
+        <Fact>
+        Public Sub ShiftTrips_TlvAndBackEqual()
+            Dim tShift As New QuavitoShiftItem
+            tShift.TripCol.Add(New QuavitoTripItem With {.fkIdShift = 5, .fkPersID = 815, .orgTaxiID = "TX1",
+                .Start = New Date(2024, 3, 15, 6, 10, 0), .End = New Date(2024, 3, 15, 6, 40, 0),
+                .kmOcc = 12.5D, .Price = 31.2D, .VatRate = 7D, .Tip = 1.8D, .SeatCon = True, .Comment = "Bahnhof"})
+            tShift.TripCol.Add(New QuavitoTripItem With {.fkIdShift = 5, .fkPersID = 815, .orgTaxiID = "TX1",
+                .Start = New Date(2024, 3, 15, 7, 0, 0), .End = New Date(2024, 3, 15, 7, 20, 0),
+                .kmOcc = 8D, .Price = 19.4D, .VatRate = 7D})
+
+            Dim tBack = DirectCast(RoundTrip(tShift.TripCol, New QuavitoTripCol), QuavitoTripCol)
+
+            Assert.Equal(2, tBack.Count)
+            For i As Integer = 0 To 1
+                Dim tOrg As QuavitoTripItem = tShift.TripCol(i), tNew As QuavitoTripItem = tBack(i)
+                Assert.Equal(tOrg.fkIdShift, tNew.fkIdShift)
+                Assert.Equal(tOrg.fkPersID, tNew.fkPersID)
+                Assert.Equal(tOrg.orgTaxiID, tNew.orgTaxiID)
+                Assert.Equal(tOrg.Start, tNew.Start)
+                Assert.Equal(tOrg.End, tNew.End)
+                Assert.Equal(tOrg.kmOcc, tNew.kmOcc)
+                Assert.Equal(tOrg.Price, tNew.Price)
+                Assert.Equal(tOrg.VatRate, tNew.VatRate)
+                Assert.Equal(tOrg.Tip, tNew.Tip)
+                Assert.Equal(tOrg.SeatCon, tNew.SeatCon)
+                Assert.Equal(tOrg.Comment, tNew.Comment)
+            Next
+        End Sub
+
+        <Fact>
+        Public Sub PersonWithAddresses_TlvAndBackEqual()
+            Dim tPers As New TmxPersonItem With {.PersNr = 4711, .PersID = "P4711", .Rufname = "Toni", .Nachname = "Muster", .Sex = 1}
+            Dim tBackPers = DirectCast(RoundTrip(tPers, New TmxPersonItem), TmxPersonItem)
+            Assert.Equal(4711, tBackPers.PersNr)
+            Assert.Equal("P4711", tBackPers.PersID)
+            Assert.Equal("Toni", tBackPers.Rufname)
+            Assert.Equal("Muster", tBackPers.Nachname)
+            Assert.Equal(1, tBackPers.Sex)
+
+            Dim tAdrs As New TmxAddressItemCol
+            tAdrs.Add(New QuavitoAddressItem With {.AddressOwner = 4711, .AddressName = "Toni Muster", .AddressStreet = "Hauptstr. 1", .AddressPostCode = "12345", .AddressLocal = "Musterstadt"})
+            tAdrs.Add(New QuavitoAddressItem With {.AddressOwner = 4711, .AddressName = "Büro", .AddressStreet = "Ringweg 9", .AddressPostCode = "54321", .AddressLocal = "Beispielort"})
+            Dim tBackAdrs = DirectCast(RoundTrip(tAdrs, New TmxAddressItemCol), TmxAddressItemCol)
+            Assert.Equal(2, tBackAdrs.Count)
+            For i As Integer = 0 To 1
+                Assert.Equal(tAdrs(i).AddressOwner, tBackAdrs(i).AddressOwner)
+                Assert.Equal(tAdrs(i).AddressName, tBackAdrs(i).AddressName)
+                Assert.Equal(tAdrs(i).AddressStreet, tBackAdrs(i).AddressStreet)
+                Assert.Equal(tAdrs(i).AddressPostCode, tBackAdrs(i).AddressPostCode)
+                Assert.Equal(tAdrs(i).AddressLocal, tBackAdrs(i).AddressLocal)
+            Next
+        End Sub
+
+    End Class
+
+End Namespace
