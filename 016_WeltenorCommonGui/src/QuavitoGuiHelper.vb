@@ -26,7 +26,7 @@ Public Class QuavitoGuiHelper
     ''' <param name="AddHdlr">True to add handler, False to remove</param>
     ''' <returns>Returns true if removal was successful</returns>
     Public Shared Function StepHandlerControling(ByVal C As Control, _
-                    ByVal CtrlHdlrDelegate As QuavitoGuiCommonEventHandlerOld, _
+                    ByVal CtrlHdlrDelegate As TmxGuiCommonEventHandlerOld, _
                     ByVal KeyDownHdl As KeyEventHandler, _
                     ByVal AddHdlr As Boolean) As Boolean
         ' GetKey records whether the KeyDown step ran without error. The outer Catch uses it
@@ -42,9 +42,9 @@ Public Class QuavitoGuiHelper
             If CtrlHdlrDelegate IsNot Nothing Then
                 '=== assumption: given handler-Sub implements GuiCommon ===
                 If AddHdlr Then
-                    AddHandler CtrlBse.QuavitoCtrlEvent, CtrlHdlrDelegate
+                    AddHandler CtrlBse.TmxCtrlEvent, CtrlHdlrDelegate
                 Else
-                    RemoveHandler CtrlBse.QuavitoCtrlEvent, CtrlHdlrDelegate
+                    RemoveHandler CtrlBse.TmxCtrlEvent, CtrlHdlrDelegate
                 End If
 
             ElseIf KeyDownHdl IsNot Nothing Then
@@ -99,7 +99,7 @@ Public Class QuavitoGuiHelper
     ''' <param name="AddHdlr">True to add handler, False to remove</param>
     ''' <returns>Returns true if removal was successful</returns>
     Public Shared Function StepHandlerControling(ByVal C As Control, _
-                    ByVal CtrlHdlrDelegate As QuavitoGuiCommonEventHandlerOld, _
+                    ByVal CtrlHdlrDelegate As TmxGuiCommonEventHandlerOld, _
                     ByVal KeyDownHdl As KeyEventHandler, _
                     ByVal AddHdlr As Boolean, ByVal AddBoth As Boolean) As Boolean
         Dim GetKey As Boolean = False
@@ -133,9 +133,9 @@ Public Class QuavitoGuiHelper
             If CtrlHdlrDelegate IsNot Nothing Then
                 '=== assumption: given handler-Sub implements GuiCommon ===
                 If AddHdlr Then
-                    AddHandler CtrlBse.QuavitoCtrlEvent, CtrlHdlrDelegate
+                    AddHandler CtrlBse.TmxCtrlEvent, CtrlHdlrDelegate
                 Else
-                    RemoveHandler CtrlBse.QuavitoCtrlEvent, CtrlHdlrDelegate
+                    RemoveHandler CtrlBse.TmxCtrlEvent, CtrlHdlrDelegate
                 End If
 
             End If

@@ -180,7 +180,7 @@ Partial Public Class ucTmxMover
             Try
                 Dim bRet As Boolean = False
                 For Each Ctrl As Control In Controls
-                    If CType(Ctrl, ucTmxButton).TmxButtonTypeMode = ButtonType Then
+                    If CType(Ctrl, ucTmxButton).QuavitoButtonTypeMode = ButtonType Then
                         bRet = Ctrl.Visible
                         Exit For
                     End If
@@ -194,7 +194,7 @@ Partial Public Class ucTmxMover
 
             Try
                 For Each Ctrl As Control In Controls
-                    If CType(Ctrl, ucTmxButton).TmxButtonTypeMode = ButtonType Then
+                    If CType(Ctrl, ucTmxButton).QuavitoButtonTypeMode = ButtonType Then
                         Ctrl.Visible = Value
                         Exit For
                     End If
@@ -224,7 +224,7 @@ Partial Public Class ucTmxMover
     Public Sub TmxClickNext()
         With tmxBtnNext
             If .Enabled And .Visible Then
-                .TmxClickExtern()
+                .QuavitoClickExtern()
             End If
         End With
     End Sub
@@ -233,7 +233,7 @@ Partial Public Class ucTmxMover
     Public Sub TmxClickPreview()
         With tmxBtnPrev
             If .Enabled And .Visible Then
-                .TmxClickExtern()
+                .QuavitoClickExtern()
             End If
         End With
     End Sub
@@ -258,8 +258,8 @@ Partial Public Class ucTmxMover
             ' These handlers are detached only from ucTmxButton children.
             If TypeOf e.Control Is ucTmxButton Then
                 With CType(e.Control, ucTmxButton)
-                    RemoveHandler .TmxClickExtended, AddressOf TmxBtnClickHandling
-                    RemoveHandler .TmxCtrlEvent, AddressOf CtrlHandling
+                    RemoveHandler .QuavitoClickExtended, AddressOf TmxBtnClickHandling
+                    RemoveHandler .QuavitoCtrlEvent, AddressOf CtrlHandling
                 End With
             End If
         Catch ex As Exception
@@ -315,8 +315,8 @@ Partial Public Class ucTmxMover
             tmxBtnNext.Left = ClientSize.Width - tmxBtnNext.Width - 5
         End If
 
-        AddHandler tmxBtnNext.TmxCtrlEvent, AddressOf CtrlHandlingEx
-        AddHandler tmxBtnPrev.TmxCtrlEvent, AddressOf CtrlHandlingEx
+        AddHandler tmxBtnNext.QuavitoCtrlEvent, AddressOf CtrlHandlingEx
+        AddHandler tmxBtnPrev.QuavitoCtrlEvent, AddressOf CtrlHandlingEx
 
 
     End Sub
@@ -331,7 +331,7 @@ Partial Public Class ucTmxMover
         Dim EvtTyp As TmxGuiCommonEventTypesOld = E.CommonGuiEventType
     End Sub
 
-    Private Sub CtrlHandlingEx(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnNext.TmxCtrlEvent
+    Private Sub CtrlHandlingEx(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnNext.QuavitoCtrlEvent
         ' The next button is wired to this handler twice, by the Handles clause and by AddHandler
         ' in Load, so each of its events arrives twice. Comparing with the last argument lets the
         ' second delivery of the same object pass without raising a second step request.

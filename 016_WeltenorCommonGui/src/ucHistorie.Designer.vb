@@ -82,7 +82,7 @@ Partial Class ucHistorie
         Me.chkData.BackColor = System.Drawing.SystemColors.ControlDark
         Me.chkData.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.chkData.ControlID = ""
-        Me.chkData.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.StringCompare
+        Me.chkData.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.chkData.Font = New System.Drawing.Font("Courier New", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.chkData.FormattingEnabled = True
         Me.chkData.Location = New System.Drawing.Point(763, 67)
@@ -108,7 +108,7 @@ Partial Class ucHistorie
         Me.chkCtrl.BackColor = System.Drawing.SystemColors.ControlDark
         Me.chkCtrl.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.chkCtrl.ControlID = ""
-        Me.chkCtrl.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.StringCompare
+        Me.chkCtrl.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.chkCtrl.Font = New System.Drawing.Font("Courier New", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.chkCtrl.FormattingEnabled = True
         Me.chkCtrl.Location = New System.Drawing.Point(763, 367)

@@ -13,7 +13,7 @@ Public Class ucHistorie
     Private Const cCLASSID As String = "Weltenor.Common.Gui.UcHistorie"
     Private _NextKey() As Windows.Forms.Keys = {Keys.Enter, Keys.Down}
     Private _PrevKey() As Windows.Forms.Keys = {Keys.Up}
-    Private _EnmTabState As ObleZa.Common.Controls.KsCtrlTabStates = ObleZa.Common.Controls.KsCtrlTabStates.StringCompare
+    Private _EnmTabState As ObleZa.Common.Controls.KsCtrlTabStates = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
     Private _StrCtrlID As String = String.Empty
 
     Private _CommonLog As LogMashine
@@ -23,7 +23,7 @@ Public Class ucHistorie
 #Region "IKsControlHandler"
     Private _UcNode As Windows.Forms.TreeNode
     Private _UcParentNode As Windows.Forms.TreeNode
-    Public Property UcNode() As System.Windows.Forms.TreeNode Implements ObleZa.Common.Controls.IKsControlHandler.UcNode
+    Public Property UcNode() As System.Windows.Forms.TreeNode Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.UcNode
         Get
             Return _UcNode
         End Get
@@ -31,7 +31,7 @@ Public Class ucHistorie
             _UcNode = value
         End Set
     End Property
-    Public Property UcParentNode() As System.Windows.Forms.TreeNode Implements ObleZa.Common.Controls.IKsControlHandler.UcParentNode
+    Public Property UcParentNode() As System.Windows.Forms.TreeNode Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.UcParentNode
         Get
             Return _UcParentNode
         End Get
@@ -41,12 +41,12 @@ Public Class ucHistorie
     End Property
 #End Region
 
-    Private _HistoResult As DataExchange.TmxHistoDataResult
+    Private _HistoResult As DataExchange.QuavitoHistoDataResult
     Private _FlagChkChge As Boolean
     Private _ChangeBySet As Boolean = False
 
 #Region "ITmxDtaAccUcInterf"
-    Public Event TmxDataAccessEvent(ByRef dta As DataAcc.DataExchange.TmxDtaAccUserControlArgs) Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.TmxDataAccessEvent
+    Public Event TmxDataAccessEvent As DataAcc.Interfaces.TmxDtaAccUcDataEventHandler Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.TmxDataAccessEvent
 
     Public Function AcuatalizeUCDataObject(ByVal SetData As Boolean) As Boolean Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.AcuatalizeUCDataObject
 
@@ -57,7 +57,7 @@ Public Class ucHistorie
 
     End Function
 
-    Public Function CauseAction(ByVal Action As Interfaces.TmxUiCtrlActions) As Boolean Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.CauseAction
+    Public Function CauseAction(ByVal Action As Interfaces.QuavitoUiCtrlActions) As Boolean Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.CauseAction
 
     End Function
 
@@ -111,7 +111,7 @@ Public Class ucHistorie
             _HistoResult = Data
             Return pvtSetData(_HistoResult)
         Catch ex As Exception
-            AddExcept(New AppLogExceptEntry(KsLogLevel.App_MarderHirn, "Exception while set history-data (external)", ex, "Weltenor.Common.Gui.UcHistorie [pvtSetData]"))
+            AddExcept(New AppLogExceptEntry(KsLogLevel.Errors, "Exception while set history-data (external)", ex, "Weltenor.Common.Gui.UcHistorie [pvtSetData]"))
             Return False
         End Try
 
@@ -132,15 +132,15 @@ Public Class ucHistorie
 
 #Region "ITmxUiCtrlBase"
 
-    Public Event TmxMainEvent(ByVal sender As Object, ByRef arg As Interfaces.TmxUICtrlMainEventArgs) Implements Interfaces.ITmxUiCtrlBase.TmxMainEvent
+    Public Event TmxMainEvent As Interfaces.QuavitoUiCtrlMainEventHandler Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.QuavitoMainEvent
 
-    Public Event TmxParentRefresh(ByVal sender As Object, ByVal arg As Interfaces.TmxUiCtrlRefeshEventArgs) Implements Interfaces.ITmxUiCtrlBase.TmxParentRefresh
+    Public Event TmxParentRefresh As Interfaces.QuavitoUiCtrlRefeshEventHandler Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.QuavitoParentRefresh
 
     ''' <summary>
     ''' Setting this only replaces the stored result and does not redraw. The display changes only
     ''' through SetData or a check-list change.
     ''' </summary>
-    Public Property UcDataObject() As Object Implements Interfaces.ITmxUiCtrlBase.UcDataObject
+    Public Property UcDataObject() As Object Implements DataAcc.Interfaces.ITmxDtaAccUcInterf.UcDataObject
         Get
             Return _HistoResult
         End Get
@@ -216,7 +216,7 @@ Public Class ucHistorie
     ''' columns must exist before rows are added. The first step that fails stops the rest and
     ''' returns False.
     ''' </summary>
-    Private Function pvtSetData(ByVal Data As DataExchange.TmxHistoDataResult) As Boolean
+    Private Function pvtSetData(ByVal Data As DataExchange.QuavitoHistoDataResult) As Boolean
         If Not pvtSetCheck(Data.FieldDefs) Then Return False
 
         If Not pvtSetColums(Data.FieldDefs) Then Return False
@@ -226,7 +226,7 @@ Public Class ucHistorie
         Return True
     End Function
 
-    Private Function pvtSetListData(ByVal Data As DataExchange.TmxHistoDataResult) As Boolean
+    Private Function pvtSetListData(ByVal Data As DataExchange.QuavitoHistoDataResult) As Boolean
         Try
             Dim myOk As Boolean = True
             lvwHist.Items.Clear()
@@ -427,8 +427,8 @@ Public Class ucHistorie
                         Next
 
 
-                    Case TypeOf Entry Is DataExchange.TmxHistoDataRowText
-                        Dim RowObj As DataExchange.TmxHistoDataRowText = Entry
+                    Case TypeOf Entry Is DataExchange.QuavitoHistoDataRowText
+                        Dim RowObj As DataExchange.QuavitoHistoDataRowText = Entry
 
 
                         Dim myStrVal As ObleZa.Common.DAP.TlvBinary.KsTlvBinString = Nothing
@@ -629,7 +629,7 @@ Public Class ucHistorie
     ''' action.
     ''' </summary>
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
-        Dim Arg As New Interfaces.TmxUICtrlMainEventArgs(Me, Interfaces.TmxUiCtrlActions.dta_Close)
+        Dim Arg As New Interfaces.TmxUICtrlMainEventArgs(Me, Interfaces.QuavitoUiCtrlActions.UCClose)
         RaiseEvent TmxMainEvent(Me, Arg)
     End Sub
 

@@ -32,7 +32,7 @@ Public Class ucQuavitoButton
       ''' This event carries the mouse arguments, so handlers can tell which button was used.
       ''' </summary>
       Public Event QuavitoClickExtended(ByVal Sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-      Public Event QuavitoCtrlEvent As QuavitoGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.QuavitoCtrlEvent
+      Public Event QuavitoCtrlEvent As TmxGuiCommonEventHandlerOld Implements IQuavitoGuiBaseMemberOld.TmxCtrlEvent
     #End Region 'Events ------------------------------------------------------
     #Region "Properties: IQuavitoGuiBaseMember"
       '----------------------------------------------------------------------

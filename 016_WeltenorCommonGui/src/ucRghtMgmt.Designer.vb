@@ -70,7 +70,7 @@ Partial Class ucRghtMgmt
         Me.KsCheckedListBox1.BackColor = System.Drawing.SystemColors.ControlDark
         Me.KsCheckedListBox1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.KsCheckedListBox1.ControlID = ""
-        Me.KsCheckedListBox1.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.ghoosted
+        Me.KsCheckedListBox1.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.KsCheckedListBox1.Font = New System.Drawing.Font("Courier New", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.KsCheckedListBox1.FormattingEnabled = True
         Me.KsCheckedListBox1.Location = New System.Drawing.Point(3, 95)
@@ -96,7 +96,7 @@ Partial Class ucRghtMgmt
         Me.KsDateTextBox1.BackColor = System.Drawing.SystemColors.ControlDark
         Me.KsDateTextBox1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.KsDateTextBox1.ControlID = ""
-        Me.KsDateTextBox1.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.ghoosted
+        Me.KsDateTextBox1.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.KsDateTextBox1.EmptyIsMaxVal = False
         Me.KsDateTextBox1.EmptyIsToday = True
         Me.KsDateTextBox1.EmptyValue = New Date(2100, 1, 1, 0, 0, 0, 0)
@@ -131,7 +131,7 @@ Partial Class ucRghtMgmt
         Me.KsDateTextBox2.BackColor = System.Drawing.SystemColors.ControlDark
         Me.KsDateTextBox2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.KsDateTextBox2.ControlID = ""
-        Me.KsDateTextBox2.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.ghoosted
+        Me.KsDateTextBox2.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.KsDateTextBox2.EmptyIsMaxVal = False
         Me.KsDateTextBox2.EmptyIsToday = True
         Me.KsDateTextBox2.EmptyValue = New Date(2100, 1, 1, 0, 0, 0, 0)
@@ -168,7 +168,7 @@ Partial Class ucRghtMgmt
         Me.KsCheckedListBox2.BackColor = System.Drawing.SystemColors.ControlDark
         Me.KsCheckedListBox2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.KsCheckedListBox2.ControlID = ""
-        Me.KsCheckedListBox2.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.ghoosted
+        Me.KsCheckedListBox2.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.KsCheckedListBox2.Font = New System.Drawing.Font("Courier New", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.KsCheckedListBox2.FormattingEnabled = True
         Me.KsCheckedListBox2.Location = New System.Drawing.Point(291, 96)
@@ -196,7 +196,7 @@ Partial Class ucRghtMgmt
         Me.KsListBox1.BackColor = System.Drawing.SystemColors.ControlDark
         Me.KsListBox1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.KsListBox1.ControlID = ""
-        Me.KsListBox1.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.ghoosted
+        Me.KsListBox1.ControlTabState = ObleZa.Common.Controls.KsCtrlTabStates.MiddleElement
         Me.KsListBox1.Font = New System.Drawing.Font("Courier New", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.KsListBox1.FormattingEnabled = True
         Me.KsListBox1.ItemHeight = 16

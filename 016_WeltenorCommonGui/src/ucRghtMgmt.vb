@@ -28,7 +28,7 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
     ''' </summary>
     Private _PrevKey As Keys() = {Keys.Up}
     'ksCtrl Tab handler
-    Private _EnmTabState As KsCtrlTabStates = KsCtrlTabStates.ghoosted
+    Private _EnmTabState As KsCtrlTabStates = KsCtrlTabStates.MiddleElement
     Private _StrCtrlID As String = String.Empty
     Private _OwnerID As Integer = 0
     'log
@@ -43,8 +43,8 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
     ''' </summary>
     Private _CommEntry As TmxCommItem
     Public Event TmxDataAccessEvent As TmxDtaAccUcDataEventHandler Implements ITmxDtaAccUcInterf.TmxDataAccessEvent
-    Public Event TmxMainEvent As TmxUiCtrlMainEventHandler Implements ITmxDtaAccUcInterf.TmxMainEvent
-    Public Event TmxParentRefresh As TmxUiCtrlRefeshEventHandler Implements ITmxDtaAccUcInterf.TmxParentRefresh
+    Public Event TmxMainEvent As QuavitoUiCtrlMainEventHandler Implements ITmxDtaAccUcInterf.QuavitoMainEvent
+    Public Event TmxParentRefresh As QuavitoUiCtrlRefeshEventHandler Implements ITmxDtaAccUcInterf.QuavitoParentRefresh
     Public Event NextControl As NextControlEventHander Implements IKsControlHandler.NextControl
 #End Region
 #Region " Construction / Destruction "
@@ -64,7 +64,7 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
 #Region " Implements to Interface (using 'this' interface methods) "
 #Region " ITmxDataAccessUserControl"
 #Region " Public properties "
-    Public Property OwnerID() As Integer Implements ITmxDtaAccUcInterf.OwnerID
+    Public Property OwnerID() As Integer
         Get
             Return _OwnerID
         End Get
@@ -110,7 +110,7 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
     End Function
     Public Function CauseAction(ByVal Action As String) As Boolean Implements ITmxDtaAccUcInterf.CauseAction
     End Function
-    Public Function CauseAction(ByVal Action As TmxUiCtrlActions) As Boolean
+    Public Function CauseAction(ByVal Action As TmxUiCtrlActions) As Boolean Implements ITmxDtaAccUcInterf.CauseAction
 
     End Function
 #End Region
@@ -145,7 +145,7 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
         Try
             Return pvtSetData(CType(Data, TmxCommItem))
         Catch ex As Exception
-            AddExcept(New AppLogExceptEntry(KsLogLevel.exception, _
+            AddExcept(New AppLogExceptEntry(KsLogLevel.Errors, _
                                             "Exception while set address-data (external)", _
                                             ex, _
                                             "Weltenor.Common.Gui.UcKommDaten " & "[pvtSetData]"))
@@ -260,7 +260,7 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
             With Data
             End With
         Catch ex As Exception
-            AddExcept(New AppLogExceptEntry(KsLogLevel.exception, _
+            AddExcept(New AppLogExceptEntry(KsLogLevel.Errors, _
                                             "Exception while set address-data", _
                                             ex, _
                                             "Weltenor.Common.Gui.UcKommDaten " & "[pvtSetData]"))
@@ -272,7 +272,7 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
             With Data
             End With
         Catch ex As Exception
-            AddExcept(New AppLogExceptEntry(KsLogLevel.exception, _
+            AddExcept(New AppLogExceptEntry(KsLogLevel.Errors, _
                                             "Exception while get address-data", _
                                             ex, _
                                             "Weltenor.Common.Gui.UcKommDaten " & "[pvtGetData]"))
@@ -346,23 +346,23 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
 
 
         Dim args As New TmxUICtrlMainEventArgs(DirectCast(entry, TmxDbAccBase), _
-                                               TmxUiCtrlActions.WriteDbEntry)
+                                               TmxUiCtrlActions.DataSave)
         ' Handlers run synchronously and fill args.ParentUCAnswer before the next line reads it.
         RaiseEvent TmxMainEvent(Me, args)
-        ' ParentUCAnswer is a bit set. With the NoAction bit present, the only possible reaction
-        ' is a message box, shown only if ShowMessage is also set. Without NoAction, ShowMessage
+        ' ParentUCAnswer is a bit set. With the NotSuccessfull bit present, the only possible reaction
+        ' is a message box, shown only if FailureDescInMsgBox is also set. Without NotSuccessfull, FailureDescInMsgBox
         ' is not looked at.
-        If CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.TmxUiCtrlAnswers.NoAction Then
-            If (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.TmxUiCtrlAnswers.ShowMessage) = Weltenor.Common.Interfaces.TmxUiCtrlAnswers.ShowMessage Then
+        If CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.NotSuccessfull Then
+            If (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.FailureDescInMsgBox) = Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.FailureDescInMsgBox Then
                 MsgBox(args.MsgBoxText, args.MsgBoxStyle, args.MsgBoxTitle)
             End If
         Else
-            ' Select Case True takes the first matching case. If both ResetMask and RefreshUCData
+            ' Select Case True takes the first matching case. If both ClearMask and ClearObjects
             ' are set, only the mask reset happens.
             Select Case True
-                Case (CInt(args.ParentUCAnswer) And TmxUiCtrlAnswers.ResetMask) = TmxUiCtrlAnswers.ResetMask
+                Case (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearMask) = Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearMask
                     ClearMask()
-                Case (CInt(args.ParentUCAnswer) And TmxUiCtrlAnswers.RefreshUCData) = TmxUiCtrlAnswers.RefreshUCData
+                Case (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearObjects) = Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearObjects
             End Select
         End If
 
@@ -387,18 +387,18 @@ Public Class ucRghtMgmt : Implements ITmxDtaAccUcInterf : Implements IKsControlH
 
         'delete
         Dim args As New TmxUICtrlMainEventArgs(entry, _
-                                               TmxUiCtrlActions.DeleteDbEntry)
+                                               TmxUiCtrlActions.DataDelete)
         RaiseEvent TmxMainEvent(Me, args)
         ' The host's answer is evaluated the same way as for apply.
-        If CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.TmxUiCtrlAnswers.NoAction Then
-            If (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.TmxUiCtrlAnswers.ShowMessage) = Weltenor.Common.Interfaces.TmxUiCtrlAnswers.ShowMessage Then
+        If CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.NotSuccessfull Then
+            If (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.FailureDescInMsgBox) = Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.FailureDescInMsgBox Then
                 MsgBox(args.MsgBoxText, args.MsgBoxStyle, args.MsgBoxTitle)
             End If
         Else
             Select Case True
-                Case (CInt(args.ParentUCAnswer) And TmxUiCtrlAnswers.ResetMask) = TmxUiCtrlAnswers.ResetMask
+                Case (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearMask) = Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearMask
                     ClearMask()
-                Case (CInt(args.ParentUCAnswer) And TmxUiCtrlAnswers.RefreshUCData) = TmxUiCtrlAnswers.RefreshUCData
+                Case (CInt(args.ParentUCAnswer) And Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearObjects) = Weltenor.Common.Interfaces.QuavitoUiCtrlParentAnswer.ClearObjects
                     ' Dropping the held record means the next apply creates a new entry, and
                     ' further deletes exit early.
                     Me.UcDataObject = Nothing

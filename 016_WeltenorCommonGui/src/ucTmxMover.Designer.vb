@@ -22,8 +22,8 @@ Partial Class ucTmxMover
     'Das Bearbeiten mit dem Code-Editor ist nicht möglich.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.tmxBtnPrev = New um_gui.ccTmxButton
-        Me.tmxBtnNext = New um_gui.ccTmxButton
+        Me.tmxBtnPrev = New Weltenor.Common.Gui.ccQuavitoButton
+        Me.tmxBtnNext = New Weltenor.Common.Gui.ccQuavitoButton
         Me.Label1 = New System.Windows.Forms.Label
         Me.SuspendLayout()
         '
@@ -39,12 +39,12 @@ Partial Class ucTmxMover
         Me.tmxBtnPrev.TabIndex = 2
         Me.tmxBtnPrev.Text = "Zurück"
         Me.tmxBtnPrev.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.tmxBtnPrev.TmxArrowMode = um_gui.ccTmxButton.TmxCciMoveArrow.ArrowBack
-        Me.tmxBtnPrev.TmxButtonType = TmxGlobalDTC.TmxCciButtonTypes.tmxBtnNormal
-        Me.tmxBtnPrev.TmxDrawFocusRect = True
-        Me.tmxBtnPrev.TmxEventOnClick = TmxGlobalDTC.TmxGuiCommonEventTypes.NoEvent
-        Me.tmxBtnPrev.TmxIsMover = False
-        Me.tmxBtnPrev.TmxWithShaddow = True
+        Me.tmxBtnPrev.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.Left
+        Me.tmxBtnPrev.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Normal
+        Me.tmxBtnPrev.QuavitoDrawFocusRect = True
+        Me.tmxBtnPrev.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Normal
+        Me.tmxBtnPrev.QuavitoIsMover = False
+        Me.tmxBtnPrev.QuavitoWithShaddow = True
         '
         'tmxBtnNext
         '
@@ -59,12 +59,12 @@ Partial Class ucTmxMover
         Me.tmxBtnNext.TabIndex = 3
         Me.tmxBtnNext.Text = "Weiter"
         Me.tmxBtnNext.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.tmxBtnNext.TmxArrowMode = um_gui.ccTmxButton.TmxCciMoveArrow.ArrowNext
-        Me.tmxBtnNext.TmxButtonType = TmxGlobalDTC.TmxCciButtonTypes.tmxBtnNormal
-        Me.tmxBtnNext.TmxDrawFocusRect = True
-        Me.tmxBtnNext.TmxEventOnClick = TmxGlobalDTC.TmxGuiCommonEventTypes.NoEvent
-        Me.tmxBtnNext.TmxIsMover = False
-        Me.tmxBtnNext.TmxWithShaddow = True
+        Me.tmxBtnNext.QuavitoArrowMode = Weltenor.Common.Gui.ccQuavitoButton.QuavitoCciMoveArrow.Right
+        Me.tmxBtnNext.QuavitoButtonType = Weltenor.Common.Gui.QuavitoCciButtonTypes.Normal
+        Me.tmxBtnNext.QuavitoDrawFocusRect = True
+        Me.tmxBtnNext.QuavitoEventOnClick = Weltenor.Common.Gui.QuavitoGuiCommonEventTypes.Normal
+        Me.tmxBtnNext.QuavitoIsMover = False
+        Me.tmxBtnNext.QuavitoWithShaddow = True
         '
         'Label1
         '
@@ -89,8 +89,8 @@ Partial Class ucTmxMover
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents tmxBtnPrev As um_gui.ccTmxButton
-    Friend WithEvents tmxBtnNext As um_gui.ccTmxButton
+    Friend WithEvents tmxBtnPrev As Weltenor.Common.Gui.ccQuavitoButton
+    Friend WithEvents tmxBtnNext As Weltenor.Common.Gui.ccQuavitoButton
     Friend WithEvents Label1 As System.Windows.Forms.Label
 
 End Class

@@ -188,12 +188,12 @@ Public Class QuavitoCcListRows
             For x As Integer = _SelectedIndex + 1 To Me.Count - 1
                 Try
                     If CaseSensitive Then
-                        If Me.Item(x).Item(Column.ColumnIDX).Value.ToString.StartsWith(SearchExp) Then
+                        If Me.Item(x).ListItem(Column.ColumnIDX).Value.ToString.StartsWith(SearchExp) Then
                             Result = x
                             Exit For
                         End If
                     Else
-                        If Me.Item(x).Item(Column.ColumnIDX).Value.ToString.ToLower.StartsWith(SearchExp) Then
+                        If Me.Item(x).ListItem(Column.ColumnIDX).Value.ToString.ToLower.StartsWith(SearchExp) Then
                             Result = x
                             Exit For
                         End If
@@ -205,12 +205,12 @@ Public Class QuavitoCcListRows
                 For x As Integer = 0 To _SelectedIndex
                     Try
                         If CaseSensitive Then
-                            If Me.Item(x).Item(Column.ColumnIDX).Value.ToString.StartsWith(SearchExp) Then
+                            If Me.Item(x).ListItem(Column.ColumnIDX).Value.ToString.StartsWith(SearchExp) Then
                                 Result = x
                                 Exit For
                             End If
                         Else
-                            If Me.Item(x).Item(Column.ColumnIDX).Value.ToString.ToLower.StartsWith(SearchExp) Then
+                            If Me.Item(x).ListItem(Column.ColumnIDX).Value.ToString.ToLower.StartsWith(SearchExp) Then
                                 Result = x
                                 Exit For
                             End If

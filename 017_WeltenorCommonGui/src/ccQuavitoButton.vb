@@ -537,7 +537,7 @@ Public Class ccQuavitoButton
 
 
             'draw arrow if neccessary
-            _drwHlp.quavitoDrawArrow(grf, _RectArr, _ArrMode, FColorN, Nothing, Nothing)
+            _drwHlp.tmxDrawArrow(grf, _RectArr, _ArrMode, FColorN, Nothing, Nothing)
 
             'draw FocusRect
             If Me.Focused And _DrawFocusRect Then

@@ -274,7 +274,7 @@ Partial Public Class ccQuavitoCombo2
                     _data.SelectNext()
                     ' An index of -1 means no row is selected, and the current text is kept.
                     If _data.SelectedIndex > -1 Then
-                        MyBase.Text = _data.SelectedRow.Item(0).ToString
+                        MyBase.Text = _data.SelectedRow.ListItem(0).ToString
                         DrawMain(Nothing)
                     End If
                     e.Handled = True
@@ -282,7 +282,7 @@ Partial Public Class ccQuavitoCombo2
                 Case Keys.Up
                     _data.SelectPrev()
                     If _data.SelectedIndex > -1 Then
-                        MyBase.Text = _data.SelectedRow.Item(0).ToString
+                        MyBase.Text = _data.SelectedRow.ListItem(0).ToString
                         DrawMain(Nothing)
                     End If
                     e.Handled = True
@@ -333,7 +333,7 @@ Partial Public Class ccQuavitoCombo2
             ' if a row ends up selected.
             _data.FindNextItem(e.KeyChar.ToString, _data.Columns.Item(0), True, False)
             If _data.SelectedIndex > -1 Then
-                MyBase.Text = _data.SelectedRow.Item(0).ToString
+                MyBase.Text = _data.SelectedRow.ListItem(0).ToString
                 DrawMain(Nothing)
             End If
         End If
@@ -511,7 +511,7 @@ Partial Public Class ccQuavitoCombo2
                 ' Setting Text refreshes the control. Both selection events fire after the text is
                 ' updated.
                 If _data.SelectedRow IsNot Nothing Then
-                    Text = _data.SelectedRow.Item(0).ToString
+                    Text = _data.SelectedRow.ListItem(0).ToString
                 Else
                     Text = String.Empty
                 End If

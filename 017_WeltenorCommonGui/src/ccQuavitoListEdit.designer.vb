@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Public Class ccQuavitoListEdit
+Partial Public Class ccQuavitoList
     Inherits Control
 
     'Control overrides dispose to clean up the component list.

@@ -3,7 +3,7 @@ Imports System.Drawing.Color
 Imports System.Drawing.Point
 Imports System.Drawing.FontStyle
 
-Partial Public Class ccQuavitoListEdit
+Partial Public Class ccQuavitoList
     Inherits Control
 
 #Region " Class variables and Properties "
@@ -602,7 +602,7 @@ Partial Public Class ccQuavitoListEdit
                     Me._CrntEdtRow = Line
                     ' A point between columns gives no column, and the Catch clears the current
                     ' edit cell.
-                    Me._CrntEdtItm = Line.Item(Me.GetColumnAtPoint(e.Location).ColumnIDX)
+                    Me._CrntEdtItm = Line.ListItem(Me.GetColumnAtPoint(e.Location).ColumnIDX)
                 Catch ex As Exception
                     Me._CrntEdtRow = Nothing
                     Me._CrntEdtItm = Nothing
@@ -616,7 +616,7 @@ Partial Public Class ccQuavitoListEdit
                         Try
                             ' The redraw and QuavitoRowCheckedChanged happen even if toggling
                             ' throws.
-                            Line.Item(Clm.ColumnIDX).Checked = Not Line.Item(Clm.ColumnIDX).Checked
+                            Line.ListItem(Clm.ColumnIDX).Checked = Not Line.ListItem(Clm.ColumnIDX).Checked
                         Finally
                             Me.DrawList(Nothing, False)
                             RaiseEvent QuavitoRowCheckedChanged(Me, New QuavitoCcListEventArgs(Line, Clm))
@@ -926,7 +926,7 @@ Partial Public Class ccQuavitoListEdit
             '_===========================================================================
 
             Try
-                Return Me._Data(Me.QuavitoScrlBar.Value + Index)
+                Return Me._DisplData(Me.QuavitoScrlBar.Value + Index)
             Catch ex As Exception
                 'HERE we are getting an Exception, if the Mouse-Pointer is inside the 
                 'Visible List-Control Area, but does not fit to an actual ITEM
@@ -1049,6 +1049,7 @@ Partial Public Class ccQuavitoListEdit
         Dim Clm As QuavitoCcListColumn = Me.GetColumnAtPoint(Point)
         If Clm Is Nothing Then Return False
         If Not Clm.ColumnChecked Then Return False
+        If Not Clm.ColumnCheckChangeByClick Then Return False
         Dim bx As Integer = Clm.Start + Me._ColumnSpace
         ' The check box hit zone starts after the column spacing and is ItemHeight - 4 pixels
         ' wide. With Start 100, ColumnSpace 15 and ItemHeight 20, clicks from X 115 to 131 toggle
@@ -1233,7 +1234,7 @@ Partial Public Class ccQuavitoListEdit
                         Col = Me.GetNextEditColumn(Nothing)
                     End If
                     If Col IsNot Nothing And Me._CrntEdtRow IsNot Nothing Then
-                        Me.LocateTextBox(Me._CrntEdtRow, Me._CrntEdtRow.Item(Col.ColumnIDX), True, True)
+                        Me.LocateTextBox(Me._CrntEdtRow, Me._CrntEdtRow.ListItem(Col.ColumnIDX), True, True)
                     End If
                 Catch ex As Exception
 
@@ -1300,21 +1301,21 @@ Partial Public Class ccQuavitoListEdit
 
                 ' The item's value type picks the box. Date and number boxes also take the
                 ' column's DataFormat.
-                Select Case Row.Item(Col.ColumnIDX).GetTypeOfValue
-                    Case quavitoCciListDataTypes.DateString
+                Select Case Row.ListItem(Col.ColumnIDX).GetTypeOfValue
+                    Case quavitoCciListDataTypes.Date
                         'If they are out of scope, nothing will happen
                         'therefor neccessary for safety
                         Me.LocateTextBoxToPoint(Rct, Me.txtDte, SetFocus, SetVisible)
                         Me.txtDte.Visible = SetVisible
                         Me.txtDte.Format = Col.DataFormat
 
-                    Case quavitoCciListDataTypes.NumberString
+                    Case quavitoCciListDataTypes.Numeric
                         'If they are out of scope, nothing will happen
                         'therefor neccessary for safety
                         Me.LocateTextBoxToPoint(Rct, Me.txtNbr, SetFocus, SetVisible)
                         Me.txtNbr.Visible = SetVisible
                         Me.txtNbr.Format = Col.DataFormat
-                    Case quavitoCciListDataTypes.Text, quavitoCciListDataTypes.ImageText, quavitoCciListDataTypes.Undefined
+                    Case quavitoCciListDataTypes.Text, quavitoCciListDataTypes.Object, quavitoCciListDataTypes.Unknown
                         'If they are out of scope, nothing will happen
                         'therefor neccessary for safety
                         Me.LocateTextBoxToPoint(Rct, Me.txtTxt, SetFocus, SetVisible)
@@ -1325,7 +1326,7 @@ Partial Public Class ccQuavitoListEdit
                 ' Each load is wrapped separately, so a value that does not convert leaves that
                 ' box with its previous content.
                 If SetVisible Then
-                    Dim Itm As QuavitoCcListItem = Row.Item(Col.ColumnIDX)
+                    Dim Itm As QuavitoCcListItem = Row.ListItem(Col.ColumnIDX)
                     If Me.txtDte.Visible Then
                         Try
                             Me.txtDte.Value = Itm.Value
@@ -1371,7 +1372,7 @@ Partial Public Class ccQuavitoListEdit
             End If
             Dim Row As QuavitoCcListRow = Me.GetLineAtPoint(Point)
 
-            Dim Item As QuavitoCcListItem = Row.Item(Col.ColumnIDX)
+            Dim Item As QuavitoCcListItem = Row.ListItem(Col.ColumnIDX)
 
             Me._CrntEdtRow = Row
             Me._CrntEdtItm = Item
@@ -1389,21 +1390,21 @@ Partial Public Class ccQuavitoListEdit
                     Next
                 End If
 
-                Select Case Row.Item(Col.ColumnIDX).GetTypeOfValue
-                    Case quavitoCciListDataTypes.DateString
+                Select Case Row.ListItem(Col.ColumnIDX).GetTypeOfValue
+                    Case quavitoCciListDataTypes.Date
                         'If they are out of scope, nothing will happen
                         'therefor neccessary for safety
                         Me.LocateTextBoxToPoint(Rct, Me.txtDte, SetFocus, SetVisible)
                         Me.txtDte.Visible = SetVisible
                         Me.txtDte.Format = Col.DataFormat
 
-                    Case quavitoCciListDataTypes.NumberString
+                    Case quavitoCciListDataTypes.Numeric
                         'If they are out of scope, nothing will happen
                         'therefor neccessary for safety
                         Me.LocateTextBoxToPoint(Rct, Me.txtNbr, SetFocus, SetVisible)
                         Me.txtNbr.Visible = SetVisible
                         Me.txtNbr.Format = Col.DataFormat
-                    Case quavitoCciListDataTypes.Text, quavitoCciListDataTypes.ImageText, quavitoCciListDataTypes.Undefined
+                    Case quavitoCciListDataTypes.Text, quavitoCciListDataTypes.Object, quavitoCciListDataTypes.Unknown
                         'If they are out of scope, nothing will happen
                         'therefor neccessary for safety
                         Me.LocateTextBoxToPoint(Rct, Me.txtTxt, SetFocus, SetVisible)
@@ -1412,7 +1413,7 @@ Partial Public Class ccQuavitoListEdit
 
 
                 If SetVisible Then
-                    Dim Itm As QuavitoCcListItem = Row.Item(Col.ColumnIDX)
+                    Dim Itm As QuavitoCcListItem = Row.ListItem(Col.ColumnIDX)
                     If Me.txtDte.Visible Then
                         Try
                             Me.txtDte.Value = Itm.Value

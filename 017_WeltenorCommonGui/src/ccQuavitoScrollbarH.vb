@@ -136,10 +136,10 @@ Public Class ccQuavitoScrollbarH
         'draw bg
         With _drwHlp
             '-Pfeil links
-            .quavitoDrawArrow(e.Graphics, New Rectangle(0, 0, 23,
+            .tmxDrawArrow(e.Graphics, New Rectangle(0, 0, 23,
                                                     Me.ClientSize.Height), quavitoCciDirection.Left)
             '-Pfeil rechts
-            .quavitoDrawArrow(e.Graphics, New Rectangle(Me.ClientSize.Width - 23,
+            .tmxDrawArrow(e.Graphics, New Rectangle(Me.ClientSize.Width - 23,
                                                     0, 23, Me.ClientSize.Height), quavitoCciDirection.Right)
             '-slider
             DrawSlider(e.Graphics)
@@ -149,8 +149,8 @@ Public Class ccQuavitoScrollbarH
     Private Sub DrawSlider(grf As Graphics, Optional Rct As Rectangle = Nothing)
         With _drwHlp
             '-Slider bg
-            .quavitoDrawScrbSlideBar(grf, New Rectangle(23, 0, Me.ClientSize.Width - 46, Me.ClientSize.Height))
-            .quavitoDrawScrbSlider(grf, _SldRct, False)
+            .tmxDrawScrbSlideBar(grf, New Rectangle(23, 0, Me.ClientSize.Width - 46, Me.ClientSize.Height))
+            .tmxDrawScrbSlider(grf, _SldRct, False)
         End With
     End Sub
 

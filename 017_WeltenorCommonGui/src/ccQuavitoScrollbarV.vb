@@ -141,10 +141,10 @@ Public Class ccQuavitoScrollbarV
         'draw bg
         With _drwHlp
             '-Pfeil oben
-            .quavitoDrawArrow(e.Graphics, New Rectangle(0, 0, Me.ClientSize.Width, 23),
+            .tmxDrawArrow(e.Graphics, New Rectangle(0, 0, Me.ClientSize.Width, 23),
                           quavitoCciDirection.Up)
             '-pfeil unten
-            .quavitoDrawArrow(e.Graphics, New Rectangle(0, Me.ClientSize.Height - 23,
+            .tmxDrawArrow(e.Graphics, New Rectangle(0, Me.ClientSize.Height - 23,
                                                     Me.ClientSize.Width, 23),
                           quavitoCciDirection.Down)
             '-slider
@@ -156,8 +156,8 @@ Public Class ccQuavitoScrollbarV
         With _drwHlp
             '-Slider bg
             '-slider
-            .quavitoDrawScrbSlideBar(grf, New Rectangle(0, 23, Me.ClientSize.Width, Me.ClientSize.Height - 46))
-            .quavitoDrawScrbSlider(grf, _SldRct, True)
+            .tmxDrawScrbSlideBar(grf, New Rectangle(0, 23, Me.ClientSize.Width, Me.ClientSize.Height - 46))
+            .tmxDrawScrbSlider(grf, _SldRct, True)
         End With
     End Sub
 

@@ -375,9 +375,9 @@ Public Class ccQuavitoTabHeader
 
             'and draw our arrow
             If _IsExpanded = True Then
-                _drwHlp.quavitoDrawArrow(grf, _RectArr, quavitoCciDirection.Up, clrCaption, Nothing, Nothing)
+                _drwHlp.tmxDrawArrow(grf, _RectArr, quavitoCciDirection.Up, clrCaption, Nothing, Nothing)
             Else
-                _drwHlp.quavitoDrawArrow(grf, _RectArr, quavitoCciDirection.Down, clrCaption, Nothing, Nothing)
+                _drwHlp.tmxDrawArrow(grf, _RectArr, quavitoCciDirection.Down, clrCaption, Nothing, Nothing)
             End If
 
         Catch ex As Exception

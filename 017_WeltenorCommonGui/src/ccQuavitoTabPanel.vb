@@ -143,7 +143,7 @@ Public Class ccQuavitoTabPanel
 
         ' This pairs with the RemoveHandler in ControlRemoved, so a removed tab no longer restacks
         ' this panel.
-        AddHandler NewTab.QuavitoExpandedStateChanged, AddressOf Me.EventHandlerTabExpandChange
+        AddHandler NewTab.TmxExpandedStateChanged, AddressOf Me.EventHandlerTabExpandChange
 
     End Sub
 
@@ -189,7 +189,7 @@ Public Class ccQuavitoTabPanel
         'we have to remove the handler 
         Try
             ' Non-tab controls fail the cast. That exception is ignored.
-            RemoveHandler CType(e.Control, ucQuavitoTabH).QuavitoExpandedStateChanged, AddressOf Me.EventHandlerTabExpandChange
+            RemoveHandler CType(e.Control, ucQuavitoTabH).TmxExpandedStateChanged, AddressOf Me.EventHandlerTabExpandChange
         Catch ex As Exception
 
         End Try

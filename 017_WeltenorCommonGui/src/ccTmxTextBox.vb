@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Text box that turns Enter into a move to the next field and keeps its input background colour.
 ''' </summary>
-Public Class ccTmxTextBox
+Public Class ccQuavitoTextBox
     Inherits System.Windows.Forms.TextBox
     Private _IsInternal As Boolean = False
     Private _InternalAbbord As Boolean = False
@@ -21,14 +21,14 @@ Public Class ccTmxTextBox
         End Set
     End Property
     ''' <summary>
-    ''' On Enter, handlers of TmxEnterPressed can set e.Handled to keep the focus here. Otherwise a
+    ''' On Enter, handlers of QuavitoEnterPressed can set e.Handled to keep the focus here. Otherwise a
     ''' Tab keystroke moves to the next control.
     ''' </summary>
     Private Sub ccTmxTextBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case System.Windows.Forms.Keys.Enter
                 If Not _InternalAbbord Then
-                    If _FireEnterEvent Then RaiseEvent TmxEnterPressed(Me, e)
+                    If _FireEnterEvent Then RaiseEvent QuavitoEnterPressed(Me, e)
                     If Not e.Handled Then
                         System.Windows.Forms.SendKeys.Send("{TAB}")
                         e.Handled = True
@@ -39,7 +39,7 @@ Public Class ccTmxTextBox
                 _KeyHandled = True 'Avoid the keypressed422 straglers...
             Case System.Windows.Forms.Keys.Tab
                 ' Tab only raises the event. The focus change itself is left to the form.
-                If _FireEnterEvent Then RaiseEvent TmxEnterPressed(Me, e)
+                If _FireEnterEvent Then RaiseEvent QuavitoEnterPressed(Me, e)
             Case Else
                 _KeyHandled = False
         End Select
@@ -53,7 +53,7 @@ Public Class ccTmxTextBox
             e.Handled = False
         End If
     End Sub
-    Public Event TmxEnterPressed As TmxCcCtrlKeyEventHandler
+    Public Event QuavitoEnterPressed As QuavitoCcCtrlKeyEventHandler
     ''' <summary>
     ''' Refocuses only while _InternalAbbord is set. Reset clears it afterwards.
     ''' </summary>

@@ -251,14 +251,14 @@ Public Class quavitoGuiColors
                 buttonColorStruct.ButtonNormEnd = _ButtonNormEnd_Del
                 buttonColorStruct.ButtonNormStart = _ButtonNormStart_Del
                 buttonColorStruct.ButtonShadowEnd = _ButtonShadowEnd_Del
-                buttonColorStruct.ButtonShadowEnd = _ButtonShadowStart_Del
+                buttonColorStruct.ButtonShadowStart = _ButtonShadowStart_Del
 
                 buttonColorStruct.FontActive = _FontActive_Del
                 buttonColorStruct.FontDisAbl = _FontDisAbl_Del
                 buttonColorStruct.FontHovred = _FontHovred_Del
                 buttonColorStruct.FontNormal = _FontNormal_Del
 
-            Case QuavitoCciButtonTypes.Move ' 3=move action buttons
+            Case QuavitoCciButtonTypes.Moving ' 3=move action buttons
                 buttonColorStruct.ButtonActvEnd = _ButtonActvEnd_Move
                 buttonColorStruct.ButtonActvStart = _ButtonActvStart_Move
                 buttonColorStruct.ButtonDisAEnd = _ButtonDisAEnd_Move
@@ -268,7 +268,7 @@ Public Class quavitoGuiColors
                 buttonColorStruct.ButtonNormEnd = _ButtonNormEnd_Move
                 buttonColorStruct.ButtonNormStart = _ButtonNormStart_Move
                 buttonColorStruct.ButtonShadowEnd = _ButtonShadowEnd_Move
-                buttonColorStruct.ButtonShadowEnd = _ButtonShadowStart_Move
+                buttonColorStruct.ButtonShadowStart = _ButtonShadowStart_Move
 
                 buttonColorStruct.FontActive = _FontActive_Move
                 buttonColorStruct.FontDisAbl = _FontDisAbl_Move
@@ -285,14 +285,14 @@ Public Class quavitoGuiColors
                 buttonColorStruct.ButtonNormEnd = _ButtonNormEnd_norm
                 buttonColorStruct.ButtonNormStart = _ButtonNormStart_norm
                 buttonColorStruct.ButtonShadowEnd = _ButtonShadowEnd_norm
-                buttonColorStruct.ButtonShadowEnd = _ButtonShadowStart_norm
+                buttonColorStruct.ButtonShadowStart = _ButtonShadowStart_norm
 
                 buttonColorStruct.FontActive = _FontActive_norm
                 buttonColorStruct.FontDisAbl = _FontDisAbl_norm
                 buttonColorStruct.FontHovred = _FontHovred_norm
                 buttonColorStruct.FontNormal = _FontNormal_norm
 
-            Case QuavitoCciButtonTypes.Okee ' 1=Okee buttons
+            Case QuavitoCciButtonTypes.OK ' 1=Okee buttons
                 buttonColorStruct.ButtonActvEnd = _ButtonActvEnd_OK
                 buttonColorStruct.ButtonActvStart = _ButtonActvStart_OK
                 buttonColorStruct.ButtonDisAEnd = _ButtonDisAEnd_OK
@@ -302,7 +302,7 @@ Public Class quavitoGuiColors
                 buttonColorStruct.ButtonNormEnd = _ButtonNormEnd_OK
                 buttonColorStruct.ButtonNormStart = _ButtonNormStart_OK
                 buttonColorStruct.ButtonShadowEnd = _ButtonShadowEnd_OK
-                buttonColorStruct.ButtonShadowEnd = _ButtonShadowStart_OK
+                buttonColorStruct.ButtonShadowStart = _ButtonShadowStart_OK
 
                 buttonColorStruct.FontActive = _FontActive_OK
                 buttonColorStruct.FontDisAbl = _FontDisAbl_OK

@@ -31,18 +31,18 @@ Friend Class tmxCciItemDraw
         ' Uses the drop-down box arrow colours.
         Me.tmxDrawArrow(grf, Rect, Direction, tmxGuiColors.CtrlItemComboArrow, tmxGuiColors.CtrlItemComboArrowBckgdStart, tmxGuiColors.CtrlItemComboArrowBckgdEnd)
     End Sub
-    Friend Sub tmxDrawArrow(ByVal grf As Graphics, ByVal Rect As Rectangle, ByVal Direction As ccTmxButton.TmxCciMoveArrow, ByVal ArrowColor As Color, ByVal BackColorStart As Color, ByVal BackColorEnd As Color)
+    Friend Sub tmxDrawArrow(ByVal grf As Graphics, ByVal Rect As Rectangle, ByVal Direction As ccQuavitoButton.QuavitoCciMoveArrow, ByVal ArrowColor As Color, ByVal BackColorStart As Color, ByVal BackColorEnd As Color)
         Select Case Direction
-            Case ccTmxButton.TmxCciMoveArrow.Down
+            Case ccQuavitoButton.QuavitoCciMoveArrow.Down
                 Me.tmxDrawArrow(grf, Rect, tmxCciDirection.Down, ArrowColor, BackColorStart, BackColorEnd)
-            Case ccTmxButton.TmxCciMoveArrow.Left
+            Case ccQuavitoButton.QuavitoCciMoveArrow.Left
                 Me.tmxDrawArrow(grf, Rect, tmxCciDirection.Left, ArrowColor, BackColorStart, BackColorEnd)
             ' None draws nothing at all, not even the background.
-            Case ccTmxButton.TmxCciMoveArrow.None
+            Case ccQuavitoButton.QuavitoCciMoveArrow.None
 
-            Case ccTmxButton.TmxCciMoveArrow.Right
+            Case ccQuavitoButton.QuavitoCciMoveArrow.Right
                 Me.tmxDrawArrow(grf, Rect, tmxCciDirection.Right, ArrowColor, BackColorStart, BackColorEnd)
-            Case ccTmxButton.TmxCciMoveArrow.Up
+            Case ccQuavitoButton.QuavitoCciMoveArrow.Up
                 Me.tmxDrawArrow(grf, Rect, tmxCciDirection.Up, ArrowColor, BackColorStart, BackColorEnd)
         End Select
     End Sub
@@ -295,13 +295,13 @@ Friend Class tmxCciItemDraw
                     grf.DrawString(Column.Text, FntData, New SolidBrush(tmxGuiColors.CtrlItemListFontHeader), RectText, Locfrmtdraw)
                     If Not Column.SortMode = TmxCcListSortMode.SortDisabled Then
                         Select Case Column.SortMode
-                            Case TmxCcListSortMode.SortDescending
+                            Case TmxCcListSortMode.Descending
                                 ' Transparent background colours leave only the triangle visible
                                 ' over the header gradient.
                                 tmxDrawArrow(grf, RectArrow, tmxCciDirection.Down, tmxGuiColors.CtrlItemListFontHeader, System.Drawing.Color.Transparent, System.Drawing.Color.Transparent)
-                            Case TmxCcListSortMode.SortAscending
+                            Case TmxCcListSortMode.Ascending
                                 tmxDrawArrow(grf, RectArrow, tmxCciDirection.Up, tmxGuiColors.CtrlItemListFontHeader, System.Drawing.Color.Transparent, System.Drawing.Color.Transparent)
-                            Case TmxCcListSortMode.SortNone
+                            Case TmxCcListSortMode.NoSort
                                 Dim PenSN As Pen = Nothing
                                 Try
                                     PenSN = New Pen(tmxGuiColors.CtrlItemListFontHeader, 3)
@@ -440,7 +440,7 @@ Friend Class tmxCciItemDraw
                             RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - RectDrawImg.Right), CSng(LineRect.Height - 4))
                             ' The check state is read from the row's item at ColumnIDX, not from
                             ' Item.
-                            If Line.Item(Column.ColumnIDX).Checked Then
+                            If Line.ListItem(Column.ColumnIDX).Checked Then
                                 grf.DrawImage(My.Resources.check_sel_en, RectImg)
                             Else
                                 grf.DrawImage(My.Resources.check_unsel_en, RectImg)

@@ -231,7 +231,7 @@
             End Try
         End If
     End Sub
-    Public Event TabExpanded As TmxCcTabEventHandler 'Used for single detailed event handling.
+    Public Event TabExpanded As QuavitoCcTabEventHandler 'Used for single detailed event handling.
     ''' <summary>
     ''' Unhooks the tab, renumbers MyIndex and closes the gap in the stack. A removed control that
     ''' is not a ucTmxTabH makes the first cast throw, and the rest is skipped.

@@ -22,7 +22,7 @@ Partial Class ucTmxTabH
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.hdrTmx = New Weltenor.Common.Gui.ccTmxTabHeader
+        Me.hdrTmx = New Weltenor.Common.Gui.ccQuavitoTabHeader
         Me.SuspendLayout()
         '
         'hdrTmx
@@ -49,6 +49,6 @@ Partial Class ucTmxTabH
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents hdrTmx As Weltenor.Common.Gui.ccTmxTabHeader
+    Friend WithEvents hdrTmx As Weltenor.Common.Gui.ccQuavitoTabHeader
 
 End Class

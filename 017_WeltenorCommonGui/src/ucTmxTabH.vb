@@ -113,12 +113,12 @@
     End Sub
     Private Sub ucTmxTabH_Layout(ByVal sender As Object, ByVal e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
     End Sub
-    Public Event TmxExpandedStateChanged As TmxGuiBaseEventHandler
+    Public Event TmxExpandedStateChanged As QuavitoGuiBaseEventHandler
     ''' <summary>
     ''' Height is adjusted before the event is raised, so the container restacks using the new
     ''' height.
     ''' </summary>
-    Private Sub hdrTmx_TmxExpandedStateChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles hdrTmx.TmxExpandedStateChanged
+    Private Sub hdrTmx_TmxExpandedStateChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles hdrTmx.QuavitoExpandedStateChanged
         Me.DrawNew()
         RaiseEvent TmxExpandedStateChanged(Me, New System.EventArgs)
     End Sub
