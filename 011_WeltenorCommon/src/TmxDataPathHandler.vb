@@ -210,7 +210,7 @@ Public Class TmxDataPathHandler
         Dim msg As String = "Beim Versuch, einen Dateinamen zu erstellten" & vbNewLine & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Der Vorgang wurde abgebrochen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenverarbeitung", msg, "TmxDataPathHandler.GetFileName: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenverarbeitung", msg, "TmxDataPathHandler.GetFileName: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       Return String.Empty
     End Try
@@ -247,7 +247,7 @@ Public Class TmxDataPathHandler
                 """" & FName & """" & vbNewLine & vbNewLine & "zu überprüfen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Überprüfung wurde abgebrochen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ExistsFile [1]: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ExistsFile [1]: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       result = False
 
@@ -276,7 +276,7 @@ Public Class TmxDataPathHandler
                 """" & FName & """" & vbNewLine & vbNewLine & "zu überprüfen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Überprüfung wurde abgebrochen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ExistsFile [2]: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ExistsFile [2]: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       result = False
 
@@ -305,7 +305,7 @@ Public Class TmxDataPathHandler
                 """" & FName & """" & vbNewLine & vbNewLine & "zu lesen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Daten wurden nicht gelesen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ReadExistingFile [1]: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ReadExistingFile [1]: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       Return New Byte() {}
 
@@ -329,7 +329,7 @@ Public Class TmxDataPathHandler
                 """" & FName & """" & vbNewLine & vbNewLine & "zu lesen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Daten wurden nicht gelesen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ReadExistingFile [2]: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.ReadExistingFile [2]: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       Return New Byte() {}
 
@@ -396,7 +396,7 @@ Public Class TmxDataPathHandler
                 """" & _DirOfTmp & """" & vbNewLine & vbNewLine & "zu löschen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Daten wurden nicht oder nicht vollständig gelöscht!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.DeleteTempFiles: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.DeleteTempFiles: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       result = False
     End Try
@@ -470,7 +470,7 @@ Public Class TmxDataPathHandler
                 """" & FileName & """" & vbNewLine & vbNewLine & "zu lesen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Daten wurden nicht gelesen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.pvtReadExistingFile: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.pvtReadExistingFile: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
     Finally
       If StrmR IsNot Nothing Then
@@ -521,7 +521,7 @@ Public Class TmxDataPathHandler
                 """" & FileName & """" & vbNewLine & vbNewLine & "zu schreiben " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Daten wurden nicht geschrieben!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff (Vorbereitung)", msg, "TmxDataPathHandler.pvtWriteFile [1]: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff (Vorbereitung)", msg, "TmxDataPathHandler.pvtWriteFile [1]: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       result = False
     End Try
@@ -578,7 +578,7 @@ Public Class TmxDataPathHandler
                 """" & Filename & """" & vbNewLine & vbNewLine & "zu schreiben " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Daten wurden nicht geschrieben!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.pvtWriteFile [2]: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenzugriff", msg, "TmxDataPathHandler.pvtWriteFile [2]: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       result = False
     Finally
@@ -649,7 +649,7 @@ Public Class TmxDataPathHandler
                 """" & Data & """" & vbNewLine & vbNewLine & "zu überprüfen " & _
                             "trat der nachfolgend aufgeführte Fehler auf." & vbNewLine & _
                             "Die Überprüfung wurde nicht abgeschlossen!"
-        Gui.TmxMsgBox.ShowError(Owner, "Fehler Datenverarbeitung", msg, "TmxDataPathHandler.GetValidatedDir: ", ex, Gui.ucTmxMsg.SymbolMode.Error)
+        Gui.QuavitoMsgBox.ShowError(Owner, "Fehler Datenverarbeitung", msg, "TmxDataPathHandler.GetValidatedDir: ", ex, Gui.ucQuavitoMsg.SymbolMode.Error)
       End If
       Return String.Empty
     End Try

@@ -17,6 +17,14 @@ Public Enum TmxBtnChkDisplayModes As Integer
     ArrowLeft = 7
     ArrowRight = 8
     UserDefined = 99
+    ' The other names the screens give a button/check that carries its own designer images.
+    Text = UserDefined
+    TextOnly = UserDefined
+    Standard = UserDefined
+    NoCheck = UserDefined
+    ImageAndText = UserDefined
+    TextLeftOfImage = UserDefined
+    Display_Image = UserDefined
 End Enum
 
 Public Enum TmxBtnTypeModes As Integer
@@ -31,6 +39,16 @@ Public Enum TmxBtnTypeModes As Integer
     Close = 8
     Maximize = 9
     Minimize = 10
+    ' The other names the screens give the button modes (pairs of buttons with one name stay Normal, as only
+    ' one sibling may hold another mode).
+    ButtonType_Text = Normal
+    Menu = Normal
+    ButtonsForInitialAndActivity = Normal
+    CheckBox = Normal
+    Set2Default = Normal
+    BTN_PUSH = Normal
+    IsSaver = Save
+    IsCancel = Cancel
 End Enum
 
 Public Delegate Sub TmxCheckChangedHander(ByVal Sender As Object, ByVal E As TmxCheckChangedEventArgs)
@@ -62,6 +80,66 @@ Public Enum TmxGuiCommonEventTypesOld As Integer
     SaveRequset = 4
     DeleteRequest = 5
     CancelRequest = 6
+    ' The other names the screens give these requests. The manual entry's Storno button (TmxCancel) is what
+    ' the booking list receives as LöschenItem; the accept request of the settings pages is their save.
+    [Nothing] = Normal
+    Unspecified = Normal
+    LostFocuse = Normal
+    QuavitoGuiCcCtrl_Click = Normal
+    QuavitoGuiCcCtrl_GridMenu = Normal
+    CmbClicked = Normal
+    CmbSchichtClicked = Normal
+    SelectedDataTyp = Normal
+    SelcetionKdDta = Normal
+    SelectedFahrzeug = Normal
+    FahrzeugSelectet = Normal
+    DataChanged_SelectionChanged = Normal
+    keyDownInsert = Normal
+    Close = CloseRequest
+    Closing = CloseRequest
+    REQUEST_CLOSE_WINDOW = CloseRequest
+    QuavitoGuiCcCtrl_Close = CloseRequest
+    TmxGoForward = StepNextRequst
+    NextControl = StepNextRequst
+    QuavitoGuiNext = StepNextRequst
+    tcNextRequest = StepNextRequst
+    REQUEST_MOVE_NEXT = StepNextRequst
+    quavitoPress1 = StepNextRequst
+    cNEXTDECISION = StepNextRequst
+    Click_Left_CheckedYes = StepNextRequst
+    QuavitoGuiCcCtrl_Move = StepNextRequst
+    tmxGoBackward = StepPrevRequst
+    PrevControl = StepPrevRequst
+    QuavitoGuiPrevios = StepPrevRequst
+    tcPrevRequest = StepPrevRequst
+    REQUEST_MOVE_PREV = StepPrevRequst
+    quavitoPress2 = StepPrevRequst
+    cPREVIOUSDECISION = StepPrevRequst
+    Click_Left_CheckedNo = StepPrevRequst
+    QuavitoGuiCcCtrl_Resize = StepPrevRequst
+    QuavitoCtrlCmdBack = StepPrevRequst
+    Save = SaveRequset
+    Speichern = SaveRequset
+    EventRised = SaveRequset
+    EventOk = SaveRequset
+    OkEntered = SaveRequset
+    TmxOK = SaveRequset
+    QuavitoCtrlCmdOk = SaveRequset
+    REQUEST_ACCEPT_PARAMS = SaveRequset
+    QuavitoEventOnClick = SaveRequset
+    BookEvent = SaveRequset
+    TmxAccSaveSussessful = SaveRequset
+    QuavitoItemSelectionClick = SaveRequset
+    QuavitoGuiCcCtrl_GetScriptObject = SaveRequset
+    keyDownDelete = DeleteRequest
+    CmbSchichtDeleteClicked = DeleteRequest
+    Cancel = CancelRequest
+    TmxCancel = CancelRequest
+    tmxAccCancel = CancelRequest
+    QuavitoCtrlCmdCancel = CancelRequest
+    DiscardChanges = CancelRequest
+    QuavitoGuiProztressBWD = CancelRequest
+    LöschenItem = CancelRequest
 End Enum
 
 Public Delegate Sub TmxGuiSteppStdEventHandlerOld(ByVal Sender As Object, ByVal e As System.EventArgs)

@@ -55,6 +55,89 @@ Public Enum QuavitoCciButtonTypes
     ''' </summary>
     Moving
 
+    ' The other names the callers give the button types: save/confirm buttons take the OK colours, delete,
+    ' cancel and close buttons the Delete colours (as the No button of ShowYesNo), navigation buttons Moving.
+    Standard = Normal
+    Std = Normal
+    StdButton = Normal
+    StandardButton = Normal
+    BtnStandard = Normal
+    BtnTypeNormal = Normal
+    tbtNormal = Normal
+    tmxcbtNormal = Normal
+    tmxcbtNone = Normal
+    cmdNormal = Normal
+    quavitoButtonSTD = Normal
+    ClassicButtonStandard = Normal
+    PushButton = Normal
+    tbtPushButton = Normal
+    Action = Normal
+    ActionStatic = Normal
+    SingleClick = Normal
+    GraphicalButton = Normal
+    rectangle = Normal
+    Solid = Normal
+    Special1 = Normal
+    OwnerDraw = Normal
+    NotBorder = Normal
+    DialogBtn = Normal
+    CCI_bt_Text = Normal
+    QuickLaunchAppButton = Normal
+    ExportPDF = Normal
+    Edit = Normal
+    quavitoButtonOPEN = Normal
+    SelectionButton = Normal
+    QuavitoBtnType01 = Normal
+    TmxCciRectangle = Normal
+    tctImgChk = Normal
+    tctImgBack = Normal
+    OkButton = OK
+    cciOK = OK
+    BtTypeOk = OK
+    CciOkBtn = OK
+    TmxOkButton = OK
+    tOK = OK
+    MainButtonOk = OK
+    QuavitoCciButtonOK = OK
+    quavitoCciButtonDfltOK = OK
+    QuavitoCci_BT_ok = OK
+    Save = OK
+    quavitoSaveButton = OK
+    TmxSaveButton1 = OK
+    DefaultButton = OK
+    [Default] = OK
+    QuavitoCciButtonNew = Normal
+    Del = Delete
+    DeleteButton = Delete
+    CciDeleteBtn = Delete
+    TmxDeleteButton1 = Delete
+    cmdDelete = Delete
+    BtTypeError = Delete
+    QuavitoCci_BT_Warning = Delete
+    TmxCciCorner = Delete
+    Cancel = Delete
+    CancelCancel = Delete
+    CancelNo = Delete
+    cciCancel = Delete
+    BtTypeCancel = Delete
+    CciCancelBtn = Delete
+    quavitoCancelButton = Delete
+    QuavitoCciButtonCancel = Delete
+    quavitoCciButtonDfltCancel = Delete
+    ClassicButtonCancel = Delete
+    tmxcbtAbort = Delete
+    QuavitoQuit = Delete
+    BtnEsc = Delete
+    TmxCloseButton = Delete
+    CloseButton = Delete
+    MainButtonClose = Delete
+    Navigate = Moving
+    HighLightButton = Moving
+    quavitoCciMoveButton = Moving
+    quavitoCciButtonMover = Moving
+    Back = Moving
+    Fore = Moving
+    MenuButMain = OK
 End Enum
 
 #End Region

@@ -536,6 +536,7 @@ Public Class QuavitoCcListRow
   Private _IsBold As Boolean = False
   Private _IsItalic As Boolean = False
   Private _IsUnderLine As Boolean = False
+  Private _BackColor As Color = Color.Empty
   
 #Region " (De)Konstruktor "
   ''' <summary>
@@ -932,6 +933,19 @@ Public Class QuavitoCcListRow
     End Get
     Set(ByVal Value As Boolean)
       _IsBold = Value
+    End Set
+  End Property
+
+  ''' <summary>
+  ''' Background of the row when it is not selected (the person list marks new persons with it).
+  ''' Color.Empty keeps the list's dark/light alternation.
+  ''' </summary>
+  Public Property Backcolor As Color
+    Get
+      Return _BackColor
+    End Get
+    Set(ByVal Value As Color)
+      _BackColor = Value
     End Set
   End Property
   

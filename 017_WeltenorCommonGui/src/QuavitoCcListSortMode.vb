@@ -18,4 +18,22 @@ Public Enum QuavitoCcListSortMode
     Ascending
     Descending
     NoSort
+    ' The other names the callers give the modes. The empty-km sheet cycles teslsmNumeric (ascending),
+    ' teslsmAscend (descending) and teslsmAlphabetic (unsorted); columns reset to unsorted show the NoSort marker.
+    None = SortDisabled
+    teslsmNone = SortDisabled
+    tmxclUseStandard = SortDisabled
+    NotSortable = SortDisabled
+    SdA01 = Ascending
+    tmxclSortAsc = Ascending
+    quavitoSrtASC = Ascending
+    teslsmNumeric = Ascending
+    SdD02 = Descending
+    tmxclSortDesc = Descending
+    quavitoSrtDESC = Descending
+    teslsmAscend = Descending
+    tmxclNoSort = NoSort
+    quavitoSrtNothing = NoSort
+    SearchField = NoSort
+    teslsmAlphabetic = NoSort
 End Enum

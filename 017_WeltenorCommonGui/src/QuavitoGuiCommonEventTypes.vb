@@ -45,4 +45,46 @@ Public Enum QuavitoGuiCommonEventTypes
     ''' Send a request to open a new instance of this ui-part
     ''' </summary>
     NewRequest
+    ' The other names the screens give the plain click notification of a button (QuavitoEventOnClick).
+    None = Normal
+    Non = Normal
+    NoEvent = Normal
+    gceNone = Normal
+    tctNone = Normal
+    CCI_None = Normal
+    quavitoEventNon = Normal
+    quavitoNotSet = Normal
+    quavitoUnknownEvent = Normal
+    Unspecified = Normal
+    QuavitoNoEvent = Normal
+    TmxNoEvents = Normal
+    QuavitoGuiCommonEventNone = Normal
+    QuavitoGuiCcCtrl_None = Normal
+    QuavitoGui01BaseNoneDefined = Normal
+    EventDefault = Normal
+    EvtDefault = Normal
+    Click = Normal
+    Std_Click = Normal
+    EvClick = Normal
+    CciClick = Normal
+    teitClick = Normal
+    MouseClick = Normal
+    Click_LeftUp = Normal
+    QuavitoCciOnClick = Normal
+    QuavitoSingleClick = Normal
+    QuavitoLeftMouseUp = Normal
+    tmxetmxOnMouseClick = Normal
+    QuavitoGUI_ClickCall = Normal
+    QuavitoGuiCmdEvenClickExtern = Normal
+    QuavitoCommand = Normal
+    QuavitoEvntKeyUp = Normal
+    CommonUser = Normal
+    GUI_COMMON = Normal
+    TmxCtrlEvent = Normal
+    CcArgEventShow = Normal
+    CancelOnClick = Normal
+    Ok = Normal
+    QuavitoOk = Normal
+    BeginAsync = Normal
+    quavitoGuiLastTag = Normal
 End Enum

@@ -316,7 +316,7 @@ Public Class QuavitoMsgBox
     ''' <param name="Excpt">The exception if evaluated</param>
     ''' <param name="Symbol">The message symbol</param>
     ''' <remarks>Can be called with all parameters nothing, but should be defined at least Title</remarks>
-    Public Overloads Shared Sub ShowError(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal Title As String, ByVal Msg As String, ByVal Source As String, ByVal Excpt As Exception, ByVal Symbol As ucQuavitoMsg.SymbolMode)
+    Public Overloads Shared Sub ShowError(ByVal Owner As System.Windows.Forms.IWin32Window, Optional ByVal Title As String = Nothing, Optional ByVal Msg As String = Nothing, Optional ByVal Source As String = Nothing, Optional ByVal Excpt As Exception = Nothing, Optional ByVal Symbol As ucQuavitoMsg.SymbolMode = ucQuavitoMsg.SymbolMode.None)
         Try
             Dim myMsg As frmMsg = New frmMsg
             With myMsg

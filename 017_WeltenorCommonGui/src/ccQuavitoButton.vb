@@ -167,6 +167,38 @@ Public Class ccQuavitoButton
         Down
         Right
         Left
+        ' The other names the screens give the arrow modes.
+        NoArrow = None
+        Non = None
+        None_ = None
+        Auto = None
+        ArrowNone = None
+        MoveNone = None
+        MoveNothing = None
+        MoveArrowNone = None
+        Mover_off = None
+        CciMove_None = None
+        QuavitoCciNONE = None
+        QuavitoCciNoMove = None
+        QuavitoCci_arrowNone = None
+        quavitoArrowNone = None
+        cciNoArrow = None
+        cmaWithoutArrow = None
+        ctmxcmaNone = None
+        cMoveNone = None
+        mvNon = None
+        amvNone = None
+        tmaNone = None
+        toNone = None
+        uamtNoArrow = None
+        VUp = Up
+        amvUp = Up
+        VDown = Down
+        amvDown = Down
+        ArrowRight = Right
+        RightArrow = Right
+        ArrowLeft = Left
+        LeftArrow = Left
     End Enum
 
     Public Property QuavitoArrowMode() As QuavitoCciMoveArrow

@@ -150,6 +150,13 @@ Partial Public Class ccQuavitoTabBar
         SelectItem.MyRect = CalcNewRectAngle()
         _BtnCol.Add(SelectItem)
     End Sub
+    ''' <summary>
+    ''' Adds a tab whose function ID is its position (1-based), continuing the numbering of the
+    ''' tabs added before it.
+    ''' </summary>
+    Public Sub AddItem(ByVal xTxt As String)
+        AddItem(xTxt, _BtnCol.Count + 1)
+    End Sub
     Public Sub AddItem(ByVal xTxt As String, ByVal xFctId As Integer)
         Try
             ' Errors from the item constructor are swallowed, and the item is not added.

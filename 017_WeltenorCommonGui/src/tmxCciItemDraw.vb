@@ -378,6 +378,11 @@ Friend Class tmxCciItemDraw
                     DrawListLine(grf, LineRect, DrawListLineMode.Light, DrawListLineType.DataLine)
                     FontColor = tmxGuiColors.CtrlItemListFontLineLight
                 End If
+                If Not Line.Backcolor.IsEmpty Then
+                    Using BrBack As New SolidBrush(Line.Backcolor)
+                        grf.FillRectangle(BrBack, LineRect)
+                    End Using
+                End If
             End If
             Line.IsVisibleFnd = True
             Line.DrawnRectangle = LineRect

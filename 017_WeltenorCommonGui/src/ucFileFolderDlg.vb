@@ -14,6 +14,14 @@ Public Class ucFileFolderDlg
         OpenFile = 0
         SaveFile = 1
         BrowseFolder = 2
+        ' The other names the screens give the modes.
+        GetFile = OpenFile
+        fodFileDirectories = OpenFile
+        QuavitoCciFileFolderFileModusOpen = OpenFile
+        OpenFolder = BrowseFolder
+        fodFolderDirectories = BrowseFolder
+        Ordner_auswählen = BrowseFolder
+        QuavitoCciFileFolderFolderModus = BrowseFolder
     End Enum
 
     Private _IsInternal As Boolean = False

@@ -121,10 +121,10 @@ Partial Class QuavitoGateWayAccess
             Params = Me.GetNewParams()
             With Params
                 .Add("WriteData", New Common.FktHdl.QuavitoParamItem("WriteData",
-                                                                 RS.ToDataLine(HasIDKey:=True,
-                                                                               HasDeletedKey:=True,
-                                                                               HasIgnoreKey:=True,
-                                                                               HasErr:=bolHasErr),
+                                                                 RS.ToDataLine(WithLines:=True,
+                                                                               UseExtended:=True,
+                                                                               IsBase64:=True,
+                                                                               HasError:=bolHasErr),
                                                                                Common.FktHdl.QuavitoParamDataTypes.Blob_InitData))
             End With
 

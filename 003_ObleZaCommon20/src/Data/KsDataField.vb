@@ -97,6 +97,10 @@ Namespace Data
 
 #If SILVERLIGHT <> 1 Then
 #Region " Stream "
+    ' The form the client's gateway calls (019), without asking for the error flag.
+    Public Sub SetValue(Value As Object)
+      SetValue(Value, False)
+    End Sub
     Public Sub SetValue(Value As Object, ByRef HasError As Boolean)
       Try
 

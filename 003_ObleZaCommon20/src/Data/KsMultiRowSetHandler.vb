@@ -13,7 +13,7 @@ Public Class KsMultiRowSetHandler
         End Get
     End Property
 
-    Public ReadOnly Property Item(ByVal Index As Integer) As KsDataRowSet
+    Default Public ReadOnly Property Item(ByVal Index As Integer) As KsDataRowSet
         Get
             Try
                 ' Collection indexes start at 1. An index out of range returns Nothing instead of
@@ -25,7 +25,7 @@ Public Class KsMultiRowSetHandler
         End Get
     End Property
 
-    Public ReadOnly Property Item(ByVal Name As String) As KsDataRowSet
+    Default Public ReadOnly Property Item(ByVal Name As String) As KsDataRowSet
         Get
             Try
                 If _RSColl.Contains(Name) Then

@@ -327,7 +327,7 @@ Namespace Data
         ''' </summary>
         ''' <value>Index of the KsDataRow</value>
         ''' <returns>KsDataRow, Nothing if not found.</returns>
-        Public ReadOnly Property Row(ByVal Index As Integer) As KsDataRow
+        Default Public ReadOnly Property Row(ByVal Index As Integer) As KsDataRow
             Get
                 Try
                     ' This is a 1-based position. Integer arguments, and smaller integer types
@@ -346,7 +346,7 @@ Namespace Data
         ''' </summary>
         ''' <value>Key or Counter Value of a DataRow</value>
         ''' <returns>KsDataRow, Nothing if not found.</returns>
-        Public ReadOnly Property Row(ByVal NbrKey As Object) As KsDataRow
+        Default Public ReadOnly Property Row(ByVal NbrKey As Object) As KsDataRow
             Get
                 Try
                     Dim xNb As Integer = 0

@@ -57,6 +57,8 @@ Namespace DataExchange
         Modified = Edit
         UpdateValuesInDb = Edit
         UnSpecified = None
+        New_Data = Add
+        To_be_deleted = Delete
 
     End Enum
 

@@ -168,6 +168,18 @@ Public Class TmxCommItem
         End Set
     End Property
 
+    ''' <summary>
+    ''' One of the visibility flags, named by its meaning (see QuavitoFlagType).
+    ''' </summary>
+    Public Property QuavitoVisibleFlagSet(ByVal Flag As QuavitoFlagType) As Boolean
+        Get
+            Return VisibleFlag(CInt(Flag))
+        End Get
+        Set(ByVal value As Boolean)
+            VisibleFlag(CInt(Flag)) = value
+        End Set
+    End Property
+
     Public Function GetCommDataHash() As String
         Dim HashCodes As New TmxHashCodes()
         With HashCodes
@@ -375,4 +387,12 @@ Public Class TmxCommItem
     End Function
 
 End Class
+
+''' <summary>
+''' Index of a communication entry's visibility flag (VisFlag0 to VisFlag7): CommVisFlag is the
+''' first, the entry's release ("Eintrag freigeben") in the entry editor.
+''' </summary>
+Public Enum QuavitoFlagType
+    CommVisFlag = 0
+End Enum
 End Namespace

@@ -17,6 +17,13 @@ Public Enum TmxEmptyKmSortModes
     PersNrAndDateStart = DriverNbrDepAndDate
     PersNameAndDateStart = DriverNameDepAndDate
     KmAsc = EmptyKm
+    ' the names the empty-km sheet (019) gives them: arriving driver = the ending shift's, departing = the starting one's
+    TeksmNone = NoSort
+    TeksmByKonz = KonzIDAndDate
+    TeksmByKennz = KennzAndDate
+    TeksmByKmEmpty = KmAsc
+    TeksmByArrDrv = PersNameAndDate
+    TeksmByDepDrv = PersNameAndDateStart
 End Enum
 
 End Namespace

@@ -12,6 +12,12 @@ Namespace ShiftTripMovement
             OnlyShifts
             OnlyOneClearing
             OnlyClearings
+            ' the names the screens give the collection that carries freshly built booking items (no parent check)
+            Standard = AllItems
+            Adding = AllItems
+            IsMinTmp = AllItems
+            HandleWithShiftItemCol = AllItems
+            QuavitoCci_SBC_Trips = AllItems
         End Enum
 
         Private _thrdObj As New Object

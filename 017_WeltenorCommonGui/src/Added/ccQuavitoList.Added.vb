@@ -18,6 +18,24 @@ Partial Public Class ccQuavitoList
     End Property
 
     ''' <summary>
+    ''' The scroll position under the name the trip sheet (019) reads it by, to restore it later
+    ''' through DisplayFromIndex.
+    ''' </summary>
+    <System.ComponentModel.Browsable(False)> _
+    Public ReadOnly Property DisplayStartIndex() As Integer
+        Get
+            Return Me.DisplayFromIndex
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Draws the list again at once after its cells were changed from outside (as QuavitoRefresh).
+    ''' </summary>
+    Public Sub RefreshList()
+        Me.QuavitoRefresh()
+    End Sub
+
+    ''' <summary>
     ''' Number of rows in which an item of a check-box column is checked.
     ''' </summary>
     Public Function GetCheckedRowCount() As Integer
