@@ -6,7 +6,11 @@
 '   <base>/Quavito/Update/UpdateLog/           base64 of UTF-8 text: the version and the files it brings
 '   <base>/Quavito/Update/UpdateList/          base64 of UTF-8 lines "name|size", one per update file
 '   <base>/Quavito/Update/UpdateFile/<name>    the file's bytes as they are (frmHpt.DownLoadFile writes them raw)
-' Every answer is computed from the folder of update files and the version given at start.
+'   <base>/Quavito/Updt/<x.y>/<one of the five>  the same five as the client (019, QuavitoUpdCheck) asks them,
+'                                              under its own major.minor; any <x.y> is served from the one folder
+'   <base>/Quavito/IsAvailable                 200 while the folder exists (the client's check before it asks)
+' Every answer is computed from the folder of update files and the version given at start. The log starts with
+' "@@<version>", the header line by which the client (UcUpdate) tells the versions' notes apart.
 '
 ' Start: mono UpdateServer.exe <update folder> <version> [--port N] [--servers Servers.txt] [--type cnp|setup]
 '                              [--cut N]
@@ -86,6 +90,11 @@ Public Module UpdateServerStub
     Private Sub Answer(ByVal ctx As HttpListenerContext)
         Dim url As String = Uri.UnescapeDataString(ctx.Request.Url.AbsolutePath)
         Console.WriteLine(ctx.Request.HttpMethod & " " & url)
+        If url.EndsWith("/Quavito/IsAvailable", StringComparison.OrdinalIgnoreCase) Then
+            Send(ctx, If(_Folder.Exists, 200, 404), Nothing)
+            Return
+        End If
+        url = RegularExpressions.Regex.Replace(url, "/Quavito/Updt/[^/]+/", "/Quavito/Update/", RegularExpressions.RegexOptions.IgnoreCase)
         Dim at As Integer = url.IndexOf("/Quavito/Update/", StringComparison.OrdinalIgnoreCase)
         If at < 0 Then
             Send(ctx, 404, Nothing)
@@ -120,6 +129,7 @@ Public Module UpdateServerStub
 
             Case "updatelog"
                 Dim sb As New StringBuilder
+                sb.AppendLine("@@" & _Version.ToString)
                 sb.AppendLine("Version " & _Version.ToString & " vom " & Newest(files).ToString("dd.MM.yyyy"))
                 For Each f As FileInfo In files
                     sb.AppendLine("  " & f.Name & "  " & f.Length.ToString & " Bytes  " & f.LastWriteTime.ToString("dd.MM.yyyy HH:mm"))

@@ -77,6 +77,55 @@ Namespace P022_DorreNex
             End Using
         End Sub
 
+        ''' <summary>The client's half of the job: its update screen (IxnoRio.UcUpdate, side-bar entry 106) asks the
+        ''' stand-in through QuavitoUpdCheck, shows the newer version, and "Download und Programmneustart" fetches the
+        ''' files into the update folder with the list that DorreNex ("copyonly restart") copies from, then asks the
+        ''' client to close for the update.</summary>
+        <Fact>
+        Public Sub ClientUpdateScreen_NewerVersion_DownloadsForDorreNexAndAsksToRestart()
+            Using env As New UpdateEnvironment()
+                env.AddUpdateFile("p022_gamma.bin", RandomBytes(70000))
+                env.StartServer("1.2.0.0")
+                Dim all As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
+                Dim seen As New Dictionary(Of String, Object)
+                Dim t As New Thread(Sub()
+                                        Try
+                                            ' NwSettings and QuavitoInitControl are Friend: called as frmHpt calls them.
+                                            Dim nw As Object = Activator.CreateInstance(GetType(IxnoRio.UcUpdate).Assembly.GetType("IxnoRio.NwSettings"), True)
+                                            seen("read") = nw.GetType.GetMethod("ReadData", all).Invoke(nw, Nothing)
+                                            Using frm As New Form With {.Size = New Drawing.Size(1100, 800)}
+                                                Dim uc As New IxnoRio.UcUpdate
+                                                AddHandler uc.CloseMe, Sub(s, e) seen("close") = True
+                                                frm.Controls.Add(uc)
+                                                frm.Show()
+                                                uc.GetType.GetMethod("QuavitoInitControl", all).Invoke(uc, {Nothing, nw})
+                                                seen("version") = uc.Controls("lblVersRem").Text
+                                                seen("info") = uc.Controls("updInfo").Text
+                                                Dim btn As Control = uc.Controls("btnDwn")
+                                                seen("button") = btn.Visible AndAlso btn.Text = "Download und Programmneustart"
+                                                GetType(Control).GetMethod("OnClick", all).Invoke(btn, {EventArgs.Empty})
+                                                seen("restart") = nw.GetType.GetProperty("UpdateAndRestart", all).GetValue(nw)
+                                            End Using
+                                        Catch ex As Exception
+                                            seen("failure") = ex.ToString
+                                        End Try
+                                    End Sub)
+                t.SetApartmentState(ApartmentState.STA)
+                t.Start()
+                Assert.True(t.Join(60000), "UcUpdate did not finish")
+                Assert.False(seen.ContainsKey("failure"), CStr(If(seen.ContainsKey("failure"), seen("failure"), "")))
+                Assert.Equal(True, seen("read"))
+                Assert.Equal("1.2.0.0", seen("version"))
+                Assert.Contains("p022_gamma.bin  70000 Bytes", CStr(seen("info")))
+                Assert.Equal(True, seen("button"))
+                Assert.Equal(True, seen("restart"))
+                Assert.True(seen.ContainsKey("close"))
+                Dim updDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Weltenor", "Client10", "TmpUpdate")
+                Assert.Equal(File.ReadAllBytes(env.UpdateFile("p022_gamma.bin")), File.ReadAllBytes(Path.Combine(updDir, "p022_gamma.bin")))
+                Assert.Equal("p022_gamma.bin|70000", File.ReadAllText(Path.Combine(updDir, "$$$_UpdList.txt")).Trim)
+            End Using
+        End Sub
+
 #Region " Helpers "
 
         Private Shared Function RandomBytes(ByVal n As Integer) As Byte()
