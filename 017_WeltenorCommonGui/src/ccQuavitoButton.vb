@@ -350,21 +350,23 @@ Public Class ccQuavitoButton
 
     Private Sub ccQuavitoButton_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
-        ' Rects first, because DrawItem reads them.
+        ' Rects first, because DrawItem reads them. Before the handle exists (designer code) there is
+        ' nothing to draw yet: under Mono, CreateGraphics there would leave the button outside its parent.
         CalcSizes()
-        DrawItem(Nothing)
+        If IsHandleCreated Then DrawItem(Nothing)
 
     End Sub
 
     ''' <summary>
-    ''' Enter acts as a click: Ctrl+Enter reports the Right button, plain Enter reports Left. All
-    ''' other keys are ignored.
+    ''' Enter raises QuavitoEnterPressed and acts as a click: Ctrl+Enter reports the Right button,
+    ''' plain Enter reports Left. All other keys are ignored.
     ''' </summary>
     Private Sub ccQuavitoButton_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Select Case e.KeyCode
             Case Keys.Enter
                 e.Handled = True
+                RaiseEvent QuavitoEnterPressed(Me, e)
 
 
                 'raise event
@@ -431,6 +433,7 @@ Public Class ccQuavitoButton
                     'calc arrow rect
                     _RectArr.Width = Font.Height
                     _RectArr.Height = _RectArr.Width
+                    _RectArr.Y = 3
                     'calc text rect
                     _RectTxt.X = cITEM_RADIUS
                     _RectTxt.Y = cITEM_RADIUS + _RectArr.Bottom + 1
@@ -438,7 +441,6 @@ Public Class ccQuavitoButton
                     _RectTxt.Height = _RectBtn.Height - 2 * cITEM_RADIUS - _RectArr.Height
                     'set arrow pos
                     _RectArr.X = (_RectTxt.Width - _RectArr.Width) \ 2 + cITEM_RADIUS
-                    _RectArr.Y = 3
 
                 Case QuavitoCciMoveArrow.Left
                     'calc arrow rect

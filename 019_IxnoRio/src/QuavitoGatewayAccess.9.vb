@@ -266,7 +266,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                 PrgRes = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData))
                 Select Case prtDataConn.ResultDataType.ToLower
-                    Case "QuavitoProgressInfo".ToLower
+                    Case "QuavitoProgressInfo".ToLower, QuavitoProgressInfo.sTmxDataType.ToLower
                         PrgObj = New QuavitoProgressInfo()
                         If PrgObj.FromDataString(PrgRes) Then
                             TaskPrg = PrgObj

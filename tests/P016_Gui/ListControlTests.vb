@@ -43,19 +43,7 @@ Namespace P016_Gui
         End Class
 
         Private Shared Sub OnUiThread(ByVal act As Action)
-            Dim failure As Exception = Nothing
-            Dim t As New Thread(Sub()
-                                    Try
-                                        act()
-                                    Catch ex As Exception
-                                        failure = ex
-                                    End Try
-                                End Sub)
-            t.SetApartmentState(ApartmentState.STA)
-            t.IsBackground = True
-            t.Start()
-            If Not t.Join(60000) Then Throw New TimeoutException("UI thread did not finish")
-            If failure IsNot Nothing Then Throw New Exception("UI run failed: " & failure.Message, failure)
+            UiThread.Run(act)
         End Sub
 
         ''' <summary>A shown form with a list of the columns Name (text, check box) and Nr, and one row per name.</summary>

@@ -88,7 +88,7 @@ Namespace P022_DorreNex
                 env.StartServer("1.2.0.0")
                 Dim all As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
                 Dim seen As New Dictionary(Of String, Object)
-                Dim t As New Thread(Sub()
+                UiThread.Run(Sub()
                                         Try
                                             ' NwSettings and QuavitoInitControl are Friend: called as frmHpt calls them.
                                             Dim nw As Object = Activator.CreateInstance(GetType(IxnoRio.UcUpdate).Assembly.GetType("IxnoRio.NwSettings"), True)
@@ -110,9 +110,6 @@ Namespace P022_DorreNex
                                             seen("failure") = ex.ToString
                                         End Try
                                     End Sub)
-                t.SetApartmentState(ApartmentState.STA)
-                t.Start()
-                Assert.True(t.Join(60000), "UcUpdate did not finish")
                 Assert.False(seen.ContainsKey("failure"), CStr(If(seen.ContainsKey("failure"), seen("failure"), "")))
                 Assert.Equal(True, seen("read"))
                 Assert.Equal("1.2.0.0", seen("version"))
@@ -136,16 +133,15 @@ Namespace P022_DorreNex
         End Function
 
         ''' <summary>Runs frmHpt in an application domain of its own whose base folder (where frmHpt copies the
-        ''' update to) ends with a separator, as a program's does; the test host's domain has none there.</summary>
+        ''' update to) ends with a separator, as a program's does; the test host's domain has none there. The
+        ''' domain is made once and never unloaded: Mono crashes later when a domain with Windows Forms in it goes.</summary>
+        Private Shared ReadOnly UpdaterDomain As New Lazy(Of AppDomain)(
+            Function() AppDomain.CreateDomain("P022_DorreNex", Nothing,
+                New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar}))
+
         Private Shared Function RunUpdater(ByVal clickNews As Boolean, ByVal clickUpdate As Boolean, ByVal abortWhenStalled As Boolean) As UiSeen
-            Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar}
-            Dim dom As AppDomain = AppDomain.CreateDomain("P022_DorreNex", Nothing, setup)
-            Try
-                Dim runner As UpdaterRunner = CType(dom.CreateInstanceAndUnwrap(GetType(UpdaterRunner).Assembly.FullName, GetType(UpdaterRunner).FullName), UpdaterRunner)
-                Return runner.Run(clickNews, clickUpdate, abortWhenStalled)
-            Finally
-                AppDomain.Unload(dom)
-            End Try
+            Dim runner As UpdaterRunner = CType(UpdaterDomain.Value.CreateInstanceAndUnwrap(GetType(UpdaterRunner).Assembly.FullName, GetType(UpdaterRunner).FullName), UpdaterRunner)
+            Return runner.Run(clickNews, clickUpdate, abortWhenStalled)
         End Function
 
         ''' <summary>What the user saw during one run of frmHpt.</summary>
