@@ -1508,7 +1508,7 @@ Partial Public Class ccQuavitoList
     ''' </summary>
     Private Sub _DisplData_SelectionChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles _DisplData.SelectionChanged
         If Not Me._IsInternal Then
-            Me.DrawList(Nothing, True)
+            If IsHandleCreated Then Me.DrawList(Nothing, True)
             RaiseEvent QuavitoMarkingChanged(Me, New QuavitoCcListEventArgs(Me._DisplData.SelectedRow, Nothing))
         End If
     End Sub

@@ -114,7 +114,7 @@ Public Class ccQuavitoScrollbarV
             _Value = value
             If _Value < _Min Then _Value = _Min
             If _Value > _Max Then _Value = _Max
-            DrawSlider(Me.CreateGraphics)
+            If IsHandleCreated Then DrawSlider(Me.CreateGraphics)
         End Set
     End Property
 

@@ -180,6 +180,23 @@ Namespace P016_Gui
                        End Sub)
         End Sub
 
+        ''' <summary>As the login dialog fills its year list in the designer and before it is shown: an early
+        ''' window is never moved into the dialog under Mono, so the list would stay invisible.</summary>
+        <Fact>
+        Public Sub FilledAndSelectedBeforeItsForm_MakesNoWindowEarly()
+            OnUiThread(Sub()
+                           Dim lst As New ScreenList With {.Size = New Size(300, 120), .DisplayFromIndex = -1}
+                           lst.Headers.Add(New QuavitoCcListColumn With {.ColumnName = "Jahr", .ColumnWidth = 100})
+                           For y As Integer = 2027 To 2018 Step -1
+                               lst.Rows.Add().Add(y)
+                           Next
+                           lst.SelectedIndex = 1
+                           Assert.False(lst.IsHandleCreated)
+                           Assert.False(lst.Controls("scrlBar").IsHandleCreated)
+                           lst.Dispose()
+                       End Sub)
+        End Sub
+
         <Fact>
         Public Sub FrmList_EnterClosesThePopupWithTheChosenRow()
             OnUiThread(Sub()
