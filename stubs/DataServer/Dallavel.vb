@@ -8,4 +8,8 @@ Public Module Dallavel
     Public Sub Start(ByVal Port As Integer)
     End Sub
 
+    ''' <summary>Stops the listener.</summary>
+    Public Sub [Stop]()
+    End Sub
+
 End Module

@@ -45,7 +45,18 @@ Imports Weltenor.Common.DataAcc.DataExchange
 
 Public Module DataServerStub
 
+    Private _Server As KsDexServer
+
     Public Function Main(ByVal args() As String) As Integer
+        Dim Rc As Integer = Start(args)
+        If Rc <> 0 Then Return Rc
+        Do
+            Thread.Sleep(1000)
+        Loop
+    End Function
+
+    ''' <summary>Reads the data folder and starts the servers as the command line says; 0 when they run.</summary>
+    Public Function Start(ByVal args() As String) As Integer
         Dim port As Integer = 0
         Dim settingsFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Weltenor", "Client10", "NwSetts.txt")
         Dim apiPort As Integer = 25580
@@ -91,19 +102,24 @@ Public Module DataServerStub
             "I=MainChnl_AsyncMode=2",
             "B=MainChnl_RequiresLoggedInUser=0"})
 
-        Dim server As New KsDexServer()
-        server.MainConnWorkerFactory = New DataWorkerFactory
-        If Not server.StartServer(cnfFile) Then
+        _Server = New KsDexServer()
+        _Server.MainConnWorkerFactory = New DataWorkerFactory
+        If Not _Server.StartServer(cnfFile) Then
             Console.Error.WriteLine("DataServer: the DEX server did not start on 127.0.0.1:" & port.ToString)
             Return 1
         End If
         Dallavel.Start(apiPort)
         Console.WriteLine("DataServer: 127.0.0.1:" & port.ToString & "  data " & DataStore.Folder)
         Console.Out.Flush()
-        Do
-            Thread.Sleep(1000)
-        Loop
+        Return 0
     End Function
+
+    ''' <summary>Stops the servers (a test that runs the stand-in in its own process).</summary>
+    Public Sub [Stop]()
+        Dallavel.Stop()
+        If _Server IsNot Nothing Then _Server.StopServer(5)
+        _Server = Nothing
+    End Sub
 
     ''' <summary>The port of the first line of the client's settings, "xS = address:port".</summary>
     Private Function PortFromSettings(ByVal settingsFile As String) As Integer
@@ -283,6 +299,8 @@ Public Class DataStore
     Public Shared Sub Load(ByVal DataFolder As String)
         If Not Directory.Exists(DataFolder) Then Throw New ArgumentException("no such folder: " & DataFolder)
         Folder = Path.GetFullPath(DataFolder)
+        _Files.Clear()
+        Users.Clear()
         For Each f As String In Directory.GetFiles(Folder, "*.txt")
             Dim n As String = Path.GetFileName(f)
             If n.Equals("servers.txt", StringComparison.OrdinalIgnoreCase) Then Continue For
