@@ -778,7 +778,7 @@ Partial Friend Class QuavitoGateWayAccess
 #End Region
 
 #Region "KSST Liste aktualisieren"
-    Private _QuavariaAccntList As Weltenor.Common.DataAcc.DataTransportClasses.Kasse. _
+    Private _QuavariaAccntList As New Weltenor.Common.DataAcc.DataTransportClasses.Kasse. _
         TmxQuavariaKontenCol
     Friend Function RefreshQuavariaAccountLists() As Boolean
         Try
@@ -815,7 +815,7 @@ Partial Friend Class QuavitoGateWayAccess
 #End Region
 
 #Region "Btext-Liste Aktualisieren"
-    Private _QuavariaBTextList As Weltenor.Common.DataAcc.DataTransportClasses.Kasse. _
+    Private _QuavariaBTextList As New Weltenor.Common.DataAcc.DataTransportClasses.Kasse. _
         TmxQuavariaBtxtItemCol
 
     Friend Function RefreshQuavariaBTextLists() As Boolean

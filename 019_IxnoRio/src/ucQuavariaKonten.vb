@@ -312,6 +312,8 @@ Partial Public Class ucQuavariaKonten
                     txtKtoNr.Focus()
                 End With
             Else
+                If Sender.Equals(quavitoBtnOk) Then SaveData() Else DeleteData()
+                UpdateBaseData()
                 FillList()
                 _CrntKto = New QuavitoQuavariaKonto
                 txtKtoBez.Text = "" : txtKtoDtv.Value = 0 : txtKtoNr.Value = 0

@@ -62,7 +62,7 @@ Public Class ucQuavariaManEing
     ''' </summary>
     Friend Function TmxGetData() As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.TmxQuavariaBookItem
         SetData()
-        Return _CrntItem.MyClone
+        Return _CrntItem?.MyClone
     End Function
 
     Friend Function TmxSetData(ByVal Itm As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.TmxQuavariaBookItem) As Boolean
@@ -129,6 +129,7 @@ Public Class ucQuavariaManEing
         tmxDecMwst.Tag = 0
         tmxIntGKTO.Value = 0
         tmxIntGKTO.Tag = Nothing
+        _CrntItem = Nothing
         ' An unset date is year 1 and the date field's minimum is 2000-01-01. A carried-over date
         ' lets input start at the receipt number, otherwise at the date.
         If _LastDate.Year > 2000 Then
@@ -277,20 +278,10 @@ Public Class ucQuavariaManEing
     End Sub
 
 
-    Private Sub tmxBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmxBtnOK.Click, tmxBtnStrn.Click
-        If sender.Equals(tmxBtnOK) Then
-            RaiseEvent TmxCtrlEvent(Me, New TmxGuiCommonEventArgsOld(TmxGuiCommonEventTypesOld.TmxOK))
-        Else
-            RaiseEvent TmxCtrlEvent(Me, New TmxGuiCommonEventArgsOld(TmxGuiCommonEventTypesOld.TmxCancel))
-        End If
-        ' RaiseEvent runs the handlers before this clear, so a listener has to call TmxGetData
-        ' inside its handler, while the fields still hold the entry.
-        TmxClear()
-    End Sub
-
     ''' <summary>
-    ''' The button's own event, a click and Enter each raise the same OK or cancel event and then
-    ''' clear the panel.
+    ''' The button's own event, which a click and Enter raise, raises the OK or cancel event and then
+    ''' clears the panel. RaiseEvent runs the handlers before this clear, so a listener has to call
+    ''' TmxGetData inside its handler, while the fields still hold the entry.
     ''' </summary>
     Private Sub tmxBtnOK_TmxCtrlEvent(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgs) Handles tmxBtnOK.QuavitoCtrlEvent, tmxBtnStrn.QuavitoCtrlEvent
         If Sender.Equals(tmxBtnOK) Then
@@ -301,14 +292,6 @@ Public Class ucQuavariaManEing
         TmxClear()
     End Sub
 
-    Private Sub tmxBtn_TmxEnterPressed(ByVal Sender As Object, ByRef e As System.Windows.Forms.KeyEventArgs) Handles tmxBtnOK.QuavitoEnterPressed, tmxBtnStrn.QuavitoEnterPressed
-        If Sender.Equals(tmxBtnOK) Then
-            RaiseEvent TmxCtrlEvent(Me, New TmxGuiCommonEventArgsOld(TmxGuiCommonEventTypesOld.TmxOK))
-        Else
-            RaiseEvent TmxCtrlEvent(Me, New TmxGuiCommonEventArgsOld(TmxGuiCommonEventTypesOld.TmxCancel))
-        End If
-        TmxClear()
-    End Sub
     Private Sub ucQuavariaManEing_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Return or Execute on a focused button acts like a click. Suppressing the key stops it
         ' from reaching the button a second time.

@@ -27,7 +27,9 @@ Public Class ucQuavariaManKmpl
             'Grunddaten sichern
             _GtwAcc = GtwAcc
 
-            'Kasse
+            'Kasse: die Konten- und Buchungstextlisten des Gateways laden
+            _GtwAcc.RefreshQuavariaAccountLists()
+            _GtwAcc.RefreshQuavariaBTextLists()
             For Each _b As QuavitoQuavariaKonto In _GtwAcc.ListCashAccnts
                 ' Only the cash account with ID 1 is used. If none exists, _CrntBook stays
                 ' Nothing, the first access to it in FillList throws, and the catch below turns

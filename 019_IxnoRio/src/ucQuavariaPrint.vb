@@ -219,9 +219,9 @@ Public Class ucQuavariaPrint
                 ' second Enter declines instead of printing.
                 pRSult = MsgBox(pMsg, (MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2), "Drucknachfrage")
                 If pRSult = MsgBoxResult.Yes Then
-                    ' Only the account ID and EingSoll go into the request. The chosen date and
-                    ' type shape just the file name below.
-                    If _GtwAcc.GetPdfOFQuavariaCashBook(_CrntBook.ID, 0, _CrntBook.EingSoll) Then
+                    ' The account ID, the chosen row's type (2400 for the whole book) as the interval
+                    ' code and EingSoll go into the request. The chosen date shapes the file name below.
+                    If _GtwAcc.GetPdfOFQuavariaCashBook(_CrntBook.ID, BkType, _CrntBook.EingSoll) Then
                         If _GtwAcc.HasResult Then
                             Call DsplResult(pDate, BkType)
                         End If
