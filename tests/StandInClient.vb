@@ -36,6 +36,17 @@ Namespace StandIn
             Probe.Stop()
             DataServer.DataStore.TariffGrantedForTests = GrantTariff
             Assert.Equal(0, DataServer.DataServerStub.Start({DataDir, "--port", Port.ToString, "--api-port", ApiPort.ToString}))
+            ' The DEX server opens its port on its own thread: a client that comes at once would be refused.
+            Dim Until As Date = Date.Now.AddSeconds(20)
+            Do
+                Try
+                    Using Probe2 As New TcpClient("127.0.0.1", Port)
+                    End Using
+                    Exit Do
+                Catch ex As SocketException When Date.Now < Until
+                    Thread.Sleep(50)
+                End Try
+            Loop
         End Sub
 
         ''' <summary>The records of a data file as they are now on disk, each split at |.</summary>
@@ -171,6 +182,15 @@ Namespace StandIn
             Else
                 GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {EventArgs.Empty})
             End If
+            Pump(200)
+        End Sub
+
+        ''' <summary>A mouse click as Windows Forms hands it to a control: Click, then MouseClick (the control's
+        ''' handlers of either run, as for a real press and release of the left button).</summary>
+        Friend Sub MouseClick(ByVal Ctl As Control)
+            Dim E As New MouseEventArgs(MouseButtons.Left, 1, Ctl.Width \ 2, Ctl.Height \ 2, 0)
+            GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {E})
+            GetType(Control).GetMethod("OnMouseClick", All).Invoke(Ctl, {E})
             Pump(200)
         End Sub
 
