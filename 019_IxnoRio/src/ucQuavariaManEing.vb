@@ -81,11 +81,11 @@ Public Class ucQuavariaManEing
                     tmxTxtBlg.Text = .Beleg
                     tmxTxtBTxt.Text = .BText
                     ' With EingSoll the income is shown from SollB, otherwise from HabenB. The
-                    ' contra account is read from the side opposite the non-zero debit amount.
+                    ' contra account is read from the side that is not the cash book.
                     If _CrntBook.EingSoll Then
                         tmxDecEin.Value = .SollB
                         tmxDecAus.Value = .HabenB
-                        If .SollB <> 0 Then
+                        If .KtoIdS = _CrntBook.ID Then
                             tmxIntGKTO.Value = .KtoNrH
                             tmxIntGKTO.Tag = _GtwAcc.ListCashAccnts.GetKontoByID(.KtoIdH)
                             lblKtoInfo.Text = .KtoBezH
@@ -98,7 +98,7 @@ Public Class ucQuavariaManEing
                         tmxDecEin.Value = .HabenB
                         tmxDecAus.Value = .SollB
                         tmxIntGKTO.Value = .KtoNrS
-                        If .SollB <> 0 Then
+                        If .KtoIdS = _CrntBook.ID Then
                             tmxIntGKTO.Value = .KtoNrH
                             tmxIntGKTO.Tag = _GtwAcc.ListCashAccnts.GetKontoByID(.KtoIdH)
                             lblKtoInfo.Text = .KtoBezH
