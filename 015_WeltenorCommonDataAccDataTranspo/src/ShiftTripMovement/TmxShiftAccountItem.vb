@@ -18,7 +18,7 @@ Namespace ShiftTripMovement
     Public Class TmxShiftAccountItem
         Implements IComparable(Of TmxShiftAccountItem)
 
-        Private _thrdObj As Object
+        Private _thrdObj As New Object
         Private _ID As Integer = 0
         Private _fkTaxiID As Integer = 0
         Private _fkPersID As Integer = 0
@@ -37,8 +37,8 @@ Namespace ShiftTripMovement
 
         Private _TripCount As Integer = 0
 
-        Private _Ums() As Decimal
-        Private _UmsCorr() As Decimal
+        Private _Ums(6) As Decimal
+        Private _UmsCorr(6) As Decimal
         Private _TmpCosts As Decimal
         Private _tmpPaym As Decimal
         Private _TmpSumm As Decimal
@@ -46,7 +46,7 @@ Namespace ShiftTripMovement
         Private _TmpComp As Decimal
         Private _TmpComp2 As Decimal
         Private _Given As Decimal
-        Private _BookItemColl As TmxShiftAddBookItemCol
+        Private _BookItemColl As New TmxShiftAddBookItemCol(TmxShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift)
 
         'Begin Revision Info
         Private _IntRowState As Integer = 0
