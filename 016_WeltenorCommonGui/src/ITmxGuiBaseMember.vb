@@ -122,7 +122,7 @@ Public Enum TmxGuiCommonEventTypesOld As Integer
     Speichern = SaveRequset
     EventRised = SaveRequset
     EventOk = SaveRequset
-    OkEntered = SaveRequset
+    OkEntered = StepNextRequst
     TmxOK = SaveRequset
     QuavitoCtrlCmdOk = SaveRequset
     REQUEST_ACCEPT_PARAMS = SaveRequset

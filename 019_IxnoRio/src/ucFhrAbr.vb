@@ -199,7 +199,7 @@ Public Class ucFhrAbr
     ''' Forward and back only move the tab bar. Cancel and save success are passed on to the owner
     ''' unchanged, and other event types are ignored.
     ''' </summary>
-    Private Sub CtrlHandling(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld)
+    Private Sub CtrlHandling(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles tmxMove.TmxCtrlEvent
 
         Select Case e.CommonGuiEventType
             Case TmxGuiCommonEventTypesOld.TmxGoForward
