@@ -284,20 +284,15 @@ Public Module ShiftAccounts
 
         ' The account's bookings are written anew; those with a temporary id get the next free id.
         Dim BookFile As DataFile = Books()
-        BookFile.Rows.RemoveAll(Function(b) b.Customer.Equals(Rq.Customer, StringComparison.OrdinalIgnoreCase) AndAlso b.Int("account") = A.ID)
         Dim NextID As Integer = If(BookFile.Rows.Count = 0, 0, BookFile.Rows.Max(Function(b) b.ID))
-        Dim NewIDs As New Dictionary(Of Integer, Integer)
-        For Each Sht As TmxShiftAccountItemExt01 In Shifts
-            For Each Bk As QuavitoShiftAddBookItem In Sht.BookItemCol
-                If Bk.IDint32 <= 0 Then NextID += 1 : NewIDs(Bk.IDint32) = NextID
-            Next
-        Next
+        BookFile.Rows.RemoveAll(Function(b) b.Customer.Equals(Rq.Customer, StringComparison.OrdinalIgnoreCase) AndAlso b.Int("account") = A.ID)
         For Each Sht As TmxShiftAccountItemExt01 In Shifts
             For Each Bk As QuavitoShiftAddBookItem In Sht.BookItemCol
                 Dim B As DataRecord = BookFile.AddNew(Rq.Customer)
+                If Bk.IDint32 <= 0 Then NextID += 1
                 B("account") = A("id")
                 B("shift") = Sht.IDint32.ToString
-                B("id") = If(NewIDs.ContainsKey(Bk.IDint32), NewIDs(Bk.IDint32), Bk.IDint32).ToString
+                B("id") = If(Bk.IDint32 <= 0, NextID, Bk.IDint32).ToString
                 B("type") = Bk.fkDataTypeID.ToString
                 B.SetValue("date", Bk.Date)
                 B("label") = Bk.Labelling
