@@ -101,6 +101,7 @@ Public Module ShiftAccounts
             .ShiftKmTotal = S.Dec("kmend") - S.Dec("kmstart")
             .ShiftKmOccupied = S.Dec("kmocc")
             .TaxamTripCount = S.Int("hirings")
+            .TaxamTotalKM = New TmxShiftDiffMoneyItem With {.Start = S.Dec("kmstart"), .End = S.Dec("kmend")}
         End With
         For Each T As DataRecord In DataStore.Table("trips.txt").OfCustomer(Customer).Where(Function(r) r.Int("shift") = S.ID).OrderBy(Function(r) r.Int("nr"))
             Dim Trp As New QuavitoTripItem
