@@ -1,0 +1,146 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Tests.StandIn
+Imports Weltenor.Common.Gui
+Imports Xunit
+
+Namespace P019_IxnoRio
+
+    ''' <summary>
+    ''' "Fahrer / Abrechnung" (entry 1, behind the tariff) against the data-server stand-in, as a user goes through
+    ''' its steps in the default (new) layout: driver, shifts, bookings of each shift, wage, summary and save.
+    ''' </summary>
+    Public Class AccountsTests
+
+        Private Shared Function Money(ByVal Value As Decimal) As String
+            Return Value.ToString("#,##0.00")
+        End Function
+
+        Private Shared Function Lst(ByVal Parent As Control, ByVal Name As String) As ccQuavitoList
+            Return CType(Parent.Controls.Find(Name, True)(0), ccQuavitoList)
+        End Function
+
+        Private Shared Function Text(ByVal Parent As Control, ByVal Name As String) As String
+            Return Parent.Controls.Find(Name, True)(0).Text
+        End Function
+
+        Private Shared Sub Key(ByVal Ctl As Control, ByVal K As Keys)
+            Ctl.Focus()
+            GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {New KeyEventArgs(K)})
+        End Sub
+
+        ''' <summary>A mouse click (Click and MouseClick, as a real click raises both).</summary>
+        Private Shared Sub MouseClick(ByVal S As ClientSession, ByVal Ctl As Control, Optional ByVal X As Integer = 5, Optional ByVal Y As Integer = 5)
+            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {EventArgs.Empty})
+            GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
+            S.Pump(300)
+        End Sub
+
+        ''' <summary>A mouse click on the check box of a list row in the column Col.</summary>
+        Private Shared Sub ClickCheck(ByVal S As ClientSession, ByVal L As ccQuavitoList, ByVal Row As Integer, Optional ByVal Col As Integer = 0)
+            MouseClick(S, L, L.Headers(Col).Start + L.ColumnSpace + 4, L.DataRectangle.Y + Row * L.ItemHeight + L.ItemHeight \ 2)
+        End Sub
+
+        ''' <summary>The driver chosen in step 1 by name, with Enter as the list takes it.</summary>
+        Private Shared Sub ChooseDriver(ByVal S As ClientSession, ByVal Abr As Control, ByVal Name As String)
+            Dim Pers As ccQuavitoList = Lst(Abr.Controls("ucPSel2a"), "lvwSel")
+            Pers.SelectedIndex = Enumerable.Range(0, Pers.Rows.Count).First(Function(i) CStr(Pers.Rows(i).ListItem(1).Value).Trim = Name)
+            Key(Pers, Keys.Enter)
+            S.Pump(1500)
+        End Sub
+
+        ''' <summary>Step 3 for each shift ("nächste", at the last "Speichern &amp; weiter"), then on to the summary.</summary>
+        Private Shared Sub ShiftPagesToSummary(ByVal S As ClientSession, ByVal Abr As Control, ByVal Shifts As Integer)
+            For i As Integer = 1 To Shifts
+                MouseClick(S, Abr.Controls.Find("quavitoNavNext", True)(0))
+            Next
+            S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+            S.Pump(500)
+        End Sub
+
+        ''' <summary>
+        ''' Anna Becker's two open shifts of November 2026 (turnover 81.89 and 75.73) accounted: on the page of each
+        ''' shift its card trip is marked "unbar" (29.73 and 36.11), the summary shows what the client works out,
+        ''' 90.00 are given and the account is saved with its shifts and bookings. Her shifts are then no longer
+        ''' open, her account list shows the account, and opening it brings back its shifts, bookings and sums.
+        ''' </summary>
+        <Fact>
+        Public Sub FullAccountingOfTwoShifts_SavedAndReadBackWithItsSums()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        ChooseDriver(S, Abr, "Becker, Anna")
+                        Dim Shifts As ccQuavitoList = Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel")
+                        Assert.Equal({Money(81.89D), Money(75.73D)}, Enumerable.Range(0, Shifts.Rows.Count).Select(Function(i) Money(CDec(Shifts.Rows(i).ListItem(3).Value))).ToArray)
+                        ClickCheck(S, Shifts, 0)
+                        ClickCheck(S, Shifts, 1)
+                        Assert.Equal("2 Schicht(en) gewählt, Umsatz: " & Money(157.62D), Text(Abr.Controls.Find("ShiftSel", True)(0), "lblSum"))
+                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                        S.Pump(500)
+
+                        Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
+                        For Each Card As Decimal In {29.73D, 36.11D}
+                            Assert.Equal(Money(Card), Money(CDec(Fares.Rows(2).ListItem("betr").Value)))
+                            ClickCheck(S, Fares, 2, 8)
+                            MouseClick(S, Abr.Controls.Find("quavitoNavNext", True)(0))
+                        Next
+                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                        S.Pump(500)
+                        Assert.Equal({Money(157.62D), Money(-65.84D), Money(91.78D)}, {Text(Abr, "lblUms"), Text(Abr, "lblProv"), Text(Abr, "lblTotal")})
+                        Abr.Controls.Find("txtGiven", True)(0).Text = Money(90D)
+                        Abr.Controls.Find("txtBem", True)(0).Text = "November"
+                        S.Click(Abr.Controls.Find("btnSave", True)(0))
+                        S.Pump(500)
+
+                        Dim Acc As String() = Srv.Rows("accounts.txt").Single(Function(r) r(0) = "Test" AndAlso r(3) = "1")
+                        Assert.Equal({"2026", "157.62", "-65.84", "91.78", "90.00", "1.78", "November", "5;8"}, {Acc(2), Acc(5), Acc(8), Acc(10), Acc(11), Acc(12), Acc(13), Acc(17)})
+                        Assert.Equal({"5|1300|29.73", "8|1300|36.11"}, Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = Acc(1)).Select(Function(r) r(2) & "|" & r(4) & "|" & r(11)).ToArray)
+
+                        ChooseDriver(S, Abr, "Becker, Anna")
+                        Assert.Equal(0, Shifts.Rows.Count)
+                        Dim Accounts As ccQuavitoList = Lst(Abr.Controls.Find("AbrSel", True)(0), "lvwSel")
+                        Assert.Equal({Money(157.62D), Money(1.78D)}, {Money(CDec(Accounts.Rows(0).ListItem(1).Value)), Money(CDec(Accounts.Rows(0).ListItem(2).Value))})
+                        Accounts.SelectedIndex = 0
+                        Key(Accounts, Keys.Enter)
+                        S.Pump(1500)
+                        Assert.Equal("2 Schicht(en) gewählt, Umsatz: " & Money(157.62D), Text(Abr.Controls.Find("ShiftSel", True)(0), "lblSum"))
+                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                        S.Pump(500)
+                        Assert.True(Fares.Rows(2).ListItem(8).Checked)
+                        ShiftPagesToSummary(S, Abr, 2)
+                        Assert.Equal({Money(157.62D), Money(-65.84D), Money(91.78D), Money(90D), Money(1.78D), "November"},
+                                     {Text(Abr, "lblUms"), Text(Abr, "lblProv"), Text(Abr, "lblTotal"), Text(Abr, "txtGiven"), Text(Abr, "lblRest"), Text(Abr, "txtBem")})
+                    End Sub)
+            End Using
+        End Sub
+
+        ''' <summary>
+        ''' A shift chosen by mistake and unchosen again: with no shift chosen the shift page says so and refuses to go
+        ''' on (Weiter greyed, Ctrl+W does nothing), and no account is written.
+        ''' </summary>
+        <Fact>
+        Public Sub NoShiftChosen_ShiftPageRefusesToGoOn()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        ChooseDriver(S, Abr, "Schulz, Jonas")
+                        Dim Shifts As ccQuavitoList = Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel")
+                        ClickCheck(S, Shifts, 0)
+                        Assert.True(Abr.Controls.Find("tmxBtnNext", True)(0).Enabled)
+                        ClickCheck(S, Shifts, 0)
+                        Assert.Equal("0 Schicht(en) gewählt, Umsatz: " & Money(0D), Text(Abr.Controls.Find("ShiftSel", True)(0), "lblSum"))
+                        Assert.False(Abr.Controls.Find("tmxBtnNext", True)(0).Enabled)
+                        Key(Abr.Controls("tmxMove"), Keys.Control Or Keys.W)
+                        S.Pump(500)
+                        Assert.True(Abr.Controls.Find("ShiftSel", True)(0).Visible)
+                        Assert.False(Abr.Controls.Find("ucShtDta2", True)(0).Visible)
+                    End Sub)
+                Assert.DoesNotContain(Srv.Rows("accounts.txt"), Function(r) r(3) = "2" AndAlso r(2) = "2026")
+            End Using
+        End Sub
+
+    End Class
+
+End Namespace
