@@ -365,14 +365,14 @@ Namespace DataExchange
                         .AddField("TypeID", Me.TypeID)
                         .AddField("TypeLabel", Me.TypeLabel)
                         .AddField("TypeNr", Me.TypeNr)
-                        .AddField("ValueBinary", Nothing)
-                        .AddField("ValueDate", Nothing)
-                        .AddField("ValueNumeric", Nothing)
-                        .AddField("ValueString", Nothing)
-                        .AddField("IconBinary", Nothing)
-                        .AddField("IconKey", Nothing)
-                        .AddField("IconFile", Nothing)
-                        .AddField("Description", Nothing)
+                        .AddField("ValueBinary", Me.ValueBinary)
+                        .AddField("ValueDate", Me.ValueDate)
+                        .AddField("ValueNumeric", Me.ValueNumeric)
+                        .AddField("ValueString", Me.ValueString)
+                        .AddField("IconBinary", Me.IconBinary)
+                        .AddField("IconKey", Me.IconKey)
+                        .AddField("IconFile", Me.IconFile)
+                        .AddField("Description", Me.Description)
                     End With
                     Return True
                 End If
