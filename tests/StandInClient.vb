@@ -36,6 +36,18 @@ Namespace StandIn
             Probe.Stop()
             DataServer.DataStore.TariffGrantedForTests = GrantTariff
             Assert.Equal(0, DataServer.DataServerStub.Start({DataDir, "--port", Port.ToString, "--api-port", ApiPort.ToString}))
+            ' The DEX server starts listening a moment after StartServer returns (a login sooner is refused).
+            Dim Until As Date = Date.Now.AddSeconds(20)
+            Do
+                Try
+                    Using C As New TcpClient("127.0.0.1", Port)
+                    End Using
+                    Exit Do
+                Catch ex As SocketException
+                    If Date.Now > Until Then Throw
+                    Thread.Sleep(50)
+                End Try
+            Loop
         End Sub
 
         ''' <summary>The records of a data file as they are now on disk, each split at |.</summary>
@@ -171,6 +183,14 @@ Namespace StandIn
             Else
                 GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {EventArgs.Empty})
             End If
+            Pump(200)
+        End Sub
+
+        ''' <summary>A left mouse click as the mouse delivers it: Click, then MouseClick (from which a ccQuavitoButton
+        ''' raises its QuavitoCtrlEvent); for screens that handle a button's Click.</summary>
+        Friend Sub MouseClick(ByVal Ctl As Control)
+            GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {EventArgs.Empty})
+            GetType(Control).GetMethod("OnMouseClick", All).Invoke(Ctl, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
             Pump(200)
         End Sub
 
