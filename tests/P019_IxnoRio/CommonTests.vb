@@ -77,6 +77,82 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>Entry 112: the customer's entries are shown by type; a changed and a new entry are saved to
+        ''' comms.txt and shown again after a new login.</summary>
+        <Fact>
+        Public Sub CommData_ChangedAndAdded_WrittenBackAndShownAfterNewLogin()
+            Using Srv As New StandInServer
+                Dim Shown As String() = Nothing
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(112)
+                        Shown = {S.Find(Of Control)("quavitoTxtTel1").Text, S.Find(Of Control)("quavitoTxtMail1").Text, S.Find(Of Control)("quavitoTxtFax1").Text}
+                        S.Find(Of Control)("quavitoTxtTel1").Text = "030 1111111"
+                        S.Find(Of Control)("quavitoTxtFax1").Text = "030 2222222"
+                        S.Click(S.Find(Of Control)("btnSave"))
+                    End Sub)
+                Assert.Equal({"030 9876543", "buero@taxi-test.example", ""}, Shown)
+                Dim Saved As String() = Srv.Rows("comms.txt").Where(Function(r) r(0) = "Test").Select(Function(r) String.Join("|", r.Skip(2).Take(3))).ToArray
+                Assert.Equal({"1|Telefon 1|030 1111111", "9|eMail 1|buero@taxi-test.example", "2|Telefax 1|030 2222222"}, Saved)
+
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(112)
+                        Shown = {S.Find(Of Control)("quavitoTxtTel1").Text, S.Find(Of Control)("quavitoTxtFax1").Text}
+                    End Sub)
+                Assert.Equal({"030 1111111", "030 2222222"}, Shown)
+            End Using
+        End Sub
+
+        ''' <summary>
+        ''' Entry 111: the new password is confirmed and stored (its hash in users.txt); the client logs out and asks for
+        ''' the new login, where the old password is refused (1009, the dialog stays open) and the new one taken.
+        ''' </summary>
+        <Fact>
+        Public Sub Password_Changed_OldOneRefusedAtNextLogin_NewOneTaken()
+            Using Srv As New StandInServer
+                Dim LogIns As Integer = 0
+                Dim Relogged As Boolean = False
+                Dim Messages As List(Of String) = Nothing
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        S.OnModal(Function(F As Form)
+                                      Select Case True
+                                          Case TypeOf F Is IxnoRio.frmPwdChange
+                                              F.Controls("txtPwd1").Text = "neues1234"
+                                              F.Controls("txtPwd2").Text = "neues1234"
+                                              F.BeginInvoke(Sub() S.MouseClick(F.Controls("btnSave")))
+                                          Case F.Text = "Möchten Sie das neue Passwort endgültig übernehmen?"
+                                              F.BeginInvoke(Sub() S.MouseClick(F.Controls.Find("btn1", True)(0)))
+                                          Case TypeOf F Is IxnoRio.frmPwdWait
+                                          Case TypeOf F Is IxnoRio.frmLogIn
+                                              F.Controls("txtUsrNme").Text = "chef"
+                                              F.BeginInvoke(Sub()
+                                                                F.Controls("txtPwd").Text = "taxi"
+                                                                S.Click(F.Controls("BtnLogIn"))
+                                                                LogIns += 1
+                                                                F.Controls("txtPwd").Text = "neues1234"
+                                                                S.Click(F.Controls("BtnLogIn"))
+                                                                LogIns += 1
+                                                            End Sub)
+                                          Case Else
+                                              Return False
+                                      End Select
+                                      Return True
+                                  End Function)
+                        S.Open(111)
+                        S.WaitFor(Function() LogIns = 2 AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(F) F.Modal))
+                        Relogged = S.Gateway IsNot Nothing
+                        Messages = S.Messages
+                    End Sub)
+                Assert.Contains(Messages, Function(M) M.StartsWith("Das neue Passwort wurde übernommen."))
+                Assert.Contains(Messages, Function(M) M.Contains("1009") AndAlso M.Contains("Das Passwort ist falsch."))
+                Assert.True(Relogged)
+                Dim Hash As String = New Weltenor.Server.Clients.TmxDbSvrConn().GenPwdHsh("neues1234")
+                Assert.Equal({"Test", "chef", Hash, "1"}, Srv.Rows("users.txt")(0))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
