@@ -65,7 +65,8 @@ Namespace P019_IxnoRio
                         S.Open(113)
                         S.WaitFor(Function() Rows.Count > 0)
                     End Sub)
-                Assert.Equal({"P-Schein | Becker, Anna | 2027-01-31", "Hauptuntersuchung | B-TX 102 | 2027-02-28"}, Rows)
+                ' Birthdays of the next 30 days (Geburtstag) come and go with the calendar.
+                Assert.Equal({"P-Schein | Becker, Anna | 2027-01-31", "Hauptuntersuchung | B-TX 102 | 2027-02-28"}, Rows.Where(Function(r) Not r.StartsWith("Geburtstag")))
 
                 Dim Messages As List(Of String) = Nothing
                 ClientSession.Run(Srv,
