@@ -29,16 +29,11 @@ Namespace P019_IxnoRio
             GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {New KeyEventArgs(K)})
         End Sub
 
-        ''' <summary>A mouse click (Click and MouseClick, as a real click raises both).</summary>
-        Private Shared Sub MouseClick(ByVal S As ClientSession, ByVal Ctl As Control, Optional ByVal X As Integer = 5, Optional ByVal Y As Integer = 5)
-            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {EventArgs.Empty})
-            GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
-            S.Pump(300)
-        End Sub
-
         ''' <summary>A mouse click on the check box of a list row in the column Col.</summary>
         Private Shared Sub ClickCheck(ByVal S As ClientSession, ByVal L As ccQuavitoList, ByVal Row As Integer, Optional ByVal Col As Integer = 0)
-            MouseClick(S, L, L.Headers(Col).Start + L.ColumnSpace + 4, L.DataRectangle.Y + Row * L.ItemHeight + L.ItemHeight \ 2)
+            Dim X As Integer = L.Headers(Col).Start + L.ColumnSpace + 4, Y As Integer = L.DataRectangle.Y + Row * L.ItemHeight + L.ItemHeight \ 2
+            GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(L, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
+            S.Pump(200)
         End Sub
 
         ''' <summary>The driver chosen in step 1 by name, with Enter as the list takes it.</summary>
@@ -52,7 +47,7 @@ Namespace P019_IxnoRio
         ''' <summary>Step 3 for each shift ("nächste", at the last "Speichern &amp; weiter"), then on to the summary.</summary>
         Private Shared Sub ShiftPagesToSummary(ByVal S As ClientSession, ByVal Abr As Control, ByVal Shifts As Integer)
             For i As Integer = 1 To Shifts
-                MouseClick(S, Abr.Controls.Find("quavitoNavNext", True)(0))
+                S.MouseClick(Abr.Controls.Find("quavitoNavNext", True)(0))
             Next
             S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
             S.Pump(500)
@@ -83,7 +78,7 @@ Namespace P019_IxnoRio
                         For Each Card As Decimal In {29.73D, 36.11D}
                             Assert.Equal(Money(Card), Money(CDec(Fares.Rows(2).ListItem("betr").Value)))
                             ClickCheck(S, Fares, 2, 8)
-                            MouseClick(S, Abr.Controls.Find("quavitoNavNext", True)(0))
+                            S.MouseClick(Abr.Controls.Find("quavitoNavNext", True)(0))
                         Next
                         S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
                         S.Pump(500)
