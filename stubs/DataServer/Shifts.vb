@@ -1,8 +1,7 @@
 ' DataServer stand-in (not the product's server), area "Shifts": the shift sheets (module Shifts: tree, shift
 ' data, driver and type changes, repair) and the driver accounts (module ShiftAccounts: open shifts, accounts).
 
-Imports Weltenor.Common.FktHdl
-Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
+Imports STM = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
 Public Module Shifts
 
@@ -84,10 +83,10 @@ Public Module ShiftAccounts
     ''' A shift of shifts.txt as the account pages take it: its figures, its turnover by VAT index (fares and
     ''' surcharges of its trips) and its trips (id = shift id * 100 + trip number).
     ''' </summary>
-    Private Function ShiftItem(ByVal Customer As String, ByVal S As DataRecord) As TmxShiftAccountItemExt01
+    Private Function ShiftItem(ByVal Customer As String, ByVal S As DataRecord) As STM.TmxShiftAccountItemExt01
         Dim Drv As DataRecord = DataStore.Table("drivers.txt").Find(Customer, S.Int("driver"))
         Dim Veh As DataRecord = DataStore.Table("vehicles.txt").Find(Customer, S.Int("vehicle"))
-        Dim Sht As New TmxShiftAccountItemExt01
+        Dim Sht As New STM.TmxShiftAccountItemExt01
         With Sht
             .IDint32 = S.ID
             .fkTaxiID = S.Int("vehicle")
@@ -101,10 +100,10 @@ Public Module ShiftAccounts
             .ShiftKmTotal = S.Dec("kmend") - S.Dec("kmstart")
             .ShiftKmOccupied = S.Dec("kmocc")
             .TaxamTripCount = S.Int("hirings")
-            .TaxamTotalKM = New TmxShiftDiffMoneyItem With {.Start = S.Dec("kmstart"), .End = S.Dec("kmend")}
+            .TaxamTotalKM = New STM.TmxShiftDiffMoneyItem With {.Start = S.Dec("kmstart"), .End = S.Dec("kmend")}
         End With
         For Each T As DataRecord In DataStore.Table("trips.txt").OfCustomer(Customer).Where(Function(r) r.Int("shift") = S.ID).OrderBy(Function(r) r.Int("nr"))
-            Dim Trp As New QuavitoTripItem
+            Dim Trp As New STM.QuavitoTripItem
             With Trp
                 .IDint32 = S.ID * 100 + T.Int("nr")
                 .fkIdShift = S.ID
@@ -132,19 +131,19 @@ Public Module ShiftAccounts
         Dim Taxi As Integer = Rq.Params.ParamByName("fkTaxiID").Int32
         Dim Pers As Integer = Rq.Params.ParamByName("fkPersID").Int32
         Dim Taken As HashSet(Of Integer) = AccountedShifts(Rq.Customer, 0)
-        Dim Lst As New TmxShiftAccountListExt01
+        Dim Lst As New STM.TmxShiftAccountListExt01
         For Each S As DataRecord In DataStore.Table("shifts.txt").OfCustomer(Rq.Customer).OrderBy(Function(r) r.Dat("start"))
             If S.Int("driver") <> Pers OrElse S.Dat("start").Year <> Year OrElse Not S.Bool("closed") OrElse Taken.Contains(S.ID) Then Continue For
             If (Month > 0 AndAlso S.Dat("start").Month <> Month) OrElse (Taxi > 0 AndAlso S.Int("vehicle") <> Taxi) Then Continue For
             Lst.Add(ShiftItem(Rq.Customer, S))
         Next
-        Rq.AnswerAsTask("QuavitoShftAccItmListBin", Convert.FromBase64String(Lst.MyCloneStrB64), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
+        Rq.AnswerAsTask("QuavitoShftAccItmListBin", Convert.FromBase64String(Lst.MyCloneStrB64), Weltenor.Common.FktHdl.QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
     End Sub
 
     ''' <summary>An account of accounts.txt; WithShifts adds its shifts with their bookings.</summary>
-    Private Function AccountItem(ByVal Customer As String, ByVal A As DataRecord, ByVal WithShifts As Boolean) As TmxAccountItemExt01
+    Private Function AccountItem(ByVal Customer As String, ByVal A As DataRecord, ByVal WithShifts As Boolean) As STM.TmxAccountItemExt01
         Dim Drv As DataRecord = DataStore.Table("drivers.txt").Find(Customer, A.Int("driver"))
-        Dim Acc As New TmxAccountItemExt01
+        Dim Acc As New STM.TmxAccountItemExt01
         With Acc
             .IDint32 = A.ID
             .fkPersID = A.Int("driver")
@@ -169,7 +168,7 @@ Public Module ShiftAccounts
             For Each ID As Integer In ShiftIDs(A)
                 Dim S As DataRecord = DataStore.Table("shifts.txt").Find(Customer, ID)
                 If S Is Nothing Then Continue For
-                Dim Sht As TmxShiftAccountItemExt01 = ShiftItem(Customer, S)
+                Dim Sht As STM.TmxShiftAccountItemExt01 = ShiftItem(Customer, S)
                 For Each B As DataRecord In BookRows.Where(Function(r) r.Int("shift") = ID)
                     Sht.BookItemCol.Add(BookItem(B))
                 Next
@@ -179,8 +178,8 @@ Public Module ShiftAccounts
         Return Acc
     End Function
 
-    Private Function BookItem(ByVal B As DataRecord) As QuavitoShiftAddBookItem
-        Dim Itm As New QuavitoShiftAddBookItem(B.Int("shift"), B.Int("account"))
+    Private Function BookItem(ByVal B As DataRecord) As STM.QuavitoShiftAddBookItem
+        Dim Itm As New STM.QuavitoShiftAddBookItem(B.Int("shift"), B.Int("account"))
         With Itm
             .IDint32 = B.ID
             .fkDataTypeID = B.Int("type")
@@ -209,7 +208,7 @@ Public Module ShiftAccounts
         Dim Year As Integer = Rq.Params.ParamByName("WorkYear").Int32
         Dim Month As Integer = Rq.Params.ParamByName("Month").Int32
         Dim Pers As Integer = Rq.Params.ParamByName("fkPersID").Int32
-        Dim Lst As New TmxAccountItemList
+        Dim Lst As New STM.TmxAccountItemList
         For Each A As DataRecord In Accounts.OfCustomer(Rq.Customer)
             If A.Int("driver") <> Pers OrElse A.Int("year") <> Year OrElse (Month > 0 AndAlso A.Dat("date").Month <> Month) Then Continue For
             Lst.Add(AccountItem(Rq.Customer, A, False))
@@ -233,7 +232,7 @@ Public Module ShiftAccounts
     ''' bookings entered for them; bookings with a temporary id (not positive) get the next free id.
     ''' </summary>
     Private Sub SaveAccount(ByVal Rq As DataRequest)
-        Dim Acc As TmxAccountItemExt01 = TryCast(TmxAccountItem.Deserial(Rq.Params.ParamByName("WriteData").String), TmxAccountItemExt01)
+        Dim Acc As STM.TmxAccountItemExt01 = TryCast(STM.TmxAccountItem.Deserial(Rq.Params.ParamByName("WriteData").String), STM.TmxAccountItemExt01)
         If Acc Is Nothing OrElse Acc.Shifts.Count = 0 Then
             Rq.Fail(1400, "Abrechnung abgelehnt", "Die Abrechnung enthält keine Schichten.")
             Return
@@ -247,15 +246,15 @@ Public Module ShiftAccounts
             End If
         End If
         Dim Taken As HashSet(Of Integer) = AccountedShifts(Rq.Customer, Acc.IDint32)
-        Dim Shifts As New TmxShiftAccountListExt01
-        For Each Sent As TmxShiftAccountItem In Acc.Shifts
+        Dim Shifts As New STM.TmxShiftAccountListExt01
+        For Each Sent As STM.TmxShiftAccountItem In Acc.Shifts
             Dim S As DataRecord = DataStore.Table("shifts.txt").Find(Rq.Customer, Sent.IDint32)
             If S Is Nothing OrElse S.Int("driver") <> Acc.fkPersID OrElse Taken.Contains(S.ID) Then
                 Rq.Fail(1409, "Abrechnung abgelehnt", "Die Schicht " & Sent.IDint32.ToString & " ist keine offene Schicht dieses Fahrers.")
                 Return
             End If
-            Dim Sht As TmxShiftAccountItemExt01 = ShiftItem(Rq.Customer, S)
-            For Each Bk As QuavitoShiftAddBookItem In Sent.BookItemCol
+            Dim Sht As STM.TmxShiftAccountItemExt01 = ShiftItem(Rq.Customer, S)
+            For Each Bk As STM.QuavitoShiftAddBookItem In Sent.BookItemCol
                 Sht.BookItemCol.Add(Bk)
             Next
             Shifts.Add(Sht)
@@ -287,8 +286,8 @@ Public Module ShiftAccounts
         Dim BookFile As DataFile = Books()
         Dim NextID As Integer = If(BookFile.Rows.Count = 0, 0, BookFile.Rows.Max(Function(b) b.ID))
         BookFile.Rows.RemoveAll(Function(b) b.Customer.Equals(Rq.Customer, StringComparison.OrdinalIgnoreCase) AndAlso b.Int("account") = A.ID)
-        For Each Sht As TmxShiftAccountItemExt01 In Shifts
-            For Each Bk As QuavitoShiftAddBookItem In Sht.BookItemCol
+        For Each Sht As STM.TmxShiftAccountItemExt01 In Shifts
+            For Each Bk As STM.QuavitoShiftAddBookItem In Sht.BookItemCol
                 Dim B As DataRecord = BookFile.AddNew(Rq.Customer)
                 If Bk.IDint32 <= 0 Then NextID += 1
                 B("account") = A("id")
@@ -315,7 +314,7 @@ Public Module ShiftAccounts
         Next
         Accounts.Save()
         BookFile.Save()
-        Rq.AnswerAsTask("TmxOk", Encoding.ASCII.GetBytes("ok"), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
+        Rq.AnswerAsTask("TmxOk", Encoding.ASCII.GetBytes("ok"), Weltenor.Common.FktHdl.QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
     End Sub
 
 End Module
