@@ -1,14 +1,325 @@
 ' DataServer stand-in (not the product's server), area "Shifts": the shift sheets (module Shifts: tree, shift
 ' data, driver and type changes, repair) and the driver accounts (module ShiftAccounts: open shifts, accounts).
+' shifts.txt: one record per shift; "closed" = the taximeter closed the shift (its end is there; else it is
+' unfinished and waits for a repair), "type" = bits 1 Werkstattfahrt, 2 Taxameterwechsel, "locked" = its sheet
+' was printed (Schichtabschluss: no more changes). Turnover = price + surcharge; km total = kmend - kmstart.
+' trips.txt: the trips of a shift (its id in "shift"), numbered by "nr"; a trip's id is shift * 100 + nr.
+
+Imports ObleZa.Common.Server.Data
+Imports Weltenor.Common.FktHdl
+Imports Weltenor.Common.DataAcc.DataTransportClasses.Misc
+Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
 Public Module Shifts
 
     Public Function Handle(ByVal Rq As DataRequest) As Boolean
         Select Case Rq.Command
+            Case "QuavitoFClt/1.0/Shifts/Lists/TreeData3" : TreeData(Rq)
+            Case "QuavitoFClt/0.6/Shifts/Info/ShowInfoData" : ShowInfoData(Rq)
+            Case "QuavitoFClt/0.6/Shifts/Shift/Edit/Vehicle" : EditShift(Rq)
+            Case "TmxFClt/1.0/Shifts/Shift/SetShiftChangeDriver" : ChangeDriver(Rq)
+            Case "QuavitoFClt/1.0/Shifts/Shift/GetShiftToRepair" : GetRepair(Rq)
+            Case "TmxFClt/1.0/Shifts/Shift/SetShiftRepairData" : SetRepair(Rq)
+            Case "TmxFClt/0.6/Pdf/Shifts/GetShift" : ShiftPdf(Rq)
+            Case "TmxFClt/1.0/Pdf/Shifts/GetShiftBreak" : BreakPdf(Rq)
             Case Else : Return False
         End Select
         Return True
     End Function
+
+#Region " Reading the shifts (also for other areas) "
+
+    Public ReadOnly DE As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("de-DE")
+
+    ''' <summary>The customer's shifts, by start.</summary>
+    Public Function ShiftsOf(ByVal Customer As String) As List(Of DataRecord)
+        Return DataStore.Table("shifts.txt").OfCustomer(Customer).OrderBy(Function(s) s.Dat("start")).ToList
+    End Function
+
+    ''' <summary>The customer's shifts that start from From up to UpTo, of the given vehicles and drivers (Nothing: all).</summary>
+    Public Function ShiftsIn(ByVal Customer As String, ByVal From As Date, ByVal UpTo As Date, Optional ByVal Vehicles As ICollection(Of Integer) = Nothing, Optional ByVal Drivers As ICollection(Of Integer) = Nothing) As List(Of DataRecord)
+        Return ShiftsOf(Customer).Where(Function(s) s.Dat("start") >= From AndAlso s.Dat("start") <= UpTo AndAlso
+            (Vehicles Is Nothing OrElse Vehicles.Contains(s.Int("vehicle"))) AndAlso (Drivers Is Nothing OrElse Drivers.Contains(s.Int("driver")))).ToList
+    End Function
+
+    ''' <summary>The customer's shift with this id, or Nothing.</summary>
+    Public Function FindShift(ByVal Customer As String, ByVal ID As Integer) As DataRecord
+        Return DataStore.Table("shifts.txt").Find(Customer, ID)
+    End Function
+
+    ''' <summary>The trips of a shift, by number.</summary>
+    Public Function TripsOf(ByVal Shift As DataRecord) As List(Of DataRecord)
+        Return DataStore.Table("trips.txt").OfCustomer(Shift.Customer).Where(Function(t) t.Int("shift") = Shift.ID).OrderBy(Function(t) t.Int("nr")).ToList
+    End Function
+
+    ''' <summary>The first and last moment of a period of a work year as the client numbers them (ucMonSel): 1 to 12
+    ''' the months, 13 to 16 the quarters, 17 and 18 the half years, any other number the whole year.</summary>
+    Public Sub Period(ByVal Year As Integer, ByVal Nr As Integer, ByRef From As Date, ByRef UpTo As Date)
+        Dim Months As Integer = 12
+        From = New Date(Year, 1, 1)
+        Select Case Nr
+            Case 1 To 12 : From = New Date(Year, Nr, 1) : Months = 1
+            Case 13 To 16 : From = New Date(Year, (Nr - 13) * 3 + 1, 1) : Months = 3
+            Case 17, 18 : From = New Date(Year, (Nr - 17) * 6 + 1, 1) : Months = 6
+        End Select
+        UpTo = From.AddMonths(Months).AddSeconds(-1)
+    End Sub
+
+    ''' <summary>The ids of a list as the client sends them ("1;2;3", "101,205,"); an empty list gives Nothing (all).</summary>
+    Public Function IdList(ByVal Text As String) As List(Of Integer)
+        Dim Ids As List(Of Integer) = (String.Empty & Text).Split(";"c, ","c).Where(Function(p) p.Trim.Length > 0).Select(Function(p) CInt(Val(p))).ToList
+        Return If(Ids.Count = 0, Nothing, Ids)
+    End Function
+
+    Public Function Vehicle(ByVal Customer As String, ByVal ID As Integer) As DataRecord
+        Return DataStore.Table("vehicles.txt").Find(Customer, ID)
+    End Function
+
+    Public Function Driver(ByVal Customer As String, ByVal ID As Integer) As DataRecord
+        Return DataStore.Table("drivers.txt").Find(Customer, ID)
+    End Function
+
+    ''' <summary>"Becker, Anna" ("?" for an unknown driver).</summary>
+    Public Function DriverName(ByVal Customer As String, ByVal ID As Integer) As String
+        Dim d As DataRecord = Driver(Customer, ID)
+        Return If(d Is Nothing, "?", d("lastname") & ", " & d("firstname"))
+    End Function
+
+    ''' <summary>The vehicle as the shift screens show it: "plate / number".</summary>
+    Public Function VehicleInfo(ByVal Customer As String, ByVal ID As Integer) As String
+        Dim v As DataRecord = Vehicle(Customer, ID)
+        Return If(v Is Nothing, "?", v("plate") & " / " & v("number"))
+    End Function
+
+    ''' <summary>The taximeter turnover of a shift: fares plus surcharges.</summary>
+    Public Function Turnover(ByVal Shift As DataRecord) As Decimal
+        Return Shift.Dec("price") + Shift.Dec("surcharge")
+    End Function
+
+    ''' <summary>The kilometres of a shift: odometer at its end minus at its start (0 while unfinished).</summary>
+    Public Function KmTotal(ByVal Shift As DataRecord) As Decimal
+        Return If(Shift.Bool("closed"), Shift.Dec("kmend") - Shift.Dec("kmstart"), 0D)
+    End Function
+
+    ''' <summary>Can the shift still be changed (driver, type)? Not once its sheet is printed, nor while unfinished.</summary>
+    Public Function Editable(ByVal Shift As DataRecord) As Boolean
+        Return Shift.Bool("closed") AndAlso Not Shift.Bool("locked")
+    End Function
+
+    ''' <summary>A shifts.txt record with its trips as the project's shift transport object (QuavitoShiftItem): the
+    ''' counters from the record, one trip item (type 120, taximeter trip) per trips.txt record.</summary>
+    Public Function ShiftItem(ByVal Shift As DataRecord) As QuavitoShiftItem
+        Dim Itm As New QuavitoShiftItem
+        Dim Closed As Boolean = Shift.Bool("closed")
+        With Itm
+            .IDint32 = Shift.ID
+            .fkTaxiID = Shift.Int("vehicle")
+            .fkPersID = Shift.Int("driver")
+            ' The start, end and sums records: the shift's own id where the record is there.
+            .fkRDStart = Shift.ID
+            .fkRDEnd = If(Closed, Shift.ID, -1)
+            .fkRDSums = .fkRDEnd
+            .InfoDriverName = DriverName(Shift.Customer, .fkPersID)
+            .VehicleInfo = VehicleInfo(Shift.Customer, .fkTaxiID)
+            .StartDate.Date = Shift.Dat("start")
+            .EndDate.Date = If(Closed, Shift.Dat("end"), Shift.Dat("start"))
+            .Lasting = CInt((.EndDate.Date - .StartDate.Date).TotalMinutes)
+            .KmTot.Start = Shift.Dec("kmstart")
+            .KmTot.End = Shift.Dec("kmstart") + KmTotal(Shift)
+            .KmTot.Difference = KmTotal(Shift)
+            .KmBes.Difference = Shift.Dec("kmocc")
+            .Hirings.Difference = Shift.Int("hirings")
+            .Price.Difference = Shift.Dec("price")
+            .SurCharge.Difference = Shift.Dec("surcharge")
+            ' The turnover counters: 1 the fares, 2 the surcharges.
+            .UmsU1.End = Shift.Dec("price")
+            .UmsU2.End = Shift.Dec("surcharge")
+            .IsService = (Shift.Int("type") And 1) <> 0
+            .IsTmChange = (Shift.Int("type") And 2) <> 0
+            .ShiftClosed = Shift.Bool("locked")
+            .FreeForEdit = Editable(Shift)
+            For Each t As DataRecord In TripsOf(Shift)
+                .TripCol.Add(New QuavitoTripItem With {.IDint32 = Shift.ID * 100 + t.Int("nr"), .fkIdShift = Shift.ID, .fkIdTaxiID = Itm.fkTaxiID,
+                    .fkPersID = Itm.fkPersID, .Start = t.Dat("start"), .End = t.Dat("end"), .kmOcc = t.Dec("kmocc"), .kmEmpty = t.Dec("kmempty"),
+                    .Price = t.Dec("price"), .ScChrge = t.Dec("surcharge"), .VatRate = t.Dec("vatrate"), .RdType = 120, .Comment = t("payment")})
+            Next
+        End With
+        Return Itm
+    End Function
+
+    ''' <summary>Money and kilometres as the German reports write them.</summary>
+    Public Function Money(ByVal Value As Decimal) As String
+        Return Value.ToString("#,##0.00", DE)
+    End Function
+
+    Public Function Km(ByVal Value As Decimal) As String
+        Return Value.ToString("#,##0.0", DE)
+    End Function
+
+    ''' <summary>A PDF of text lines, answered as a progress task (result type PDF).</summary>
+    Public Sub AnswerPdfTask(ByVal Rq As DataRequest, ByVal Lines As IEnumerable(Of String))
+        Rq.AnswerAsTask("PDF", Pdf.Render(Lines), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
+    End Sub
+
+    ''' <summary>Refuses a request for an unknown shift (gateway error); True when the shift is there.</summary>
+    Private Function Known(ByVal Rq As DataRequest, ByVal Shift As DataRecord) As Boolean
+        If Shift Is Nothing Then Rq.Fail(1404, "Schicht nicht gefunden", "Diese Schicht gibt es beim Kunden nicht.")
+        Return Shift IsNot Nothing
+    End Function
+
+    ''' <summary>Refuses a change of a shift that can no longer be changed (gateway error); True when it can.</summary>
+    Private Function Changeable(ByVal Rq As DataRequest, ByVal Shift As DataRecord) As Boolean
+        If Not Known(Rq, Shift) Then Return False
+        If Not Editable(Shift) Then Rq.Fail(1409, "Änderung abgelehnt", "Die Schicht ist abgeschlossen oder unvollständig und kann so nicht geändert werden.")
+        Return Editable(Shift)
+    End Function
+
+    ''' <summary>The "ok" of a write that the client sends as a progress task (TmxOk).</summary>
+    Private Sub AnswerOk(ByVal Rq As DataRequest)
+        Rq.AnswerAsTask("TmxOk", Encoding.ASCII.GetBytes("ok"), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
+    End Sub
+
+#End Region
+
+#Region " Shift sheets "
+
+    ''' <summary>
+    ''' TreeData3: the shifts of a month of the work year (0: the whole year) of one vehicle (fkTaxiID) or one driver
+    ''' (fkPersID; 0: all), one row per shift with the fields that ucShiftInfoSel and ShiftListDataDecoder read, as a
+    ''' row-set file (BLOB!QuavitoSelItmLstBIN).
+    ''' </summary>
+    Private Sub TreeData(ByVal Rq As DataRequest)
+        Dim From, UpTo As Date
+        Dim Month As Integer = Rq.Params.ParamByName("Month").Int32
+        Period(Rq.Params.ParamByName("WorkYear").Int32, If(Month = 0, 19, Month), From, UpTo)
+        Dim Fzg As Integer = Rq.Params.ParamByName("fkTaxiID").Int32
+        Dim Pers As Integer = Rq.Params.ParamByName("fkPersID").Int32
+        Dim rs As New KsDataRowSet
+        For Each s As DataRecord In ShiftsIn(Rq.Customer, From, UpTo, If(Fzg = 0, Nothing, {Fzg}), If(Pers = 0, Nothing, {Pers}))
+            Dim v As DataRecord = Vehicle(Rq.Customer, s.Int("vehicle"))
+            Dim row As New KsDataRow(rs.RowCount + 1)
+            With row
+                .AddField("ShiftID", s.ID)
+                .AddField("ChildOfInt32", s.Int("vehicle"))
+                .AddField("PersID", s.Int("driver"))
+                .AddField("PersName", DriverName(Rq.Customer, s.Int("driver")))
+                .AddField("Kennz", If(v Is Nothing, "?", v("plate")))
+                .AddField("KonzID", If(v Is Nothing, "?", v("number")))
+                .AddField("ShiftStart", s.Dat("start"))
+                .AddField("SortDate", s.Dat("start"))
+                .AddField("UmsTaxam", Turnover(s))
+                .AddField("UmsGesamt", Turnover(s))
+                .AddField("KmTot", KmTotal(s))
+                .AddField("KmBes", s.Dec("kmocc"))
+                .AddField("AbrID", 0)
+                .AddField("WerkSt", (s.Int("type") And 1) <> 0)
+                .AddField("TaxamProb", (s.Int("type") And 2) <> 0)
+                .AddField("ToEdit", Editable(s))
+                .AddField("Closed", s.Bool("locked"))
+                .AddField("Unfertig", Not s.Bool("closed"))
+                .AddField("ShiftTyp", 0)
+                .AddField("Leihe", 0)
+                .AddField("IsDeleted", False)
+            End With
+            rs.AddRow(row)
+        Next
+        Dim Lists As New KsMultiRowSetHandler
+        Lists.Add(rs)
+        Rq.AnswerAsTask("QuavitoSelItmLstBIN", DataRequest.RowSetBytes(Lists))
+    End Sub
+
+    ''' <summary>ShowInfoData: one shift with its trips, a TmxDbAccResult holding the serialised QuavitoShiftItem.</summary>
+    Private Sub ShowInfoData(ByVal Rq As DataRequest)
+        Dim s As DataRecord = FindShift(Rq.Customer, Rq.Params.ParamByName("ID").Int32)
+        If Not Known(Rq, s) Then Return
+        Dim Res As New TmxDbAccResult With {.RetCode = 0, .DataStr = ShiftItem(s).MyCloneStrB64, .DataType = "QuavitoShiftItem"}
+        Rq.Answer("QuavitoDbAccResultQuavitoTLV", Res.MakeTransportData)
+    End Sub
+
+    ''' <summary>Edit/Vehicle: with TypeChange the shift's type (Werkst, TmWechsel), else its vehicle (fkTaxiID).</summary>
+    Private Sub EditShift(ByVal Rq As DataRequest)
+        Dim s As DataRecord = FindShift(Rq.Customer, Rq.Params.ParamByName("ID").Int32)
+        If Not Changeable(Rq, s) Then Return
+        With Rq.Params
+            If .ParamByName("TypeChange").Boolean Then
+                s.SetValue("type", If(.ParamByName("Werkst").Boolean, 1, 0) Or If(.ParamByName("TmWechsel").Boolean, 2, 0))
+            ElseIf Vehicle(Rq.Customer, .ParamByName("fkTaxiID").Int32) IsNot Nothing Then
+                s.SetValue("vehicle", .ParamByName("fkTaxiID").Int32)
+            Else
+                Rq.Fail(1404, "Fahrzeug nicht gefunden", "Dieses Fahrzeug gibt es beim Kunden nicht.")
+                Return
+            End If
+        End With
+        s.File.Save()
+        Rq.Answer("QuavitoDbAccResultQuavitoTLV", New TmxDbAccResult With {.RetCode = 0, .RetMsg = "OK"}.MakeTransportData)
+    End Sub
+
+    ''' <summary>SetShiftChangeDriver: the shift gets the driver NewDriverID, who must be employed over the whole shift.</summary>
+    Private Sub ChangeDriver(ByVal Rq As DataRequest)
+        Dim s As DataRecord = FindShift(Rq.Customer, Rq.Params.ParamByName("ShiftID").Int32)
+        If Not Changeable(Rq, s) Then Return
+        Dim d As DataRecord = Driver(Rq.Customer, Rq.Params.ParamByName("NewDriverID").Int32)
+        If d Is Nothing OrElse d.Dat("from") > s.Dat("start").Date OrElse d.Dat("upto") < s.Dat("end").Date Then
+            Rq.Fail(1409, "Fahrerwechsel abgelehnt", "Der Fahrer ist unbekannt oder zur Zeit der Schicht nicht beschäftigt.")
+            Return
+        End If
+        s.SetValue("driver", d.ID)
+        s.File.Save()
+        AnswerOk(Rq)
+    End Sub
+
+    ''' <summary>GetShift (0.6): the sheet of one shift as a PDF. Printing it closes the shift for changes.</summary>
+    Private Sub ShiftPdf(ByVal Rq As DataRequest)
+        Dim s As DataRecord = FindShift(Rq.Customer, Rq.Params.ParamByName("ID").Int32)
+        If Not Known(Rq, s) Then Return
+        Dim L As New List(Of String) From {
+            "Schichtzettel Nr. " & s.ID.ToString & "   Fahrzeug: " & VehicleInfo(s.Customer, s.Int("vehicle")) & "   Fahrer: " & DriverName(s.Customer, s.Int("driver")),
+            "Beginn: " & s.Dat("start").ToString("dd.MM.yyyy HH:mm") & "   Ende: " & If(s.Bool("closed"), s.Dat("end").ToString("dd.MM.yyyy HH:mm"), "-"),
+            "km-Stand: " & Km(s.Dec("kmstart")) & " - " & Km(s.Dec("kmstart") + KmTotal(s)) & "   km gesamt: " & Km(KmTotal(s)) & "   km besetzt: " & Km(s.Dec("kmocc")),
+            String.Empty, "Nr   Beginn   Ende   km besetzt   km leer   Fahrpreis   Zuschlag   Zahlart"}
+        For Each t As DataRecord In TripsOf(s)
+            L.Add(String.Join("   ", t("nr"), t.Dat("start").ToString("HH:mm"), t.Dat("end").ToString("HH:mm"), Km(t.Dec("kmocc")), Km(t.Dec("kmempty")),
+                  Money(t.Dec("price")), Money(t.Dec("surcharge")), t("payment")))
+        Next
+        L.Add(String.Empty)
+        L.Add("Touren: " & s("hirings") & "   Fahrpreis: " & Money(s.Dec("price")) & "   Zuschläge: " & Money(s.Dec("surcharge")) & "   Umsatz: " & Money(Turnover(s)))
+        L.Add("bar: " & Money(s.Dec("cash")) & "   Karte: " & Money(s.Dec("card")) & "   Pause: " & s("pause") & " min")
+        s("locked") = "1"
+        s.File.Save()
+        Rq.AnswerBinary("PDF", Pdf.Render(L))
+    End Sub
+
+    ''' <summary>GetShiftBreak: the break sheets (Pausenzettel) of the shifts of IDList, one block per finished shift.</summary>
+    Private Sub BreakPdf(ByVal Rq As DataRequest)
+        Dim L As New List(Of String)
+        For Each id As Integer In If(IdList(Rq.Params.ParamByName("IDList").String), New List(Of Integer))
+            Dim s As DataRecord = FindShift(Rq.Customer, id)
+            If s Is Nothing OrElse Not s.Bool("closed") Then Continue For
+            Dim Work As TimeSpan = s.Dat("end") - s.Dat("start")
+            L.AddRange({"Pausenzettel Schicht " & s.ID.ToString & "   " & DriverName(s.Customer, s.Int("driver")) & "   " & VehicleInfo(s.Customer, s.Int("vehicle")),
+                "Schicht: " & s.Dat("start").ToString("dd.MM.yyyy HH:mm") & " - " & s.Dat("end").ToString("dd.MM.yyyy HH:mm") & "   Dauer: " & Work.ToString("hh\:mm"),
+                "Pausen: " & s("pause") & " min   Arbeitszeit: " & (Work - TimeSpan.FromMinutes(s.Int("pause"))).ToString("hh\:mm"), String.Empty})
+        Next
+        If L.Count = 0 Then
+            Rq.Fail(1404, "Keine Pausenzettel", "Für die gewählten Schichten gibt es keine Pausenzettel.")
+            Return
+        End If
+        AnswerPdfTask(Rq, L)
+    End Sub
+
+#End Region
+
+#Region " Repair "
+
+    Private Sub GetRepair(ByVal Rq As DataRequest)
+        Rq.Fail(1404, "Keine Reparaturdaten", "Zu dieser Schicht liegen keine Reparaturdaten vor.")
+    End Sub
+
+    Private Sub SetRepair(ByVal Rq As DataRequest)
+        Rq.Fail(1404, "Keine Reparaturdaten", "Zu dieser Schicht liegen keine Reparaturdaten vor.")
+    End Sub
+
+#End Region
 
 End Module
 
