@@ -39,8 +39,8 @@ Public Class frmChngDrv
                                         .BorrowState = 0 And _
                                         (.fkRDEnd > 0 And .fkRDStart > 0))
 
-                    lblvon.Text = .StartDate.ToString("dd/MM/yyyy HH:mm")
-                    lblBis.Text = .EndDate.ToString("dd/MM/yyyy HH:mm")
+                    lblvon.Text = .StartDate.Date.ToString("dd/MM/yyyy HH:mm")
+                    lblBis.Text = .EndDate.Date.ToString("dd/MM/yyyy HH:mm")
                     lblDrvr.Text = .InfoDriverName
                     Dim TgIdx As Integer
                     ' Text before the first "/" is the plate and text after it the licence, so "AB

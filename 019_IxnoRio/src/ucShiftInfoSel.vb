@@ -1112,16 +1112,12 @@ Partial Public Class ucShiftInfoSel
                 Me.Cursor = Cursors.WaitCursor
                 If Me.FrmShift IsNot Nothing Then
                     Me.FrmShift.Close()
-                    Me.FrmShift.Dispose()
-                    Me.FrmShift = Nothing
                 End If
             End If
             If Sender.Equals(Me.FrmRep) Then
                 Me.Cursor = Cursors.WaitCursor
                 If Me.FrmRep IsNot Nothing Then
                     Me.FrmRep.Close()
-                    Me.FrmRep.Dispose()
-                    Me.FrmRep = Nothing
                 End If
             End If
             Me.ShiftDisp.Focus()
