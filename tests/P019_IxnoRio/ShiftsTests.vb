@@ -88,15 +88,135 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>Vehicle evaluation: the shift turnover report of vehicle 1 for November, written where the screen
+        ''' puts it; its text holds the month's sums of that vehicle's shifts.</summary>
+        <Fact>
+        Public Sub VehicleEvaluation_ShiftReport_HoldsTheMonthsSums()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Text As String = Nothing
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(5)
+                        Check(S.Find(Of Control)("FzgSel"), "B-TX 101")
+                        Pick(S.Find(Of Control)("MonSel"), "November")
+                        Text = Report(S, "tmxBtnDetail", "DirPdfOutCars", "FzgUmsEinzel_")
+                    End Sub)
+                Assert.Contains("Fahrzeug-Schichtumsätze November 2026", Text)
+                Assert.Contains("Summe B-TX 101 / 1   Schichten 2   km 121,0   besetzt 65,0   Touren 6   Fahrpreis 166,94   Zuschläge 3,00   Umsatz 169,94", Text)
+                Assert.DoesNotContain("B-TX 102", Text)
+            End Using
+        End Sub
+
+        ''' <summary>Vehicle evaluation: the check of the kilometres between shifts for November, shown in frmEmptKmSht.</summary>
+        <Fact>
+        Public Sub VehicleEvaluation_KmBetweenShifts_ShowsTheGaps()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Rows As New List(Of String)
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(5)
+                        Check(S.Find(Of Control)("FzgSel"), "B-TX 101")
+                        Check(S.Find(Of Control)("FzgSel"), "B-TX 102")
+                        Pick(S.Find(Of Control)("MonSel"), "November")
+                        S.OnModal(Function(F As Form)
+                                      If Not TypeOf F Is IxnoRio.frmEmptKmSht Then Return False
+                                      Rows.AddRange(CType(F.Controls.Find("lvwSel", True)(0), ccQuavitoList).Rows.Cast(Of QuavitoCcListRow).Select(AddressOf RowText))
+                                      F.Close()
+                                      Return True
+                                  End Function)
+                        S.Click(S.Find(Of Control)("tmxBtnZwSht"))
+                        S.WaitFor(Function() Rows.Count > 0)
+                    End Sub)
+                Assert.Equal(2, Rows.Count)
+                Assert.Contains(Rows, Function(r) r.StartsWith("1 | B-TX 101 | 140 |") AndAlso r.Contains("Becker, Anna") AndAlso r.Contains("Schulz, Jonas"))
+                Assert.Contains(Rows, Function(r) r.StartsWith("2 | B-TX 102 | 115 |") AndAlso r.Contains("Hoffmann, Marek"))
+            End Using
+        End Sub
+
+        ''' <summary>Driver evaluation: the shift turnover report of Anna Becker for November; its text holds her sums.</summary>
+        <Fact>
+        Public Sub DriverEvaluation_ShiftReport_HoldsTheMonthsSums()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Text As String = Nothing
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(4)
+                        Check(S.Find(Of Control)("UcPSel2a1"), "Becker")
+                        Pick(S.Find(Of Control)("UcMonSel1"), "November")
+                        Text = Report(S, "quavitoBtnDetail", "DirPdfOutEmploy", "PersEinzelUms_")
+                    End Sub)
+                Assert.Contains("Personal-Schichtumsätze November 2026", Text)
+                Assert.Contains("Summe Becker, Anna   Schichten 2   km 108,0   besetzt 59,4   Touren 6   Fahrpreis 154,62   Zuschläge 3,00   Umsatz 157,62", Text)
+                Assert.DoesNotContain("Schulz", Text)
+            End Using
+        End Sub
+
+        ''' <summary>Driver evaluation: the working-time record asked for a quarter is refused with the screen's hint,
+        ''' and no report is written.</summary>
+        <Fact>
+        Public Sub DriverEvaluation_WorkingTimeForAQuarter_Refused()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Messages As New List(Of String), Written As Boolean = True
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(4)
+                        Check(S.Find(Of Control)("UcPSel2a1"), "Becker")
+                        Pick(S.Find(Of Control)("UcMonSel1"), "Viertes Quartal")
+                        S.Messages.Clear()
+                        S.Click(S.Find(Of Control)("quavitoBtnArbZt"))
+                        S.WaitFor(Function() S.Messages.Count > 0)
+                        Messages.AddRange(S.Messages)
+                        Dim Dir As String = CStr(Gateway(S, "DirPdfOutEmploy"))
+                        Written = Directory.Exists(Dir) AndAlso Directory.GetFiles(Dir, "PersArbZtNw_*").Length > 0
+                    End Sub)
+                Assert.Equal({"Für diese Funktion können nur Monate, jedoch keine Zeiträume ausgewählt werden"}, Messages)
+                Assert.False(Written)
+            End Using
+        End Sub
+
         ' ---- the user's moves ----
 
-        ''' <summary>Marks the row of a selector's list (ucPSel2a, ucFzgSel, ucMonSel) that shows Text, as a click on it.</summary>
+        ''' <summary>The list of a selector (ucPSel2a, ucFzgSel, ucMonSel) or the list itself.</summary>
+        Private Shared Function ListOf(ByVal Selector As Control) As ccQuavitoList
+            Return If(TypeOf Selector Is ccQuavitoList, CType(Selector, ccQuavitoList), CType(Selector.Controls.Find("lvwSel", True)(0), ccQuavitoList))
+        End Function
+
+        ''' <summary>The index among the shown rows of the row that shows Text.</summary>
+        Private Shared Function RowIndex(ByVal Lst As ccQuavitoList, ByVal Text As String) As Integer
+            Return Enumerable.Range(0, Lst.DisplayedRows.Count).First(Function(i) RowText(Lst.DisplayedRows(i)).Contains(Text))
+        End Function
+
+        ''' <summary>Marks the row that shows Text, as the keyboard does.</summary>
         Private Shared Sub Pick(ByVal Selector As Control, ByVal Text As String)
-            Dim Lst As ccQuavitoList = If(TypeOf Selector Is ccQuavitoList, CType(Selector, ccQuavitoList), CType(Selector.Controls.Find("lvwSel", True)(0), ccQuavitoList))
-            Dim Row As QuavitoCcListRow = Lst.Rows.Cast(Of QuavitoCcListRow).First(Function(r) RowText(r).Contains(Text))
-            Lst.SelectedIndex = Row.Index
+            Dim Lst As ccQuavitoList = ListOf(Selector)
+            Lst.SelectedIndex = RowIndex(Lst, Text)
             Application.DoEvents()
         End Sub
+
+        ''' <summary>Ticks the check box of the row that shows Text with a mouse click on it.</summary>
+        Private Shared Sub Check(ByVal Selector As Control, ByVal Text As String)
+            Dim Lst As ccQuavitoList = ListOf(Selector)
+            Dim Col As QuavitoCcListColumn = Lst.Headers.Cast(Of QuavitoCcListColumn).First(Function(c) c.ColumnChecked)
+            Dim Y As Integer = Lst.DataRectangle.Y + (RowIndex(Lst, Text) - Lst.DisplayFromIndex) * Lst.ItemHeight + Lst.ItemHeight \ 2
+            GetType(Control).GetMethod("OnMouseClick", All).Invoke(Lst, {New MouseEventArgs(MouseButtons.Left, 1, Col.Start + Lst.ColumnSpace + 2, Y, 0)})
+            Application.DoEvents()
+        End Sub
+
+        ''' <summary>A member of the client's gateway (its output folders).</summary>
+        Private Shared Function Gateway(ByVal S As StandIn.ClientSession, ByVal Name As String) As Object
+            Return S.Gateway.GetType.GetProperty(Name, All).GetValue(S.Gateway)
+        End Function
+
+        ''' <summary>Clicks a report button and reads the PDF that the screen writes to its folder (Folder: the gateway's
+        ''' property) under a name that starts with Prefix: the text lines of its pages.</summary>
+        Private Shared Function Report(ByVal S As StandIn.ClientSession, ByVal Button As String, ByVal Folder As String, ByVal Prefix As String) As String
+            Dim Dir As String = CStr(Gateway(S, Folder))
+            S.Click(S.Find(Of Control)(Button))
+            S.WaitFor(Function() Directory.Exists(Dir) AndAlso Directory.GetFiles(Dir, Prefix & "*").Length > 0)
+            Dim Pdf As String = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Directory.GetFiles(Dir, Prefix & "*")(0)))
+            Assert.StartsWith("%PDF-", Pdf)
+            Return String.Join(vbLf, Text.RegularExpressions.Regex.Matches(Pdf, "\((.*?)\) '").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
+        End Function
 
         ''' <summary>The tab "Schichtanzeige" of the shift sheets; the list once it is filled.</summary>
         Private Shared Function ShowShifts(ByVal S As StandIn.ClientSession) As ccQuavitoList
