@@ -311,12 +311,65 @@ Public Module Shifts
 
 #Region " Repair "
 
+    ''' <summary>The customer's unfinished shift of the id, or Nothing after the gateway error for any other.</summary>
+    Private Function Unfinished(ByVal Rq As DataRequest, ByVal ID As Integer) As DataRecord
+        Dim s As DataRecord = FindShift(Rq.Customer, ID)
+        If Not Known(Rq, s) Then Return Nothing
+        If Not s.Bool("closed") Then Return s
+        Rq.Fail(1409, "Keine Reparatur nötig", "Die Schicht ist vollständig und braucht keine Reparatur.")
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' GetShiftToRepair: the start record of an unfinished shift (frmShiftRepair, ucShiftRepS) as a row-set file.
+    ''' The stand-in keeps no raw taximeter reports: neither the shift's (RawData) nor a connecting one (AddRawData,
+    ''' AddSeqNr 0; AddRdID names the vehicle's next shift, if any), so the screen says that the data for a repair
+    ''' are missing.
+    ''' </summary>
     Private Sub GetRepair(ByVal Rq As DataRequest)
-        Rq.Fail(1404, "Keine Reparaturdaten", "Zu dieser Schicht liegen keine Reparaturdaten vor.")
+        Dim s As DataRecord = Unfinished(Rq, Rq.Params.ParamByName("ShiftID").Int32)
+        If s Is Nothing Then Return
+        Dim NextShift As DataRecord = ShiftsOf(Rq.Customer).FirstOrDefault(Function(x) x.Int("vehicle") = s.Int("vehicle") AndAlso x.Dat("start") > s.Dat("start"))
+        Dim d As DataRecord = Driver(Rq.Customer, s.Int("driver"))
+        Dim row As New KsDataRow(1)
+        With row
+            .AddField("ID", s.ID) : .AddField("fkPersID", s.Int("driver")) : .AddField("fkTarifID", 0) : .AddField("fkFzgID", s.Int("vehicle"))
+            .AddField("fkRdStart", s.ID) : .AddField("fkRdEnde", 0) : .AddField("OrgDriver", If(d Is Nothing, String.Empty, d("number")))
+            .AddField("StartDate", s.Dat("start")) : .AddField("AddAsStart", False) : .AddField("Datum", s.Dat("start"))
+            .AddField("KmTot", s.Dec("kmstart")) : .AddField("KmBes", 0D) : .AddField("Tour", 0) : .AddField("Fahrpreis", 0D) : .AddField("Zuschlag", 0D)
+            For i As Integer = 1 To 4
+                .AddField("Umsatz" & i.ToString, 0D)
+            Next
+            .AddField("RawData", String.Empty) : .AddField("AddRawData", String.Empty) : .AddField("AddSeqNr", 0L)
+            .AddField("AddRdID", If(NextShift Is Nothing, 0, NextShift.ID))
+        End With
+        Dim rs As New KsDataRowSet
+        rs.AddRow(row)
+        Dim Lists As New KsMultiRowSetHandler
+        Lists.Add(rs)
+        Rq.AnswerAsTask("QuavitoSelItmLstBIN", DataRequest.RowSetBytes(Lists))
     End Sub
 
+    ''' <summary>SetShiftRepairData: the end of an unfinished shift from the repair item (WriteData, Base64 of its
+    ''' data string): end time, odometer, occupied km, hirings, fares and surcharges; the shift is then finished.</summary>
     Private Sub SetRepair(ByVal Rq As DataRequest)
-        Rq.Fail(1404, "Keine Reparaturdaten", "Zu dieser Schicht liegen keine Reparaturdaten vor.")
+        Dim Rep As New TmxShiftRepairItem
+        Rep.FromDataString(Encoding.UTF8.GetString(Convert.FromBase64String(Rq.Params.ParamByName("WriteData").String)))
+        Dim s As DataRecord = Unfinished(Rq, Rep.ShiftDbID)
+        If s Is Nothing Then Return
+        If Rep.EventDate <= s.Dat("start") OrElse Rep.KmTotal < s.Dec("kmstart") Then
+            Rq.Fail(1409, "Reparatur abgelehnt", "Das Schichtende muss nach dem Beginn und der km-Stand nicht unter dem des Beginns liegen.")
+            Return
+        End If
+        s.SetValue("end", Rep.EventDate)
+        s.SetValue("kmend", Rep.KmTotal)
+        s.SetValue("kmocc", Rep.KmBesetzt)
+        s.SetValue("hirings", Rep.Touren)
+        s.SetValue("price", Rep.FahrPreis)
+        s.SetValue("surcharge", Rep.Zuschlag)
+        s("closed") = "1"
+        s.File.Save()
+        AnswerOk(Rq)
     End Sub
 
 #End Region
