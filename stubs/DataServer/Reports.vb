@@ -53,12 +53,12 @@ Public Module Reports
         Dim L As New List(Of String) From {Name & " " & Title, String.Empty}
         If List.Count = 0 Then L.Add("Keine Schichten im gewählten Zeitraum.")
         For Each g In List.GroupBy(Function(s) s.Int(If(ByVehicle, "vehicle", "driver"))).OrderBy(Function(x) x.Key)
-            Dim Who As String = If(ByVehicle, Shifts.VehicleInfo(Rq.Customer, g.Key), Shifts.DriverName(Rq.Customer, g.Key))
+            Dim Who As String = If(ByVehicle, Shifts.VehicleInfo(Rq.Customer, g.Key), Shifts.DriverText(Rq.Customer, g.Key))
             If PerShift Then
                 L.Add(Who)
                 For Each s As DataRecord In g
                     L.Add(String.Join("   ", "  " & s.Dat("start").ToString("dd.MM.yyyy HH:mm") & " - " & s.Dat("end").ToString("HH:mm"),
-                        If(ByVehicle, Shifts.DriverName(Rq.Customer, s.Int("driver")), Shifts.VehicleInfo(Rq.Customer, s.Int("vehicle"))),
+                        If(ByVehicle, Shifts.DriverText(Rq.Customer, s.Int("driver")), Shifts.VehicleInfo(Rq.Customer, s.Int("vehicle"))),
                         "km " & Shifts.Km(Shifts.KmTotal(s)), "besetzt " & Shifts.Km(s.Dec("kmocc")), "Touren " & s("hirings"), "Umsatz " & Shifts.Money(Shifts.Turnover(s))))
                 Next
             End If
@@ -93,7 +93,7 @@ Public Module Reports
         Dim L As New List(Of String) From {"Arbeitszeitnachweis " & Title, "Kurze Pausen (unter 15 Minuten): " & If(Rq.Params.ParamByName("KurzePausen").Boolean, "berücksichtigt", "nicht berücksichtigt"), String.Empty}
         If List.Count = 0 Then L.Add("Keine Schichten im gewählten Zeitraum.")
         For Each g In List.GroupBy(Function(s) s.Int("driver")).OrderBy(Function(x) x.Key)
-            L.Add(Shifts.DriverName(Rq.Customer, g.Key))
+            L.Add(Shifts.DriverText(Rq.Customer, g.Key))
             For Each s As DataRecord In g
                 L.Add(String.Join("   ", "  " & s.Dat("start").ToString("dd.MM.yyyy"), "Beginn " & s.Dat("start").ToString("HH:mm"), "Ende " & s.Dat("end").ToString("HH:mm"),
                     "Pause " & s("pause") & " min", "Arbeitszeit " & Hours(Work(s))))
@@ -135,14 +135,14 @@ Public Module Reports
     Private Sub KmBetweenShifts(ByVal Rq As DataRequest)
         Dim Items As New List(Of TmxShiftEmptyKmBtwnShiftsData)
         For Each g In CheckShifts(Rq).GroupBy(Function(s) s.Int("vehicle")).OrderBy(Function(x) x.Key)
-            Dim v As DataRecord = Shifts.Vehicle(Rq.Customer, g.Key)
+            Dim v As DataRecord = Shifts.VehicleRecord(Rq.Customer, g.Key)
             Dim List As List(Of DataRecord) = g.ToList
             For i As Integer = 1 To List.Count - 1
                 Dim a As DataRecord = List(i - 1), b As DataRecord = List(i)
                 If b.Dec("kmstart") - a.Dec("kmend") < Rq.Params.ParamByName("Diff").Decimal Then Continue For
                 Items.Add(New TmxShiftEmptyKmBtwnShiftsData With {.FzgID = g.Key, .Kennz = v("plate"), .KonzID = v("number"), .KonzNr = v.Int("number"),
-                    .ShiftIDEnd = a.ID, .ShiftDateEnd = a.Dat("end"), .PersIDEnd = a.Int("driver"), .PersNameEnd = Shifts.DriverName(Rq.Customer, a.Int("driver")),
-                    .ShiftIDStart = b.ID, .ShiftDateStart = b.Dat("start"), .PersIDStart = b.Int("driver"), .PersNameStart = Shifts.DriverName(Rq.Customer, b.Int("driver")),
+                    .ShiftIDEnd = a.ID, .ShiftDateEnd = a.Dat("end"), .PersIDEnd = a.Int("driver"), .PersNameEnd = Shifts.DriverText(Rq.Customer, a.Int("driver")),
+                    .ShiftIDStart = b.ID, .ShiftDateStart = b.Dat("start"), .PersIDStart = b.Int("driver"), .PersNameStart = Shifts.DriverText(Rq.Customer, b.Int("driver")),
                     .KmDiff = b.Dec("kmstart") - a.Dec("kmend")})
             Next
         Next
@@ -154,12 +154,12 @@ Public Module Reports
     Private Sub KmInShifts(ByVal Rq As DataRequest)
         Dim Items As New List(Of TmxTripEmptyKmData)
         For Each s As DataRecord In CheckShifts(Rq)
-            Dim v As DataRecord = Shifts.Vehicle(Rq.Customer, s.Int("vehicle"))
+            Dim v As DataRecord = Shifts.VehicleRecord(Rq.Customer, s.Int("vehicle"))
             For Each t As DataRecord In Shifts.TripsOf(s).Where(Function(x) x.Dec("kmempty") >= Rq.Params.ParamByName("MinKm").Decimal)
                 Items.Add(New TmxTripEmptyKmData With {.ID = s.ID * 100 + t.Int("nr"), .SID = s.ID, .FzgID = s.Int("vehicle"), .PersID = s.Int("driver"),
                     .Start = t.Dat("start"), .Ende = t.Dat("end"), .SStart = s.Dat("start"), .SEnde = s.Dat("end"), .KmEmpty = t.Dec("kmempty"),
                     .KmOcc = t.Dec("kmocc"), .Price = t.Dec("price"), .Kennz = v("plate"), .KonzID = v("number"), .KonzNr = v.Int("number"),
-                    .PersName = Shifts.DriverName(Rq.Customer, s.Int("driver"))})
+                    .PersName = Shifts.DriverText(Rq.Customer, s.Int("driver"))})
             Next
         Next
         AnswerCheck(Rq, "Schicht-Leerkilometer", Items, Items.Select(Function(x) String.Join("   ", x.Kennz, "leer " & Shifts.Km(x.KmEmpty),

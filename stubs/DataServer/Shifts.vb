@@ -71,23 +71,23 @@ Public Module Shifts
         Return If(Ids.Count = 0, Nothing, Ids)
     End Function
 
-    Public Function Vehicle(ByVal Customer As String, ByVal ID As Integer) As DataRecord
+    Public Function VehicleRecord(ByVal Customer As String, ByVal ID As Integer) As DataRecord
         Return DataStore.Table("vehicles.txt").Find(Customer, ID)
     End Function
 
-    Public Function Driver(ByVal Customer As String, ByVal ID As Integer) As DataRecord
+    Public Function DriverRecord(ByVal Customer As String, ByVal ID As Integer) As DataRecord
         Return DataStore.Table("drivers.txt").Find(Customer, ID)
     End Function
 
     ''' <summary>"Becker, Anna" ("?" for an unknown driver).</summary>
-    Public Function DriverName(ByVal Customer As String, ByVal ID As Integer) As String
-        Dim d As DataRecord = Driver(Customer, ID)
-        Return If(d Is Nothing, "?", d("lastname") & ", " & d("firstname"))
+    Public Function DriverText(ByVal Customer As String, ByVal ID As Integer) As String
+        Dim d As DataRecord = DriverRecord(Customer, ID)
+        Return If(d Is Nothing, "?", Common.DriverName(d))
     End Function
 
     ''' <summary>The vehicle as the shift screens show it: "plate / number".</summary>
     Public Function VehicleInfo(ByVal Customer As String, ByVal ID As Integer) As String
-        Dim v As DataRecord = Vehicle(Customer, ID)
+        Dim v As DataRecord = VehicleRecord(Customer, ID)
         Return If(v Is Nothing, "?", v("plate") & " / " & v("number"))
     End Function
 
@@ -119,7 +119,7 @@ Public Module Shifts
             .fkRDStart = Shift.ID
             .fkRDEnd = If(Closed, Shift.ID, -1)
             .fkRDSums = .fkRDEnd
-            .InfoDriverName = DriverName(Shift.Customer, .fkPersID)
+            .InfoDriverName = DriverText(Shift.Customer, .fkPersID)
             .VehicleInfo = VehicleInfo(Shift.Customer, .fkTaxiID)
             .StartDate.Date = Shift.Dat("start")
             .EndDate.Date = If(Closed, Shift.Dat("end"), Shift.Dat("start"))
@@ -196,13 +196,13 @@ Public Module Shifts
         Dim Pers As Integer = Rq.Params.ParamByName("fkPersID").Int32
         Dim rs As New KsDataRowSet
         For Each s As DataRecord In ShiftsIn(Rq.Customer, From, UpTo, If(Fzg = 0, Nothing, {Fzg}), If(Pers = 0, Nothing, {Pers}))
-            Dim v As DataRecord = Vehicle(Rq.Customer, s.Int("vehicle"))
+            Dim v As DataRecord = VehicleRecord(Rq.Customer, s.Int("vehicle"))
             Dim row As New KsDataRow(rs.RowCount + 1)
             With row
                 .AddField("ShiftID", s.ID)
                 .AddField("ChildOfInt32", s.Int("vehicle"))
                 .AddField("PersID", s.Int("driver"))
-                .AddField("PersName", DriverName(Rq.Customer, s.Int("driver")))
+                .AddField("PersName", DriverText(Rq.Customer, s.Int("driver")))
                 .AddField("Kennz", If(v Is Nothing, "?", v("plate")))
                 .AddField("KonzID", If(v Is Nothing, "?", v("number")))
                 .AddField("ShiftStart", s.Dat("start"))
@@ -243,7 +243,7 @@ Public Module Shifts
         With Rq.Params
             If .ParamByName("TypeChange").Boolean Then
                 s.SetValue("type", If(.ParamByName("Werkst").Boolean, 1, 0) Or If(.ParamByName("TmWechsel").Boolean, 2, 0))
-            ElseIf Vehicle(Rq.Customer, .ParamByName("fkTaxiID").Int32) IsNot Nothing Then
+            ElseIf VehicleRecord(Rq.Customer, .ParamByName("fkTaxiID").Int32) IsNot Nothing Then
                 s.SetValue("vehicle", .ParamByName("fkTaxiID").Int32)
             Else
                 Rq.Fail(1404, "Fahrzeug nicht gefunden", "Dieses Fahrzeug gibt es beim Kunden nicht.")
@@ -258,7 +258,7 @@ Public Module Shifts
     Private Sub ChangeDriver(ByVal Rq As DataRequest)
         Dim s As DataRecord = FindShift(Rq.Customer, Rq.Params.ParamByName("ShiftID").Int32)
         If Not Changeable(Rq, s) Then Return
-        Dim d As DataRecord = Driver(Rq.Customer, Rq.Params.ParamByName("NewDriverID").Int32)
+        Dim d As DataRecord = DriverRecord(Rq.Customer, Rq.Params.ParamByName("NewDriverID").Int32)
         If d Is Nothing OrElse d.Dat("from") > s.Dat("start").Date OrElse d.Dat("upto") < s.Dat("end").Date Then
             Rq.Fail(1409, "Fahrerwechsel abgelehnt", "Der Fahrer ist unbekannt oder zur Zeit der Schicht nicht beschäftigt.")
             Return
@@ -273,7 +273,7 @@ Public Module Shifts
         Dim s As DataRecord = FindShift(Rq.Customer, Rq.Params.ParamByName("ID").Int32)
         If Not Known(Rq, s) Then Return
         Dim L As New List(Of String) From {
-            "Schichtzettel Nr. " & s.ID.ToString & "   Fahrzeug: " & VehicleInfo(s.Customer, s.Int("vehicle")) & "   Fahrer: " & DriverName(s.Customer, s.Int("driver")),
+            "Schichtzettel Nr. " & s.ID.ToString & "   Fahrzeug: " & VehicleInfo(s.Customer, s.Int("vehicle")) & "   Fahrer: " & DriverText(s.Customer, s.Int("driver")),
             "Beginn: " & s.Dat("start").ToString("dd.MM.yyyy HH:mm") & "   Ende: " & If(s.Bool("closed"), s.Dat("end").ToString("dd.MM.yyyy HH:mm"), "-"),
             "km-Stand: " & Km(s.Dec("kmstart")) & " - " & Km(s.Dec("kmstart") + KmTotal(s)) & "   km gesamt: " & Km(KmTotal(s)) & "   km besetzt: " & Km(s.Dec("kmocc")),
             String.Empty, "Nr   Beginn   Ende   km besetzt   km leer   Fahrpreis   Zuschlag   Zahlart"}
@@ -296,7 +296,7 @@ Public Module Shifts
             Dim s As DataRecord = FindShift(Rq.Customer, id)
             If s Is Nothing OrElse Not s.Bool("closed") Then Continue For
             Dim Work As TimeSpan = s.Dat("end") - s.Dat("start")
-            L.AddRange({"Pausenzettel Schicht " & s.ID.ToString & "   " & DriverName(s.Customer, s.Int("driver")) & "   " & VehicleInfo(s.Customer, s.Int("vehicle")),
+            L.AddRange({"Pausenzettel Schicht " & s.ID.ToString & "   " & DriverText(s.Customer, s.Int("driver")) & "   " & VehicleInfo(s.Customer, s.Int("vehicle")),
                 "Schicht: " & s.Dat("start").ToString("dd.MM.yyyy HH:mm") & " - " & s.Dat("end").ToString("dd.MM.yyyy HH:mm") & "   Dauer: " & Work.ToString("hh\:mm"),
                 "Pausen: " & s("pause") & " min   Arbeitszeit: " & (Work - TimeSpan.FromMinutes(s.Int("pause"))).ToString("hh\:mm"), String.Empty})
         Next
@@ -330,7 +330,7 @@ Public Module Shifts
         Dim s As DataRecord = Unfinished(Rq, Rq.Params.ParamByName("ShiftID").Int32)
         If s Is Nothing Then Return
         Dim NextShift As DataRecord = ShiftsOf(Rq.Customer).FirstOrDefault(Function(x) x.Int("vehicle") = s.Int("vehicle") AndAlso x.Dat("start") > s.Dat("start"))
-        Dim d As DataRecord = Driver(Rq.Customer, s.Int("driver"))
+        Dim d As DataRecord = DriverRecord(Rq.Customer, s.Int("driver"))
         Dim row As New KsDataRow(1)
         With row
             .AddField("ID", s.ID) : .AddField("fkPersID", s.Int("driver")) : .AddField("fkTarifID", 0) : .AddField("fkFzgID", s.Int("vehicle"))
