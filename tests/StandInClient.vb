@@ -36,14 +36,15 @@ Namespace StandIn
             Probe.Stop()
             DataServer.DataStore.TariffGrantedForTests = GrantTariff
             Assert.Equal(0, DataServer.DataServerStub.Start({DataDir, "--port", Port.ToString, "--api-port", ApiPort.ToString}))
-            ' The DEX server opens its port on its own thread: a client that comes at once would be refused.
+            ' The DEX server starts listening a moment after StartServer returns (a login sooner is refused).
             Dim Until As Date = Date.Now.AddSeconds(20)
             Do
                 Try
-                    Using Probe2 As New TcpClient("127.0.0.1", Port)
+                    Using C As New TcpClient("127.0.0.1", Port)
                     End Using
                     Exit Do
-                Catch ex As SocketException When Date.Now < Until
+                Catch ex As SocketException
+                    If Date.Now > Until Then Throw
                     Thread.Sleep(50)
                 End Try
             Loop
@@ -185,12 +186,11 @@ Namespace StandIn
             Pump(200)
         End Sub
 
-        ''' <summary>A mouse click as Windows Forms hands it to a control: Click, then MouseClick (the control's
-        ''' handlers of either run, as for a real press and release of the left button).</summary>
+        ''' <summary>A left mouse click as the mouse delivers it: Click, then MouseClick (from which a ccQuavitoButton
+        ''' raises its QuavitoCtrlEvent); for screens that handle a button's Click.</summary>
         Friend Sub MouseClick(ByVal Ctl As Control)
-            Dim E As New MouseEventArgs(MouseButtons.Left, 1, Ctl.Width \ 2, Ctl.Height \ 2, 0)
-            GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {E})
-            GetType(Control).GetMethod("OnMouseClick", All).Invoke(Ctl, {E})
+            GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {EventArgs.Empty})
+            GetType(Control).GetMethod("OnMouseClick", All).Invoke(Ctl, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
             Pump(200)
         End Sub
 
