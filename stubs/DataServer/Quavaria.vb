@@ -4,7 +4,7 @@
 ' by the text number the user gives), quavaria_bookings.txt (the bookings of a cash book; shiftacc: the driver
 ' account taken over) and quavaria_closings.txt (the closings: debit and credit summed from the book's start, so
 ' that debit - credit is the balance that the booking list carries over). It reads drivers.txt and the driver
-' accounts that the driver accounting saves in accounts.txt (columns id, driver, date, turnover, cash).
+' accounts that the driver accounting saves in accounts.txt (columns id, driver, date, turnover, given, rest).
 ' The lists are those of the work year; the booking list starts with the carry-over of the last closing (or of
 ' the years before) and holds the bookings after it. A refused change gets a TmxDbAccResult with a return code
 ' (the edit screens show it), a refused take-over the gateway error.
@@ -339,9 +339,10 @@ Public Module Quavaria
 
 #Region " Driver accounts taken over "
 
-    ''' <summary>The driver accounts that the driver accounting saved (accounts.txt, read by column name).</summary>
+    ''' <summary>The driver accounts that the driver accounting saved (accounts.txt, read by column name): the
+    ''' turnover, the cash the driver handed over (given) and what is left open of the account (rest).</summary>
     Private Function DriverAccounts() As DataFile
-        Return DataStore.Table("accounts.txt", "customer|id|driver|date|turnover|cash")
+        Return DataStore.Table("accounts.txt", "customer|id|driver|date|turnover|given|rest")
     End Function
 
     ''' <summary>The driver accounts that bookings (not cancelled) have taken over.</summary>
@@ -356,14 +357,14 @@ Public Module Quavaria
         Dim Col As New QuavitoQuavariaShtAccItmCol
         For Each R As DataRecord In DriverAccounts().OfCustomer(Rq.Customer).Where(Function(x) x.Dat("date").Year = WorkYear(Rq) AndAlso x.Dat("date") <= UpTo AndAlso Not Done.Contains(x.ID)).OrderBy(Function(x) x.Dat("date"))
             Dim D As DataRecord = DataStore.Table("drivers.txt").Find(Rq.Customer, R.Int("driver"))
-            Col.Add(New QuavitoQuavariaShtAccItm With {.ID = R.ID, .BuchDat = R.Dat("date"), .UmsKmpl = R.Dec("turnover"), .RestBetr = R.Dec("cash"),
+            Col.Add(New QuavitoQuavariaShtAccItm With {.ID = R.ID, .BuchDat = R.Dat("date"), .UmsKmpl = R.Dec("turnover"), .RestBetr = R.Dec("rest"),
                 .FreeForEdit = True, .PersID = R.Int("driver"), .PersNr = If(D Is Nothing, 0, D.Int("number")), .PersName = If(D Is Nothing, String.Empty, D("lastname") & ", " & D("firstname"))})
         Next
         AnswerObject(Rq, "CashShiftAccListBin", Col.MyCloneStrB64)
     End Sub
 
     ''' <summary>
-    ''' ImportShftAcc: each driver account of the list ("12;15") becomes a booking of its cash into the book, against
+    ''' ImportShftAcc: each driver account of the list ("12;15") becomes a booking of the cash handed over into the book, against
     ''' the customer's first system account that is no book, once. Refused as a whole: an unknown account, one already
     ''' taken over or in a closed period.
     ''' </summary>
@@ -388,7 +389,7 @@ Public Module Quavaria
             R.SetValue("book", B.ID) : R.SetValue("date", A.Dat("date").Date) : R("receipt") = "FA-" & A("id")
             R("text") = "Fahrerabrechnung " & If(D Is Nothing, A("driver"), D("lastname") & ", " & D("firstname"))
             R.SetValue("debitacc", If(EingSoll, B.ID, Contra.ID)) : R.SetValue("creditacc", If(EingSoll, Contra.ID, B.ID))
-            R.SetValue("debit", If(EingSoll, A.Dec("cash"), 0D)) : R.SetValue("credit", If(EingSoll, 0D, A.Dec("cash")))
+            R.SetValue("debit", If(EingSoll, A.Dec("given"), 0D)) : R.SetValue("credit", If(EingSoll, 0D, A.Dec("given")))
             For Each C As String In {"vat", "vatidx", "ust", "vst", "deleted"}
                 R(C) = "0"
             Next

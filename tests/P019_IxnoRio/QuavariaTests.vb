@@ -77,14 +77,15 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>"Datenübernahme": a driver account that the driver accounting saved is listed, taken over into the
-        ''' cash book as one booking of its cash, and then no longer offered.</summary>
+        ''' cash book as one booking of the cash handed over, and then no longer offered.</summary>
         <Fact>
         Public Sub DriverAccount_TakenOver_BookedOnce()
             Using Srv As New StandInServer()
                 ' A driver account as the driver accounting (entry 1) saves it.
-                Dim Accounts As DataServer.DataFile = DataServer.DataStore.Table("accounts.txt", "customer|id|driver|date|turnover|cash")
+                Dim Accounts As DataServer.DataFile = DataServer.DataStore.Table("accounts.txt")
                 Dim Saved As DataServer.DataRecord = Accounts.AddNew("Test")
-                Saved("driver") = "1" : Saved("date") = "2026-11-03" : Saved("turnover") = "150.40" : Saved("cash") = "98.60"
+                Saved("year") = "2026" : Saved("driver") = "1" : Saved("date") = "2026-11-03 10:00:00"
+                Saved("turnover") = "150.40" : Saved("total") = "100.00" : Saved("given") = "98.60" : Saved("rest") = "1.40"
                 Accounts.Save()
                 Dim Offered As QuavitoCcListRow = Nothing, LeftOver As Integer = -1, Top As QuavitoCcListRow = Nothing
                 Run(Srv,
@@ -98,7 +99,7 @@ Namespace P019_IxnoRio
                     End Sub)
 
                 Assert.Equal("Becker, Anna", Offered("Pnme").Value)
-                Assert.Equal(98.6D, CDec(Offered("Rest").Value))
+                Assert.Equal({150.4D, 1.4D}, {CDec(Offered("Betr").Value), CDec(Offered("Rest").Value)})
                 Assert.Equal(0, LeftOver)
                 Assert.Equal("Fahrerabrechnung Becker, Anna", Top("Txt").Value)
                 Assert.Equal(357.8D, CDec(Top("Best").Value))
