@@ -51,6 +51,7 @@ Namespace P019_IxnoRio
         Public Sub Closing_MadeAndListed_SameDayAgainRefused()
             Using Srv As New StandInServer()
                 Dim Closing As QuavitoCcListRow = Nothing, Carry As QuavitoCcListRow = Nothing, BookRows As Integer = 0
+                Dim Messages As List(Of String) = Nothing
                 Run(Srv,
                     Sub(S)
                         S.OnModal(Function(F) F.Text = "Abschluss erstellen" AndAlso Answer(F, "Yes", "Ja"))
@@ -60,6 +61,7 @@ Namespace P019_IxnoRio
                         S.MouseClick(Part(Of ccQuavitoButton)(Abs, "btnClose"))
                         Closing = Part(Of ccQuavitoList)(Abs, "lvwSel").Rows(0)
                         S.MouseClick(Part(Of ccQuavitoButton)(Abs, "btnClose"))
+                        Messages = S.Messages
                         Dim Man As Control = ShowTab(S, Scr, 1, "QuavariaMan")
                         BookRows = Part(Of ccQuavitoList)(Man, "lvwSel").Rows.Count
                         Carry = Part(Of ccQuavitoList)(Man, "lvwSel").Rows(0)
@@ -68,6 +70,7 @@ Namespace P019_IxnoRio
                 Assert.Equal({#11/30/2026#, "Monatsabschluss", 259.2D}, {Closing("Datum").Value, Closing("Abschluss").Value, CDec(Closing("Saldo").Value)})
                 Dim Made As String() = Srv.Rows("quavaria_closings.txt").Last
                 Assert.Equal(2, Srv.Rows("quavaria_closings.txt").Length)
+                Assert.Contains("Fehler beim Erstellen des Abschlusses", Messages)
                 Assert.Equal({"Test", "1", "2026-11-30", "2111"}, {Made(0), Made(2), Made(3), Made(4)})
                 Assert.Equal({300D, 40.8D}, {Num(Made(5)), Num(Made(6))})
                 Assert.Equal(1, BookRows)
