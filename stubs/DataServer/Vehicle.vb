@@ -206,11 +206,10 @@ Public Module Vehicle
 
     ''' <summary>One thing a vehicle did: a shift's start or end, a trip, an event (type as the client's activity types).</summary>
     Private Class Act
-        Public Type As Integer
-        Public Start As Date
-        Public [End] As Date
-        Public Shift As DataRecord
-        Public Driver As Integer
+        Public Type As Integer, Start As Date, [End] As Date, Shift As DataRecord, Driver As Integer
+        Public Sub New(ByVal Type As Integer, ByVal Start As Date, ByVal [End] As Date, ByVal Shift As DataRecord, ByVal Driver As Integer)
+            Me.Type = Type : Me.Start = Start : Me.End = [End] : Me.Shift = Shift : Me.Driver = Driver
+        End Sub
     End Class
 
     Private Function DriverName(ByVal Customer As String, ByVal ID As Integer) As String
@@ -236,15 +235,11 @@ Public Module Vehicle
     Private Function ActsOf(ByVal Rq As DataRequest, ByVal v As DataRecord) As List(Of Act)
         Dim Acts As New List(Of Act)
         For Each s As DataRecord In ShiftsOf(Rq, v)
-            Acts.Add(New Act With {.Type = 101, .Start = s.Dat("start"), .End = s.Dat("start"), .Shift = s, .Driver = s.Int("driver")})
-            For Each t As DataRecord In TripsOf(s)
-                Acts.Add(New Act With {.Type = 120, .Start = t.Dat("start"), .End = t.Dat("end"), .Shift = s, .Driver = s.Int("driver")})
-            Next
-            If s("end") <> String.Empty Then Acts.Add(New Act With {.Type = 102, .Start = s.Dat("start"), .End = s.Dat("end"), .Shift = s, .Driver = s.Int("driver")})
+            Acts.Add(New Act(101, s.Dat("start"), s.Dat("start"), s, s.Int("driver")))
+            Acts.AddRange(TripsOf(s).Select(Function(t) New Act(120, t.Dat("start"), t.Dat("end"), s, s.Int("driver"))))
+            If s.Bool("closed") Then Acts.Add(New Act(102, s.Dat("start"), s.Dat("end"), s, s.Int("driver")))
         Next
-        For Each e As DataRecord In EventsOf(Rq, v)
-            Acts.Add(New Act With {.Type = e.Int("type"), .Start = e.Dat("start"), .End = e.Dat("end"), .Driver = e.Int("driver")})
-        Next
+        Acts.AddRange(EventsOf(Rq, v).Select(Function(e) New Act(e.Int("type"), e.Dat("start"), e.Dat("end"), Nothing, e.Int("driver"))))
         Return Acts.OrderBy(Function(a) a.End).ToList
     End Function
 
@@ -289,7 +284,7 @@ Public Module Vehicle
             Dim Sh As New QuavitoShiftItem With {.IDint32 = s.ID, .fkTaxiID = v.ID, .fkPersID = s.Int("driver"), .fkRDStart = s.ID,
                 .InfoDriverName = DriverName(Rq.Customer, s.Int("driver")), .VehicleInfo = v("plate") & " / " & v("number"),
                 .ShiftType = s.Int("type"), .ShiftClosed = s.Bool("closed")}
-            Dim Closed As Boolean = s("end") <> String.Empty
+            Dim Closed As Boolean = s.Bool("closed")
             Sh.StartDate.Date = s.Dat("start")
             If Closed Then
                 Sh.fkRDEnd = s.ID
