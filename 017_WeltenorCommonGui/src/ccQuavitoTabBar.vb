@@ -41,7 +41,7 @@ Partial Public Class ccQuavitoTabBar
         quavitoPaintItems(e.Graphics)
     End Sub
 
-    Private Sub ccQuavitoTabBar_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub ccQuavitoTabBar_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         ' Clicks on disabled items or on empty space leave the selection unchanged.
         Dim itm As QuavitoCcNavSelectItem = _BtnCol.GetItemAtLocation(e.X, e.Y)
         If itm IsNot Nothing Then
@@ -51,7 +51,7 @@ Partial Public Class ccQuavitoTabBar
         End If
     End Sub
 
-    Private Sub ccQuavitoTabBar_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ccQuavitoTabBar_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         _BtnCol.HoveredIndex = -1
     End Sub
 
@@ -59,7 +59,7 @@ Partial Public Class ccQuavitoTabBar
     ''' Moving over empty space or a disabled item keeps the previous hover. Only MouseLeave clears
     ''' it.
     ''' </summary>
-    Private Sub ccQuavitoTabBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub ccQuavitoTabBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Dim itm As QuavitoCcNavSelectItem = _BtnCol.GetItemAtLocation(e.X, e.Y)
         If itm IsNot Nothing Then
             If itm.IsEnabled Then
