@@ -151,7 +151,7 @@ Partial Friend Class QuavitoGateWayAccess
         ' "C:\Outside\b.txt" and "C:\Out\" fail. The trailing backslash stops a sibling folder
         ' that shares the prefix from matching.
         Dim basePath As String = Path.GetFullPath(BaseDir)
-        If Not basePath.EndsWith("\") Then basePath &= "\"
+        If Not basePath.EndsWith(Path.DirectorySeparatorChar) Then basePath &= Path.DirectorySeparatorChar
         ' The comparison ignores case, matching Windows path rules. FileFullName must already be a
         ' full path, as FileInfo.FullName is.
         Return FileFullName.Length > basePath.Length AndAlso _
