@@ -15,8 +15,8 @@
 '       (CSVdataQuavito), 5 the same as two named files (CSVdataQuavito2Ext).
 '   quavitoFClt/…/VerifyExp (ShiftIDs), VerifyExp2 and VerifyExp3 (FzgIDs, Start, Ende)   the INSIKA data: one
 '       line "<Base64 name>|<Base64 XML>" per shift (ShiftVerifyDataInsika).
-'   TmxFClt/1.0/Pdf/Shifts/GetShift2, …/GetShiftBreak   shift sheets of vehicles (IDList, Start, End, ShftIDs) and
-'       break sheets of shifts (IDList) as PDF (Pdf.Render).
+'   TmxFClt/1.0/Pdf/Shifts/GetShift2   the shift sheets of vehicles (IDList, Start, End, ShftIDs) as PDF (Pdf.Render);
+'       the break sheets (GetShiftBreak) are the Shifts area's.
 '   QuavitoFClt/1.0/Shifts/Shift/ExportLexWv1   the cash export of month Monat: the cash takings per day and VAT
 '       rate booked from the cash account (Konto0) to the takings accounts (Konto1 19 %, Konto2 7 %, Konto4 0 %),
 '       BuchDat as booking date, BuchText as text; behind the tariff (DataStore.TariffGrantedForTests).
@@ -39,7 +39,6 @@ Public Module Export
             Case "QuavitoFClt/0.6/Shifts/Shift/Export2Csv2", "QuavitoFClt/0.6/Shifts/Shift/Export2Csv3", "QuavitoFClt/1.0/Shifts/Shift/ExportTCv2" : Csv(Rq)
             Case "quavitoFClt/0.6/Shifts/Shift/VerifyExp", "quavitoFClt/0.6/Shifts/Shift/VerifyExp2", "quavitoFClt/1.0/Shifts/Shift/VerifyExp3" : Insika(Rq)
             Case "TmxFClt/1.0/Pdf/Shifts/GetShift2" : ShiftPdf(Rq)
-            Case "TmxFClt/1.0/Pdf/Shifts/GetShiftBreak" : BreakPdf(Rq)
             Case "QuavitoFClt/1.0/Shifts/Shift/ExportLexWv1" : Cash(Rq)
             Case Else : Return False
         End Select
@@ -305,22 +304,6 @@ Public Module Export
         Next
         Lines.Add("Schichten: " & Shifts.Count.ToString & "   Fahrpreis gesamt: " & Shifts.Sum(Function(s) s.Dec("price")).ToString("0.00", Inv) &
                   "   Zuschlag gesamt: " & Shifts.Sum(Function(s) s.Dec("surcharge")).ToString("0.00", Inv))
-        Rq.AnswerAsTask("PDF", Pdf.Render(Lines))
-    End Sub
-
-    ''' <summary>GetShiftBreak: the break sheets of the shifts in IDList.</summary>
-    Private Sub BreakPdf(ByVal Rq As DataRequest)
-        Dim Shifts As List(Of DataRecord) = ShiftsByID(Rq, Par(Rq, "IDList").String)
-        If Shifts Is Nothing Then Return
-        Dim Lines As New List(Of String)
-        For Each S As DataRecord In Shifts
-            Dim V As DataRecord = Vehicle(S), D As DataRecord = Driver(S)
-            Dim Work As TimeSpan = S.Dat("end") - S.Dat("start") - TimeSpan.FromMinutes(S.Int("pause"))
-            Lines.AddRange({"Pausenzettel Schicht " & S.ID.ToString & "   " & S.Dat("start").ToString("dd.MM.yyyy", Inv),
-                "Fahrer " & D("number") & " " & D("lastname") & ", " & D("firstname") & "   Fahrzeug " & V("number") & " " & V("plate"),
-                "Schicht " & S.Dat("start").ToString("HH:mm", Inv) & " - " & S.Dat("end").ToString("HH:mm", Inv) & "   Pausen " & S("pause") & " min   Arbeitszeit " &
-                CInt(Math.Floor(Work.TotalHours)).ToString & ":" & Work.Minutes.ToString("00"), ""})
-        Next
         Rq.AnswerAsTask("PDF", Pdf.Render(Lines))
     End Sub
 #End Region
