@@ -30,11 +30,11 @@ Namespace P019_IxnoRio
                                            ClickTab(Exp, cSEL_CSV)
                                            Dim Other As Control = Exp.Controls("OtherExp")
                                            For Each Opt As String In {"chkQuavitoUniversal", "chkFmtSepK", "chkFmtNbrEng", "chkFmtDteAllg"}
-                                               UserClick(Other.Controls.Find(Opt, True)(0))
+                                               S.MouseClick(Other.Controls.Find(Opt, True)(0))
                                            Next
                                            Other.Controls.Find("quavitoTxtFile", True)(0).Text = Dir & "\"
                                            ConfirmExport(S)
-                                           UserClick(Other.Controls.Find("btnExport", True)(0))
+                                           S.MouseClick(Other.Controls.Find("btnExport", True)(0))
                                            S.WaitFor(Function() Directory.GetFiles(Dir, "*_TRP.CSV").Length > 0)
                                        End Sub)
                 Assert.Equal({"Schicht,Beginn,Ende,Konzession,Kennzeichen,Personalnr,Fahrer,km gesamt,km besetzt,Touren,Fahrpreis,Zuschlag,Umsatz,bar,Karte",
@@ -60,7 +60,7 @@ Namespace P019_IxnoRio
                                            ClickTab(Exp, cSEL_ISK)
                                            Dim Isk As Control = Exp.Controls("InSkExp")
                                            Isk.Controls.Find("quavitoTxtFile", True)(0).Text = Dir & "\"
-                                           UserClick(Isk.Controls.Find("quavitoBtnExp", True)(0))
+                                           S.MouseClick(Isk.Controls.Find("quavitoBtnExp", True)(0))
                                            S.WaitFor(Function() Directory.GetFiles(Dir).Length = 2)
                                        End Sub)
             End Using
@@ -79,7 +79,7 @@ Namespace P019_IxnoRio
                                            ClickRow(ListIn(Lxw, "ctrlMonSel"), November)
                                            Lxw.Controls.Find("txtDteBDat", True)(0).Text = "2026-11-30"
                                            Lxw.Controls.Find("tmxTxtFile", True)(0).Text = Target
-                                           UserClick(Lxw.Controls.Find("btnExport", True)(0))
+                                           S.MouseClick(Lxw.Controls.Find("btnExport", True)(0))
                                            S.WaitFor(Function() File.Exists(Target))
                                        End Sub)
             End Using
@@ -120,7 +120,7 @@ Namespace P019_IxnoRio
         Private Shared Sub ConfirmExport(ByVal S As ClientSession)
             S.OnModal(Function(F As Form)
                           If Not F.Text.Contains("SCHICHTABSCHLUSS") Then Return False
-                          UserClick(F.Controls.Find("btn1", True)(0))
+                          S.MouseClick(F.Controls.Find("btn1", True)(0))
                           Return True
                       End Function)
         End Sub
@@ -151,12 +151,6 @@ Namespace P019_IxnoRio
             Dim Itm As Object = Items.Cast(Of Object).First(Function(i) CInt(i.GetType.GetProperty("FctID").GetValue(i)) = FctID)
             Dim R As Drawing.Rectangle = CType(Itm.GetType.GetProperty("MyRect", All).GetValue(Itm), Drawing.Rectangle)
             MouseClick(Bar, R.X + R.Width \ 2, R.Y + R.Height \ 2)
-        End Sub
-
-        ''' <summary>A left click on the middle of a control: its Click and MouseClick, as a mouse makes them.</summary>
-        Private Shared Sub UserClick(ByVal Ctl As Control)
-            GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {EventArgs.Empty})
-            MouseClick(Ctl, Ctl.Width \ 2, Ctl.Height \ 2)
         End Sub
 
         Private Shared Sub MouseClick(ByVal Ctl As Control, ByVal X As Integer, ByVal Y As Integer)
