@@ -119,16 +119,25 @@ Namespace StandIn
                               LoggedIn = True
                               Return True
                           End Function)
+                ' The client is a German office program: its date boxes read their text in the German culture.
+                Dim Culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+                Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.GetCultureInfo("de-DE")
                 Using Tmr As New Windows.Forms.Timer With {.Interval = 100}
                     AddHandler Tmr.Tick, AddressOf S.Tick
                     Tmr.Start()
-                    Frm.Show()
-                    S.WaitFor(Function() LoggedIn AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(F) F.Modal) AndAlso S.Gateway IsNot Nothing, 60)
-                    S._Handler = Nothing
-                    Body(S)
-                    Tmr.Stop()
+                    Try
+                        Frm.Show()
+                        S.WaitFor(Function() LoggedIn AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(F) F.Modal) AndAlso S.Gateway IsNot Nothing, 60)
+                        S._Handler = Nothing
+                        Body(S)
+                    Finally
+                        ' Modal forms that a failed body left open, or that closing opens, are closed by the timer.
+                        S._Handler = Nothing
+                        Frm.Close()
+                        Tmr.Stop()
+                        Thread.CurrentThread.CurrentCulture = Culture
+                    End Try
                 End Using
-                Frm.Close()
             End Using
         End Sub
 
