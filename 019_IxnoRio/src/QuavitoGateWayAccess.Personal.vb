@@ -121,7 +121,7 @@ Partial Class QuavitoGateWayAccess
             Params = Me.GetNewParams()
             With Params
                 .Add("WriteData", New Common.FktHdl.QuavitoParamItem("WriteData",
-                                                                 RS.ToDataLine(WithLines:=True,
+                                                                 RS.ToDataLine(WithLines:=False,
                                                                                UseExtended:=True,
                                                                                IsBase64:=True,
                                                                                HasError:=bolHasErr),
