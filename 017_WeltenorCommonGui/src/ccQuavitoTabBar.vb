@@ -25,10 +25,10 @@ Partial Public Class ccQuavitoTabBar
     Dim _IsInternal As Boolean
     Dim _ItemWidth As Integer
 
-    Private WithEvents _BtnCol As New QuavitoCcNavSelectItems
+    Private WithEvents _BtnCol As New QuavitoCcNavSelectItems With {.IsSideBar = False, .ItemDistance = cITEM_DIST}
     Dim _RectLbl As Rectangle
-    Dim _RctDraw As ccQuavitoDrawRndRect
-    Dim _DrawBase As quavitoCciItemDraw
+    Dim _RctDraw As New ccQuavitoDrawRndRect
+    Dim _DrawBase As New quavitoCciItemDraw
 
     Public Event QuavitoNewSelection As QuavitoMainSelectEventHandler
 
@@ -41,7 +41,7 @@ Partial Public Class ccQuavitoTabBar
         quavitoPaintItems(e.Graphics)
     End Sub
 
-    Private Sub ccQuavitoTabBar_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub ccQuavitoTabBar_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         ' Clicks on disabled items or on empty space leave the selection unchanged.
         Dim itm As QuavitoCcNavSelectItem = _BtnCol.GetItemAtLocation(e.X, e.Y)
         If itm IsNot Nothing Then
@@ -51,7 +51,7 @@ Partial Public Class ccQuavitoTabBar
         End If
     End Sub
 
-    Private Sub ccQuavitoTabBar_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ccQuavitoTabBar_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         _BtnCol.HoveredIndex = -1
     End Sub
 
@@ -59,13 +59,19 @@ Partial Public Class ccQuavitoTabBar
     ''' Moving over empty space or a disabled item keeps the previous hover. Only MouseLeave clears
     ''' it.
     ''' </summary>
-    Private Sub ccQuavitoTabBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub ccQuavitoTabBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Dim itm As QuavitoCcNavSelectItem = _BtnCol.GetItemAtLocation(e.X, e.Y)
         If itm IsNot Nothing Then
             If itm.IsEnabled Then
                 _BtnCol.HoveredIndex = itm.Index
             End If
         End If
+    End Sub
+
+    ''' <summary>The label with the text lies below the items, over the whole width.</summary>
+    Private Sub ccQuavitoTabBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        _RectLbl = New Rectangle(0, ClientSize.Height - cLABEL_HEIGTH, ClientSize.Width, cLABEL_HEIGTH)
+        Invalidate()
     End Sub
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Visible), System.ComponentModel.Browsable(True)> _
