@@ -297,7 +297,7 @@ Partial Class ucChld_PersMainData
         '
         'btnSave
         '
-        Me.btnSave.Location = New System.Drawing.Point(190, 530)
+        Me.btnSave.Location = New System.Drawing.Point(660, 484)
         Me.btnSave.Name = "btnSave"
         Me.btnSave.Size = New System.Drawing.Size(160, 32)
         Me.btnSave.TabIndex = 15
