@@ -126,7 +126,7 @@ Namespace P019_IxnoRio
                                    Assert.Equal("Paßwort vorhanden", Pwd.Text)
                                    Usr.Text = ""
                                    S.Click(S.Find(Of Control)("chldWebAcc").Controls.Find("btnSave", True)(0))
-                                   S.WaitFor(Function() S.Messages.Contains("Datenbankzugriffsfehler"))
+                                   S.WaitFor(Function() S.Messages.Any(Function(m) m.EndsWith("Bitte geben Sie einen Benutzernamen an.")))
                                    Assert.Equal("abecker", Srv.Rows("webaccess.txt")(0)(3))
                                    Usr.Text = "anna.becker"
                                    Pwd.Text = "geheim1"
