@@ -83,7 +83,8 @@ Public Module Personal
         If r Is Nothing Then r = Drivers().AddNew(Rq.Customer)
         r.SetValue("number", Itm.PersNr)
         r("lastname") = Itm.Nachname : r("firstname") = Itm.Vornamen
-        r.SetValue("from", Itm.Eintritt.Date) : r.SetValue("upto", Itm.Austritt.Date) : r.SetValue("birth", Itm.GebDat.Date)
+        r.SetValue("from", Itm.Eintritt.Date) : r.SetValue("upto", Itm.Austritt.Date)
+        r("birth") = If(Itm.GebDat.Year > 1900, DataStore.Fmt(Itm.GebDat.Date), "")
         r.SetValue("sex", Itm.Sex) : r("title") = Itm.Titel : r("callname") = Itm.Rufname : r("birthplace") = Itm.GebOrt
         r("birthname") = Itm.GebName : r.SetValue("nation", Itm.fkNat) : r("taxid") = Itm.StPflID
         r("socialsec") = Itm.SvNr : r("remark") = Itm.Bem
@@ -142,9 +143,10 @@ Public Module Personal
     ' ---- appointments ------------------------------------------------------------------------------------------
 
     ''' <summary>
-    ''' The driver's appointment slots (rows ID, PersID, TermIDX, Bez, Ablauf, WarnGelb, WarnRot, ToEdit) into
+    ''' The driver's appointment slots (rows ID, PersID, TermIDX, Bez, Ablauf, WarnGelb, WarnRot) into
     ''' appointments.txt: a slot with an ID or an existing record of its kind is changed, a new slot with a date
-    ''' is added, a slot whose date was cleared (2100) removes its record. Answered as a task ("ok").
+    ''' is added (to handle: toedit 1), a slot whose date was cleared (2100) removes its record. Answered as a
+    ''' task ("ok").
     ''' </summary>
     Private Sub SetTermin(ByVal Rq As DataRequest)
         Dim RS As New KsDataRowSet
@@ -169,7 +171,7 @@ Public Module Personal
             r.SetValue("driver", Drv.ID) : r.SetValue("vehicle", 0) : r("target") = Drv("lastname") & ", " & Drv("firstname")
             r.SetValue("typeidx", Idx) : r("name") = Row.Field("Bez").GetString : r.SetValue("due", Due.Date)
             r.SetValue("warnyellow", Row.Field("WarnGelb").GetDateTime.Date) : r.SetValue("warnred", Row.Field("WarnRot").GetDateTime.Date)
-            r.SetValue("toedit", Row.Field("ToEdit").GetBoolean)
+            r.SetValue("toedit", True)
         Next
         Terms.Save()
         Rq.AnswerAsTask("QuavitoOk", Encoding.ASCII.GetBytes("ok"), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)
