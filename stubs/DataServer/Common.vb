@@ -343,7 +343,7 @@ Public Module Common
             .AddField("Ablauf", Due)
             .AddField("WarnGelb", Yellow)
             .AddField("WarnRot", Red)
-            .AddField("ToEdit", True)
+            .AddField("ToEdit", TypeIdx >= 100) ' the name of the fixed slots 1 to 3 (and of birthdays) is not edited
         End With
     End Sub
 
