@@ -18,16 +18,7 @@ Namespace P019_IxnoRio
     Public Class PersonalTests
 
         Private Shared Sub RunGerman(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession))
-            Dim Old As CultureInfo = Nothing
-            Try
-                ClientSession.Run(Srv, Sub(S)
-                                           Old = Thread.CurrentThread.CurrentCulture
-                                           Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
-                                           Body(S)
-                                       End Sub)
-            Finally
-                If Old IsNot Nothing Then UiThread.Run(Sub() Thread.CurrentThread.CurrentCulture = Old)
-            End Try
+            ClientSession.Run(Srv, Body)  ' the harness runs the client in the German culture
         End Sub
 
         ''' <summary>Chooses the driver in a driver selection (ucPSel2a) as the user does: marks the row, Enter.</summary>

@@ -170,20 +170,13 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>
-        ''' Runs Body in a client logged in to Srv, under the German culture that the client's date and number fields
-        ''' are written for, and goes back to the overview before the client closes.
+        ''' Runs Body in a client logged in to Srv and goes back to the overview before the client closes.
         ''' </summary>
         Private Shared Sub Run(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession))
             ClientSession.Run(Srv,
                 Sub(S)
-                    Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-                    Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.GetCultureInfo("de-DE")
-                    Try
-                        Body(S)
-                        S.Open(0)
-                    Finally
-                        Threading.Thread.CurrentThread.CurrentCulture = Culture
-                    End Try
+                    Body(S)
+                    S.Open(0)
                 End Sub)
         End Sub
 

@@ -15,18 +15,8 @@ Namespace P019_IxnoRio
     ''' </summary>
     Public Class VehicleTests
 
-        ''' <summary>ClientSession.Run with the UI thread in the German culture from the login to the close.</summary>
         Private Shared Sub RunGerman(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession))
-            Dim Old As CultureInfo = Nothing
-            UiThread.Run(Sub()
-                             Old = Thread.CurrentThread.CurrentCulture
-                             Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
-                         End Sub)
-            Try
-                ClientSession.Run(Srv, Body)
-            Finally
-                UiThread.Run(Sub() Thread.CurrentThread.CurrentCulture = Old)
-            End Try
+            ClientSession.Run(Srv, Body)  ' the harness runs the client in the German culture
         End Sub
 
         Private Shared Function Find(Of T As Control)(ByVal Parent As Control, ByVal Name As String) As T
