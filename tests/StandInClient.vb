@@ -174,6 +174,16 @@ Namespace StandIn
             Pump(200)
         End Sub
 
+        ''' <summary>A left mouse click on the control as the mouse gives it (its Click and MouseClick; none while it is disabled),
+        ''' for screens that handle a button's Click.</summary>
+        Friend Sub MouseClick(ByVal Ctl As Control)
+            If Ctl.Enabled Then
+                GetType(Control).GetMethod("OnClick", All).Invoke(Ctl, {EventArgs.Empty})
+                GetType(Control).GetMethod("OnMouseClick", All).Invoke(Ctl, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
+            End If
+            Pump(200)
+        End Sub
+
         Friend Sub WaitFor(ByVal Cond As Func(Of Boolean), Optional ByVal Seconds As Integer = 20)
             Dim Until As Date = Date.Now.AddSeconds(Seconds)
             Do Until Cond()
