@@ -9,6 +9,42 @@ Namespace P019_IxnoRio
     ''' the driver data (104).</summary>
     Public Class DallavelTests
 
+        ''' <summary>Fahrer / Stammdaten: the driver chosen in the list (Enter on the row), then the tab "Lohndaten".</summary>
+        Private Shared Function OpenWageTab(ByVal S As ClientSession, ByVal Name As String) As Control
+            Dim Scr As Control = S.Open(104)
+            Dim Lst As ccQuavitoList = CType(Scr.Controls.Find("lvwSel", True)(0), ccQuavitoList)
+            S.WaitFor(Function() Lst.Rows.Count > 0)
+            Lst.SelectedIndex = Lst.Rows.Cast(Of QuavitoCcListRow).First(Function(r) CStr(r.ListItem(1).Value).StartsWith(Name)).Index
+            Lst.Focus()
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Lst, {New KeyEventArgs(Keys.Enter)})
+            S.Pump(300)
+            CType(Scr.Controls.Find("quavitoTab", True)(0), ccQuavitoTabBar).QuavitoSelectFunction(4)
+            S.Pump(300)
+            Return Scr.Controls.Find("PersBlData", True)(0)
+        End Function
+
+        Private Shared Function Find(Of T As Control)(ByVal Parent As Control, ByVal Name As String) As T
+            Return CType(Parent.Controls.Find(Name, True)(0), T)
+        End Function
+
+        ''' <summary>The client in a German office: its date boxes write and read dd/MM/yyyy in the current culture.</summary>
+        Private Shared Sub InGerman(ByVal Body As Action)
+            Dim Old As Globalization.CultureInfo = Nothing
+            UiThread.Run(Sub()
+                             Old = Threading.Thread.CurrentThread.CurrentCulture
+                             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                         End Sub)
+            Try
+                Body()
+            Finally
+                UiThread.Run(Sub() Threading.Thread.CurrentThread.CurrentCulture = Old)
+            End Try
+        End Sub
+
+        Private Shared Function Rows(ByVal Lst As ccQuavitoList) As String()
+            Return Lst.Rows.Cast(Of QuavitoCcListRow).Select(Function(r) String.Join("|", Enumerable.Range(0, r.Count).Select(Function(i) CStr(r.ListItem(i).Value)))).ToArray
+        End Function
+
         Private Shared Function Num(ByVal Row As String(), ByVal Col As Integer) As Decimal
             Return Decimal.Parse(Row(Col), Globalization.CultureInfo.InvariantCulture)
         End Function
@@ -24,8 +60,14 @@ Namespace P019_IxnoRio
                 ClientSession.Run(Srv,
                     Sub(S)
                         S.Open(114)
+                        Dim Month As Control = S.Find(Of Control)("lblMonth")
+                        For i As Integer = 1 To 12
+                            If Month.Text = MonthName(11) & " 2026" Then Exit For
+                            S.MouseClick(S.Find(Of Control)("btnMonAb"))
+                        Next
                         Dim Shifts As ccQuavitoList = S.Find(Of ccQuavitoList)("lvwShft")
                         S.WaitFor(Function() Shifts.Rows.Count = 2)
+                        S.Messages.Clear()
                         Drivers = S.Find(Of ccQuavitoList)("lvwDrvr").Rows.Cast(Of QuavitoCcListRow).Select(Function(r) CStr(r.ListItem(1).Value)).ToArray
                         S.OnModal(Function(F As Form)
                                       If Not TypeOf F Is IxnoRio.frmBLAprev Then Return False
@@ -45,6 +87,50 @@ Namespace P019_IxnoRio
                 Assert.Equal({"Test", "1", "1", "2026"}, G.Take(4).ToArray)
                 Assert.Equal("5,8", G(5))
                 Assert.Equal({15D, 0D, 0D, 157.62D, 208.5D, 15.76D, 0D, 224.26D}, Enumerable.Range(6, 8).Select(Function(i) Num(G, i)).ToArray)
+            End Using
+        End Sub
+
+        ''' <summary>Fahrer / Stammdaten, driver Schulz (no template yet), tab "Lohndaten": the proposal (this month on,
+        ''' open end) saved with an hourly wage of 14.50 is written back and listed.</summary>
+        <Fact>
+        Public Sub WageTemplate_SavedForADriver_WrittenBackAndListed()
+            Using Srv As New StandInServer()
+                Dim Listed As String() = Nothing
+                InGerman(Sub() ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Tab As Control = OpenWageTab(S, "Schulz")
+                        Find(Of ccQuavitoTextBoxDec)(Tab, "txtDecStdLhn").Value = 14.5D
+                        S.MouseClick(Find(Of Control)(Tab, "tmxSave"))
+                        Listed = Rows(Find(Of ccQuavitoList)(Tab, "LvwSel"))
+                    End Sub))
+
+                Dim Month As New Date(Date.Today.Year, Date.Today.Month, 1)
+                Assert.Equal({"neuer Eintrag|", Month.ToString("dd.MM.yyyy") & "|offen"}, Listed)
+                Dim T As String() = Srv.Rows("wage_templates.txt").Last
+                Assert.Equal({"Test", "4", "2"}, T.Take(3).ToArray)
+                Assert.Equal({Month.ToString("yyyy-MM-dd"), "2100-01-01"}, T.Skip(4).Take(2).ToArray)
+                Assert.Equal(14.5D, Num(T, 6))
+            End Using
+        End Sub
+
+        ''' <summary>A template whose end lies before its begin is refused: the screen shows the server's reason and
+        ''' nothing is written.</summary>
+        <Fact>
+        Public Sub WageTemplate_EndBeforeBegin_Refused()
+            Using Srv As New StandInServer()
+                Dim Msgs As String() = Nothing
+                InGerman(Sub() ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Tab As Control = OpenWageTab(S, "Schulz")
+                        S.Messages.Clear()
+                        Find(Of ccQuavitoTextBoxDate)(Tab, "txtDteVon").Value = New Date(2026, 12, 1)
+                        Find(Of ccQuavitoTextBoxDate)(Tab, "txtDteBis").Value = New Date(2026, 11, 30)
+                        S.MouseClick(Find(Of Control)(Tab, "tmxSave"))
+                        Msgs = S.Messages.ToArray
+                    End Sub))
+
+                Assert.Equal({"Fehlernummer: 2" & vbCrLf & vbCrLf & "Der Beginn (01.12.2026) liegt nach dem Ende (30.11.2026)."}, Msgs)
+                Assert.Equal(3, Srv.Rows("wage_templates.txt").Length)
             End Using
         End Sub
 
