@@ -73,7 +73,11 @@ Public Module Dallavel
                 End Using
                 Dim Resp As TmxDallavelResponse
                 SyncLock DataStore.Lock
-                    Resp = Handle(Cmd)
+                    Try
+                        Resp = Handle(Cmd)
+                    Catch ex As Exception
+                        Resp = Fail(1500, "Serverfehler", ex.Message)
+                    End Try
                 End SyncLock
                 Resp.Command = Cmd.Command
                 Resp.ToJsonText(Body, False)
@@ -205,10 +209,10 @@ Public Module Dallavel
         Dim Month As Integer = P(Cmd, "Month").GetInt32, Year As Integer = P(Cmd, "Year").GetInt32
         Select Case Cmd.Command
             Case TmxApiCmds.cCmdGetPersBLAausw
-                ' The drivers with a template and shifts of the month that no gross wage holds yet.
-                Dim MStart As New Date(Year, Month, 1)
+                ' The drivers (or the one of PersID) with a template and shifts of the month that no gross wage holds yet.
+                Dim MStart As New Date(Year, Month, 1), Only As Integer = P(Cmd, "PersID").GetInt32
                 Dim Items As New List(Of IKsJsnItem)
-                For Each D As DataRecord In DataStore.Table("drivers.txt").OfCustomer(Cst)
+                For Each D As DataRecord In DataStore.Table("drivers.txt").OfCustomer(Cst).Where(Function(x) Only = 0 OrElse x.ID = Only)
                     Dim T As DataRecord = TemplateRecs(Cst, D.ID).LastOrDefault(Function(x) x.Dat("from") < MStart.AddMonths(1) AndAlso x.Dat("upto") >= MStart)
                     If T Is Nothing Then Continue For
                     Dim Itm As TmxBlaPersSelItem = ToTmpl(T, New TmxBlaPersSelItem With {.PersID = D("number"), .PersNr = D.Int("number"), .Nachname = D("lastname"), .Vorname = D("firstname")})
