@@ -8,6 +8,11 @@
 ' LogIn checks user (UsrNme), customer (CltID) and password (UsrPwd) against users.txt as the DEX login does and
 ' opens a session (SID, UID = the user's number); every other command needs that session, LogOut ends it. The
 ' gross-wage commands (entry 114) are behind the tariff: refused unless DataStore.TariffGrantedForTests.
+'   GetEmplGPTData, SetEmplGPTData  a driver's templates / one saved, changed or deleted (no overlapping periods)
+'   GetEmplGPSel, GetEmplGPShftSel  the drivers with a template and open shifts in the month / the shifts chosen
+'   GetPersBLA                      mode 0 the preview (999), 10 saved, 11 saved with its PDF (998); ID > 0 replaces
+'                                   (cancels) that gross wage
+'   ReadBLA, GetEmplGPList, DelGrossPaym  one to edit (mode 0) or as PDF (mode 2) / the driver's of the year / delete
 ' Own data files (drivers, shifts, trips and vehicles are only read):
 '   wage_templates.txt  the drivers' wage templates (GetEmplGPTData / SetEmplGPTData)
 '   gross_wages.txt     the gross wages made (GetPersBLA mode 10/11), with the template's rates they were made with
