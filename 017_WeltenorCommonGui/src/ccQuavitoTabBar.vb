@@ -25,10 +25,10 @@ Partial Public Class ccQuavitoTabBar
     Dim _IsInternal As Boolean
     Dim _ItemWidth As Integer
 
-    Private WithEvents _BtnCol As New QuavitoCcNavSelectItems
+    Private WithEvents _BtnCol As New QuavitoCcNavSelectItems With {.IsSideBar = False, .ItemDistance = cITEM_DIST}
     Dim _RectLbl As Rectangle
-    Dim _RctDraw As ccQuavitoDrawRndRect
-    Dim _DrawBase As quavitoCciItemDraw
+    Dim _RctDraw As New ccQuavitoDrawRndRect
+    Dim _DrawBase As New quavitoCciItemDraw
 
     Public Event QuavitoNewSelection As QuavitoMainSelectEventHandler
 
@@ -66,6 +66,12 @@ Partial Public Class ccQuavitoTabBar
                 _BtnCol.HoveredIndex = itm.Index
             End If
         End If
+    End Sub
+
+    ''' <summary>The label with the text lies below the items, over the whole width.</summary>
+    Private Sub ccQuavitoTabBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        _RectLbl = New Rectangle(0, ClientSize.Height - cLABEL_HEIGTH, ClientSize.Width, cLABEL_HEIGTH)
+        Invalidate()
     End Sub
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Visible), System.ComponentModel.Browsable(True)> _
