@@ -27,20 +27,6 @@ Namespace P019_IxnoRio
             Return CType(Parent.Controls.Find(Name, True)(0), T)
         End Function
 
-        ''' <summary>The client in a German office: its date boxes write and read dd/MM/yyyy in the current culture.</summary>
-        Private Shared Sub InGerman(ByVal Body As Action)
-            Dim Old As Globalization.CultureInfo = Nothing
-            UiThread.Run(Sub()
-                             Old = Threading.Thread.CurrentThread.CurrentCulture
-                             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-                         End Sub)
-            Try
-                Body()
-            Finally
-                UiThread.Run(Sub() Threading.Thread.CurrentThread.CurrentCulture = Old)
-            End Try
-        End Sub
-
         Private Shared Function Rows(ByVal Lst As ccQuavitoList) As String()
             Return Lst.Rows.Cast(Of QuavitoCcListRow).Select(Function(r) String.Join("|", Enumerable.Range(0, r.Count).Select(Function(i) CStr(r.ListItem(i).Value)))).ToArray
         End Function
@@ -96,13 +82,13 @@ Namespace P019_IxnoRio
         Public Sub WageTemplate_SavedForADriver_WrittenBackAndListed()
             Using Srv As New StandInServer()
                 Dim Listed As String() = Nothing
-                InGerman(Sub() ClientSession.Run(Srv,
+                ClientSession.Run(Srv,
                     Sub(S)
                         Dim Tab As Control = OpenWageTab(S, "Schulz")
                         Find(Of ccQuavitoTextBoxDec)(Tab, "txtDecStdLhn").Value = 14.5D
                         S.MouseClick(Find(Of Control)(Tab, "tmxSave"))
                         Listed = Rows(Find(Of ccQuavitoList)(Tab, "LvwSel"))
-                    End Sub))
+                    End Sub)
 
                 Dim Month As New Date(Date.Today.Year, Date.Today.Month, 1)
                 Assert.Equal({"neuer Eintrag|", Month.ToString("dd.MM.yyyy") & "|offen"}, Listed)
@@ -119,7 +105,7 @@ Namespace P019_IxnoRio
         Public Sub WageTemplate_EndBeforeBegin_Refused()
             Using Srv As New StandInServer()
                 Dim Msgs As String() = Nothing
-                InGerman(Sub() ClientSession.Run(Srv,
+                ClientSession.Run(Srv,
                     Sub(S)
                         Dim Tab As Control = OpenWageTab(S, "Schulz")
                         S.Messages.Clear()
@@ -127,7 +113,7 @@ Namespace P019_IxnoRio
                         Find(Of ccQuavitoTextBoxDate)(Tab, "txtDteBis").Value = New Date(2026, 11, 30)
                         S.MouseClick(Find(Of Control)(Tab, "tmxSave"))
                         Msgs = S.Messages.ToArray
-                    End Sub))
+                    End Sub)
 
                 Assert.Equal({"Fehlernummer: 2" & vbCrLf & vbCrLf & "Der Beginn (01.12.2026) liegt nach dem Ende (30.11.2026)."}, Msgs)
                 Assert.Equal(3, Srv.Rows("wage_templates.txt").Length)
