@@ -203,6 +203,13 @@ Namespace StandIn
             Pump(200)
         End Sub
 
+        ''' <summary>A key pressed on the control as the keyboard delivers it, the control focused first.</summary>
+        Friend Sub Key(ByVal Ctl As Control, ByVal K As Keys)
+            Ctl.Focus()
+            GetType(Control).GetMethod("OnKeyDown", All).Invoke(Ctl, {New KeyEventArgs(K)})
+            Pump(300)
+        End Sub
+
         Friend Sub WaitFor(ByVal Cond As Func(Of Boolean), Optional ByVal Seconds As Integer = 20)
             Dim Until As Date = Date.Now.AddSeconds(Seconds)
             Do Until Cond()

@@ -21,6 +21,7 @@
 '       rate booked from the cash account (Konto0) to the takings accounts (Konto1 19 %, Konto2 7 %, Konto4 0 %),
 '       BuchDat as booking date, BuchText as text; behind the tariff (DataStore.TariffGrantedForTests).
 
+Imports ShiftData = DataServer.Shifts
 Imports System.Globalization
 Imports ObleZa.Common.Server.Data
 Imports Weltenor.Common.FktHdl
@@ -60,32 +61,12 @@ Public Module Export
         Return Rq.Params.ParamByName(Name)
     End Function
 
-    ''' <summary>The customer's shifts that start in [Start, Upto), ordered by their start.</summary>
-    Private Function ShiftsIn(ByVal Rq As DataRequest, ByVal Start As Date, ByVal Upto As Date) As List(Of DataRecord)
-        Return DataStore.Table("shifts.txt").OfCustomer(Rq.Customer).
-            Where(Function(s) s.Dat("start") >= Start AndAlso s.Dat("start") < Upto).OrderBy(Function(s) s.Dat("start")).ToList
-    End Function
-
-    ''' <summary>The period of a month number of the work year (1-12, 13-16 quarters, 17/18 half years, else the year).</summary>
-    Private Sub Period(ByVal Year As Integer, ByVal Month As Integer, ByRef Start As Date, ByRef Upto As Date)
-        Select Case Month
-            Case 1 To 12 : Start = New Date(Year, Month, 1) : Upto = Start.AddMonths(1)
-            Case 13 To 16 : Start = New Date(Year, (Month - 13) * 3 + 1, 1) : Upto = Start.AddMonths(3)
-            Case 17, 18 : Start = New Date(Year, (Month - 17) * 6 + 1, 1) : Upto = Start.AddMonths(6)
-            Case Else : Start = New Date(Year, 1, 1) : Upto = Start.AddYears(1)
-        End Select
-    End Sub
-
     Private Function Vehicle(ByVal S As DataRecord) As DataRecord
         Return If(DataStore.Table("vehicles.txt").Find(S.Customer, S.Int("vehicle")), New DataRecord(DataStore.Table("vehicles.txt"), {S.Customer}))
     End Function
 
     Private Function Driver(ByVal S As DataRecord) As DataRecord
         Return If(DataStore.Table("drivers.txt").Find(S.Customer, S.Int("driver")), New DataRecord(DataStore.Table("drivers.txt"), {S.Customer}))
-    End Function
-
-    Private Function Trips(ByVal S As DataRecord) As List(Of DataRecord)
-        Return DataStore.Table("trips.txt").OfCustomer(S.Customer).Where(Function(t) t.Int("shift") = S.ID).OrderBy(Function(t) t.Int("nr")).ToList
     End Function
 
     ''' <summary>The shifts of a list of ids; Nothing (after the error answer) when one is not the customer's.</summary>
@@ -107,11 +88,11 @@ Public Module Export
     ''' <summary>TreeData (Month, fkTaxiID, fkPersID) and ShiftData (Month, FzgIDs, PersIDs, a progress task).</summary>
     Private Sub ShiftList(ByVal Rq As DataRequest, ByVal AsTask As Boolean)
         Dim Start, Upto As Date
-        Period(Par(Rq, "WorkYear").Int32, Par(Rq, "Month").Int32, Start, Upto)
+        ShiftData.Period(Par(Rq, "WorkYear").Int32, Par(Rq, "Month").Int32, Start, Upto)
         Dim Cars As HashSet(Of Integer) = Ids(If(AsTask, Par(Rq, "FzgIDs").String, Par(Rq, "fkTaxiID").Int32.ToString))
         Dim Drvs As HashSet(Of Integer) = Ids(If(AsTask, Par(Rq, "PersIDs").String, Par(Rq, "fkPersID").Int32.ToString))
         Dim Col As New TmxSelectionItemCollection
-        For Each S As DataRecord In ShiftsIn(Rq, Start, Upto)
+        For Each S As DataRecord In ShiftData.ShiftsIn(Rq.Customer, Start, Upto)
             If Cars.Count > 0 AndAlso Not Cars.Contains(S.Int("vehicle")) Then Continue For
             If Drvs.Count > 0 AndAlso Not Drvs.Contains(S.Int("driver")) Then Continue For
             Dim V As DataRecord = Vehicle(S), D As DataRecord = Driver(S)
@@ -142,7 +123,7 @@ Public Module Export
             "Beginn " & S.Dat("start").ToString("dd.MM.yyyy HH:mm", Inv) & "   Ende " & S.Dat("end").ToString("dd.MM.yyyy HH:mm", Inv) & "   Pause " & S("pause") & " min",
             "km " & S("kmstart") & " - " & S("kmend") & " (" & (S.Int("kmend") - S.Int("kmstart")).ToString & " km, besetzt " & S("kmocc") & ")   Touren " & S("hirings"),
             "Fahrpreis " & S("price") & "   Zuschlag " & S("surcharge") & "   bar " & S("cash") & "   Karte " & S("card")}
-        For Each T As DataRecord In Trips(S)
+        For Each T As DataRecord In ShiftData.TripsOf(S)
             L.Add("  Tour " & T("nr") & "  " & T.Dat("start").ToString("HH:mm", Inv) & "-" & T.Dat("end").ToString("HH:mm", Inv) & "  " & T("kmocc") & " km  " &
                   T("price") & " + " & T("surcharge") & "  " & T("vatrate") & " %  " & T("payment"))
         Next
@@ -165,7 +146,7 @@ Public Module Export
         Dim Mode As Integer = Par(Rq, "ExpMode").Int32
         Dim Marks As DataFile = DataStore.Table(cExports, "customer|shift|exported|expmode")
         Dim Done As New HashSet(Of Integer)(Marks.OfCustomer(Rq.Customer).Select(Function(m) m.Int("shift")))
-        Dim Shifts As List(Of DataRecord) = ShiftsIn(Rq, Par(Rq, "@Start").Date, Par(Rq, "@Ende").Date.AddSeconds(1)).Where(Function(s)
+        Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "@Start").Date, Par(Rq, "@Ende").Date).Where(Function(s)
                 Select Case Par(Rq, "DataMode").Int32
                     Case 0 : If Not Items.Contains(s.Int("driver")) Then Return False
                     Case 1 : If Not Items.Contains(s.Int("vehicle")) Then Return False
@@ -199,7 +180,7 @@ Public Module Export
                     D("number"), D("lastname") & " " & D("firstname"), Num(S.Dec("kmend") - S.Dec("kmstart")), Num(S.Dec("kmocc")), S("hirings"),
                     Num(S.Dec("price")), Num(S.Dec("surcharge")), Num(S.Dec("price") + S.Dec("surcharge")), Num(S.Dec("cash")), Num(S.Dec("card"))}) &
                     If(Mode = 10, Sep & Pause.ToString, ""))
-                For Each T As DataRecord In Trips(S)
+                For Each T As DataRecord In ShiftData.TripsOf(S)
                     TrpLines.Add(String.Join(Sep, {S.ID.ToString, T("nr"), T.Dat("start").ToString(DtFmt, Inv), T.Dat("end").ToString(DtFmt, Inv),
                         Num(T.Dec("kmocc")), Num(T.Dec("kmempty")), Num(T.Dec("price")), Num(T.Dec("surcharge")), T("vatrate"), T("payment")}))
                 Next
@@ -238,7 +219,7 @@ Public Module Export
         Dim Trp As New KsDataRowSet With {.RowSetName = "Touren"}
         For Each S As DataRecord In Shifts
             Sht.AddRow(RowOf(S, Sht.RowCount + 1))
-            For Each T As DataRecord In Trips(S)
+            For Each T As DataRecord In ShiftData.TripsOf(S)
                 Trp.AddRow(RowOf(T, Trp.RowCount + 1))
             Next
         Next
@@ -265,7 +246,7 @@ Public Module Export
             If Shifts Is Nothing Then Return
         Else
             Dim Cars As HashSet(Of Integer) = Ids(Par(Rq, "FzgIDs").String)
-            Shifts = ShiftsIn(Rq, Par(Rq, "Start").Date, Par(Rq, "Ende").Date.AddSeconds(1)).Where(Function(s) Cars.Contains(s.Int("vehicle"))).ToList
+            Shifts = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "Ende").Date).Where(Function(s) Cars.Contains(s.Int("vehicle"))).ToList
         End If
         Dim Out As New StringBuilder
         For Each S As DataRecord In Shifts
@@ -274,7 +255,7 @@ Public Module Export
                 New XAttribute("Driver", D("number")), New XAttribute("Start", S.Dat("start").ToString("s", Inv)), New XAttribute("End", S.Dat("end").ToString("s", Inv)),
                 New XAttribute("KmStart", S("kmstart")), New XAttribute("KmEnd", S("kmend")), New XAttribute("KmOcc", S("kmocc")), New XAttribute("Hirings", S("hirings")),
                 New XAttribute("Price", S("price")), New XAttribute("Surcharge", S("surcharge")), New XAttribute("Cash", S("cash")), New XAttribute("Card", S("card")))
-            For Each T As DataRecord In Trips(S)
+            For Each T As DataRecord In ShiftData.TripsOf(S)
                 X.Add(New XElement("Trip", New XAttribute("Nr", T("nr")), New XAttribute("Start", T.Dat("start").ToString("s", Inv)),
                     New XAttribute("End", T.Dat("end").ToString("s", Inv)), New XAttribute("KmOcc", T("kmocc")), New XAttribute("KmEmpty", T("kmempty")),
                     New XAttribute("Price", T("price")), New XAttribute("Surcharge", T("surcharge")), New XAttribute("Vat", T("vatrate")), New XAttribute("Payment", T("payment"))))
@@ -296,7 +277,7 @@ Public Module Export
         Dim Cars As HashSet(Of Integer) = Ids(Par(Rq, "IDList").String)
         Dim Only As HashSet(Of Integer) = Ids(Par(Rq, "ShftIDs").String)
         Dim Lines As New List(Of String) From {"Schichtzettel " & Par(Rq, "Start").Date.ToString("dd.MM.yyyy", Inv) & " - " & Par(Rq, "End").Date.ToString("dd.MM.yyyy", Inv), ""}
-        Dim Shifts As List(Of DataRecord) = ShiftsIn(Rq, Par(Rq, "Start").Date, Par(Rq, "End").Date).
+        Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "End").Date.AddSeconds(-1)).
             Where(Function(s) Cars.Contains(s.Int("vehicle")) AndAlso (Only.Count = 0 OrElse Only.Contains(s.ID))).ToList
         For Each S As DataRecord In Shifts
             Lines.AddRange(ShiftLines(S))
@@ -316,12 +297,12 @@ Public Module Export
             Return
         End If
         Dim Start, Upto As Date
-        Period(Par(Rq, "WorkYear").Int32, Math.Max(1, Math.Min(12, Par(Rq, "Monat").Int32)), Start, Upto)
+        ShiftData.Period(Par(Rq, "WorkYear").Int32, Math.Max(1, Math.Min(12, Par(Rq, "Monat").Int32)), Start, Upto)
         Dim Text As String = Par(Rq, "BuchText").String
         If Text.Length = 0 Then Text = "Kasseneinnahmen"
         Dim Acc As New Dictionary(Of Integer, Integer) From {{19, Par(Rq, "Konto1").Int32}, {7, Par(Rq, "Konto2").Int32}, {0, Par(Rq, "Konto4").Int32}}
         Dim Lines As New List(Of String) From {"Belegdatum;Buchungsdatum;Belegnummer;Buchungstext;Betrag;Sollkonto;Habenkonto"}
-        Dim Bookings = ShiftsIn(Rq, Start, Upto).SelectMany(Function(s) Trips(s)).Where(Function(t) t("payment").Equals("Bar", StringComparison.OrdinalIgnoreCase)).
+        Dim Bookings = ShiftData.ShiftsIn(Rq.Customer, Start, Upto).SelectMany(Function(s) ShiftData.TripsOf(s)).Where(Function(t) t("payment").Equals("Bar", StringComparison.OrdinalIgnoreCase)).
             GroupBy(Function(t) New With {Key .Day = t.Dat("start").Date, Key .Vat = t.Int("vatrate")}).OrderBy(Function(g) g.Key.Day).ThenBy(Function(g) g.Key.Vat)
         For Each G In Bookings
             Dim Haben As Integer = 0

@@ -53,14 +53,9 @@ Public Module Vehicle
         End Get
     End Property
 
-    Private Function WorkYear(ByVal Rq As DataRequest) As Integer
-        Dim y As Integer = Rq.Params.ParamByName("WorkYear").Int32
-        Return If(y > 0, y, Now.Year)
-    End Function
-
     ''' <summary>The customer's vehicles in service in the work year.</summary>
     Private Function VehiclesOfYear(ByVal Rq As DataRequest) As List(Of DataRecord)
-        Dim y As Integer = WorkYear(Rq)
+        Dim y As Integer = Common.WorkYear(Rq)
         Return Vehicles.OfCustomer(Rq.Customer).Where(Function(v) v.Dat("from").Year <= y AndAlso v.Dat("upto").Year >= y).ToList
     End Function
 
@@ -213,22 +208,18 @@ Public Module Vehicle
     End Class
 
     Private Function DriverName(ByVal Customer As String, ByVal ID As Integer) As String
-        Dim d As DataRecord = DataStore.Table("drivers.txt").Find(Customer, ID)
-        Return If(d Is Nothing, String.Empty, d("lastname") & ", " & d("firstname"))
+        Dim d As DataRecord = Shifts.DriverRecord(Customer, ID)
+        Return If(d Is Nothing, String.Empty, Common.DriverName(d))
     End Function
 
     Private Function ShiftsOf(ByVal Rq As DataRequest, ByVal v As DataRecord) As List(Of DataRecord)
-        Return DataStore.Table("shifts.txt").OfCustomer(Rq.Customer).Where(Function(s) s.Int("vehicle") = v.ID AndAlso s.Dat("start").Year = WorkYear(Rq)).
+        Return DataStore.Table("shifts.txt").OfCustomer(Rq.Customer).Where(Function(s) s.Int("vehicle") = v.ID AndAlso s.Dat("start").Year = Common.WorkYear(Rq)).
             OrderBy(Function(s) s.Dat("start")).ToList
-    End Function
-
-    Private Function TripsOf(ByVal Shift As DataRecord) As IEnumerable(Of DataRecord)
-        Return DataStore.Table("trips.txt").OfCustomer(Shift.Customer).Where(Function(t) t.Int("shift") = Shift.ID)
     End Function
 
     Private Function EventsOf(ByVal Rq As DataRequest, ByVal v As DataRecord) As IEnumerable(Of DataRecord)
         Return DataStore.Table("vehicle_events.txt", "customer|vehicle|driver|start|end|type").OfCustomer(Rq.Customer).
-            Where(Function(e) e.Int("vehicle") = v.ID AndAlso e.Dat("start").Year = WorkYear(Rq))
+            Where(Function(e) e.Int("vehicle") = v.ID AndAlso e.Dat("start").Year = Common.WorkYear(Rq))
     End Function
 
     ''' <summary>Everything the vehicle did in the work year, oldest first.</summary>
@@ -236,7 +227,7 @@ Public Module Vehicle
         Dim Acts As New List(Of Act)
         For Each s As DataRecord In ShiftsOf(Rq, v)
             Acts.Add(New Act(101, s.Dat("start"), s.Dat("start"), s, s.Int("driver")))
-            Acts.AddRange(TripsOf(s).Select(Function(t) New Act(120, t.Dat("start"), t.Dat("end"), s, s.Int("driver"))))
+            Acts.AddRange(Shifts.TripsOf(s).Select(Function(t) New Act(120, t.Dat("start"), t.Dat("end"), s, s.Int("driver"))))
             If s.Bool("closed") Then Acts.Add(New Act(102, s.Dat("start"), s.Dat("end"), s, s.Int("driver")))
         Next
         Acts.AddRange(EventsOf(Rq, v).Select(Function(e) New Act(e.Int("type"), e.Dat("start"), e.Dat("end"), Nothing, e.Int("driver"))))
@@ -299,7 +290,7 @@ Public Module Vehicle
             Sh.SurCharge.Difference = s.Dec("surcharge")
             Sh.UmsU1.End = s.Dec("price") + s.Dec("surcharge")
             Dim Items As New List(Of QuavitoTripItem)
-            For Each t As DataRecord In TripsOf(s)
+            For Each t As DataRecord In Shifts.TripsOf(s)
                 Items.Add(New QuavitoTripItem With {.RdType = 120, .fkIdShift = s.ID, .fkIdTaxiID = v.ID, .fkPersID = s.Int("driver"),
                     .Start = t.Dat("start"), .End = t.Dat("end"), .kmOcc = t.Dec("kmocc"), .kmEmpty = t.Dec("kmempty"),
                     .Price = t.Dec("price"), .ScChrge = t.Dec("surcharge"), .VatRate = t.Dec("vatrate")})

@@ -24,11 +24,6 @@ Namespace P019_IxnoRio
             Return Parent.Controls.Find(Name, True)(0).Text
         End Function
 
-        Private Shared Sub Key(ByVal Ctl As Control, ByVal K As Keys)
-            Ctl.Focus()
-            GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ctl, {New KeyEventArgs(K)})
-        End Sub
-
         ''' <summary>A mouse click on the check box of a list row in the column Col.</summary>
         Private Shared Sub ClickCheck(ByVal S As ClientSession, ByVal L As ccQuavitoList, ByVal Row As Integer, Optional ByVal Col As Integer = 0)
             Dim X As Integer = L.Headers(Col).Start + L.ColumnSpace + 4, Y As Integer = L.DataRectangle.Y + Row * L.ItemHeight + L.ItemHeight \ 2
@@ -40,7 +35,7 @@ Namespace P019_IxnoRio
         Private Shared Sub ChooseDriver(ByVal S As ClientSession, ByVal Abr As Control, ByVal Name As String)
             Dim Pers As ccQuavitoList = Lst(Abr.Controls("ucPSel2a"), "lvwSel")
             Pers.SelectedIndex = Enumerable.Range(0, Pers.Rows.Count).First(Function(i) CStr(Pers.Rows(i).ListItem(1).Value).Trim = Name)
-            Key(Pers, Keys.Enter)
+            S.Key(Pers, Keys.Enter)
             S.Pump(1500)
         End Sub
 
@@ -97,7 +92,7 @@ Namespace P019_IxnoRio
                         Dim Accounts As ccQuavitoList = Lst(Abr.Controls.Find("AbrSel", True)(0), "lvwSel")
                         Assert.Equal({Money(157.62D), Money(1.78D)}, {Money(CDec(Accounts.Rows(0).ListItem(1).Value)), Money(CDec(Accounts.Rows(0).ListItem(2).Value))})
                         Accounts.SelectedIndex = 0
-                        Key(Accounts, Keys.Enter)
+                        S.Key(Accounts, Keys.Enter)
                         S.Pump(1500)
                         Assert.Equal("2 Schicht(en) gewählt, Umsatz: " & Money(157.62D), Text(Abr.Controls.Find("ShiftSel", True)(0), "lblSum"))
                         S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
@@ -127,7 +122,7 @@ Namespace P019_IxnoRio
                         ClickCheck(S, Shifts, 0)
                         Assert.Equal("0 Schicht(en) gewählt, Umsatz: " & Money(0D), Text(Abr.Controls.Find("ShiftSel", True)(0), "lblSum"))
                         Assert.False(Abr.Controls.Find("tmxBtnNext", True)(0).Enabled)
-                        Key(Abr.Controls("tmxMove"), Keys.Control Or Keys.W)
+                        S.Key(Abr.Controls("tmxMove"), Keys.Control Or Keys.W)
                         S.Pump(500)
                         Assert.True(Abr.Controls.Find("ShiftSel", True)(0).Visible)
                         Assert.False(Abr.Controls.Find("ucShtDta2", True)(0).Visible)

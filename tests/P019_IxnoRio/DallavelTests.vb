@@ -15,9 +15,7 @@ Namespace P019_IxnoRio
             Dim Lst As ccQuavitoList = CType(Scr.Controls.Find("lvwSel", True)(0), ccQuavitoList)
             S.WaitFor(Function() Lst.Rows.Count > 0)
             Lst.SelectedIndex = Lst.Rows.Cast(Of QuavitoCcListRow).First(Function(r) CStr(r.ListItem(1).Value).StartsWith(Name)).Index
-            Lst.Focus()
-            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Lst, {New KeyEventArgs(Keys.Enter)})
-            S.Pump(300)
+            S.Key(Lst, Keys.Enter)
             CType(Scr.Controls.Find("quavitoTab", True)(0), ccQuavitoTabBar).QuavitoSelectFunction(4)
             S.Pump(300)
             Return Scr.Controls.Find("PersBlData", True)(0)

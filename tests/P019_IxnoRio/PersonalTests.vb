@@ -17,19 +17,13 @@ Namespace P019_IxnoRio
     ''' </summary>
     Public Class PersonalTests
 
-        Private Shared Sub RunGerman(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession))
-            ClientSession.Run(Srv, Body)  ' the harness runs the client in the German culture
-        End Sub
-
         ''' <summary>Chooses the driver in a driver selection (ucPSel2a) as the user does: marks the row, Enter.</summary>
         Private Shared Sub ChooseDriver(ByVal S As ClientSession, ByVal Name As String)
             Dim Lst As ccQuavitoList = CType(S.Find(Of Control)("persSel").Controls.Find("lvwSel", True)(0), ccQuavitoList)
             Dim Row As Func(Of QuavitoCcListRow) = Function() Lst.DisplayedRows.Cast(Of QuavitoCcListRow).FirstOrDefault(Function(r) r.ListItem(1).Value.ToString.Trim = Name)
             S.WaitFor(Function() Row() IsNot Nothing)
             Lst.SelectedRow = Row()
-            Lst.Focus()
-            GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Lst, {New KeyEventArgs(Keys.Enter)})
-            S.Pump(300)
+            S.Key(Lst, Keys.Enter)
         End Sub
 
         ''' <summary>A mouse click on the tab with this number (the tabs lie in a row, 12 pixels apart).</summary>
@@ -47,7 +41,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub Driver_ReadAndEdit_WrittenBackAndShownAfterNewLogin()
             Using Srv As New StandInServer()
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                                    S.Open(104)
                                    ChooseDriver(S, "Becker, Anna")
                                    Assert.Equal("Becker", S.Find(Of Control)("txtNachname").Text)
@@ -57,7 +51,7 @@ Namespace P019_IxnoRio
                                    S.WaitFor(Function() S.Find(Of Control)("persSel").Visible)
                                End Sub)
                 Assert.Equal({"Becker", "Anna-Lena", "2020-01-01"}, Driver(Srv, "1").Skip(3).Take(3))
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                                    S.Open(104)
                                    ChooseDriver(S, "Becker, Anna-Lena")
                                    Assert.Equal("Anna-Lena", S.Find(Of Control)("txtVornamen").Text)
@@ -69,7 +63,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub Driver_EmptyLastName_RefusedBeforeSending()
             Using Srv As New StandInServer()
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                                    S.Open(104)
                                    ChooseDriver(S, "Schulz, Jonas")
                                    S.Find(Of Control)("txtNachname").Text = ""
@@ -85,7 +79,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub Rfid_NewChip_ListedFirstAndWrittenBack()
             Using Srv As New StandInServer()
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                                    S.Open(104)
                                    ChooseDriver(S, "Becker, Anna")
                                    ClickTab(S, 6)
@@ -109,7 +103,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub WebAccess_ShownRefusedEmptyAndSaved()
             Using Srv As New StandInServer(GrantTariff:=True)
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                                    S.Open(115)
                                    ChooseDriver(S, "Becker, Anna")
                                    Dim Usr As Control = S.Find(Of Control)("txtUsrNme"), Pwd As Control = S.Find(Of Control)("txtPwd")

@@ -38,7 +38,7 @@ Namespace P019_IxnoRio
                                       Return True
                                   End Function)
                         Disp.SelectedIndex = 0
-                        PressEnter(Disp)
+                        S.Key(Disp, Keys.Enter)
                         S.WaitFor(Function() Shown.Count > 0)
                     End Sub)
                 Assert.Equal(2, Rows.Count)
@@ -77,7 +77,7 @@ Namespace P019_IxnoRio
                                       Return True
                                   End Function)
                         Disp.SelectedIndex = 0
-                        PressEnter(Disp)
+                        S.Key(Disp, Keys.Enter)
                         S.WaitFor(Function() Disp.Rows.Count = 1)
                         Left = Disp.Rows.Count
                     End Sub)
@@ -225,11 +225,6 @@ Namespace P019_IxnoRio
             S.WaitFor(Function() Disp.Rows.Count > 0)
             Return Disp
         End Function
-
-        Private Shared Sub PressEnter(ByVal Ctl As Control)
-            GetType(Control).GetMethod("OnKeyDown", All).Invoke(Ctl, {New KeyEventArgs(Keys.Enter)})
-            Application.DoEvents()
-        End Sub
 
         Private Shared Function RowText(ByVal Row As QuavitoCcListRow) As String
             Return String.Join(" | ", Row.Cast(Of QuavitoCcListItem).Select(Function(i) Convert.ToString(i.Value, Globalization.CultureInfo.InvariantCulture)))

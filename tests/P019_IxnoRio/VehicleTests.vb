@@ -15,10 +15,6 @@ Namespace P019_IxnoRio
     ''' </summary>
     Public Class VehicleTests
 
-        Private Shared Sub RunGerman(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession))
-            ClientSession.Run(Srv, Body)  ' the harness runs the client in the German culture
-        End Sub
-
         Private Shared Function Find(Of T As Control)(ByVal Parent As Control, ByVal Name As String) As T
             Return CType(Parent.Controls.Find(Name, True)(0), T)
         End Function
@@ -32,14 +28,13 @@ Namespace P019_IxnoRio
         Private Shared Sub Choose(ByVal S As ClientSession, ByVal Lst As ccQuavitoList, ByVal I As Integer)
             Lst.SelectedIndex = I
             S.Pump(200)
-            GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Lst, {New KeyEventArgs(Keys.Enter)})
-            S.Pump(300)
+            S.Key(Lst, Keys.Enter)
         End Sub
 
         <Fact>
         Public Sub MasterData_VehicleChosen_ReadIntoTheInfoTab()
             Using Srv As New StandInServer()
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                     S.Messages.Clear()  ' the current appointments shown after the login
                     Dim Scr As Control = S.Open(102)
                     Dim Lst As ccQuavitoList = Find(Of ccQuavitoList)(Scr, "lvwSel")
@@ -63,7 +58,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub Break_EnteredForAVehicle_WrittenBackAndShownAfterTheReload()
             Using Srv As New StandInServer()
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                     S.Messages.Clear()  ' the current appointments shown after the login
                     Dim Scr As Control = S.Open(102)
                     Dim Lst As ccQuavitoList = Find(Of ccQuavitoList)(Scr, "lvwSel")
@@ -86,7 +81,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub Break_ShorterThanFiveDays_RefusedBeforeAnythingIsSent()
             Using Srv As New StandInServer()
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                     S.Messages.Clear()  ' the current appointments shown after the login
                     Dim Scr As Control = S.Open(102)
                     Find(Of ccQuavitoList)(Scr, "lvwSel").SelectedIndex = 0
@@ -105,7 +100,7 @@ Namespace P019_IxnoRio
         <Fact>
         Public Sub Activity_Refreshed_ListsEachVehiclesLastActivity_DoubleClickShowsItsShift()
             Using Srv As New StandInServer(GrantTariff:=True)
-                RunGerman(Srv, Sub(S)
+                ClientSession.Run(Srv, Sub(S)
                     S.Messages.Clear()  ' the current appointments shown after the login
                     Dim Scr As Control = S.Open(2)
                     Dim Lst As ccQuavitoList = Find(Of ccQuavitoList)(Scr, "lvwSel")
