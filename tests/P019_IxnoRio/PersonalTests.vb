@@ -59,6 +59,23 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>The forms' font as fonts.conf maps it (FONTCONFIG_FILE): the screens keep their designed size, and
+        ''' the "Termine" tab's save button lies inside the page, above the page's mover.</summary>
+        <Fact>
+        Public Sub Appointments_SaveButton_VisibleAboveTheMover()
+            Using Srv As New StandInServer()
+                ClientSession.Run(Srv, Sub(S)
+                                   Dim Page As Control = S.Open(104)
+                                   ChooseDriver(S, "Schulz, Jonas")
+                                   ClickTab(S, 5)
+                                   Dim Btn As Control = S.Find(Of Control)("PersTermData").Controls.Find("btnSave", True)(0)
+                                   Dim Shown As Drawing.Rectangle = Btn.RectangleToScreen(Btn.ClientRectangle)
+                                   Assert.True(Page.Parent.RectangleToScreen(Page.Parent.ClientRectangle).Contains(Shown), Shown.ToString)
+                                   Assert.True(Shown.Bottom <= S.Find(Of Control)("quavitoMover").RectangleToScreen(Drawing.Rectangle.Empty).Top, Shown.ToString)
+                               End Sub)
+            End Using
+        End Sub
+
         ''' <summary>The page's own check: without a last name nothing is sent and the record stays.</summary>
         <Fact>
         Public Sub Driver_EmptyLastName_RefusedBeforeSending()
