@@ -49,7 +49,7 @@ Public Class frmBlaEdit
                     ' Column 0 carries the row check box. All selection code reads
                     ' ListItem(0).Checked, so this column must stay first.
                     .ColumnChecked = True
-                    .DataFormat = "dd/MM/ hh:mm"
+                    .DataFormat = "dd/MM/ HH:mm"
                     .ColumnDataType = quavitoCciListDataTypes.DateTime
                     .HeaderAlignment = ContentAlignment.MiddleLeft
                     .RowAlignment = ContentAlignment.MiddleLeft
@@ -62,7 +62,7 @@ Public Class frmBlaEdit
                     .ColumnName = "bis" 'Columnname absichtlich nicht übersetzt
                     .ColumnWidth = 110
                     .ColumnChecked = False
-                    .DataFormat = "dd/MM/ hh:mm"
+                    .DataFormat = "dd/MM/ HH:mm"
                     .ColumnDataType = quavitoCciListDataTypes.DateTime
                     .HeaderAlignment = ContentAlignment.MiddleLeft
                     .RowAlignment = ContentAlignment.MiddleLeft

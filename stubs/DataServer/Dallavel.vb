@@ -1,6 +1,6 @@
 ' DataServer stand-in (not the product's server), area "Dallavel": the DALLAVEL API that 020's TmxDallavel talks
 ' to, over plain HTTP on 127.0.0.1 (its own port: --api-port, 25580 by default), in the same process and on the
-' same data as the DEX side.
+' same data as the DEX side. A connection is kept for as long as the client keeps it open (HTTP/1.1 keep-alive).
 '   GET  /Api/IsAvailable  200 and a short text.
 '   POST /Api/Extern       a TmxDallavelCommand; the answer is a TmxDallavelResponse (015's classes) whose Type is
 '                          the one the calling TmxDallavel method accepts; a refusal is a TmxDallavelErrorObj or a
@@ -31,75 +31,128 @@ Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api
 
 Public Module Dallavel
 
-    Private _Http As HttpListener
+    Private _Http As Sockets.TcpListener
+    Private ReadOnly _Conns As New List(Of Sockets.TcpClient)
     Private ReadOnly _Sessions As New Dictionary(Of String, DataUser)
     Private ReadOnly De As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("de-DE")
     Private Const TmplCols As String = "from|upto|hourly|feepercent|feepaym|feenet|night|nightplus|sunday|holiday|xmas|maxpercent|mva|mva08|mva14|percentuse|night2306|nightmin2|dutystroke|dutysec|addonadd|shortbreak"
 
     ''' <summary>Starts the API's listener on 127.0.0.1:Port.</summary>
     Public Sub Start(ByVal Port As Integer)
-        Dim Http As New HttpListener
-        Http.Prefixes.Add("http://127.0.0.1:" & Port.ToString & "/Api/")
+        Dim Http As New Sockets.TcpListener(IPAddress.Loopback, Port)
         Http.Start()
         _Http = Http
         Dim T As New Thread(Sub() Listen(Http)) With {.IsBackground = True}
         T.Start()
     End Sub
 
-    ''' <summary>Stops the listener.</summary>
+    ''' <summary>Stops the listener and closes the open connections.</summary>
     Public Sub [Stop]()
-        If _Http IsNot Nothing Then _Http.Close()
+        If _Http IsNot Nothing Then _Http.Stop()
         _Http = Nothing
+        SyncLock _Conns
+            For Each C As Sockets.TcpClient In _Conns
+                C.Close()
+            Next
+            _Conns.Clear()
+        End SyncLock
         SyncLock DataStore.Lock
             _Sessions.Clear()
         End SyncLock
     End Sub
 
-    Private Sub Listen(ByVal Http As HttpListener)
+    ''' <summary>Each connection is served on a thread of its own for as long as the client keeps it open: the client
+    ''' (006's KsHttpClient2) holds its keep-alive connection between calls, however long, and sends its next request
+    ''' on it (Mono's HttpListener closed it after 15 s without a request, so that request was lost).</summary>
+    Private Sub Listen(ByVal Http As Sockets.TcpListener)
         Do
-            Dim Ctx As HttpListenerContext
+            Dim Conn As Sockets.TcpClient
             Try
-                Ctx = Http.GetContext()
+                Conn = Http.AcceptTcpClient()
             Catch ex As Exception
-                Exit Do ' closed
+                Exit Do ' stopped
             End Try
-            ThreadPool.QueueUserWorkItem(Sub() Serve(Ctx))
+            SyncLock _Conns
+                _Conns.Add(Conn)
+            End SyncLock
+            Dim T As New Thread(Sub() Serve(Conn)) With {.IsBackground = True}
+            T.Start()
         Loop
     End Sub
 
-    Private Sub Serve(ByVal Ctx As HttpListenerContext)
+    ''' <summary>The HTTP/1.1 requests of one connection, one after the other, until the client closes it or asks to
+    ''' ("Connection: close").</summary>
+    Private Sub Serve(ByVal Conn As Sockets.TcpClient)
         Try
-            Dim Body As String = "DALLAVEL-API (Stand-in)"
-            Ctx.Response.ContentType = "text/plain; charset=utf-8"
-            If Ctx.Request.Url.AbsolutePath.EndsWith("/Extern", StringComparison.OrdinalIgnoreCase) Then
-                Dim Cmd As New TmxDallavelCommand
-                Using Rd As New StreamReader(Ctx.Request.InputStream, Encoding.UTF8)
-                    Cmd.FromJsonText(Rd.ReadToEnd)
-                End Using
-                Dim Resp As TmxDallavelResponse
-                SyncLock DataStore.Lock
-                    Try
-                        Resp = Handle(Cmd)
-                    Catch ex As Exception
-                        Resp = Fail(1500, "Serverfehler", ex.Message)
-                    End Try
-                End SyncLock
-                Resp.Command = Cmd.Command
-                Resp.ToJsonText(Body, False)
-                Ctx.Response.ContentType = "application/json; charset=utf-8"
-                Console.WriteLine(Now.ToString("HH:mm:ss") & "  API " & Cmd.Command & "  -> " & Resp.Type)
-                Console.Out.Flush()
-            ElseIf Not Ctx.Request.Url.AbsolutePath.EndsWith("/IsAvailable", StringComparison.OrdinalIgnoreCase) Then
-                Ctx.Response.StatusCode = 404
-            End If
-            Dim Bytes As Byte() = Encoding.UTF8.GetBytes(Body)
-            Ctx.Response.ContentLength64 = Bytes.Length
-            Ctx.Response.OutputStream.Write(Bytes, 0, Bytes.Length)
-            Ctx.Response.Close()
+            Dim Stm As Sockets.NetworkStream = Conn.GetStream
+            Dim Close As Boolean
+            Do
+                ' The request line and the header lines, up to the empty line; then the body of Content-Length bytes.
+                Dim Head As New List(Of Byte)
+                Do Until Head.Count >= 4 AndAlso Head(Head.Count - 4) = 13 AndAlso Head(Head.Count - 3) = 10 AndAlso Head(Head.Count - 2) = 13 AndAlso Head(Head.Count - 1) = 10
+                    Dim B As Integer = Stm.ReadByte
+                    If B < 0 Then Exit Try ' closed by the client
+                    Head.Add(CByte(B))
+                Loop
+                Dim Lines As String() = Encoding.ASCII.GetString(Head.ToArray).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                Dim Hdr As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                For Each L As String In Lines.Skip(1).Where(Function(x) x.Contains(":"))
+                    Hdr(L.Substring(0, L.IndexOf(":"c)).Trim) = L.Substring(L.IndexOf(":"c) + 1).Trim
+                Next
+                Dim Len As Integer = 0
+                If Hdr.ContainsKey("Content-Length") Then Len = Integer.Parse(Hdr("Content-Length"))
+                Dim Body(Len - 1) As Byte
+                Dim Got As Integer = 0
+                Do While Got < Len
+                    Dim N As Integer = Stm.Read(Body, Got, Len - Got)
+                    If N = 0 Then Exit Try
+                    Got += N
+                Loop
+                Close = Hdr.ContainsKey("Connection") AndAlso Hdr("Connection").Equals("close", StringComparison.OrdinalIgnoreCase)
+                Dim Status As String = "200 OK", Type As String = "text/plain; charset=utf-8"
+                Dim Text As Byte() = Encoding.UTF8.GetBytes(Reply(Lines(0).Split(" "c)(1), Body, Status, Type))
+                Dim Answer As Byte() = Encoding.ASCII.GetBytes("HTTP/1.1 " & Status & vbCrLf & "Content-Type: " & Type & vbCrLf & "Content-Length: " & Text.Length.ToString &
+                    vbCrLf & If(Close, "Connection: close" & vbCrLf, "") & vbCrLf)
+                Stm.Write(Answer, 0, Answer.Length)
+                Stm.Write(Text, 0, Text.Length)
+            Loop Until Close
+        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is ObjectDisposedException
+            ' the connection is gone
         Catch ex As Exception
             Console.Error.WriteLine("DALLAVEL-API: " & ex.Message)
+        Finally
+            Conn.Close()
+            SyncLock _Conns
+                _Conns.Remove(Conn)
+            End SyncLock
         End Try
     End Sub
+
+    ''' <summary>The answer to a request of the path: /Api/Extern the command's answer (JSON), /Api/IsAvailable a short
+    ''' text, else 404.</summary>
+    Private Function Reply(ByVal Target As String, ByVal Request As Byte(), ByRef Status As String, ByRef Type As String) As String
+        Dim Body As String = "DALLAVEL-API (Stand-in)"
+        If Target.EndsWith("/Api/Extern", StringComparison.OrdinalIgnoreCase) Then
+            Dim Cmd As New TmxDallavelCommand
+            Cmd.FromJsonText(Encoding.UTF8.GetString(Request))
+            Dim Resp As TmxDallavelResponse
+            SyncLock DataStore.Lock
+                Try
+                    Resp = Handle(Cmd)
+                Catch ex As Exception
+                    Resp = Fail(1500, "Serverfehler", ex.Message)
+                End Try
+            End SyncLock
+            Resp.Command = Cmd.Command
+            Resp.ToJsonText(Body, False)
+            Type = "application/json; charset=utf-8"
+            Console.WriteLine(Now.ToString("HH:mm:ss") & "  API " & Cmd.Command & "  -> " & Resp.Type)
+            Console.Out.Flush()
+        ElseIf Not Target.EndsWith("/Api/IsAvailable", StringComparison.OrdinalIgnoreCase) Then
+            Status = "404 Not Found"
+        End If
+        Return Body
+    End Function
 
     Private Function Handle(ByVal Cmd As TmxDallavelCommand) As TmxDallavelResponse
         If Cmd.Command = TmxApiCmds.cCmdLogIn Then Return LogIn(Cmd)
@@ -310,7 +363,7 @@ Public Module Dallavel
             "Zeitraum " & T.Von.ToString("d", De) & " bis " & T.Bis.ToString("d", De), ""}
         Dim Hours, NightH, SunH, Turn As Decimal
         For Each S As DataRecord In Sel
-            Dim Night, Sun As Integer
+            Dim Night As Integer = 0, Sun As Integer = 0
             Dim M As Date = S.Dat("start")
             Do While M < S.Dat("end")
                 If M.Hour < 6 OrElse M.Hour >= If(T.Nacht2306, 23, 20) Then Night += 1

@@ -33,6 +33,32 @@ Namespace P019_IxnoRio
             Return Decimal.Parse(Row(Col), Globalization.CultureInfo.InvariantCulture)
         End Function
 
+        ''' <summary>Bruttolohnabrechnung: the month chosen with the arrows, the preview made ("Vorschau erstellen") and
+        ''' saved; the drivers listed, the preview's text and the messages shown.</summary>
+        Private Shared Sub GrossWageOfMonth(ByVal S As ClientSession, ByVal Month As Integer, ByRef Drivers As String(), ByRef Preview As String, ByRef Msgs As String())
+            S.Open(114)
+            Dim Lbl As Control = S.Find(Of Control)("lblMonth")
+            For i As Integer = 1 To 12
+                If Lbl.Text.StartsWith(MonthName(Month) & " ") Then Exit For
+                S.MouseClick(S.Find(Of Control)("btnMonAb"))
+            Next
+            Dim Shifts As ccQuavitoList = S.Find(Of ccQuavitoList)("lvwShft")
+            S.WaitFor(Function() Shifts.Rows.Count = 2)
+            S.Messages.Clear()
+            Drivers = S.Find(Of ccQuavitoList)("lvwDrvr").Rows.Cast(Of QuavitoCcListRow).Select(Function(r) CStr(r.ListItem(1).Value)).ToArray
+            Dim Text As String = Nothing
+            S.OnModal(Function(F As Form)
+                          If Not TypeOf F Is IxnoRio.frmBLAprev Then Return False
+                          Text = F.Controls.Find("txtPrev", True)(0).Text
+                          S.MouseClick(F.Controls.Find("btnSave", True)(0))
+                          Return True
+                      End Function)
+            S.MouseClick(S.Find(Of Control)("btnShowPrev"))
+            S.WaitFor(Function() S.Messages.Count > 0)
+            Preview = Text
+            Msgs = S.Messages.ToArray
+        End Sub
+
         ''' <summary>November 2026: Becker (driver 1) with her shifts 5 and 8 (each 8 h less 30 min pause, fares and
         ''' surcharges 81.89 and 75.73) and her template of 2026 (13.90 per hour, 10 % commission of the gross turnover):
         ''' 15 h x 13.90 = 208.50, 10 % of 157.62 = 15.76, no night or Sunday hours: 224.26.</summary>
@@ -41,28 +67,7 @@ Namespace P019_IxnoRio
             Using Srv As New StandInServer(GrantTariff:=True)
                 Dim Preview As String = Nothing
                 Dim Drivers As String() = Nothing, Msgs As String() = Nothing
-                ClientSession.Run(Srv,
-                    Sub(S)
-                        S.Open(114)
-                        Dim Month As Control = S.Find(Of Control)("lblMonth")
-                        For i As Integer = 1 To 12
-                            If Month.Text = MonthName(11) & " 2026" Then Exit For
-                            S.MouseClick(S.Find(Of Control)("btnMonAb"))
-                        Next
-                        Dim Shifts As ccQuavitoList = S.Find(Of ccQuavitoList)("lvwShft")
-                        S.WaitFor(Function() Shifts.Rows.Count = 2)
-                        S.Messages.Clear()
-                        Drivers = S.Find(Of ccQuavitoList)("lvwDrvr").Rows.Cast(Of QuavitoCcListRow).Select(Function(r) CStr(r.ListItem(1).Value)).ToArray
-                        S.OnModal(Function(F As Form)
-                                      If Not TypeOf F Is IxnoRio.frmBLAprev Then Return False
-                                      Preview = F.Controls.Find("txtPrev", True)(0).Text
-                                      S.MouseClick(F.Controls.Find("btnSave", True)(0))
-                                      Return True
-                                  End Function)
-                        S.MouseClick(S.Find(Of Control)("btnShowPrev"))
-                        S.WaitFor(Function() S.Messages.Count > 0)
-                        Msgs = S.Messages.ToArray
-                    End Sub)
+                ClientSession.Run(Srv, Sub(S) GrossWageOfMonth(S, 11, Drivers, Preview, Msgs))
 
                 Assert.Equal({"Becker, A."}, Drivers)
                 Assert.Contains("Bruttolohn: 224,26 €", Preview)
@@ -71,6 +76,26 @@ Namespace P019_IxnoRio
                 Assert.Equal({"Test", "1", "1", "2026"}, G.Take(4).ToArray)
                 Assert.Equal("5,8", G(5))
                 Assert.Equal({15D, 0D, 0D, 157.62D, 208.5D, 15.76D, 0D, 224.26D}, Enumerable.Range(6, 8).Select(Function(i) Num(G, i)).ToArray)
+            End Using
+        End Sub
+
+        ''' <summary>March 2025: Becker's night shift 21 (Friday 18-02 h, 6 night hours from 20 h) and, after it, her day
+        ''' shift 22 (Monday 06-14 h, none), each 7.50 h, with her template of 2025 (12.82 per hour, night 25 %): each
+        ''' shift counts its own night hours; 15 h x 12.82 = 192.30, 6 h x 12.82 x 25 % = 19.23: 211.53.</summary>
+        <Fact>
+        Public Sub GrossWage_NightShiftThenDayShift_NightHoursOfEachShift()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                Dim Preview As String = Nothing
+                Dim Drivers As String() = Nothing, Msgs As String() = Nothing
+                ClientSession.Run(Srv, Sub(S) GrossWageOfMonth(S, 3, Drivers, Preview, Msgs), WorkYear:=2025)
+
+                Assert.Contains("Schicht 21  07.03.2025 18:00 - 02:00  7,50 Std. (Nacht 6,00, Sonntag 0,00)", Preview)
+                Assert.Contains("Schicht 22  10.03.2025 06:00 - 14:00  7,50 Std. (Nacht 0,00, Sonntag 0,00)", Preview)
+                Assert.Contains("Zuschläge: Nacht 6,00 Std. x 25 %, Sonntag 0,00 Std. x 50 % = 19,23 €", Preview)
+                Assert.Equal({"Die Bruttolohnabrechnung Nr. 1 über 211,53 € wurde gespeichert."}, Msgs)
+                Dim G As String() = Srv.Rows("gross_wages.txt").Single
+                Assert.Equal("21,22", G(5))
+                Assert.Equal({15D, 6D, 0D, 60.1D, 192.3D, 0D, 19.23D, 211.53D}, Enumerable.Range(6, 8).Select(Function(i) Num(G, i)).ToArray)
             End Using
         End Sub
 
@@ -94,6 +119,24 @@ Namespace P019_IxnoRio
                 Assert.Equal({"Test", "4", "2"}, T.Take(3).ToArray)
                 Assert.Equal({Month.ToString("yyyy-MM-dd"), "2100-01-01"}, T.Skip(4).Take(2).ToArray)
                 Assert.Equal(14.5D, Num(T, 6))
+            End Using
+        End Sub
+
+        ''' <summary>Two template calls through the screen 20 s apart (an idle API connection is kept as long as the client
+        ''' holds it): Schulz's list (none yet), then after the pause Becker's two templates, both answered.</summary>
+        <Fact>
+        Public Sub WageTemplates_TwoCallsTwentySecondsApart_BothAnswered()
+            Using Srv As New StandInServer()
+                Dim First As String() = Nothing, Second As String() = Nothing
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        First = Rows(Find(Of ccQuavitoList)(OpenWageTab(S, "Schulz"), "LvwSel"))
+                        S.Pump(20000)
+                        Second = Rows(Find(Of ccQuavitoList)(OpenWageTab(S, "Becker"), "LvwSel"))
+                    End Sub)
+
+                Assert.Equal({"neuer Eintrag|"}, First)
+                Assert.Equal({"neuer Eintrag|", "01.01.2026|offen", "01.01.2025|31.12.2025"}, Second)
             End Using
         End Sub
 
