@@ -9,6 +9,7 @@ Imports ObleZa.Common.Server.Data
 Imports Weltenor.Common.FktHdl
 Imports Weltenor.Common.DataAcc.DataTransportClasses.Misc
 Imports Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
+Imports Weltenor.Common.TimTlv
 
 Imports STM = Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement
 
@@ -322,27 +323,83 @@ Public Module Shifts
         Return Nothing
     End Function
 
+    ''' <summary>The taximeter's running totals of a vehicle at the start of one of its shifts: the odometer (the
+    ''' shift's kmstart) and the sums of the vehicle's shifts before it (occupied km, hirings, fares, supplements),
+    ''' the turnover of their trips by VAT index (the TIM's containers 1 to 4), the number of reports (one at each
+    ''' shift's start, one at each end that is there) and of transactions (trips) so far.</summary>
+    Private Class Totals
+        Public Km, KmOcc, Fare, Supplements As Decimal
+        Public Hirings, Reports, Transactions As Integer
+        Public ReadOnly ByVat(4) As Decimal, CountByVat(4) As Integer
+
+        Public Sub New(ByVal Shift As DataRecord)
+            Km = Shift.Dec("kmstart")
+            For Each s As DataRecord In ShiftsOf(Shift.Customer).Where(Function(x) x.Int("vehicle") = Shift.Int("vehicle") AndAlso x.Dat("start") < Shift.Dat("start"))
+                KmOcc += s.Dec("kmocc") : Hirings += s.Int("hirings") : Fare += s.Dec("price") : Supplements += s.Dec("surcharge")
+                Reports += If(s.Bool("closed"), 2, 1)
+                For Each t As DataRecord In TripsOf(s)
+                    Dim i As Integer = ShiftAccounts.VatIndex(t.Dec("vatrate"))
+                    ByVat(i) += t.Dec("price") + t.Dec("surcharge")
+                    CountByVat(i) += 1
+                    Transactions += 1
+                Next
+            Next
+            Reports += 1
+        End Sub
+    End Class
+
     ''' <summary>
-    ''' GetShiftToRepair: the start record of an unfinished shift (frmShiftRepair, ucShiftRepS) as a row-set file.
-    ''' The stand-in keeps no raw taximeter reports: neither the shift's (RawData) nor a connecting one (AddRawData,
-    ''' AddSeqNr 0; AddRdID names the vehicle's next shift, if any), so the screen says that the data for a repair
-    ''' are missing.
+    ''' The taximeter's report at the start of a shift as 019's quavitoXmlAnalyst and 021's QuavitoTimReport read it:
+    ''' an XML reportEncoded with reportRequest (the turnover containers 0xE1-0xE4 with turnover 0xD8 and count 0xDC,
+    ''' report number 0xCC, last transaction 0xD3, date 0xCD and time 0xCE, TP-ID 0xC4, TIM number 0xC5),
+    ''' reportResponse (TP-ID, TIM number, report number) and ItemListEncoded profile="taxi" (vehicle 0xA0, driver
+    ''' 0xA1, km and occupied km in metres 0xA5/0xA6, hirings 0xA7, supplements 0xA8, fares 0xA9, the shift's start
+    ''' date 0xAD and time 0xAE), each Base64 of the TLV items that the project's IxlaLin classes write.
+    ''' </summary>
+    Private Function StartReport(ByVal Shift As DataRecord, ByVal T As Totals) As String
+        Dim v As DataRecord = VehicleRecord(Shift.Customer, Shift.Int("vehicle"))
+        Dim d As DataRecord = DriverRecord(Shift.Customer, Shift.Int("driver"))
+        Dim At As Date = Shift.Dat("start")
+        Dim Req As New List(Of QuavitoTimBaseObject)
+        For i As Integer = 1 To 4
+            Dim Cont As Byte() = New IxlaLinBcdSigned(&HD8, T.ByVat(i)).ToTlv.Concat(New IxlaLinBcdUnsigned(&HDC, CDec(T.CountByVat(i))).ToTlv).ToArray
+            Req.Add(New QuavitoTimBaseObject(&HE0 + i, Cont))
+        Next
+        Dim Tim As QuavitoTimBaseObject() = {New IxlaLinAscii(&HC4, v("timtp")), New IxlaLinInteger(&HC5, v.Int("tim")), New IxlaLinInteger(&HCC, T.Reports)}
+        Req.AddRange({New IxlaLinInteger(&HD3, T.Transactions), New IxlaLinBcdUnsigned(&HCD, CDec(At.ToString("yyyyMMdd"))), New IxlaLinBcdUnsigned(&HCE, CDec(At.ToString("HHmmss")))})
+        Req.AddRange(Tim)
+        Dim Items As QuavitoTimBaseObject() = {New IxlaLinAscii(&HA0, v("number")), New IxlaLinAscii(&HA1, If(d Is Nothing, "0", d("number"))),
+            New IxlaLinInteger(&HA5, CInt(T.Km * 1000)), New IxlaLinInteger(&HA6, CInt(T.KmOcc * 1000)), New IxlaLinInteger(&HA7, T.Hirings),
+            New IxlaLinBcdSigned(&HA8, T.Supplements), New IxlaLinBcdSigned(&HA9, T.Fare),
+            New IxlaLinBcdUnsigned(&HAD, CDec(At.ToString("yyyyMMdd"))), New IxlaLinBcdUnsigned(&HAE, CDec(At.ToString("HHmm")))}
+        Dim B64 As Func(Of IEnumerable(Of QuavitoTimBaseObject), String) = Function(L) Convert.ToBase64String(L.SelectMany(Function(x) x.ToTlv).ToArray)
+        Return New XElement("insika", New XElement("reportEncoded", New XElement("itemListEncoded", New XAttribute("profile", "taxi"), B64(Items)),
+            New XElement("reportRequest", B64(Req)), New XElement("reportResponse", B64(Tim)))).ToString
+    End Function
+
+    ''' <summary>
+    ''' GetShiftToRepair: the start of an unfinished shift (frmShiftRepair, ucShiftRepS) as a row-set file: its
+    ''' running totals (the fixed start side) with the taximeter's report at its start (RawData) and the report at the
+    ''' start of the vehicle's next shift (AddRawData, its report number AddSeqNr, the shift AddRdID), from which the
+    ''' screen takes the end. Without a next shift both stay empty (0), and the screen says that the data are missing.
     ''' </summary>
     Private Sub GetRepair(ByVal Rq As DataRequest)
         Dim s As DataRecord = Unfinished(Rq, Rq.Params.ParamByName("ShiftID").Int32)
         If s Is Nothing Then Return
         Dim NextShift As DataRecord = ShiftsOf(Rq.Customer).FirstOrDefault(Function(x) x.Int("vehicle") = s.Int("vehicle") AndAlso x.Dat("start") > s.Dat("start"))
         Dim d As DataRecord = DriverRecord(Rq.Customer, s.Int("driver"))
+        Dim T As New Totals(s), N As Totals = If(NextShift Is Nothing, Nothing, New Totals(NextShift))
         Dim row As New KsDataRow(1)
         With row
             .AddField("ID", s.ID) : .AddField("fkPersID", s.Int("driver")) : .AddField("fkTarifID", 0) : .AddField("fkFzgID", s.Int("vehicle"))
             .AddField("fkRdStart", s.ID) : .AddField("fkRdEnde", 0) : .AddField("OrgDriver", If(d Is Nothing, String.Empty, d("number")))
             .AddField("StartDate", s.Dat("start")) : .AddField("AddAsStart", False) : .AddField("Datum", s.Dat("start"))
-            .AddField("KmTot", s.Dec("kmstart")) : .AddField("KmBes", 0D) : .AddField("Tour", 0) : .AddField("Fahrpreis", 0D) : .AddField("Zuschlag", 0D)
+            .AddField("KmTot", T.Km) : .AddField("KmBes", T.KmOcc) : .AddField("Tour", T.Hirings) : .AddField("Fahrpreis", T.Fare) : .AddField("Zuschlag", T.Supplements)
             For i As Integer = 1 To 4
-                .AddField("Umsatz" & i.ToString, 0D)
+                .AddField("Umsatz" & i.ToString, T.ByVat(i))
             Next
-            .AddField("RawData", String.Empty) : .AddField("AddRawData", String.Empty) : .AddField("AddSeqNr", 0L)
+            .AddField("RawData", StartReport(s, T)) : .AddField("AddRawData", If(N Is Nothing, String.Empty, StartReport(NextShift, N)))
+            .AddField("AddSeqNr", If(N Is Nothing, 0L, CLng(N.Reports)))
             .AddField("AddRdID", If(NextShift Is Nothing, 0, NextShift.ID))
         End With
         Dim rs As New KsDataRowSet
@@ -352,23 +409,33 @@ Public Module Shifts
         Rq.AnswerAsTask("QuavitoSelItmLstBIN", DataRequest.RowSetBytes(Lists))
     End Sub
 
-    ''' <summary>SetShiftRepairData: the end of an unfinished shift from the repair item (WriteData, Base64 of its
-    ''' data string): end time, odometer, occupied km, hirings, fares and surcharges; the shift is then finished.</summary>
+    ''' <summary>The difference of a taximeter counter from Start to End; a counter that passed its limit (Overflow)
+    ''' counts on from 0, as the repair screen reckons it.</summary>
+    Private Function Counted(ByVal EndValue As Decimal, ByVal StartValue As Decimal, ByVal Overflow As Decimal) As Decimal
+        Return If(EndValue < StartValue, EndValue + Overflow, EndValue) - StartValue
+    End Function
+
+    ''' <summary>SetShiftRepairData: the end of an unfinished shift from the repair item (WriteData, Base64 of its data
+    ''' string): end time and odometer, and the shift's own figures (occupied km, hirings, fares, supplements) as the
+    ''' end's running totals less those at its start; the shift is then finished. An end not after the start, or an
+    ''' odometer below the start's, is refused with a message in the task (TmxMsg).</summary>
     Private Sub SetRepair(ByVal Rq As DataRequest)
         Dim Rep As New TmxShiftRepairItem
         Rep.FromDataString(Encoding.UTF8.GetString(Convert.FromBase64String(Rq.Params.ParamByName("WriteData").String)))
         Dim s As DataRecord = Unfinished(Rq, Rep.ShiftDbID)
         If s Is Nothing Then Return
         If Rep.EventDate <= s.Dat("start") OrElse Rep.KmTotal < s.Dec("kmstart") Then
-            Rq.Fail(1409, "Reparatur abgelehnt", "Das Schichtende muss nach dem Beginn und der km-Stand nicht unter dem des Beginns liegen.")
+            Dim Msg As New TmxMsgBoxData("Das Schichtende muss nach dem Beginn und der km-Stand nicht unter dem des Beginns liegen.", "Reparatur abgelehnt", 0, False)
+            Rq.AnswerAsTask("TmxMsg", Encoding.UTF8.GetBytes(Msg.ToDataString), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.UTF8String)
             Return
         End If
+        Dim T As New Totals(s)
         s.SetValue("end", Rep.EventDate)
         s.SetValue("kmend", Rep.KmTotal)
-        s.SetValue("kmocc", Rep.KmBesetzt)
-        s.SetValue("hirings", Rep.Touren)
-        s.SetValue("price", Rep.FahrPreis)
-        s.SetValue("surcharge", Rep.Zuschlag)
+        s.SetValue("kmocc", Counted(Rep.KmBesetzt, T.KmOcc, Rep.KmBesetztOverfl))
+        s.SetValue("hirings", CInt(Counted(Rep.Touren, T.Hirings, Rep.TourenOverfl)))
+        s.SetValue("price", Counted(Rep.FahrPreis, T.Fare, Rep.FahrPreisOverfl))
+        s.SetValue("surcharge", Counted(Rep.Zuschlag, T.Supplements, Rep.ZuschlagOverfl))
         s("closed") = "1"
         s.File.Save()
         AnswerOk(Rq)
@@ -439,7 +506,7 @@ Public Module ShiftAccounts
     End Function
 
     ''' <summary>The VAT index of a rate as the client books it: 1 full (19 %), 2 reduced (7 %), 4 none.</summary>
-    Private Function VatIndex(ByVal Rate As Decimal) As Integer
+    Friend Function VatIndex(ByVal Rate As Decimal) As Integer
         Return If(Rate >= 19D, 1, If(Rate > 0D, 2, 4))
     End Function
 

@@ -187,7 +187,7 @@ Namespace P019_IxnoRio
         End Function
 
         ''' <summary>Marks the row that shows Text, as the keyboard does.</summary>
-        Private Shared Sub Pick(ByVal Selector As Control, ByVal Text As String)
+        Friend Shared Sub Pick(ByVal Selector As Control, ByVal Text As String)
             Dim Lst As ccQuavitoList = ListOf(Selector)
             Lst.SelectedIndex = RowIndex(Lst, Text)
             Application.DoEvents()
@@ -219,14 +219,14 @@ Namespace P019_IxnoRio
         End Function
 
         ''' <summary>The tab "Schichtanzeige" of the shift sheets; the list once it is filled.</summary>
-        Private Shared Function ShowShifts(ByVal S As StandIn.ClientSession) As ccQuavitoList
+        Friend Shared Function ShowShifts(ByVal S As StandIn.ClientSession) As ccQuavitoList
             S.Find(Of ccQuavitoTabBar)("tmxTab").QuavitoSetToFunctionID(3)
             Dim Disp As ccQuavitoList = S.Find(Of ccQuavitoList)("ShiftDisp")
             S.WaitFor(Function() Disp.Rows.Count > 0)
             Return Disp
         End Function
 
-        Private Shared Function RowText(ByVal Row As QuavitoCcListRow) As String
+        Friend Shared Function RowText(ByVal Row As QuavitoCcListRow) As String
             Return String.Join(" | ", Row.Cast(Of QuavitoCcListItem).Select(Function(i) Convert.ToString(i.Value, Globalization.CultureInfo.InvariantCulture)))
         End Function
 
