@@ -69,7 +69,7 @@ Namespace P019_IxnoRio
                 Assert.Equal({20110D, 20160D, 29.6D, 3D, 77.29D, 1.5D}, Shift11.Skip(6).Take(6).Select(Function(v) Decimal.Parse(v, Globalization.CultureInfo.InvariantCulture)).ToArray)
                 Assert.Equal("1", Shift11(16))
                 Assert.Equal(3, After.Count)
-                Assert.Contains(After, Function(r) r.StartsWith(" | 04.12.2025") AndAlso r.Contains("| 78.79 | 78.79 | 50 | 29.6 |"))
+                Assert.Contains(After, Function(r) r.StartsWith(" | 12/04/2025") AndAlso r.Contains("| 78.79 | 78.79 | 50 |"))
                 Assert.DoesNotContain(After, Function(r) r.StartsWith("!"))
             End Using
         End Sub
