@@ -331,6 +331,7 @@ Public Class ucFhrAbr
                 Else
                     tmxStep.QuavitoDisable("2;3;4;5;6;7;8")
                 End If
+                tmxMove.TmxNextEnabled = tmxStep.QuavitoFctnIsEnable(2)
                 _PersSel2.Visible = True
                 _PersSel2.Focus()
 

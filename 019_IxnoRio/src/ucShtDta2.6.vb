@@ -388,7 +388,7 @@ Partial Public Class ucShtDta2
             Case 2
                 lvwRow.Add("Botenfahrt")
                 lvwRow.Add(_ShiftCrnt.StartDate)
-                lvwRow.Add(BkItm.Amount)
+                lvwRow.Add(BkItm.Amount + bkDta.TipAmnt)
                 lvwRow.Add("", False)
                 lvwRow.Add("", False)
                 lvwRow.Add("", True)
@@ -433,7 +433,7 @@ Partial Public Class ucShtDta2
             Case 4
                 lvwRow.Add("Pers.fahrt")
                 lvwRow.Add(_ShiftCrnt.StartDate)
-                lvwRow.Add(BkItm.Amount)
+                lvwRow.Add(BkItm.Amount + bkDta.TipAmnt)
                 lvwRow.Add("", False)
                 lvwRow.Add("", True)
                 lvwRow.Add("", False)
@@ -477,7 +477,7 @@ Partial Public Class ucShtDta2
             Case 6
                 lvwRow.Add("Pers.fahrt")
                 lvwRow.Add(_ShiftCrnt.StartDate)
-                lvwRow.Add(BkItm.Amount)
+                lvwRow.Add(BkItm.Amount + bkDta.TipAmnt)
                 lvwRow.Add("", False)
                 lvwRow.Add("", False)
                 lvwRow.Add("", True)
@@ -521,7 +521,7 @@ Partial Public Class ucShtDta2
             Case 8, 10
                 lvwRow.Add("Krankenfht.")
                 lvwRow.Add(_ShiftCrnt.StartDate)
-                lvwRow.Add(BkItm.Amount)
+                lvwRow.Add(BkItm.Amount + bkDta.TipAmnt)
                 lvwRow.Add("", False)
                 lvwRow.Add("", True)
                 lvwRow.Add("", False)
@@ -598,7 +598,7 @@ Partial Public Class ucShtDta2
                     14
                 lvwRow.Add("Schülerfht.")
                 lvwRow.Add(_ShiftCrnt.StartDate)
-                lvwRow.Add(BkItm.Amount)
+                lvwRow.Add(BkItm.Amount + bkDta.TipAmnt)
                 lvwRow.Add("", False)
                 ' Only the three middle flag items differ between 12, 13 and 14; exactly one of
                 ' them is True.

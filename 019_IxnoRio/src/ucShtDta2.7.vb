@@ -280,10 +280,6 @@ Partial Public Class ucShtDta2
                             End If
                         End If
                     Next
-                Else
-                    ''' -> BKItem ist eine neu hinzugefügte noch nicht in Crnt-Datenliste
-                    ''' in der Regel Storno-Zeile, selten neuer Datensatz der
-                    SetBkItemList.Add(BkItem, Nothing)
                 End If
                 ''' 3. CrntShift.... -> nur diejenigen löschen, die noch nur in der Ai-Liste
                 If BkItem.IDint32 < 0 Then

@@ -658,7 +658,7 @@ Public Module ShiftAccounts
                 B("shift") = Sht.IDint32.ToString
                 B("id") = If(Bk.IDint32 <= 0, NextID, Bk.IDint32).ToString
                 B("type") = Bk.fkDataTypeID.ToString
-                B.SetValue("date", Bk.Date)
+                B.SetValue("date", Weltenor.Common.QuavitoGlobalConsts.DateConditioning(Bk.Date))
                 B("label") = Bk.Labelling
                 B.SetValue("baseprice", Bk.BasePrice)
                 B("baseunit") = Bk.BaseUnit

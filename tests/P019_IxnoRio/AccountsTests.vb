@@ -106,6 +106,84 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>
+        ''' Jonas Schulz's shift of 03.11.2026 with a trip without taximeter of 23.40 that holds a tip of 2.00, fuel 45.60
+        ''' for 24 l, a tip of 6.50, a car wash of 12.00 and his advance, 20.00 given, saved; opened again and saved
+        ''' unchanged, it shows and keeps the same figures: each earlier booking is cancelled once and booked anew as it was.
+        ''' </summary>
+        <Fact>
+        Public Sub AccountWithTipTrip_ReopenedAndSavedUnchanged_KeepsItsFiguresAndBookings()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        ChooseDriver(S, Abr, "Schulz, Jonas")
+                        ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
+                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                        S.Pump(500)
+                        Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
+                        For Each Entry As String() In {({"P", "txtPrice=23.40", "txtTip=2.00"}), ({"T", "txtPrice=45.60", "txtLiter=24"}), ({"ShiftT", "txtPrice=6.50"}), ({"A", "txtBuch=Waschanlage", "txtPrice=12.00"})}
+                            S.OnModal(Function(F As Form)
+                                          For Each Field As String In Entry.Skip(1)
+                                              F.Controls.Find(Field.Split("="c)(0), True)(0).Text = Field.Split("="c)(1).Replace(".", ",")
+                                          Next
+                                          CType(F.Controls.Find("quavitoOK", True)(0), ccQuavitoButton).QuavitoClickExtern()
+                                          Return True
+                                      End Function)
+                            S.Key(Fares, If(Entry(0) = "ShiftT", Keys.T Or Keys.Shift, CType([Enum].Parse(GetType(Keys), Entry(0)), Keys)))
+                        Next
+                        S.OnModal(Nothing)
+                        Assert.Equal(Money(23.4D), Money(CDec(Fares.Rows(Fares.Rows.Count - 1).ListItem("betr").Value)))
+                        ShiftPagesToSummary(S, Abr, 1)
+                        Dim Sums As String() = {Text(Abr, "lblUms"), Text(Abr, "lblTotal")}
+                        Abr.Controls.Find("txtGiven", True)(0).Text = Money(20D)
+                        S.Click(Abr.Controls.Find("btnSave", True)(0))
+                        S.Pump(500)
+                        Dim First As String() = Srv.Rows("accounts.txt").Single(Function(r) r(3) = "2" AndAlso r(2) = "2026")
+                        Dim FirstBooks As String()() = Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = First(1)).ToArray
+
+                        ChooseDriver(S, Abr, "Schulz, Jonas")
+                        Dim Accounts As ccQuavitoList = Lst(Abr.Controls.Find("AbrSel", True)(0), "lvwSel")
+                        Accounts.SelectedIndex = 0
+                        S.Key(Accounts, Keys.Enter)
+                        S.Pump(1500)
+                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                        S.Pump(500)
+                        Assert.Equal(Money(23.4D), Money(CDec(Fares.Rows(Fares.Rows.Count - 1).ListItem("betr").Value)))
+                        ShiftPagesToSummary(S, Abr, 1)
+                        Assert.Equal(Sums, {Text(Abr, "lblUms"), Text(Abr, "lblTotal")})
+                        S.Click(Abr.Controls.Find("btnSave", True)(0))
+                        S.Pump(500)
+                        Dim Again As String() = Srv.Rows("accounts.txt").Single(Function(r) r(3) = "2" AndAlso r(2) = "2026")
+                        Dim Books As String()() = Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = First(1)).ToArray
+                        Assert.Equal(First.Skip(5).Take(8), Again.Skip(5).Take(8))
+                        ' In force: the bookings as first saved (type, date, label, amounts); no booking cancelled twice.
+                        Dim InForce As Func(Of String()(), String()) = Function(Rows) Rows.Where(Function(r) r(16) = "0" AndAlso r(17) = "-1").Select(Function(r) String.Join("|", r.Skip(4).Take(12))).OrderBy(Function(x) x).ToArray
+                        Assert.Equal(InForce(FirstBooks), InForce(Books))
+                        Dim Cancelled As String() = Books.Where(Function(r) r(17) <> "-1").Select(Function(r) r(17)).ToArray
+                        Assert.Equal(Cancelled.Distinct, Cancelled)
+                    End Sub)
+            End Using
+        End Sub
+
+        ''' <summary>
+        ''' "Weiter" with no driver chosen is greyed and Ctrl+W leaves the driver page open (no step without a driver).
+        ''' </summary>
+        <Fact>
+        Public Sub NoDriverChosen_WeiterLeavesTheDriverPageOpen()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        Assert.False(Abr.Controls.Find("tmxBtnNext", True)(0).Enabled)
+                        S.Key(Abr.Controls("tmxMove"), Keys.Control Or Keys.W)
+                        S.Pump(500)
+                        Assert.True(Abr.Controls("ucPSel2a").Visible)
+                        Assert.False(Abr.Controls.Find("ShiftSel", True)(0).Visible)
+                    End Sub)
+            End Using
+        End Sub
+
+        ''' <summary>
         ''' A shift chosen by mistake and unchosen again: with no shift chosen the shift page says so and refuses to go
         ''' on (Weiter greyed, Ctrl+W does nothing), and no account is written.
         ''' </summary>
