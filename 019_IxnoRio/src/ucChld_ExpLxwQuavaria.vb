@@ -38,6 +38,7 @@ Public Class ucChld_ExpLxwQuavaria
         Try
             _GtwAcc = GtwAcc : _GtwAcc.OwnerControl = Me
             ctrlMonSel.QuavitoOnlyMonth = True
+            txtDteBDat.WorkYear = _GtwAcc.WorkYear
 
             With _QuavariaExpReg
                 txtBtext.Text = .BuchText

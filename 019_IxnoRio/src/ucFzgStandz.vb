@@ -50,6 +50,7 @@ Public Class ucFzgStandz
             TmxInitControl = True
             _GtwAcc = GtwAcc
             _GtwAcc.OwnerControl = Me
+            tmxTxtDteVon.WorkYear = 0 : tmxTxtDteBis.WorkYear = 0 ' breaks are planned into the next year too
 
         Catch ex As Exception
             ' Any exception while taking over the gateway is reported as False.

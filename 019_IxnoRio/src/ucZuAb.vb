@@ -48,6 +48,7 @@ Partial Public Class ucZuAb
     ''' </summary>
     Friend Function QuavitoSetListData(ByVal SelectedShifts As QuavitoShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
         InitLists()
+        txtDat.WorkYear = _BearbJahr
         _ShiftList = SelectedShifts
         _VatItemCol = VATList
 

@@ -298,8 +298,9 @@ Public Module Common
 
     ''' <summary>
     ''' The current appointments as the row set "DateEntries" (the fields DateFzgPersItem.FromDataRow reads): those of
-    ''' appointments.txt still to handle whose warning time (yellow .. due) touches the work year, of the driver and
-    ''' vehicle asked (0: all), due from StartDate on; WithEmpty adds those without a due date. WithBirth adds the
+    ''' appointments.txt still to handle whose warning time (yellow .. due) touches the work year, of the vehicle asked
+    ''' (0: all), due from StartDate on; for one driver (PersID, his "Termine" tab) all of his, whatever their year or
+    ''' flag, so that a save of his slots keeps them. WithEmpty adds those without a due date. WithBirth adds the
     ''' birthdays (TermIDX -1) of the year's drivers that fall within the next 30 days. The target is the driver's name
     ''' or the vehicle's plate.
     ''' </summary>
@@ -307,10 +308,10 @@ Public Module Common
                                        ByVal StartDate As Date, ByVal WithEmpty As Boolean, ByVal WithBirth As Boolean) As KsDataRowSet
         Dim Rs As New KsDataRowSet With {.RowSetName = "DateEntries"}
         For Each R As DataRecord In DataStore.Table("appointments.txt").OfCustomer(Customer)
-            If Not R.Bool("toedit") OrElse (PersID > 0 AndAlso R.Int("driver") <> PersID) OrElse (FzgID > 0 AndAlso R.Int("vehicle") <> FzgID) Then Continue For
+            If (PersID = 0 AndAlso Not R.Bool("toedit")) OrElse (PersID > 0 AndAlso R.Int("driver") <> PersID) OrElse (FzgID > 0 AndAlso R.Int("vehicle") <> FzgID) Then Continue For
             If R("due").Length = 0 Then
                 If Not WithEmpty Then Continue For
-            ElseIf R.Dat("due") < StartDate OrElse R.Dat("due") < New Date(Year, 1, 1) OrElse R.Dat("warnyellow") > New Date(Year, 12, 31) Then
+            ElseIf R.Dat("due") < StartDate OrElse (PersID = 0 AndAlso (R.Dat("due") < New Date(Year, 1, 1) OrElse R.Dat("warnyellow") > New Date(Year, 12, 31))) Then
                 Continue For
             End If
             Dim Target As String = R("target")

@@ -145,8 +145,8 @@ Public Module Personal
     ''' <summary>
     ''' The driver's appointment slots (rows ID, PersID, TermIDX, Bez, Ablauf, WarnGelb, WarnRot) into
     ''' appointments.txt: a slot with an ID or an existing record of its kind is changed, a new slot with a date
-    ''' is added (to handle: toedit 1), a slot whose date was cleared (2100) removes its record. Answered as a
-    ''' task ("ok").
+    ''' is added, a new or changed due date is to handle (toedit 1), a slot whose date was cleared (2100) removes its
+    ''' record. Answered as a task ("ok").
     ''' </summary>
     Private Sub SetTermin(ByVal Rq As DataRequest)
         Dim RS As New KsDataRowSet
@@ -167,11 +167,12 @@ Public Module Personal
                 If r IsNot Nothing Then Terms.Rows.Remove(r)
                 Continue For
             End If
+            Dim Renewed As Boolean = r Is Nothing OrElse r.Dat("due") <> Due.Date
             If r Is Nothing Then r = Terms.AddNew(Rq.Customer)
             r.SetValue("driver", Drv.ID) : r.SetValue("vehicle", 0) : r("target") = Drv("lastname") & ", " & Drv("firstname")
             r.SetValue("typeidx", Idx) : r("name") = Row.Field("Bez").GetString : r.SetValue("due", Due.Date)
             r.SetValue("warnyellow", Row.Field("WarnGelb").GetDateTime.Date) : r.SetValue("warnred", Row.Field("WarnRot").GetDateTime.Date)
-            r.SetValue("toedit", True)
+            If Renewed Then r.SetValue("toedit", True)
         Next
         Terms.Save()
         Rq.AnswerAsTask("QuavitoOk", Encoding.ASCII.GetBytes("ok"), QuavitoProgressHdlr.QuavitoPrgHdrNativeType.Binary)

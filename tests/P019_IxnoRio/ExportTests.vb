@@ -89,6 +89,25 @@ Namespace P019_IxnoRio
                           "04.11.2026;30.11.2026;3;Kasseneinnahmen 7 %;39,62;1600;4300"}, File.ReadAllLines(Target))
         End Sub
 
+        ''' <summary>Work year 2025: the booking date of December 2025, typed and confirmed with Enter, is written as typed.</summary>
+        <Fact>
+        Public Sub CashExport_BookingDateOfTheWorkYear_WrittenAsTyped()
+            Dim Target As String = Path.Combine(NewFolder(), "Kasse.csv")
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv, Sub(S)
+                                           Dim Lxw As Control = S.Open(116).Controls("QuavariaExp")
+                                           ListIn(Lxw, "ctrlMonSel").SelectedIndex = 11  ' December
+                                           Dim BookDate As Control = Lxw.Controls.Find("txtDteBDat", True)(0)
+                                           BookDate.Text = "31.12.2025"
+                                           S.Key(BookDate, Keys.Enter)
+                                           Lxw.Controls.Find("tmxTxtFile", True)(0).Text = Target
+                                           S.MouseClick(Lxw.Controls.Find("btnExport", True)(0))
+                                           S.WaitFor(Function() File.Exists(Target))
+                                       End Sub, WorkYear:=2025)
+            End Using
+            Assert.StartsWith("01.12.2025;31.12.2025;1;", File.ReadAllLines(Target)(1))
+        End Sub
+
         ''' <summary>The break sheets need marked shifts: without them the screen hints and sends the user to the shift list.</summary>
         <Fact>
         Public Sub BreakSheets_NoShiftMarked_RefusedWithHint()

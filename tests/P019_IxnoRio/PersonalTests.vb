@@ -98,6 +98,31 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>"Termine" tab: the driver's appointment outside the work year (and not to handle) is shown in its slot;
+        ''' saving another slot adds that one and keeps the shown one unchanged.</summary>
+        <Fact>
+        Public Sub Appointments_OutsideTheWorkYear_ShownAndKeptWhenAnotherSlotIsSaved()
+            Using Srv As New StandInServer()
+                Dim Licence As String() = Srv.Rows("appointments.txt").Single(Function(r) r(1) = "3")
+                ClientSession.Run(Srv, Sub(S)
+                                   S.Open(104)
+                                   ChooseDriver(S, "Schulz, Jonas")
+                                   ClickTab(S, 5)
+                                   Dim Term As Control = S.Find(Of Control)("PersTermData")
+                                   Dim Box As Func(Of String, String, Control) = Function(Slot, Name) Term.Controls(Slot).Controls(Name)
+                                   S.WaitFor(Function() Box("chldFS", "txtDte").Text = "30.06.2031")
+                                   Box("chldFrei1", "txtDte").Text = "20.01.2027"
+                                   Box("chldFrei1", "txtWrn1").Text = "30"
+                                   Box("chldFrei1", "txtWrn2").Text = "7"
+                                   S.Click(Term.Controls("btnSave"))
+                                   S.WaitFor(Function() S.Messages.Contains("Termine gespeichert"))
+                               End Sub)
+                Dim Rows As String()() = Srv.Rows("appointments.txt").Where(Function(r) r(2) = "2").ToArray
+                Assert.Equal(Licence, Rows.Single(Function(r) r(1) = "3"))
+                Assert.Equal({"100", "Freier Termin 1", "2027-01-20", "2026-12-21", "2027-01-13", "1"}, Rows.Single(Function(r) r(5) = "100").Skip(5))
+            End Using
+        End Sub
+
         ''' <summary>Web access (behind the tariff): shown for the driver; an empty user name is refused, a new
         ''' name and password are stored.</summary>
         <Fact>

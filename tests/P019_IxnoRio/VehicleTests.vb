@@ -78,6 +78,27 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>B-TX 102's break into next year (planned ahead): its end shown as it is, confirmed with Enter and
+        ''' written back unchanged.</summary>
+        <Fact>
+        Public Sub Break_IntoNextYear_ShownAndWrittenBackUnchanged()
+            Using Srv As New StandInServer()
+                Dim Break As String() = Srv.Rows("vehicle_breaks.txt")(0)
+                ClientSession.Run(Srv, Sub(S)
+                    S.Messages.Clear()  ' the current appointments shown after the login
+                    Dim Scr As Control = S.Open(102)
+                    Find(Of ccQuavitoList)(Scr, "lvwSel").SelectedIndex = 1
+                    S.Pump(300)
+                    Dim UpTo As ccQuavitoTextBoxDate = Find(Of ccQuavitoTextBoxDate)(Scr, "tmxTxtDteBis")
+                    S.Key(UpTo, Keys.Enter)
+                    Assert.Equal("18.01.2027", UpTo.Text)
+                    S.Click(Find(Of ccQuavitoButton)(Scr, "btnOK"))
+                    Assert.Empty(S.Messages)
+                End Sub)
+                Assert.Equal(Break, Srv.Rows("vehicle_breaks.txt")(0))
+            End Using
+        End Sub
+
         <Fact>
         Public Sub Break_ShorterThanFiveDays_RefusedBeforeAnythingIsSent()
             Using Srv As New StandInServer()
