@@ -185,7 +185,7 @@ Public Class frmChngDrv
         If e.KeyCode = Keys.Escape Then
             btnCancel.QuavitoClickExtern()
         End If
-        If e.KeyCode = Keys.Enter Then
+        If e.KeyCode = Keys.Enter AndAlso btnOK.Enabled Then
             btnOK.QuavitoClickExtern()
         End If
     End Sub
