@@ -528,9 +528,9 @@ Partial Public Class ucShiftInfo
             End If
             lvwSel.Footers(4).Text = FormatTimeSpan(tsDauToAll)
             If errNegt Then
-                lvwSel.Footers(5).Text = kmEmpToAll.ToString("#,##0.0")
-            Else
                 lvwSel.Footers(5).Text = "-,-"
+            Else
+                lvwSel.Footers(5).Text = kmEmpToAll.ToString("#,##0.0")
             End If
             lvwSel.Footers(6).Text = kmOccToAll.ToString("#,##0.0")
             lvwSel.Footers(7).Text = prf.ToString("#,##0.00")
