@@ -1002,8 +1002,6 @@ Partial Public Class ucShiftInfoSel
                             Me.FrmShift.FillData(ShiftData)
                         Else
                             Me.FrmShift.Close()
-                            Me.FrmShift.Dispose()
-                            Me.FrmShift = Nothing
                             Me.FrmRep = New frmShiftRepair
                             Me.FrmRep.QuavitoInitControl(Me._GtwAcc)
                             Me.FrmRep.QuavitoShift = ShiftData
@@ -1018,8 +1016,6 @@ Partial Public Class ucShiftInfoSel
                             Me.FrmRep.QuavitoShift = ShiftData
                         Else
                             Me.FrmRep.Close()
-                            Me.FrmRep.Dispose()
-                            Me.FrmRep = Nothing
                             Me.FrmShift = New frmShiftInfo_02
                             Me.FrmShift.TmxInitControl(Me._GtwAcc, Nothing)
                             Me.FrmShift.FillData(ShiftData)
@@ -1065,8 +1061,6 @@ Partial Public Class ucShiftInfoSel
                             Me.FrmShift.FillData(ShiftData)
                         Else
                             Me.FrmShift.Close()
-                            Me.FrmShift.Dispose()
-                            Me.FrmShift = Nothing
                             Me.FrmRep = New frmShiftRepair
                             Me.FrmRep.QuavitoInitControl(Me._GtwAcc)
                             Me.FrmRep.QuavitoShift = ShiftData
@@ -1079,8 +1073,6 @@ Partial Public Class ucShiftInfoSel
                             Me.FrmRep.QuavitoShift = ShiftData
                         Else
                             Me.FrmRep.Close()
-                            Me.FrmRep.Dispose()
-                            Me.FrmRep = Nothing
                             Me.FrmShift = New frmShiftInfo_02
                             Me.FrmShift.TmxInitControl(Me._GtwAcc, Nothing)
                             Me.FrmShift.FillData(ShiftData)
