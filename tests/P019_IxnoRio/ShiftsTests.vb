@@ -88,6 +88,122 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>Shift sheets: in "Fahrer ändern" with no driver marked, Return keeps to the disabled OK: the dialog
+        ''' stays open, nothing is asked, and the shift keeps its driver.</summary>
+        <Fact>
+        Public Sub ShiftSheets_ChangeDriver_ReturnWithNoDriverMarked_ChangesNothing()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim StillOpen As Boolean = False, Done As Boolean = False, Asked As New List(Of String)
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(108)
+                        Pick(S.Find(Of Control)("PersSel"), "Becker")
+                        Pick(S.Find(Of Control)("MonSel"), "November")
+                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        S.Messages.Clear()
+                        S.OnModal(Function(F As Form)
+                                      If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
+                                          F.BeginInvoke(Sub()
+                                                            S.Click(F.Controls.Find("btnChngeDrv", True)(0))
+                                                            F.Close()
+                                                            Done = True
+                                                        End Sub)
+                                      ElseIf TypeOf F Is IxnoRio.frmChngDrv Then
+                                          F.BeginInvoke(Sub()
+                                                            S.Key(F, Keys.Enter)
+                                                            StillOpen = F.Visible
+                                                            S.Click(F.Controls.Find("btnCancel", True)(0))
+                                                        End Sub)
+                                      Else
+                                          Return False
+                                      End If
+                                      Return True
+                                  End Function)
+                        Disp.SelectedIndex = 0
+                        S.Key(Disp, Keys.Enter)
+                        S.WaitFor(Function() Done)
+                        Asked.AddRange(S.Messages)
+                    End Sub)
+                Assert.True(StillOpen)
+                Assert.Empty(Asked)
+                Assert.Equal("1", Srv.Rows("shifts.txt").First(Function(r) r(0) = "Test" AndAlso r(1) = "5")(3))
+            End Using
+        End Sub
+
+        ''' <summary>Shift sheets: from the shift's dialog "Nächste Schicht" on to the unfinished shift after it, its repair
+        ''' dialog closed; then "Pausenzettel für alle" from the list's context menu writes the break sheets of the
+        ''' complete shifts and leaves the unfinished one out.</summary>
+        <Fact>
+        Public Sub ShiftSheets_NextToAnUnfinishedShift_ThenBreakSheetsForAll()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Repair As Boolean = False, Pdf As String = Nothing
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(108)
+                        Pick(S.Find(Of Control)("PersSel"), "Wagner")
+                        Pick(S.Find(Of Control)("MonSel"), "Dezember")
+                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        S.OnModal(Function(F As Form)
+                                      If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
+                                          F.BeginInvoke(Sub() S.Click(F.Controls.Find("tmxBtnNext", True)(0)))
+                                      ElseIf TypeOf F Is IxnoRio.frmShiftRepair Then
+                                          Repair = True
+                                          F.BeginInvoke(Sub() S.Click(F.Controls.Find("quavitoBtnClose", True)(0)))
+                                      Else
+                                          Return False
+                                      End If
+                                      Return True
+                                  End Function)
+                        Disp.SelectedIndex = 0
+                        S.Key(Disp, Keys.Enter)
+                        S.WaitFor(Function() Repair AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(F) F.Modal))
+                        Dim Dir As String = CStr(Gateway(S, "DirPdfOutShifts"))
+                        Disp.ContextMenuStrip.Show(Disp, New Drawing.Point(20, 40))
+                        S.Pump(200)
+                        CType(Disp.ContextMenuStrip.Items("tsmiBreakAll"), ToolStripMenuItem).PerformClick()
+                        S.WaitFor(Function() Directory.Exists(Dir) AndAlso Directory.GetFiles(Dir, "Pausenzettel*").Length > 0)
+                        Pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Directory.GetFiles(Dir, "Pausenzettel*")(0)))
+                    End Sub, WorkYear:=2025)
+                Assert.Contains("Pausenzettel Schicht 3 ", Pdf)
+                Assert.Contains("Pausenzettel Schicht 12 ", Pdf)
+                Assert.DoesNotContain("Pausenzettel Schicht 11 ", Pdf)
+            End Using
+        End Sub
+
+        ''' <summary>Shift sheets: the counters screen (frmShtZhlr) of a shift whose trips all have the reduced VAT rate
+        ''' shows its turnover under "erm. (7 %)".</summary>
+        <Fact>
+        Public Sub ShiftSheets_Counters_TurnoverByVatRate()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Shown As New List(Of String)
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(108)
+                        Pick(S.Find(Of Control)("PersSel"), "Becker")
+                        Pick(S.Find(Of Control)("MonSel"), "November")
+                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        S.OnModal(Function(F As Form)
+                                      If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
+                                          F.BeginInvoke(Sub()
+                                                            S.Click(F.Controls.Find("tmxBtnZhl", True)(0))
+                                                            F.Close()
+                                                        End Sub)
+                                      ElseIf TypeOf F Is IxnoRio.frmShtZhlr Then
+                                          Shown.AddRange({"lblTimUst1", "lblTimUst2", "lblTimUst4"}.Select(Function(n) F.Controls.Find(n, True)(0).Text.Replace(",", ".")))
+                                          F.Close()
+                                      Else
+                                          Return False
+                                      End If
+                                      Return True
+                                  End Function)
+                        Disp.SelectedIndex = 0
+                        S.Key(Disp, Keys.Enter)
+                        S.WaitFor(Function() Shown.Count > 0 AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(F) F.Modal))
+                    End Sub)
+                Assert.Equal({"0.00", "81.89", "0.00"}, Shown)
+            End Using
+        End Sub
+
         ''' <summary>Vehicle evaluation: the shift turnover report of vehicle 1 for November, written where the screen
         ''' puts it; its text holds the month's sums of that vehicle's shifts.</summary>
         <Fact>

@@ -108,10 +108,11 @@ Namespace P019_IxnoRio
                     Assert.StartsWith("1;B-TX 101;Schulz, Jonas;03.11.2026 13:00:00;Schichtende;", Row(Lst, 0))
                     Assert.StartsWith("2;B-TX 102;Becker, Anna;04.11.2026 16:10:00;Stromausfall;", Row(Lst, 1))
 
-                    Dim Shown As New List(Of String)
+                    Dim Shown As New List(Of String), EmptyKm As String = Nothing
                     S.OnModal(Function(F As Form)
                                   If F.GetType.Name <> "frmShiftInfo_01" Then Return False
                                   Dim Events As ccQuavitoList = Find(Of ccQuavitoList)(F, "lvwSel")
+                                  EmptyKm = Events.Footers(5).Text
                                   Shown.Add(Find(Of Label)(F, "lblFhr").Text & " / " & Find(Of Label)(F, "lblKennz").Text & " / " & Find(Of Label)(F, "lblUms").Text)
                                   Shown.AddRange(Enumerable.Range(0, Events.Rows.Count).Select(Function(I) Convert.ToString(Events.Rows(I).ListItem(0).Value)))
                                   F.Close()
@@ -122,6 +123,7 @@ Namespace P019_IxnoRio
 
                     Assert.Equal({"Schulz, Jonas / B-TX 101 / 88,05", "Schichtbeginn", "Fahrt (Taxameter)", "Fahrt (Taxameter)", "Fahrt (Taxameter)",
                                   "Pause (Taxameter)", "Schichtende"}, Shown)
+                    Assert.Equal("21,0", EmptyKm)
                     Assert.Empty(S.Messages)
                 End Sub)
             End Using
