@@ -134,14 +134,10 @@ Public Module Shifts
             .Hirings.Difference = Shift.Int("hirings")
             .Price.Difference = Shift.Dec("price")
             .SurCharge.Difference = Shift.Dec("surcharge")
-            ' The turnover counters by VAT rate, as vat.txt numbers them (1 full, 2 reduced, 4 none): each trip's fare and
-            ' surcharge in the counter whose rate, in force at the trip's start, is the trip's.
-            Dim Counters As TmxShiftDiffMoneyItem() = {.UmsU1, .UmsU2, .UmsU3, .UmsU4, .UmsU5, .UmsU6}
+            ' The turnover counters by VAT index (1 full, 2 reduced, 4 none): each trip's fare and surcharge in its rate's.
+            Dim Counters As TmxShiftDiffMoneyItem() = {.UmsU1, .UmsU2, .UmsU3, .UmsU4}
             For Each t As DataRecord In TripsOf(Shift)
-                Dim Vat As QuavitoVatDataItem = Common.VatItems(Shift.Customer, t.Dat("start").Year, 0).Cast(Of QuavitoVatDataItem).
-                    FirstOrDefault(Function(v) v.From <= t.Dat("start") AndAlso v.UpTo >= t.Dat("start"))
-                Dim Idx As Integer = If(Vat Is Nothing, 0, {1, 2, 4}.FirstOrDefault(Function(i) Vat(i) = t.Dec("vatrate")))
-                If Idx > 0 Then Counters(Idx - 1).End += t.Dec("price") + t.Dec("surcharge")
+                Counters(ShiftAccounts.VatIndex(t.Dec("vatrate")) - 1).End += t.Dec("price") + t.Dec("surcharge")
             Next
             .IsService = (Shift.Int("type") And 1) <> 0
             .IsTmChange = (Shift.Int("type") And 2) <> 0
