@@ -382,8 +382,9 @@ Public Class ucQuavariaManEing
                                     lblKtoInfo.Text = gkt.KtoBez
                                 End If
                             End If
-                            ' FokusFeld 1 to 7 moves focus to the matching field in tab order. Any
-                            ' other value leaves focus where the validation puts it.
+                            ' FokusFeld 1 to 7 moves focus to the field of the text screen's focus box
+                            ' (ucQuavariaBtxt: Datum, Buchungstext, Einnahme, Ausgabe, Konto, MwSt,
+                            ' Übernehmen). Any other value leaves focus where the validation puts it.
                             Select Case BTxtFnd.FokusFeld
                                 Case 1
                                     tmxTxtDte.Focus()
@@ -394,9 +395,9 @@ Public Class ucQuavariaManEing
                                 Case 4
                                     tmxDecAus.Focus()
                                 Case 5
-                                    tmxDecMwst.Focus()
-                                Case 6
                                     tmxIntGKTO.Focus()
+                                Case 6
+                                    tmxDecMwst.Focus()
                                 Case 7
                                     tmxBtnOK.Focus()
                             End Select

@@ -112,6 +112,41 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>A booking text saved on "Buchungstexte" with the cursor on "Konto", then called up with "/2" on
+        ''' "Buchen": the cursor goes to the contra account, so the number typed next books the payment on that account.</summary>
+        <Fact>
+        Public Sub BookingText_CursorOnAccount_TypedNumberIsContraAccount()
+            Using Srv As New StandInServer()
+                Dim Typed As Control = Nothing
+                Run(Srv,
+                    Sub(S)
+                        Dim Scr As Control = S.Open(3)
+                        Dim Txt As Control = ShowTab(S, Scr, 5, "QuavariaBtxt")
+                        Part(Of ccQuavitoTextBoxInt32)(Txt, "txtNr").Value = 2
+                        Part(Of ccQuavitoTextBox)(Txt, "txtBTxt").Text = "Toner"
+                        Part(Of ccQuavitoTextBoxDec)(Txt, "txtAusg").Value = 8.9D
+                        S.MouseClick(Part(Of ccQuavitoCheck)(Txt, "CcQuavitoCheck6"))
+                        S.MouseClick(Part(Of ccQuavitoButton)(Txt, "btnQuavitoOk"))
+
+                        Dim Man As Control = ShowTab(S, Scr, 1, "QuavariaMan")
+                        Part(Of ccQuavitoTextBoxDate)(Man, "tmxTxtDte").Value = #11/20/2026#
+                        Dim BTxt As ccQuavitoTextBox = Part(Of ccQuavitoTextBox)(Man, "tmxTxtBTxt")
+                        BTxt.Text = "/2"
+                        Leave(BTxt)
+                        S.Pump(100)
+                        Typed = BTxt.Parent.Controls.Cast(Of Control).Single(Function(c) c.Focused)
+                        Typed.Text = "4930"
+                        Leave(Typed)
+                        S.MouseClick(Part(Of ccQuavitoButton)(Man, "tmxBtnOK"))
+                    End Sub)
+
+                Assert.Equal("tmxIntGKTO", Typed.Name)
+                Dim Bk As String() = Srv.Rows("quavaria_bookings.txt").Single(Function(r) r(5) = "Toner")
+                Assert.Equal({"1", "3"}, {Bk(6), Bk(7)})
+                Assert.Equal({8.9D, 0D}, {Num(Bk(9)), Num(Bk(10))})
+            End Using
+        End Sub
+
         ''' <summary>"Buchen" without an amount: the screen refuses it and nothing is written.</summary>
         <Fact>
         Public Sub Booking_WithoutAmount_Refused()
