@@ -372,7 +372,7 @@ Public Module Dallavel
             Loop
             Dim H As Decimal = Math.Round(CDec((S.Dat("end") - S.Dat("start")).TotalMinutes - S.Int("pause")) / 60D, 2)
             Dim U As Decimal = S.Dec("price") + S.Dec("surcharge")
-            If T.ZhlgProvNetto Then U = Math.Round(DataStore.Table("trips.txt").OfCustomer(Cst).Where(Function(x) x.Int("shift") = S.ID).
+            If T.ZhlgProvNetto Then U = Math.Round(DataServer.Shifts.TripsOf(S).
                 Sum(Function(x) (x.Dec("price") + x.Dec("surcharge")) / (1D + x.Dec("vatrate") / 100D)), 2)
             Hours += H : NightH += Math.Round(Night / 60D, 2) : SunH += Math.Round(Sun / 60D, 2) : Turn += U
             L.Add("Schicht " & S("id") & "  " & S.Dat("start").ToString("g", De) & " - " & S.Dat("end").ToString("t", De) & "  " & H.ToString("N2", De) &

@@ -535,7 +535,7 @@ Public Module ShiftAccounts
             .TaxamTripCount = S.Int("hirings")
             .TaxamTotalKM = New STM.TmxShiftDiffMoneyItem With {.Start = S.Dec("kmstart"), .End = S.Dec("kmend")}
         End With
-        For Each T As DataRecord In DataStore.Table("trips.txt").OfCustomer(Customer).Where(Function(r) r.Int("shift") = S.ID).OrderBy(Function(r) r.Int("nr"))
+        For Each T As DataRecord In TripsOf(S)
             Dim Trp As New STM.QuavitoTripItem
             With Trp
                 .IDint32 = S.ID * 100 + T.Int("nr")
