@@ -154,7 +154,7 @@ Partial Class ucChldPersBetr
         Me.CcQuavitoTextBoxDate2.Size = New System.Drawing.Size(100, 22)
         Me.CcQuavitoTextBoxDate2.TabIndex = 9
         Me.CcQuavitoTextBoxDate2.Value = New Date(1900, 1, 1, 0, 0, 0, 0)
-        Me.CcQuavitoTextBoxDate2.WorkYear = 2011
+        Me.CcQuavitoTextBoxDate2.WorkYear = 0
         '
         'CcQuavitoTextBox2
         '
@@ -187,7 +187,7 @@ Partial Class ucChldPersBetr
         Me.CcQuavitoTextBoxDate1.Size = New System.Drawing.Size(100, 22)
         Me.CcQuavitoTextBoxDate1.TabIndex = 5
         Me.CcQuavitoTextBoxDate1.Value = New Date(1900, 1, 1, 0, 0, 0, 0)
-        Me.CcQuavitoTextBoxDate1.WorkYear = 2011
+        Me.CcQuavitoTextBoxDate1.WorkYear = 0
         '
         'CcQuavitoTextBox1
         '

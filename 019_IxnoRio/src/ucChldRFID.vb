@@ -25,6 +25,7 @@ Public Class ucChldRFID
             _GtwAcc = GtwAcc
             _GtwAcc.OwnerControl = Me
             _PersID = PersID
+            txtDteS.WorkYear = 0 : txtDteE.WorkYear = 0 ' chips run into other years
             FillList(GetList("", _PersID))
         Catch ex As Exception
             QuavitoInitCtrl = False

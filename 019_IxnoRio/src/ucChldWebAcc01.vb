@@ -27,6 +27,7 @@ Public Class ucChldWebAcc01
         Try
             QuavitoInitControl = True
             _GtwAcc = GtwAcc
+            txtDteUpTo.WorkYear = 0 ' the access may end in another year
             Me.Refresh()
         Catch ex As Exception
             QuavitoInitControl = False

@@ -31,6 +31,7 @@ Public Class ucChld_PrsData
     Public Sub New()
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
+        txtAbl.WorkYear = 0 ' a card runs out in a later year
 
         ' Transparent support must be enabled first, or setting a transparent BackColor throws.
         SetStyle(ControlStyles.SupportsTransparentBackColor, True)

@@ -115,6 +115,23 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>RFID tab: a chip's start in next year, typed and confirmed with Enter, stays as typed.</summary>
+        <Fact>
+        Public Sub Rfid_StartInNextYear_KeptAsTyped()
+            Using Srv As New StandInServer()
+                ClientSession.Run(Srv, Sub(S)
+                                   S.Open(104)
+                                   ChooseDriver(S, "Becker, Anna")
+                                   ClickTab(S, 6)
+                                   Dim Start As Control = S.Find(Of Control)("txtDteS")
+                                   Dim Typed As String = "04.01." & (Date.Today.Year + 1)
+                                   Start.Text = Typed
+                                   S.Key(Start, Keys.Enter)
+                                   Assert.Equal(Typed, Start.Text)
+                               End Sub)
+            End Using
+        End Sub
+
         ''' <summary>"Termine" tab: the driver's appointment outside the work year (and not to handle) is shown in its slot;
         ''' saving another slot adds that one and keeps the shown one unchanged.</summary>
         <Fact>
