@@ -290,6 +290,8 @@ Public Class ucChldBL2erst
             lvwDrvr.SelectedIndex = 0
             Call HandleSelDrvrRow(lvwDrvr.SelectedRow)
             lvwDrvr.Refresh()
+        Else
+            Call FillShifts(New Collection) 'Nur leeren!
         End If
     End Sub
 

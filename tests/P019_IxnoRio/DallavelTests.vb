@@ -79,6 +79,29 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>November 2026 (Becker with her shifts), then October, which has no driver: the shifts are emptied and
+        ''' "Vorschau erstellen" is disabled, as with no driver selected.</summary>
+        <Fact>
+        Public Sub GrossWage_EmptyMonthAfterFilledOne_PreviewDisabled()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                Dim Drivers As Integer = -1, Shifts As Integer = -1, PrevEnabled As Boolean = True
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(114)
+                        Dim Lst As ccQuavitoList = S.Find(Of ccQuavitoList)("lvwShft")
+                        S.WaitFor(Function() Lst.Rows.Count = 2 AndAlso S.Find(Of Control)("lblMonth").Text = "November 2026")
+                        S.MouseClick(S.Find(Of Control)("btnMonAb"))
+                        S.WaitFor(Function() S.Find(Of Control)("lblMonth").Text = "Oktober 2026")
+                        Drivers = S.Find(Of ccQuavitoList)("lvwDrvr").Rows.Count
+                        Shifts = Lst.Rows.Count
+                        PrevEnabled = S.Find(Of Control)("btnShowPrev").Enabled
+                    End Sub)
+
+                Assert.False(PrevEnabled)
+                Assert.Equal({0, 0}, {Drivers, Shifts})
+            End Using
+        End Sub
+
         ''' <summary>March 2025: Becker's night shift 21 (Friday 18-02 h, 6 night hours from 20 h) and, after it, her day
         ''' shift 22 (Monday 06-14 h, none), each 7.50 h, with her template of 2025 (12.82 per hour, night 25 %): each
         ''' shift counts its own night hours; 15 h x 12.82 = 192.30, 6 h x 12.82 x 25 % = 19.23: 211.53.</summary>
