@@ -542,7 +542,6 @@ Partial Public Class ucShtDta2
                         .quavitoTitle.Text = "Personenfahrt laut Taxameter buchen"
                     Else
                         .quavitoTitle.Text = "Personenfahrt ohne Taxameter buchen"
-                        .txtPrice.Value = CDec(e.Row.ListItem("betr").Value)
                     End If
                     If TypeOf e.Row.ListItem("ADD").Tag Is String Then
                         .QuavitoSetData(CStr(e.Row.ListItem("ADD").Tag))
@@ -571,6 +570,8 @@ Partial Public Class ucShtDta2
                             .txtBuch.Text = String.Empty
                         End If
                     End If
+                    ' The row shows the total with the tip: set after the stored tip, the tour price becomes total - tip.
+                    If _trp Is Nothing Then .txtPrice.Value = CDec(e.Row.ListItem("betr").Value)
                     .StartPosition = FormStartPosition.CenterParent
                     .quavitoOK.Enabled = False
                     Select Case .ShowDialog(Me)
