@@ -55,6 +55,7 @@ Public Class ucQuavariaManEing
     Friend Function InitLists(GtwAcc As TmxGateWayAccess, Buch As Weltenor.Common.DataAcc.DataTransportClasses.Kasse.TmxQuavariaKonto) As Boolean
         Me._GtwAcc = GtwAcc
         Me._CrntBook = Buch
+        tmxTxtDte.WorkYear = GtwAcc.WorkYear
     End Function
 
     ''' <summary>

@@ -426,6 +426,8 @@ Public Class ucQuavariaManKmpl
                                    Chr(13) & Chr(10) &
                                    Chr(13) & Chr(10) & DBorgComp.RetMsg, MsgBoxStyle.Exclamation, "Fehler bei der Datenspeicherung!")
                             End If
+                        Else
+                            ucManInpt.TmxLastDate = KmplBookData.DatBuch
                         End If
                     End If
                 End If

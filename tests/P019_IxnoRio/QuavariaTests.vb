@@ -166,6 +166,29 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>Work year 2025 (its closing taken back): a booking dated in it, the date confirmed with Enter, is saved
+        ''' on that day, and the date field keeps the day for the next booking.</summary>
+        <Fact>
+        Public Sub Booking_InOtherWorkYear_SavedAndDateCarriedOver()
+            Using Srv As New StandInServer()
+                Dim Closings As DataServer.DataFile = DataServer.DataStore.Table("quavaria_closings.txt")
+                Closings.Rows.Clear()
+                Closings.Save()
+                Dim Carried As String = Nothing
+                Run(Srv,
+                    Sub(S)
+                        Dim Man As Control = ShowTab(S, S.Open(3), 1, "QuavariaMan")
+                        Enter(S, Man, #12/20/2025#, "Wagenwäsche", 0D, 15D, 4930)
+                        S.Key(Part(Of ccQuavitoTextBoxDate)(Man, "tmxTxtDte"), Keys.Enter)
+                        S.MouseClick(Part(Of ccQuavitoButton)(Man, "tmxBtnOK"))
+                        Carried = Part(Of ccQuavitoTextBoxDate)(Man, "tmxTxtDte").Text
+                    End Sub, WorkYear:=2025)
+
+                Assert.Equal("20.12.2025", Carried)
+                Assert.Equal("2025-12-20", Srv.Rows("quavaria_bookings.txt").Single(Function(r) r(5) = "Wagenwäsche")(3))
+            End Using
+        End Sub
+
 #Region " Helpers "
 
         Private Shared Function Num(ByVal Text As String) As Decimal
@@ -207,12 +230,12 @@ Namespace P019_IxnoRio
         ''' <summary>
         ''' Runs Body in a client logged in to Srv and goes back to the overview before the client closes.
         ''' </summary>
-        Private Shared Sub Run(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession))
+        Private Shared Sub Run(ByVal Srv As StandInServer, ByVal Body As Action(Of ClientSession), Optional ByVal WorkYear As Integer = 2026)
             ClientSession.Run(Srv,
                 Sub(S)
                     Body(S)
                     S.Open(0)
-                End Sub)
+                End Sub, WorkYear)
         End Sub
 
         ''' <summary>Presses the button of a message box whose text is one of these.</summary>
