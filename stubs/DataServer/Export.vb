@@ -2,18 +2,18 @@
 ' Every answer is made from shifts.txt and trips.txt (read only here) for the user's customer and what the request
 ' names; the export marks the shifts it wrote in exports.txt (customer|shift|exported|expmode), which "only new
 ' data" (@ToEdit) leaves out.
-'   TmxFClt/0.6/Shifts/Lists/TreeData, QuavitoFClt/1.0/Shifts/Lists/ShiftData   the shifts of a period (Month: 1-12
+'   TmxFClt/0.6/Shifts/Lists/TreeData, QuavitoFClt/1.0/Shifts/Lists/ShiftData   the finished shifts of a period (Month: 1-12
 '       the months, 13-16 the quarters, 17/18 the half years, else the year of WorkYear), of vehicles and drivers
 '       (0 or none: all) as selection items; ValueString "fare|takings|km|km occupied|hirings|cash|card|plate|last
 '       name|first name" (numbers in the stand-in's culture, as the client parses them).
 '   QuavitoFClt/0.6/Shifts/Shift/Export   one shift as text (TextUTF8).
-'   …/Export2Csv2, …/Export2Csv3, QuavitoFClt/1.0/Shifts/Shift/ExportTCv2   the CSV export of the shifts from @Start
+'   …/Export2Csv2, …/Export2Csv3, QuavitoFClt/1.0/Shifts/Shift/ExportTCv2   the CSV export of the finished shifts from @Start
 '       to @Ende of the drivers (DataMode 0), vehicles (1), concessions (2) or all (3) in DataItems, only ShftIDs
 '       where named, with separator Sep, numbers CI (1 German, 0 English), dates CID (1 German, 0 English,
 '       2 general) and WithHeaders: ExpMode 0 raw row sets (Dex2RowSet), 1 TaxiCom and 10 TaxiCom V2 (CSVdataTC,
 '       V2 with the break; breaks under 15 min only with KurzePause), 4 shifts and trips in two parts
 '       (CSVdataQuavito), 5 the same as two named files (CSVdataQuavito2Ext).
-'   quavitoFClt/…/VerifyExp (ShiftIDs), VerifyExp2 and VerifyExp3 (FzgIDs, Start, Ende)   the INSIKA data: one
+'   quavitoFClt/…/VerifyExp (ShiftIDs), VerifyExp2 and VerifyExp3 (FzgIDs, Start, Ende: finished shifts)   the INSIKA data: one
 '       line "<Base64 name>|<Base64 XML>" per shift (ShiftVerifyDataInsika).
 '   TmxFClt/1.0/Pdf/Shifts/GetShift2   the shift sheets of vehicles (IDList, Start, End, ShftIDs) as PDF (Pdf.Render);
 '       the break sheets (GetShiftBreak) are the Shifts area's.
@@ -92,7 +92,7 @@ Public Module Export
         Dim Cars As HashSet(Of Integer) = Ids(If(AsTask, Par(Rq, "FzgIDs").String, Par(Rq, "fkTaxiID").Int32.ToString))
         Dim Drvs As HashSet(Of Integer) = Ids(If(AsTask, Par(Rq, "PersIDs").String, Par(Rq, "fkPersID").Int32.ToString))
         Dim Col As New TmxSelectionItemCollection
-        For Each S As DataRecord In ShiftData.ShiftsIn(Rq.Customer, Start, Upto)
+        For Each S As DataRecord In ShiftData.ShiftsIn(Rq.Customer, Start, Upto).Where(Function(x) x.Bool("closed"))
             If Cars.Count > 0 AndAlso Not Cars.Contains(S.Int("vehicle")) Then Continue For
             If Drvs.Count > 0 AndAlso Not Drvs.Contains(S.Int("driver")) Then Continue For
             Dim V As DataRecord = Vehicle(S), D As DataRecord = Driver(S)
@@ -153,7 +153,7 @@ Public Module Export
                     Case 2 : If Not Items.Contains(Vehicle(s).Int("number")) Then Return False
                 End Select
                 If Only.Count > 0 AndAlso Not Only.Contains(s.ID) Then Return False
-                Return Not (Par(Rq, "@ToEdit").Boolean AndAlso Done.Contains(s.ID))
+                Return s.Bool("closed") AndAlso Not (Par(Rq, "@ToEdit").Boolean AndAlso Done.Contains(s.ID))
             End Function).ToList
 
         Dim Bytes As Byte()
@@ -246,7 +246,7 @@ Public Module Export
             If Shifts Is Nothing Then Return
         Else
             Dim Cars As HashSet(Of Integer) = Ids(Par(Rq, "FzgIDs").String)
-            Shifts = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "Ende").Date).Where(Function(s) Cars.Contains(s.Int("vehicle"))).ToList
+            Shifts = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "Ende").Date).Where(Function(s) Cars.Contains(s.Int("vehicle")) AndAlso s.Bool("closed")).ToList
         End If
         Dim Out As New StringBuilder
         For Each S As DataRecord In Shifts

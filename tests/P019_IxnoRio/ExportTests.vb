@@ -49,6 +49,33 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>Work year 2025, December: the unfinished shift 11 of B-TX 103 (no end) is neither listed, nor exported (all vehicles, as the CSV tab starts), nor marked as exported.</summary>
+        <Fact>
+        Public Sub CsvExport_UnfinishedShift_LeftOutAndNotMarked()
+            Dim Dir As String = NewFolder()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv, Sub(S)
+                                           Dim Exp As Control = S.Open(110)
+                                           CheckRow(ListIn(Exp, "FzgSel"), 2)
+                                           ClickRow(ListIn(Exp, "MonSel"), 11)
+                                           ClickTab(Exp, cSEL_SHT)
+                                           Dim Shifts As ccQuavitoList = CType(Exp.Controls("ShiftDisp"), ccQuavitoList)
+                                           S.WaitFor(Function() Shifts.Rows.Count > 0)
+                                           Assert.Equal({3, 12}, Enumerable.Range(0, Shifts.Rows.Count).Select(Function(i) CType(Shifts.Rows(i).Tag, Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem).IDint32))
+                                           ClickTab(Exp, cSEL_CSV)
+                                           Dim Other As Control = Exp.Controls("OtherExp")
+                                           S.MouseClick(Other.Controls.Find("chkQuavitoUniversal", True)(0))
+                                           S.MouseClick(Other.Controls.Find("chkFmtSepK", True)(0))
+                                           Other.Controls.Find("quavitoTxtFile", True)(0).Text = Dir & "\"
+                                           ConfirmExport(S)
+                                           S.MouseClick(Other.Controls.Find("btnExport", True)(0))
+                                           S.WaitFor(Function() Directory.GetFiles(Dir, "*_TRP.CSV").Length > 0)
+                                       End Sub, WorkYear:=2025)
+                Assert.Equal({"1", "2", "3", "4", "12"}, File.ReadAllLines(Directory.GetFiles(Dir, "*_SHT.CSV").Single).Skip(1).Select(Function(l) l.Split(","c)(0)))
+                Assert.Equal({"1", "2", "3", "4", "12"}, Srv.Rows("exports.txt").Where(Function(r) r(0) = "Test").Select(Function(r) r(1)))
+            End Using
+        End Sub
+
         <Fact>
         Public Sub InsikaExport_MarkedShifts_WritesTheirVerificationData()
             Dim Dir As String = NewFolder()
