@@ -18,10 +18,11 @@
 '   gross_wages.txt     the gross wages made (GetPersBLA mode 10/11), with the template's rates they were made with
 '                       and their figures; a changed one is cancelled (cancelledby = the new one), a deleted one
 '                       has cancelledby = cancels = its own id.
-' A gross wage: per shift the hours (end - start - pause), the night hours (20-6, or 23-6 with "Nacht 23-06") and
-' Sunday hours, the turnover (fares + surcharges, net of the trips' VAT with "netto"); wage = hours x hourly wage,
-' commission = share % x turnover (when paid by commission), surcharges = night hours x hourly x night % + Sunday
-' hours x hourly x Sunday %, gross = wage + commission + surcharges.
+' A gross wage: per shift the hours (end - start - pause, + the commute with "Arbeitsweg"), the night hours (20-6,
+' or 23-6 with "Nacht 23-06") and Sunday hours, the turnover (fares + surcharges, net of the trips' VAT with "netto");
+' wage = hours x hourly wage, commission = share % x turnover (when paid by commission), surcharges = night hours x
+' hourly x night % + Sunday hours x hourly x Sunday % (with "Zuschläge begrenzen" at most max. % of the hourly wage
+' in any minute), gross = wage + commission + surcharges.
 
 Imports System.Net
 Imports System.Threading
@@ -361,16 +362,20 @@ Public Module Dallavel
     Private Function Figures(ByVal Cst As String, ByVal T As QuavitoBlaTmplData, ByVal Drv As DataRecord, ByVal Sel As List(Of DataRecord), ByVal G As DataRecord) As List(Of String)
         Dim L As New List(Of String) From {"Bruttolohnabrechnung " & Drv("lastname") & ", " & Drv("firstname") & " (" & Drv("number") & ")",
             "Zeitraum " & T.Von.ToString("d", De) & " bis " & T.Bis.ToString("d", De), ""}
-        Dim Hours, NightH, SunH, Turn As Decimal
+        Dim Hours, NightH, SunH, Turn, Cut As Decimal
         For Each S As DataRecord In Sel
             Dim Night As Integer = 0, Sun As Integer = 0
             Dim M As Date = S.Dat("start")
             Do While M < S.Dat("end")
-                If M.Hour < 6 OrElse M.Hour >= If(T.Nacht2306, 23, 20) Then Night += 1
-                If M.DayOfWeek = DayOfWeek.Sunday Then Sun += 1
+                Dim IsNight As Boolean = M.Hour < 6 OrElse M.Hour >= If(T.Nacht2306, 23, 20), IsSun As Boolean = M.DayOfWeek = DayOfWeek.Sunday
+                If IsNight Then Night += 1
+                If IsSun Then Sun += 1
+                ' Zuschläge begrenzen: the minute's percents (night and Sunday) above the given percent of the hourly wage are cut (percent-hours).
+                If T.ProzentNutzen Then Cut += Math.Max(0D, If(IsNight, T.ZschlgNacht, 0D) + If(IsSun, T.ZschlgSonntag, 0D) - T.MaxProzent) / 60D
                 M = M.AddMinutes(1)
             Loop
-            Dim H As Decimal = Math.Round(CDec((S.Dat("end") - S.Dat("start")).TotalMinutes - S.Int("pause")) / 60D, 2)
+            ' Arbeitsweg: the commute counts once per shift as working time.
+            Dim H As Decimal = Math.Round(CDec((S.Dat("end") - S.Dat("start")).TotalMinutes - S.Int("pause") + If(T.ArbWegNutzen, T.ArbWegSek / 60, 0)) / 60D, 2)
             Dim U As Decimal = S.Dec("price") + S.Dec("surcharge")
             If T.ZhlgProvNetto Then U = Math.Round(DataServer.Shifts.TripsOf(S).
                 Sum(Function(x) (x.Dec("price") + x.Dec("surcharge")) / (1D + x.Dec("vatrate") / 100D)), 2)
@@ -380,16 +385,16 @@ Public Module Dallavel
         Next
         Dim Wage As Decimal = Math.Round(Hours * T.StdLohn, 2)
         Dim Comm As Decimal = If(T.ZhlgPerProv, Math.Round(Turn * T.ProvisionPrz / 100D, 2), 0D)
-        Dim Sur As Decimal = Math.Round(NightH * T.StdLohn * T.ZschlgNacht / 100D + SunH * T.StdLohn * T.ZschlgSonntag / 100D, 2)
+        Dim Sur As Decimal = Math.Round(NightH * T.StdLohn * T.ZschlgNacht / 100D + SunH * T.StdLohn * T.ZschlgSonntag / 100D - Cut * T.StdLohn / 100D, 2)
         Dim V As Object() = {Hours, NightH, SunH, Turn, Wage, Comm, Sur, Wage + Comm + Sur}
         Dim C As String() = {"hours", "nighthours", "sundayhours", "turnover", "wage", "commission", "surcharges", "total"}
         For i As Integer = 0 To C.Length - 1
             G.SetValue(C(i), V(i))
         Next
-        L.AddRange({"", "Stundenlohn: " & Hours.ToString("N2", De) & " Std. x " & T.StdLohn.ToString("N2", De) & " € = " & Wage.ToString("N2", De) & " €",
+        L.AddRange({"", "Stundenlohn: " & Hours.ToString("N2", De) & " Std." & If(T.ArbWegNutzen, " (inkl. Arbeitsweg " & Sel.Count & " x " & (T.ArbWegSek / 3600D).ToString("N2", De) & " Std.)", "") & " x " & T.StdLohn.ToString("N2", De) & " € = " & Wage.ToString("N2", De) & " €",
             "Provision: " & If(T.ZhlgPerProv, T.ProvisionPrz.ToString("N2", De) & " % von " & Turn.ToString("N2", De) & " € = ", "") & Comm.ToString("N2", De) & " €",
             "Zuschläge: Nacht " & NightH.ToString("N2", De) & " Std. x " & T.ZschlgNacht.ToString("N0", De) & " %, Sonntag " & SunH.ToString("N2", De) & " Std. x " &
-            T.ZschlgSonntag.ToString("N0", De) & " % = " & Sur.ToString("N2", De) & " €", "Bruttolohn: " & G.Dec("total").ToString("N2", De) & " €"})
+            T.ZschlgSonntag.ToString("N0", De) & " %" & If(T.ProzentNutzen, ", begrenzt auf " & T.MaxProzent.ToString("N0", De) & " %", "") & " = " & Sur.ToString("N2", De) & " €", "Bruttolohn: " & G.Dec("total").ToString("N2", De) & " €"})
         Return L
     End Function
 

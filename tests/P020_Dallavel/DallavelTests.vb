@@ -6,6 +6,7 @@ Imports Xunit
 Imports ObleZa.Common.Json
 Imports Weltenor.Comm.DALLAVEL
 Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api
+Imports Tests.StandIn
 
 Namespace P020_Dallavel
 
@@ -104,6 +105,27 @@ Namespace P020_Dallavel
                     Assert.NotNull(Raised)
                     Assert.Equal(1013, Raised.ErrCode)
                     Assert.Equal("Benutzer unbekannt", Clt.LastDallavelError.ErrMessage)
+                End Using
+            End Using
+        End Sub
+
+        ''' <summary>GetPersBLA's preview (mode 0) from the stand-in: Becker's March 2025 shifts 21 (6 night hours) and 22, each
+        ''' 7.50 h, at her 2025 rates (12.82 per hour, night 25 %). "Arbeitsweg" 0:45 counts once per shift: 16.50 h; "Zuschläge
+        ''' begrenzen" at 10 %, below the night's 25 %: 6 h x 12.82 x 10 % = 7.69 instead of 19.23.</summary>
+        <Fact>
+        Public Sub GrossWagePreview_CommuteAndSurchargeCap_Computed()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                Using Clt As TmxDallavel = NewClient("http://127.0.0.1:" & Srv.ApiPort & "/Api/Extern")
+                    Clt.UserName = "chef" : Clt.UserCompany = "Test" : Clt.UserPwd = "taxi"
+                    Assert.True(Clt.LogIn())
+                    Dim Preview = Function(ArbWeg As Boolean, Cap As Boolean) As String
+                                      Assert.True(Clt.GenEmplGrossPym(5000, 0, 0, New Date(2025, 3, 1), New Date(2025, 3, 31), 12.82D, 0D, False, False, 25D, 40D, 50D,
+                                                                      125D, 150D, 10D, False, 0D, 14D, Cap, False, False, ArbWeg, 2700, True, False, New List(Of Integer) From {21, 22}, 0))
+                                      Assert.Equal(999, Clt.LastDbResult.DbRetVal)
+                                      Return Clt.LastDbResult.DbMessage
+                                  End Function
+                    Assert.Contains("Stundenlohn: 16,50 Std. (inkl. Arbeitsweg 2 x 0,75 Std.) x 12,82 € = 211,53 €", Preview(True, False))
+                    Assert.Contains("Zuschläge: Nacht 6,00 Std. x 25 %, Sonntag 0,00 Std. x 50 %, begrenzt auf 10 % = 7,69 €", Preview(False, True))
                 End Using
             End Using
         End Sub
