@@ -107,8 +107,8 @@ Namespace P019_IxnoRio
 
         ''' <summary>
         ''' Jonas Schulz's shift of 03.11.2026 with a trip without taximeter of 23.40 that holds a tip of 2.00, fuel 45.60
-        ''' for 24 l, a tip of 6.50, a car wash of 12.00 and his advance, 20.00 given, saved; opened again and saved
-        ''' unchanged, it shows and keeps the same figures: each earlier booking is cancelled once and booked anew as it was.
+        ''' for 24 l, a tip of 6.50, a car wash of 12.00 and his advance, 20.00 given, saved; opened again, the trip confirmed
+        ''' unchanged and saved, it shows and keeps the same figures: each earlier booking is cancelled once and booked anew as it was.
         ''' </summary>
         <Fact>
         Public Sub AccountWithTipTrip_ReopenedAndSavedUnchanged_KeepsItsFiguresAndBookings()
@@ -149,59 +149,7 @@ Namespace P019_IxnoRio
                         S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
                         S.Pump(500)
                         Assert.Equal(Money(23.4D), Money(CDec(Fares.Rows(Fares.Rows.Count - 1).ListItem("betr").Value)))
-                        ShiftPagesToSummary(S, Abr, 1)
-                        Assert.Equal(Sums, {Text(Abr, "lblUms"), Text(Abr, "lblTotal")})
-                        S.Click(Abr.Controls.Find("btnSave", True)(0))
-                        S.Pump(500)
-                        Dim Again As String() = Srv.Rows("accounts.txt").Single(Function(r) r(3) = "2" AndAlso r(2) = "2026")
-                        Dim Books As String()() = Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = First(1)).ToArray
-                        Assert.Equal(First.Skip(5).Take(8), Again.Skip(5).Take(8))
-                        ' In force: the bookings as first saved (type, date, label, amounts); no booking cancelled twice.
-                        Dim InForce As Func(Of String()(), String()) = Function(Rows) Rows.Where(Function(r) r(16) = "0" AndAlso r(17) = "-1").Select(Function(r) String.Join("|", r.Skip(4).Take(12))).OrderBy(Function(x) x).ToArray
-                        Assert.Equal(InForce(FirstBooks), InForce(Books))
-                        Dim Cancelled As String() = Books.Where(Function(r) r(17) <> "-1").Select(Function(r) r(17)).ToArray
-                        Assert.Equal(Cancelled.Distinct, Cancelled)
-                    End Sub)
-            End Using
-        End Sub
-
-        ''' <summary>
-        ''' Jonas Schulz's account with a trip without taximeter of 23.40 that holds a tip of 2.00, saved; opened again,
-        ''' the trip opened, only its passenger named and OK pressed: the dialog shows 23.40 = 21.40 + 2.00, the row keeps
-        ''' 23.40, and the account saved again keeps its turnover and the trip's amount.
-        ''' </summary>
-        <Fact>
-        Public Sub TipTripReopenedAndConfirmed_KeepsItsAmountAndTheTurnover()
-            Using Srv As New StandInServer(GrantTariff:=True)
-                ClientSession.Run(Srv,
-                    Sub(S)
-                        Dim Abr As Control = S.Open(1)
-                        ChooseDriver(S, Abr, "Schulz, Jonas")
-                        ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
-                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
-                        S.Pump(500)
-                        Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
-                        S.OnModal(Function(F As Form)
-                                      F.Controls.Find("txtPrice", True)(0).Text = "23,40"
-                                      F.Controls.Find("txtTip", True)(0).Text = "2,00"
-                                      CType(F.Controls.Find("quavitoOK", True)(0), ccQuavitoButton).QuavitoClickExtern()
-                                      Return True
-                                  End Function)
-                        S.Key(Fares, Keys.P)
-                        ShiftPagesToSummary(S, Abr, 1)
-                        S.Click(Abr.Controls.Find("btnSave", True)(0))
-                        S.Pump(500)
-                        Dim First As String() = Srv.Rows("accounts.txt").Single(Function(r) r(3) = "2" AndAlso r(2) = "2026")
-                        Dim Amounts As Func(Of String()) = Function() Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = First(1) AndAlso r(16) = "0" AndAlso r(17) = "-1").Select(Function(r) r(4) & "|" & r(11)).OrderBy(Function(x) x).ToArray
-                        Dim FirstAmounts As String() = Amounts()
-
-                        ChooseDriver(S, Abr, "Schulz, Jonas")
-                        Dim Accounts As ccQuavitoList = Lst(Abr.Controls.Find("AbrSel", True)(0), "lvwSel")
-                        Accounts.SelectedIndex = 0
-                        S.Key(Accounts, Keys.Enter)
-                        S.Pump(1500)
-                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
-                        S.Pump(500)
+                        ' The trip opened, only its passenger named and OK pressed: 23.40 = 21.40 + 2.00, the row keeps 23.40.
                         Dim Shown As String() = Nothing
                         S.OnModal(Function(F As Form)
                                       Shown = {Text(F, "txtPrice"), Text(F, "txtTourPrice"), Text(F, "txtTip")}
@@ -215,10 +163,17 @@ Namespace P019_IxnoRio
                         Assert.Equal({Money(23.4D), Money(21.4D), Money(2D)}, Shown)
                         Assert.Equal(Money(23.4D), Money(CDec(Fares.Rows(Fares.Rows.Count - 1).ListItem("betr").Value)))
                         ShiftPagesToSummary(S, Abr, 1)
+                        Assert.Equal(Sums, {Text(Abr, "lblUms"), Text(Abr, "lblTotal")})
                         S.Click(Abr.Controls.Find("btnSave", True)(0))
                         S.Pump(500)
-                        Assert.Equal(First(5), Srv.Rows("accounts.txt").Single(Function(r) r(3) = "2" AndAlso r(2) = "2026")(5))
-                        Assert.Equal(FirstAmounts, Amounts())
+                        Dim Again As String() = Srv.Rows("accounts.txt").Single(Function(r) r(3) = "2" AndAlso r(2) = "2026")
+                        Dim Books As String()() = Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = First(1)).ToArray
+                        Assert.Equal(First.Skip(5).Take(8), Again.Skip(5).Take(8))
+                        ' In force: the bookings as first saved (type, date, label, amounts); no booking cancelled twice.
+                        Dim InForce As Func(Of String()(), String()) = Function(Rows) Rows.Where(Function(r) r(16) = "0" AndAlso r(17) = "-1").Select(Function(r) String.Join("|", r.Skip(4).Take(12))).OrderBy(Function(x) x).ToArray
+                        Assert.Equal(InForce(FirstBooks), InForce(Books))
+                        Dim Cancelled As String() = Books.Where(Function(r) r(17) <> "-1").Select(Function(r) r(17)).ToArray
+                        Assert.Equal(Cancelled.Distinct, Cancelled)
                     End Sub)
             End Using
         End Sub
