@@ -18,10 +18,7 @@ Namespace P019_IxnoRio
         Private Shared Sub Repair(ByVal Srv As StandIn.StandInServer, ByVal EndDate As String, ByVal EndKm As String, ByVal Shown As List(Of String), ByVal After As List(Of String), ByVal Messages As List(Of String))
             StandIn.ClientSession.Run(Srv,
                 Sub(S)
-                    S.Open(108)
-                    ShiftsTests.Pick(S.Find(Of Control)("PersSel"), "Wagner")
-                    ShiftsTests.Pick(S.Find(Of Control)("MonSel"), "Dezember")
-                    Dim Disp As ccQuavitoList = ShiftsTests.ShowShifts(S)
+                    Dim Disp As ccQuavitoList = ShiftsTests.ShiftList(S, "Wagner", "Dezember")
                     Dim Done As Boolean = False
                     S.OnModal(Function(F As Form)
                                   If TypeOf F Is IxnoRio.frmShiftRepair Then

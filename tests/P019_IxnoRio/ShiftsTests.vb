@@ -21,10 +21,7 @@ Namespace P019_IxnoRio
                 Dim Rows As New List(Of String), Sums As String = Nothing, Shown As New List(Of String)
                 StandIn.ClientSession.Run(Srv,
                     Sub(S)
-                        S.Open(108)
-                        Pick(S.Find(Of Control)("PersSel"), "Becker")
-                        Pick(S.Find(Of Control)("MonSel"), "November")
-                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        Dim Disp As ccQuavitoList = ShiftList(S, "Becker", "November")
                         Rows.AddRange(Disp.Rows.Cast(Of QuavitoCcListRow).Select(AddressOf RowText))
                         Sums = String.Join(" ", Disp.Footers.Cast(Of QuavitoCcListColumn).Select(Function(c) c.Text))
                         S.OnModal(Function(F As Form)
@@ -58,10 +55,7 @@ Namespace P019_IxnoRio
                 Dim Left As Integer = -1, Asked As String = Nothing
                 StandIn.ClientSession.Run(Srv,
                     Sub(S)
-                        S.Open(108)
-                        Pick(S.Find(Of Control)("PersSel"), "Becker")
-                        Pick(S.Find(Of Control)("MonSel"), "November")
-                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        Dim Disp As ccQuavitoList = ShiftList(S, "Becker", "November")
                         S.OnModal(Function(F As Form)
                                       If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
                                           F.BeginInvoke(Sub() S.Click(F.Controls.Find("btnChngeDrv", True)(0)))
@@ -96,10 +90,7 @@ Namespace P019_IxnoRio
                 Dim StillOpen As Boolean = False, Done As Boolean = False, Asked As New List(Of String)
                 StandIn.ClientSession.Run(Srv,
                     Sub(S)
-                        S.Open(108)
-                        Pick(S.Find(Of Control)("PersSel"), "Becker")
-                        Pick(S.Find(Of Control)("MonSel"), "November")
-                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        Dim Disp As ccQuavitoList = ShiftList(S, "Becker", "November")
                         S.Messages.Clear()
                         S.OnModal(Function(F As Form)
                                       If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
@@ -139,10 +130,7 @@ Namespace P019_IxnoRio
                 Dim Repair As Boolean = False, Pdf As String = Nothing
                 StandIn.ClientSession.Run(Srv,
                     Sub(S)
-                        S.Open(108)
-                        Pick(S.Find(Of Control)("PersSel"), "Wagner")
-                        Pick(S.Find(Of Control)("MonSel"), "Dezember")
-                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        Dim Disp As ccQuavitoList = ShiftList(S, "Wagner", "Dezember")
                         S.OnModal(Function(F As Form)
                                       If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
                                           F.BeginInvoke(Sub() S.Click(F.Controls.Find("tmxBtnNext", True)(0)))
@@ -178,10 +166,7 @@ Namespace P019_IxnoRio
                 Dim Shown As New List(Of String)
                 StandIn.ClientSession.Run(Srv,
                     Sub(S)
-                        S.Open(108)
-                        Pick(S.Find(Of Control)("PersSel"), "Becker")
-                        Pick(S.Find(Of Control)("MonSel"), "November")
-                        Dim Disp As ccQuavitoList = ShowShifts(S)
+                        Dim Disp As ccQuavitoList = ShiftList(S, "Becker", "November")
                         S.OnModal(Function(F As Form)
                                       If TypeOf F Is IxnoRio.frmShiftInfo_02 Then
                                           F.BeginInvoke(Sub()
@@ -303,7 +288,7 @@ Namespace P019_IxnoRio
         End Function
 
         ''' <summary>Marks the row that shows Text, as the keyboard does.</summary>
-        Friend Shared Sub Pick(ByVal Selector As Control, ByVal Text As String)
+        Private Shared Sub Pick(ByVal Selector As Control, ByVal Text As String)
             Dim Lst As ccQuavitoList = ListOf(Selector)
             Lst.SelectedIndex = RowIndex(Lst, Text)
             Application.DoEvents()
@@ -334,8 +319,12 @@ Namespace P019_IxnoRio
             Return String.Join(vbLf, Text.RegularExpressions.Regex.Matches(Pdf, "\((.*?)\) '").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
         End Function
 
-        ''' <summary>The tab "Schichtanzeige" of the shift sheets; the list once it is filled.</summary>
-        Friend Shared Function ShowShifts(ByVal S As StandIn.ClientSession) As ccQuavitoList
+        ''' <summary>The shift sheets (108) of a driver and a month (the rows that show them), on the tab
+        ''' "Schichtanzeige"; the list once it is filled.</summary>
+        Friend Shared Function ShiftList(ByVal S As StandIn.ClientSession, ByVal Driver As String, ByVal Month As String) As ccQuavitoList
+            S.Open(108)
+            Pick(S.Find(Of Control)("PersSel"), Driver)
+            Pick(S.Find(Of Control)("MonSel"), Month)
             S.Find(Of ccQuavitoTabBar)("tmxTab").QuavitoSetToFunctionID(3)
             Dim Disp As ccQuavitoList = S.Find(Of ccQuavitoList)("ShiftDisp")
             S.WaitFor(Function() Disp.Rows.Count > 0)
