@@ -15,7 +15,7 @@
 '       (CSVdataQuavito), 5 the same as two named files (CSVdataQuavito2Ext).
 '   quavitoFClt/…/VerifyExp (ShiftIDs), VerifyExp2 and VerifyExp3 (FzgIDs, Start, Ende: finished shifts)   the INSIKA data: one
 '       line "<Base64 name>|<Base64 XML>" per shift (ShiftVerifyDataInsika).
-'   TmxFClt/1.0/Pdf/Shifts/GetShift2   the shift sheets of vehicles (IDList, Start, End, ShftIDs) as PDF (Pdf.Render);
+'   TmxFClt/1.0/Pdf/Shifts/GetShift2   the finished shifts' sheets of vehicles (IDList, Start, End, ShftIDs) as PDF (Pdf.Render);
 '       the break sheets (GetShiftBreak) are the Shifts area's.
 '   QuavitoFClt/1.0/Shifts/Shift/ExportLexWv1   the cash export of month Monat: the cash takings per day and VAT
 '       rate booked from the cash account (Konto0) to the takings accounts (Konto1 19 %, Konto2 7 %, Konto4 0 %),
@@ -278,7 +278,7 @@ Public Module Export
         Dim Only As HashSet(Of Integer) = Ids(Par(Rq, "ShftIDs").String)
         Dim Lines As New List(Of String) From {"Schichtzettel " & Par(Rq, "Start").Date.ToString("dd.MM.yyyy", Inv) & " - " & Par(Rq, "End").Date.ToString("dd.MM.yyyy", Inv), ""}
         Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "End").Date.AddSeconds(-1)).
-            Where(Function(s) Cars.Contains(s.Int("vehicle")) AndAlso (Only.Count = 0 OrElse Only.Contains(s.ID))).ToList
+            Where(Function(s) Cars.Contains(s.Int("vehicle")) AndAlso s.Bool("closed") AndAlso (Only.Count = 0 OrElse Only.Contains(s.ID))).ToList
         For Each S As DataRecord In Shifts
             Lines.AddRange(ShiftLines(S))
             Lines.Add("")

@@ -15,7 +15,7 @@ Namespace P019_IxnoRio
     Public Class ExportTests
 
         Private Const All As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
-        Private Const cSEL_SHT As Integer = 2, cSEL_BRK As Integer = 4, cSEL_ISK As Integer = 5, cSEL_CSV As Integer = 6
+        Private Const cSEL_SHT As Integer = 2, cSEL_PDF As Integer = 3, cSEL_BRK As Integer = 4, cSEL_ISK As Integer = 5, cSEL_CSV As Integer = 6
         Private Const November As Integer = 10
 
         <Fact>
@@ -49,10 +49,10 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
-        ''' <summary>Work year 2025, December: the unfinished shift 11 of B-TX 103 (no end) is neither listed, nor exported (all vehicles, as the CSV tab starts), nor marked as exported.</summary>
+        ''' <summary>Work year 2025, December: the unfinished shift 11 of B-TX 103 (no end) is neither listed, nor in the shift PDF (which counts 2 shifts), nor exported (all vehicles, as the CSV tab starts), nor marked as exported.</summary>
         <Fact>
         Public Sub CsvExport_UnfinishedShift_LeftOutAndNotMarked()
-            Dim Dir As String = NewFolder()
+            Dim Dir As String = NewFolder(), Pdf As String = Nothing
             Using Srv As New StandInServer(GrantTariff:=True)
                 ClientSession.Run(Srv, Sub(S)
                                            Dim Exp As Control = S.Open(110)
@@ -62,18 +62,25 @@ Namespace P019_IxnoRio
                                            Dim Shifts As ccQuavitoList = CType(Exp.Controls("ShiftDisp"), ccQuavitoList)
                                            S.WaitFor(Function() Shifts.Rows.Count > 0)
                                            Assert.Equal({3, 12}, Enumerable.Range(0, Shifts.Rows.Count).Select(Function(i) CType(Shifts.Rows(i).Tag, Weltenor.Common.DataAcc.DataExchange.QuavitoSelectionItem).IDint32))
+                                           ConfirmExport(S)
+                                           ClickTab(Exp, cSEL_PDF)
+                                           Exp.Controls("CsvExp").Controls.Find("quavitoTxtFile", True)(0).Text = Dir & "\"
+                                           S.MouseClick(Exp.Controls("CsvExp").Controls.Find("quavitoBtnExp", True)(0))
+                                           S.WaitFor(Function() Directory.GetFiles(Dir, "FzgShts_*").Length > 0)
+                                           Pdf = Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Directory.GetFiles(Dir, "FzgShts_*").Single))
                                            ClickTab(Exp, cSEL_CSV)
                                            Dim Other As Control = Exp.Controls("OtherExp")
                                            S.MouseClick(Other.Controls.Find("chkQuavitoUniversal", True)(0))
                                            S.MouseClick(Other.Controls.Find("chkFmtSepK", True)(0))
                                            Other.Controls.Find("quavitoTxtFile", True)(0).Text = Dir & "\"
-                                           ConfirmExport(S)
                                            S.MouseClick(Other.Controls.Find("btnExport", True)(0))
                                            S.WaitFor(Function() Directory.GetFiles(Dir, "*_TRP.CSV").Length > 0)
                                        End Sub, WorkYear:=2025)
                 Assert.Equal({"1", "2", "3", "4", "12"}, File.ReadAllLines(Directory.GetFiles(Dir, "*_SHT.CSV").Single).Skip(1).Select(Function(l) l.Split(","c)(0)))
                 Assert.Equal({"1", "2", "3", "4", "12"}, Srv.Rows("exports.txt").Where(Function(r) r(0) = "Test").Select(Function(r) r(1)))
             End Using
+            Assert.Contains("Schicht 3 ", Pdf) : Assert.Contains("Schicht 12 ", Pdf) : Assert.Contains("Schichten: 2 ", Pdf)
+            Assert.DoesNotContain("Schicht 11 ", Pdf)
         End Sub
 
         <Fact>
