@@ -51,7 +51,7 @@ Namespace P019_IxnoRio
 
         ''' <summary>Work year 2025, December: the unfinished shift 11 of B-TX 103 (no end) is neither listed, nor in the shift PDF (which counts 2 shifts), nor exported (all vehicles, as the CSV tab starts), nor marked as exported.</summary>
         <Fact>
-        Public Sub CsvExport_UnfinishedShift_LeftOutAndNotMarked()
+        Public Sub Export_UnfinishedShift_LeftOutAndNotMarked()
             Dim Dir As String = NewFolder(), Pdf As String = Nothing
             Using Srv As New StandInServer(GrantTariff:=True)
                 ClientSession.Run(Srv, Sub(S)
