@@ -18,11 +18,14 @@
 '   gross_wages.txt     the gross wages made (GetPersBLA mode 10/11), with the template's rates they were made with
 '                       and their figures; a changed one is cancelled (cancelledby = the new one), a deleted one
 '                       has cancelledby = cancels = its own id.
-' A gross wage: per shift the hours (end - start - pause, + the commute with "Arbeitsweg"), the night hours (20-6,
-' or 23-6 with "Nacht 23-06") and Sunday hours, the turnover (fares + surcharges, net of the trips' VAT with "netto");
-' wage = hours x hourly wage, commission = share % x turnover (when paid by commission), surcharges = night hours x
-' hourly x night % + Sunday hours x hourly x Sunday % (with "Zuschläge begrenzen" at most max. % of the hourly wage
-' in any minute), gross = wage + commission + surcharges.
+' A gross wage: per shift the hours (end - start - pause, a pause under 15 minutes only with "Kurze Pausen", + the
+' commute with "Arbeitsweg") and the turnover (fares + surcharges, net of the trips' VAT with "netto"); per minute the
+' night percent (20-6, or 23-6 with "Nacht 23-06"; "Nacht erhöht" 0-4 after a start before that midnight; none in a
+' shift with less than 2 night hours with "Nacht mind. 2 Std.") and the highest day percent that applies (Sunday,
+' the nationwide holidays, 24 Dec from 14:00, 25/26 Dec and 1 May), added up with "Zuschläge addieren", else the
+' higher of the two, with "Zuschläge begrenzen" at most max. %; wage = hours x hourly wage, commission = share % x
+' turnover (when paid by commission), surcharges = the minutes' percents of the hourly wage, meal allowance ("MvA":
+' the stored template's amount per shift of at least 8 / 14 hours), gross = wage + commission + surcharges + MvA.
 
 Imports System.Net
 Imports System.Threading
@@ -342,6 +345,9 @@ Public Module Dallavel
         G("driver") = Drv("id") : G("year") = T.Von.Year.ToString : G("shifts") = String.Join(",", Sel.Select(Function(s) s.ID))
         G("cancelledby") = "0" : G("cancels") = If(Old Is Nothing, "0", Old("id"))
         G.SetValue("edited", Date.UtcNow)
+        ' Mehrverpflegung: the amounts are the driver's stored template's for the period (the screens send only the tick).
+        Dim Stored As DataRecord = TemplateRecs(Cst, Drv.ID).LastOrDefault(Function(x) x.Dat("from") <= T.Bis AndAlso x.Dat("upto") >= T.Von)
+        If Stored IsNot Nothing Then T.MvABetrg08 = Stored.Dec("mva08") : T.MvABetrg14 = Stored.Dec("mva14")
         FromTmpl(T, G)
         Dim Lines As List(Of String) = Figures(Cst, T, Drv, Sel, G)
         Select Case P(Cmd, "Mode").GetInt32
@@ -362,40 +368,71 @@ Public Module Dallavel
     Private Function Figures(ByVal Cst As String, ByVal T As QuavitoBlaTmplData, ByVal Drv As DataRecord, ByVal Sel As List(Of DataRecord), ByVal G As DataRecord) As List(Of String)
         Dim L As New List(Of String) From {"Bruttolohnabrechnung " & Drv("lastname") & ", " & Drv("firstname") & " (" & Drv("number") & ")",
             "Zeitraum " & T.Von.ToString("d", De) & " bis " & T.Bis.ToString("d", De), ""}
-        Dim Hours, NightH, SunH, Turn, Cut As Decimal
+        ' The kinds of surcharge: their names, percents and minutes (night, raised night; Sunday, holiday, Christmas / 1 May).
+        Dim Kinds As String() = {"Nacht", "Nacht erhöht", "Sonntag", "Feiertag", "Weihnachten/1. Mai"}
+        Dim Pct As Decimal() = {T.ZschlgNacht, T.ZschlgNachtErh, T.ZschlgSonntag, T.ZschlgFeiertag, T.ZschlgWeihn}
+        Dim Mins(4) As Integer, PctMin As Decimal, N8, N14 As Integer
+        Dim Hours, Turn As Decimal
+        Dim IsNight As Func(Of Date, Boolean) = Function(M) M.Hour < 6 OrElse M.Hour >= If(T.Nacht2306, 23, 20)
         For Each S As DataRecord In Sel
-            Dim Night As Integer = 0, Sun As Integer = 0
+            Dim Night As Integer = 0, Sun As Integer = 0, Span As TimeSpan = S.Dat("end") - S.Dat("start")
+            ' Nacht mind. 2 Std.: the night minutes earn only when at least 2 hours of the shift lie in the night time.
+            Dim Earn As Boolean = Not T.NachtMin2Std OrElse Enumerable.Range(0, CInt(Math.Max(0, Span.TotalMinutes))).Count(Function(i) IsNight(S.Dat("start").AddMinutes(i))) >= 120
             Dim M As Date = S.Dat("start")
             Do While M < S.Dat("end")
-                Dim IsNight As Boolean = M.Hour < 6 OrElse M.Hour >= If(T.Nacht2306, 23, 20), IsSun As Boolean = M.DayOfWeek = DayOfWeek.Sunday
-                If IsNight Then Night += 1
-                If IsSun Then Sun += 1
-                ' Zuschläge begrenzen: the minute's percents (night and Sunday) above the given percent of the hourly wage are cut (percent-hours).
-                If T.ProzentNutzen Then Cut += Math.Max(0D, If(IsNight, T.ZschlgNacht, 0D) + If(IsSun, T.ZschlgSonntag, 0D) - T.MaxProzent) / 60D
+                ' The minute's night kind (raised 0-4 after a start before that midnight) and its day kind: the highest
+                ' percent of Sunday, holiday and Christmas / 1 May (24 Dec from 14:00, 25 and 26 Dec, 1 May) that applies.
+                Dim Ni As Integer = If(Not Earn OrElse Not IsNight(M), -1, If(M.Hour < 4 AndAlso S.Dat("start") < M.Date, 1, 0))
+                Dim Di As Integer = {If(M.DayOfWeek = DayOfWeek.Sunday, 2, -1), If(IsHoliday(M.Date), 3, -1),
+                    If((M.Month = 12 AndAlso (M.Day = 25 OrElse M.Day = 26 OrElse (M.Day = 24 AndAlso M.Hour >= 14))) OrElse (M.Month = 5 AndAlso M.Day = 1), 4, -1)}.
+                    Where(Function(k) k >= 0).OrderBy(Function(k) Pct(k)).DefaultIfEmpty(-1).Last
+                Dim NP As Decimal = If(Ni < 0, 0D, Pct(Ni)), DP As Decimal = If(Di < 0, 0D, Pct(Di))
+                ' Zuschläge addieren: night and day percents add up, else the higher counts; Zuschläge begrenzen: at most max. %.
+                Dim X As Decimal = If(T.ZschlgAddieren, NP + DP, Math.Max(NP, DP))
+                PctMin += If(T.ProzentNutzen, Math.Min(X, T.MaxProzent), X)
+                If Ni >= 0 Then Night += 1 : Mins(Ni) += 1
+                If Di >= 0 Then Sun += 1 : Mins(Di) += 1
                 M = M.AddMinutes(1)
             Loop
-            ' Arbeitsweg: the commute counts once per shift as working time.
-            Dim H As Decimal = Math.Round(CDec((S.Dat("end") - S.Dat("start")).TotalMinutes - S.Int("pause") + If(T.ArbWegNutzen, T.ArbWegSek / 60, 0)) / 60D, 2)
+            ' Arbeitsweg: the commute counts once per shift as working time; a pause under 15 minutes is taken off only with "Kurze Pausen".
+            Dim Pause As Integer = If(S.Int("pause") < 15 AndAlso Not T.KurzePause, 0, S.Int("pause"))
+            Dim H As Decimal = Math.Round(CDec(Span.TotalMinutes - Pause + If(T.ArbWegNutzen, T.ArbWegSek / 60, 0)) / 60D, 2)
+            ' Mehrverpflegung: a shift of at least 8 hours (start to end) earns the 8-hour amount, of at least 14 hours the 14-hour one.
+            If Span.TotalHours >= 14 Then N14 += 1 Else If Span.TotalHours >= 8 Then N8 += 1
             Dim U As Decimal = S.Dec("price") + S.Dec("surcharge")
             If T.ZhlgProvNetto Then U = Math.Round(DataServer.Shifts.TripsOf(S).
                 Sum(Function(x) (x.Dec("price") + x.Dec("surcharge")) / (1D + x.Dec("vatrate") / 100D)), 2)
-            Hours += H : NightH += Math.Round(Night / 60D, 2) : SunH += Math.Round(Sun / 60D, 2) : Turn += U
+            Hours += H : Turn += U
             L.Add("Schicht " & S("id") & "  " & S.Dat("start").ToString("g", De) & " - " & S.Dat("end").ToString("t", De) & "  " & H.ToString("N2", De) &
-                  " Std. (Nacht " & (Night / 60D).ToString("N2", De) & ", Sonntag " & (Sun / 60D).ToString("N2", De) & ")  Umsatz " & U.ToString("N2", De))
+                  " Std. (Nacht " & (Night / 60D).ToString("N2", De) & ", Sonn-/Feiertag " & (Sun / 60D).ToString("N2", De) & ")  Umsatz " & U.ToString("N2", De))
         Next
         Dim Wage As Decimal = Math.Round(Hours * T.StdLohn, 2)
         Dim Comm As Decimal = If(T.ZhlgPerProv, Math.Round(Turn * T.ProvisionPrz / 100D, 2), 0D)
-        Dim Sur As Decimal = Math.Round(NightH * T.StdLohn * T.ZschlgNacht / 100D + SunH * T.StdLohn * T.ZschlgSonntag / 100D - Cut * T.StdLohn / 100D, 2)
-        Dim V As Object() = {Hours, NightH, SunH, Turn, Wage, Comm, Sur, Wage + Comm + Sur}
+        Dim Sur As Decimal = Math.Round(PctMin * T.StdLohn / 6000D, 2)
+        Dim Mva As Decimal = If(T.MvA, N8 * T.MvABetrg08 + N14 * T.MvABetrg14, 0D)
+        Dim V As Object() = {Hours, Math.Round((Mins(0) + Mins(1)) / 60D, 2), Math.Round((Mins(2) + Mins(3) + Mins(4)) / 60D, 2), Turn, Wage, Comm, Sur, Wage + Comm + Sur + Mva}
         Dim C As String() = {"hours", "nighthours", "sundayhours", "turnover", "wage", "commission", "surcharges", "total"}
         For i As Integer = 0 To C.Length - 1
             G.SetValue(C(i), V(i))
         Next
+        Dim Occurred As String = String.Join(", ", Enumerable.Range(0, 5).Where(Function(k) Mins(k) > 0).Select(Function(k) Kinds(k) & " " & (Mins(k) / 60D).ToString("N2", De) & " Std. x " & Pct(k).ToString("N0", De) & " %"))
         L.AddRange({"", "Stundenlohn: " & Hours.ToString("N2", De) & " Std." & If(T.ArbWegNutzen, " (inkl. Arbeitsweg " & Sel.Count & " x " & (T.ArbWegSek / 3600D).ToString("N2", De) & " Std.)", "") & " x " & T.StdLohn.ToString("N2", De) & " € = " & Wage.ToString("N2", De) & " €",
             "Provision: " & If(T.ZhlgPerProv, T.ProvisionPrz.ToString("N2", De) & " % von " & Turn.ToString("N2", De) & " € = ", "") & Comm.ToString("N2", De) & " €",
-            "Zuschläge: Nacht " & NightH.ToString("N2", De) & " Std. x " & T.ZschlgNacht.ToString("N0", De) & " %, Sonntag " & SunH.ToString("N2", De) & " Std. x " &
-            T.ZschlgSonntag.ToString("N0", De) & " %" & If(T.ProzentNutzen, ", begrenzt auf " & T.MaxProzent.ToString("N0", De) & " %", "") & " = " & Sur.ToString("N2", De) & " €", "Bruttolohn: " & G.Dec("total").ToString("N2", De) & " €"})
+            "Zuschläge: " & If(Occurred = "", "keine", Occurred) & If(T.ProzentNutzen, ", begrenzt auf " & T.MaxProzent.ToString("N0", De) & " %", "") & " = " & Sur.ToString("N2", De) & " €"})
+        If T.MvA Then L.Add("Mehrverpflegung: " & N8 & " x " & T.MvABetrg08.ToString("N2", De) & " € (ab 8 Std.) + " & N14 & " x " & T.MvABetrg14.ToString("N2", De) & " € (ab 14 Std.) = " & Mva.ToString("N2", De) & " €")
+        L.Add("Bruttolohn: " & G.Dec("total").ToString("N2", De) & " €")
         Return L
+    End Function
+
+    ''' <summary>A nationwide public holiday: 1 Jan, Good Friday, Easter Monday, Ascension Day, Whit Monday, 3 Oct (Easter
+    ''' Sunday by the anonymous Gregorian computus).</summary>
+    Private Function IsHoliday(ByVal D As Date) As Boolean
+        Dim A As Integer = D.Year Mod 19, B As Integer = D.Year \ 100, C As Integer = D.Year Mod 100
+        Dim H As Integer = (19 * A + B - B \ 4 - (B - (B + 8) \ 25 + 1) \ 3 + 15) Mod 30
+        Dim L As Integer = (32 + 2 * (B Mod 4) + 2 * (C \ 4) - H - C Mod 4) Mod 7
+        Dim N As Integer = H + L - 7 * ((A + 11 * H + 22 * L) \ 451) + 114
+        Dim Easter As New Date(D.Year, N \ 31, N Mod 31 + 1)
+        Return (D.Month = 1 AndAlso D.Day = 1) OrElse (D.Month = 10 AndAlso D.Day = 3) OrElse {-2, 1, 39, 50}.Contains((D - Easter).Days)
     End Function
 
     ''' <summary>The gross wage's statement as a PDF: a TmxDbAccResult 998 with the PDF in Base64.</summary>

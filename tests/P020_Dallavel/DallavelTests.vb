@@ -109,9 +109,9 @@ Namespace P020_Dallavel
             End Using
         End Sub
 
-        ''' <summary>GetPersBLA's preview (mode 0) from the stand-in: Becker's March 2025 shifts 21 (6 night hours) and 22, each
-        ''' 7.50 h, at her 2025 rates (12.82 per hour, night 25 %). "Arbeitsweg" 0:45 counts once per shift: 16.50 h; "Zuschläge
-        ''' begrenzen" at 10 %, below the night's 25 %: 6 h x 12.82 x 10 % = 7.69 instead of 19.23.</summary>
+        ''' <summary>GetPersBLA's preview (mode 0) from the stand-in: Becker's March 2025 shifts 21 (20-24 night, 0-2 raised night)
+        ''' and 22, each 7.50 h, at her 2025 rates (12.82 per hour, night 25 %, raised 40 %). "Arbeitsweg" 0:45 counts once per
+        ''' shift: 16.50 h; "Zuschläge begrenzen" at 10 %, below both: 6 h x 12.82 x 10 % = 7.69 instead of 23.08.</summary>
         <Fact>
         Public Sub GrossWagePreview_CommuteAndSurchargeCap_Computed()
             Using Srv As New StandInServer(GrantTariff:=True)
@@ -125,7 +125,48 @@ Namespace P020_Dallavel
                                       Return Clt.LastDbResult.DbMessage
                                   End Function
                     Assert.Contains("Stundenlohn: 16,50 Std. (inkl. Arbeitsweg 2 x 0,75 Std.) x 12,82 € = 211,53 €", Preview(True, False))
-                    Assert.Contains("Zuschläge: Nacht 6,00 Std. x 25 %, Sonntag 0,00 Std. x 50 %, begrenzt auf 10 % = 7,69 €", Preview(False, True))
+                    Assert.Contains("Zuschläge: Nacht 4,00 Std. x 25 %, Nacht erhöht 2,00 Std. x 40 %, begrenzt auf 10 % = 7,69 €", Preview(False, True))
+                End Using
+            End Using
+        End Sub
+
+        ''' <summary>GetPersBLA's preview of Becker's own shifts at 10.00 per hour (night 25 %, raised night 40 %, Sunday 50 %,
+        ''' holiday 125 %, Christmas / 1 May 150 %). Shift 901, Wed 24 Dec 2025 20:00 - Thu 25 Dec 06:00, pause 10 min: all
+        ''' 10 h are Christmas (150 %), 20-24 and 4-6 night (25 %), 0-4 raised night (40 %). Added up: 6 x 25 + 4 x 40 +
+        ''' 10 x 150 = 1810 %-h = 181.00; not added up each hour takes the higher: 10 x 150 = 150.00. The 10-minute pause
+        ''' counts as working time (10.00 h = 100.00) unless "Kurze Pausen" takes it off (9.83 h = 98.30). Shift 902, Mon
+        ''' 15 Dec 07:00 - 21:00, pause 45 min: 13.25 h, 1 night hour, which "min. 2 Std." drops (901's 10 stay); 14 hours
+        ''' earn the stored template's 14.00 of meal allowance ("MvA"), 901's 10 hours its 8-hour 0.00, though the call sends
+        ''' 0 for both: 232.50 + 181.00 + 14.00 = 427.50.</summary>
+        <Fact>
+        Public Sub GrossWagePreview_HolidayNightAllowanceAndPause_Computed()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                Dim Shifts As DataServer.DataFile = DataServer.DataStore.Table("shifts.txt")
+                Shifts.Rows.Add(New DataServer.DataRecord(Shifts, "Test|901|1|1|2025-12-24 20:00|2025-12-25 06:00|0|0|0|0|0|0|0|0|10|0|1|0".Split("|"c)))
+                Shifts.Rows.Add(New DataServer.DataRecord(Shifts, "Test|902|1|1|2025-12-15 07:00|2025-12-15 21:00|0|0|0|0|0|0|0|0|45|0|1|0".Split("|"c)))
+                Using Clt As TmxDallavel = NewClient("http://127.0.0.1:" & Srv.ApiPort & "/Api/Extern")
+                    Clt.UserName = "chef" : Clt.UserCompany = "Test" : Clt.UserPwd = "taxi"
+                    Assert.True(Clt.LogIn())
+                    Dim Preview = Function(Add As Boolean, Min2 As Boolean, MvA As Boolean, ShortBreak As Boolean, IDs As List(Of Integer)) As String
+                                      Assert.True(Clt.GenEmplGrossPym(5000, 0, 0, New Date(2025, 12, 1), New Date(2025, 12, 31), 10D, 0D, False, False, 25D, 40D, 50D,
+                                                                      125D, 150D, 300D, MvA, 0D, 0D, False, False, Min2, False, 0, Add, ShortBreak, IDs, 0))
+                                      Assert.Equal(999, Clt.LastDbResult.DbRetVal)
+                                      Return Clt.LastDbResult.DbMessage
+                                  End Function
+                    Dim Xmas As String = "Zuschläge: Nacht 6,00 Std. x 25 %, Nacht erhöht 4,00 Std. x 40 %, Weihnachten/1. Mai 10,00 Std. x 150 % = "
+                    Dim Added As String = Preview(True, False, False, False, New List(Of Integer) From {901})
+                    Assert.Contains("Stundenlohn: 10,00 Std. x 10,00 € = 100,00 €", Added)
+                    Assert.Contains(Xmas & "181,00 €", Added)
+                    Assert.Contains("Bruttolohn: 281,00 €", Added)
+                    Dim Higher As String = Preview(False, False, False, True, New List(Of Integer) From {901})
+                    Assert.Contains("Stundenlohn: 9,83 Std. x 10,00 € = 98,30 €", Higher)
+                    Assert.Contains(Xmas & "150,00 €", Higher)
+                    Assert.Contains("Bruttolohn: 248,30 €", Higher)
+                    Dim Both As String = Preview(True, True, True, False, New List(Of Integer) From {901, 902})
+                    Assert.Contains("Stundenlohn: 23,25 Std. x 10,00 € = 232,50 €", Both)
+                    Assert.Contains(Xmas & "181,00 €", Both)
+                    Assert.Contains("Mehrverpflegung: 1 x 0,00 € (ab 8 Std.) + 1 x 14,00 € (ab 14 Std.) = 14,00 €", Both)
+                    Assert.Contains("Bruttolohn: 427,50 €", Both)
                 End Using
             End Using
         End Sub
