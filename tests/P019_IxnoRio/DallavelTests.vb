@@ -103,8 +103,9 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>March 2025: Becker's night shift 21 (Friday 18-02 h, 6 night hours from 20 h) and, after it, her day
-        ''' shift 22 (Monday 06-14 h, none), each 7.50 h, with her template of 2025 (12.82 per hour, night 25 %): each
-        ''' shift counts its own night hours; 15 h x 12.82 = 192.30, 6 h x 12.82 x 25 % = 19.23: 211.53.</summary>
+        ''' shift 22 (Monday 06-14 h, none), each 7.50 h, with her template of 2025 (12.82 per hour, night 25 %, raised night
+        ''' 40 % from 0 h after a start before midnight): each shift counts its own night hours; 15 h x 12.82 = 192.30,
+        ''' (4 h x 25 % + 2 h x 40 %) x 12.82 = 23.08: 215.38.</summary>
         <Fact>
         Public Sub GrossWage_NightShiftThenDayShift_NightHoursOfEachShift()
             Using Srv As New StandInServer(GrantTariff:=True)
@@ -112,13 +113,13 @@ Namespace P019_IxnoRio
                 Dim Drivers As String() = Nothing, Msgs As String() = Nothing
                 ClientSession.Run(Srv, Sub(S) GrossWageOfMonth(S, 3, Drivers, Preview, Msgs), WorkYear:=2025)
 
-                Assert.Contains("Schicht 21  07.03.2025 18:00 - 02:00  7,50 Std. (Nacht 6,00, Sonntag 0,00)", Preview)
-                Assert.Contains("Schicht 22  10.03.2025 06:00 - 14:00  7,50 Std. (Nacht 0,00, Sonntag 0,00)", Preview)
-                Assert.Contains("Zuschläge: Nacht 6,00 Std. x 25 %, Sonntag 0,00 Std. x 50 % = 19,23 €", Preview)
-                Assert.Equal({"Die Bruttolohnabrechnung Nr. 1 über 211,53 € wurde gespeichert."}, Msgs)
+                Assert.Contains("Schicht 21  07.03.2025 18:00 - 02:00  7,50 Std. (Nacht 6,00, Sonn-/Feiertag 0,00)", Preview)
+                Assert.Contains("Schicht 22  10.03.2025 06:00 - 14:00  7,50 Std. (Nacht 0,00, Sonn-/Feiertag 0,00)", Preview)
+                Assert.Contains("Zuschläge: Nacht 4,00 Std. x 25 %, Nacht erhöht 2,00 Std. x 40 % = 23,08 €", Preview)
+                Assert.Equal({"Die Bruttolohnabrechnung Nr. 1 über 215,38 € wurde gespeichert."}, Msgs)
                 Dim G As String() = Srv.Rows("gross_wages.txt").Single
                 Assert.Equal("21,22", G(5))
-                Assert.Equal({15D, 6D, 0D, 60.1D, 192.3D, 0D, 19.23D, 211.53D}, Enumerable.Range(6, 8).Select(Function(i) Num(G, i)).ToArray)
+                Assert.Equal({15D, 6D, 0D, 60.1D, 192.3D, 0D, 23.08D, 215.38D}, Enumerable.Range(6, 8).Select(Function(i) Num(G, i)).ToArray)
             End Using
         End Sub
 
