@@ -395,8 +395,7 @@ Public Module Dallavel
                 M = M.AddMinutes(1)
             Loop
             ' Arbeitsweg: the commute counts once per shift as working time; a pause under 15 minutes is taken off only with "Kurze Pausen".
-            Dim Pause As Integer = If(S.Int("pause") < 15 AndAlso Not T.KurzePause, 0, S.Int("pause"))
-            Dim H As Decimal = Math.Round(CDec(Span.TotalMinutes - Pause + If(T.ArbWegNutzen, T.ArbWegSek / 60, 0)) / 60D, 2)
+            Dim H As Decimal = Math.Round(CDec(Span.TotalMinutes - DataServer.Shifts.Pause(S, T.KurzePause) + If(T.ArbWegNutzen, T.ArbWegSek / 60, 0)) / 60D, 2)
             ' Mehrverpflegung: a shift of at least 8 hours (start to end) earns the 8-hour amount, of at least 14 hours the 14-hour one.
             If Span.TotalHours >= 14 Then N14 += 1 Else If Span.TotalHours >= 8 Then N8 += 1
             Dim U As Decimal = S.Dec("price") + S.Dec("surcharge")

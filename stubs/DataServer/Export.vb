@@ -92,7 +92,7 @@ Public Module Export
         Dim Cars As HashSet(Of Integer) = Ids(If(AsTask, Par(Rq, "FzgIDs").String, Par(Rq, "fkTaxiID").Int32.ToString))
         Dim Drvs As HashSet(Of Integer) = Ids(If(AsTask, Par(Rq, "PersIDs").String, Par(Rq, "fkPersID").Int32.ToString))
         Dim Col As New TmxSelectionItemCollection
-        For Each S As DataRecord In ShiftData.ShiftsIn(Rq.Customer, Start, Upto).Where(Function(x) x.Bool("closed"))
+        For Each S As DataRecord In ShiftData.ShiftsIn(Rq.Customer, Start, Upto, FinishedOnly:=True)
             If Cars.Count > 0 AndAlso Not Cars.Contains(S.Int("vehicle")) Then Continue For
             If Drvs.Count > 0 AndAlso Not Drvs.Contains(S.Int("driver")) Then Continue For
             Dim V As DataRecord = Vehicle(S), D As DataRecord = Driver(S)
@@ -146,14 +146,14 @@ Public Module Export
         Dim Mode As Integer = Par(Rq, "ExpMode").Int32
         Dim Marks As DataFile = DataStore.Table(cExports, "customer|shift|exported|expmode")
         Dim Done As New HashSet(Of Integer)(Marks.OfCustomer(Rq.Customer).Select(Function(m) m.Int("shift")))
-        Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "@Start").Date, Par(Rq, "@Ende").Date).Where(Function(s)
+        Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "@Start").Date, Par(Rq, "@Ende").Date, FinishedOnly:=True).Where(Function(s)
                 Select Case Par(Rq, "DataMode").Int32
                     Case 0 : If Not Items.Contains(s.Int("driver")) Then Return False
                     Case 1 : If Not Items.Contains(s.Int("vehicle")) Then Return False
                     Case 2 : If Not Items.Contains(Vehicle(s).Int("number")) Then Return False
                 End Select
                 If Only.Count > 0 AndAlso Not Only.Contains(s.ID) Then Return False
-                Return s.Bool("closed") AndAlso Not (Par(Rq, "@ToEdit").Boolean AndAlso Done.Contains(s.ID))
+                Return Not (Par(Rq, "@ToEdit").Boolean AndAlso Done.Contains(s.ID))
             End Function).ToList
 
         Dim Bytes As Byte()
@@ -174,8 +174,7 @@ Public Module Export
             If Hdr Then TrpLines.Add(String.Join(Sep, {"Schicht", "Tour", "Beginn", "Ende", "km besetzt", "km leer", "Fahrpreis", "Zuschlag", "MwSt", "Zahlart"}))
             For Each S As DataRecord In Shifts
                 Dim V As DataRecord = Vehicle(S), D As DataRecord = Driver(S)
-                Dim Pause As Integer = S.Int("pause")
-                If Pause < 15 AndAlso Not Par(Rq, "KurzePause").Boolean Then Pause = 0
+                Dim Pause As Integer = ShiftData.Pause(S, Par(Rq, "KurzePause").Boolean)
                 ShtLines.Add(String.Join(Sep, {S.ID.ToString, S.Dat("start").ToString(DtFmt, Inv), S.Dat("end").ToString(DtFmt, Inv), V("number"), V("plate"),
                     D("number"), D("lastname") & " " & D("firstname"), Num(S.Dec("kmend") - S.Dec("kmstart")), Num(S.Dec("kmocc")), S("hirings"),
                     Num(S.Dec("price")), Num(S.Dec("surcharge")), Num(S.Dec("price") + S.Dec("surcharge")), Num(S.Dec("cash")), Num(S.Dec("card"))}) &
@@ -246,7 +245,7 @@ Public Module Export
             If Shifts Is Nothing Then Return
         Else
             Dim Cars As HashSet(Of Integer) = Ids(Par(Rq, "FzgIDs").String)
-            Shifts = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "Ende").Date).Where(Function(s) Cars.Contains(s.Int("vehicle")) AndAlso s.Bool("closed")).ToList
+            Shifts = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "Ende").Date, Cars, FinishedOnly:=True)
         End If
         Dim Out As New StringBuilder
         For Each S As DataRecord In Shifts
@@ -277,8 +276,8 @@ Public Module Export
         Dim Cars As HashSet(Of Integer) = Ids(Par(Rq, "IDList").String)
         Dim Only As HashSet(Of Integer) = Ids(Par(Rq, "ShftIDs").String)
         Dim Lines As New List(Of String) From {"Schichtzettel " & Par(Rq, "Start").Date.ToString("dd.MM.yyyy", Inv) & " - " & Par(Rq, "End").Date.ToString("dd.MM.yyyy", Inv), ""}
-        Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "End").Date.AddSeconds(-1)).
-            Where(Function(s) Cars.Contains(s.Int("vehicle")) AndAlso s.Bool("closed") AndAlso (Only.Count = 0 OrElse Only.Contains(s.ID))).ToList
+        Dim Shifts As List(Of DataRecord) = ShiftData.ShiftsIn(Rq.Customer, Par(Rq, "Start").Date, Par(Rq, "End").Date.AddSeconds(-1), Cars, FinishedOnly:=True).
+            Where(Function(s) Only.Count = 0 OrElse Only.Contains(s.ID)).ToList
         For Each S As DataRecord In Shifts
             Lines.AddRange(ShiftLines(S))
             Lines.Add("")

@@ -34,7 +34,7 @@ Public Module Reports
         Shifts.Period(Rq.Params.ParamByName("WorkYear").Int32, Nr, From, UpTo)
         Title = If(Nr <= 12, From.ToString("MMMM yyyy", Shifts.DE), From.ToString("dd.MM.yyyy") & " - " & UpTo.ToString("dd.MM.yyyy"))
         Dim Ids As List(Of Integer) = Shifts.IdList(Rq.Params.ParamByName(If(ByVehicle, "Vehicles", "Personal")).String)
-        Return Shifts.ShiftsIn(Rq.Customer, From, UpTo, If(ByVehicle, Ids, Nothing), If(ByVehicle, Nothing, Ids)).Where(Function(s) s.Bool("closed")).ToList
+        Return Shifts.ShiftsIn(Rq.Customer, From, UpTo, If(ByVehicle, Ids, Nothing), If(ByVehicle, Nothing, Ids), FinishedOnly:=True)
     End Function
 
     ''' <summary>A line of sums over shifts: count, kilometres, hirings, fares, surcharges, turnover.</summary>
@@ -127,7 +127,7 @@ Public Module Reports
     ''' <summary>The finished shifts of the check's vehicles in its period.</summary>
     Private Function CheckShifts(ByVal Rq As DataRequest) As List(Of DataRecord)
         Return Shifts.ShiftsIn(Rq.Customer, Rq.Params.ParamByName("Start").Date, Rq.Params.ParamByName("Ende").Date,
-            Shifts.IdList(Rq.Params.ParamByName("Fzg").String)).Where(Function(s) s.Bool("closed")).ToList
+            Shifts.IdList(Rq.Params.ParamByName("Fzg").String), FinishedOnly:=True)
     End Function
 
     ''' <summary>KmBtwnShifts: the kilometres a vehicle was driven between two consecutive shifts (the next shift's

@@ -39,9 +39,11 @@ Public Module Shifts
         Return DataStore.Table("shifts.txt").OfCustomer(Customer).OrderBy(Function(s) s.Dat("start")).ToList
     End Function
 
-    ''' <summary>The customer's shifts that start from From up to UpTo, of the given vehicles and drivers (Nothing: all).</summary>
-    Public Function ShiftsIn(ByVal Customer As String, ByVal From As Date, ByVal UpTo As Date, Optional ByVal Vehicles As ICollection(Of Integer) = Nothing, Optional ByVal Drivers As ICollection(Of Integer) = Nothing) As List(Of DataRecord)
-        Return ShiftsOf(Customer).Where(Function(s) s.Dat("start") >= From AndAlso s.Dat("start") <= UpTo AndAlso
+    ''' <summary>The customer's shifts that start from From up to UpTo, of the given vehicles and drivers (Nothing: all);
+    ''' with FinishedOnly only the finished (closed) ones.</summary>
+    Public Function ShiftsIn(ByVal Customer As String, ByVal From As Date, ByVal UpTo As Date, Optional ByVal Vehicles As ICollection(Of Integer) = Nothing, Optional ByVal Drivers As ICollection(Of Integer) = Nothing,
+                             Optional ByVal FinishedOnly As Boolean = False) As List(Of DataRecord)
+        Return ShiftsOf(Customer).Where(Function(s) s.Dat("start") >= From AndAlso s.Dat("start") <= UpTo AndAlso (Not FinishedOnly OrElse s.Bool("closed")) AndAlso
             (Vehicles Is Nothing OrElse Vehicles.Contains(s.Int("vehicle"))) AndAlso (Drivers Is Nothing OrElse Drivers.Contains(s.Int("driver")))).ToList
     End Function
 
@@ -102,6 +104,11 @@ Public Module Shifts
     ''' <summary>The kilometres of a shift: odometer at its end minus at its start (0 while unfinished).</summary>
     Public Function KmTotal(ByVal Shift As DataRecord) As Decimal
         Return If(Shift.Bool("closed"), Shift.Dec("kmend") - Shift.Dec("kmstart"), 0D)
+    End Function
+
+    ''' <summary>The minutes of a shift's pause taken off its working time: a pause under 15 minutes only with "Kurze Pausen" (ShortBreaks).</summary>
+    Public Function Pause(ByVal Shift As DataRecord, ByVal ShortBreaks As Boolean) As Integer
+        Return If(Shift.Int("pause") < 15 AndAlso Not ShortBreaks, 0, Shift.Int("pause"))
     End Function
 
     ''' <summary>Can the shift still be changed (driver, type)? Not once its sheet is printed, nor while unfinished.</summary>
