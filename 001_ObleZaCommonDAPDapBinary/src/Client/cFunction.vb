@@ -227,7 +227,7 @@ Namespace Client
                 For Each Info As KsTlvBinInfoEx In DataInfo
                     Select Case Info.TagID
                         Case &H1101
-                            MyBase.TagDict.Item("SessId") = New KsTlvBinString(TlvDataArray, Info)
+                            MyBase.TagDict.Item("SessID") = New KsTlvBinString(TlvDataArray, Info)
                         Case &H1102
                             MyBase.TagDict.Item("Crypt") = New KsTlvBinInt32(TlvDataArray, Info)
                         Case &H1103
