@@ -108,7 +108,7 @@ Namespace Global.ObleZa.Common.DAP.Tools
                     Return BitConverter.GetBytes(Convert.ToInt64(Data))
                 Case TypeCode.SByte
                     Dim bytArry(0) As Byte
-                    bytArry(0) = Convert.ToByte(Data)
+                    bytArry(0) = CByte(CInt(Convert.ToSByte(Data)) And &HFF)
                     Return bytArry
                 Case TypeCode.Single
                     Return BitConverter.GetBytes(Convert.ToSingle(Data))
