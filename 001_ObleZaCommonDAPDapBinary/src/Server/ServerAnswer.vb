@@ -120,7 +120,13 @@ Namespace Server
             ' Setting Position moves the caller's stream, which is left just after the bytes that
             ' were read.
             DataStream.Position = Info.Start
-            DataStream.Read(tmpTlvVal, 0, Info.TotLength)
+            Dim tmpRead As Integer = 0
+            Dim tmpCnt As Integer
+            Do While tmpRead < Info.TotLength
+                tmpCnt = DataStream.Read(tmpTlvVal, tmpRead, Info.TotLength - tmpRead)
+                If tmpCnt = 0 Then Throw New EndOfStreamException()
+                tmpRead += tmpCnt
+            Loop
 
             MyBase.FromTlvBytes(tmpTlvVal)
 
