@@ -222,6 +222,9 @@ Public Class DAPfData : Inherits ObleZa.Common.DAP.TLV.DAPTLVAsciiText
                         Case Else
                             Throw New ObleZa.Common.DAP.GeneralExceptions.DAPUnexpectedTypeException("Unexpected datatype. Type isn't ""0x4"" or ""0x14"". Type is 0x" & Hex(clsInfo.BtType), "DAPfData.DecodeData")
                     End Select
+
+                Case Else
+                    TLV_Factory.GetTLVofStream(Data, intStart, intNext, booLesen)
             End Select
 
             If booLesen Then
