@@ -321,12 +321,14 @@ Friend Class fParameterCollection : Inherits DictionaryBase
                     clsLok = New DAPfParamter()
                     clsLok.FromTLV(TLV_Factory.GetDATAofStream(Data, intStart, intNext, booLesen))
                     Me.Add(clsLok)
+                Case Else
+                    TLV_Factory.GetDATAofStream(Data, intStart, intNext, booLesen)
             End Select
 
             If booLesen Then
                 intStart = intNext
             Else
-                MsgBox("Fehler")
+                Throw New ObleZa.Common.DAP.GeneralExceptions.DAPPackageDecodeException("A ""TLV_Factory.GetDATAofStream""-call returned a failure-value. (TAG: " & clsInfo.TAGhex & ")", "fParameterCollection.DecodeData")
             End If
         Loop
 
