@@ -1,3 +1,5 @@
+Imports System.Runtime.Serialization
+
 ''' <summary>
 ''' Base for the package exceptions. It carries the name of the raising function, and ToString puts
 ''' that name in front of the base text when it is not blank.
@@ -29,6 +31,11 @@ Public Class DAPBaseException
       MyBase.New(Message, InnerException)
       Me.mStrFunction = [Function]
    End Sub
+
+   Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+      MyBase.New(info, context)
+      Me.mStrFunction = info.GetString("mStrFunction")
+   End Sub
 #End Region
 
 #Region "Privat fields"
@@ -36,6 +43,11 @@ Public Class DAPBaseException
 #End Region
 
 #Region "Overrides"
+
+   Public Overrides Sub GetObjectData(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+      MyBase.GetObjectData(info, context)
+      info.AddValue("mStrFunction", Me.mStrFunction)
+   End Sub
 
 #Region "New to string!"
 
