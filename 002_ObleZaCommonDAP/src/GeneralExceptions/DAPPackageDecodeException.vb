@@ -32,7 +32,8 @@ Public Class DAPPackageDecodeException : Inherits DAPBaseException
         ' Gives the form Function: "name" --> message, so the failing decoder can be told from the
         ' text.
         Dim strReturn As String = "Function: """ & [Function] & """ --> " & Me.Message
-        If strReturn.Trim.Length = 0 Then
+        If Me.InnerException IsNot Nothing Then strReturn &= " (" & MyBase.ToString() & ")"
+        If [Function] Is Nothing OrElse [Function].Trim.Length = 0 Then
             strReturn = "Function: unknown --> Unexpacted exception or a function delivered a returnvalue that indicates a failure(" & MyBase.ToString() & ")"
         End If
         Return strReturn
