@@ -31,7 +31,9 @@ Public Class DAPPackageStructureException : Inherits DAPBaseException
     Public Overrides Function ToString() As String
         ' Gives the form Function: "name" --> message, naming the method that raised the error.
         Dim strReturn As String = "Function: """ & [Function] & """ --> " & Me.Message
-        If strReturn.Trim.Length = 0 Then
+        If InnerException IsNot Nothing Then strReturn &= " ---> " & InnerException.ToString()
+        If StackTrace IsNot Nothing Then strReturn &= Environment.NewLine & StackTrace
+        If [Function] Is Nothing OrElse [Function].Trim.Length = 0 Then
             strReturn = "Function: unknown --> The structure of the client-data-package isn't correct(" & MyBase.ToString() & ")"
         End If
         Return strReturn
