@@ -33,8 +33,10 @@ Public Class DAPUnexpectedTypeException : Inherits DAPBaseException
     ''' </summary>
     Public Overrides Function ToString() As String
         Dim strReturn As String = "Function: """ & [Function] & """ --> " & Me.Message
-        If strReturn.Trim.Length = 0 Then
+        If String.IsNullOrEmpty([Function]) Then
             strReturn = "Function: unknown --> Unexpected datatype or TLV-Type (Tokken)(" & MyBase.ToString() & ")"
+        ElseIf Me.InnerException IsNot Nothing Then
+            strReturn = strReturn & " (" & MyBase.ToString() & ")"
         End If
         Return strReturn
     End Function
