@@ -38,15 +38,18 @@ Namespace Logging
         End Sub
 
         Public Sub New(ByVal LogFile As String)
+            Me.New()
             Me.LogFile = LogFile
         End Sub
 
         Public Sub New(ByVal LogFile As String, ByVal LogLevel As Integer)
+            Me.New()
             Me.LogFile = LogFile
             Me.LogLevel = LogLevel
         End Sub
 
         Public Sub New(ByVal LogFile As String, ByVal LogLevel As Integer, ByVal HoldedItems As Integer)
+            Me.New()
             Me.LogFile = LogFile
             Me.LogLevel = LogLevel
             Me.HoldedItems = HoldedItems
