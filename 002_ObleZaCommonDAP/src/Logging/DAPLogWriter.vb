@@ -35,15 +35,18 @@ Namespace Logging
         End Sub
 
         Public Sub New(ByVal LogFile As String)
+            Me.New()
             Me.LogFile = LogFile
         End Sub
 
         Public Sub New(ByVal LogFile As String, ByVal LogLevel As Integer)
+            Me.New()
             Me.LogFile = LogFile
             Me.LogLevel = LogLevel
         End Sub
 
         Public Sub New(ByVal LogFile As String, ByVal LogLevel As Integer, ByVal HoldedItems As Integer)
+            Me.New()
             Me.LogFile = LogFile
             Me.LogLevel = LogLevel
             Me.HoldedItems = HoldedItems
@@ -210,7 +213,7 @@ Namespace Logging
                 hasErr = False
             Finally
                 If (Not fs Is Nothing) Then
-                    fs.Flush()
+                    If fs.CanWrite Then fs.Flush()
                     fs.Close()
                 End If
             End Try
