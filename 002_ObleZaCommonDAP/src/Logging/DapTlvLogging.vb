@@ -121,9 +121,9 @@ Namespace Logging
 
             ActDataPos = 18
             ' Decoding starts at offset 18 to skip the frame's own header. Each pass reads the
-            ' next 18-character item header, so Data shorter than 36 characters makes Substring
-            ' throw.
-            Do While Nextpos >= 0
+            ' next 18-character item header; a frame with no items ends the loop at once, and an
+            ' incomplete item header makes Substring throw.
+            Do While Nextpos >= 0 AndAlso ActDataPos < Data.Length
                 aTlvInfo.GetInfos(Data.Substring(ActDataPos, 18))
                 Dim logRow As DAPLogBaseItem
 
@@ -259,9 +259,9 @@ Namespace Logging
             'die nicht unbedingt eine Prüfung wert sind... Naja
 
             ActDataPos = 18
-            ' Starts at offset 18 past the frame header; Data shorter than 36 characters makes
-            ' Substring throw.
-            Do While Nextpos >= 0
+            ' Starts at offset 18 past the frame header; a frame with no items ends the loop at
+            ' once, and an incomplete item header makes Substring throw.
+            Do While Nextpos >= 0 AndAlso ActDataPos < Data.Length
                 aTlvInfo.GetInfos(Data.Substring(ActDataPos, 18))
                 Dim logRow As DAPLogBaseItem
 
