@@ -93,14 +93,21 @@ Namespace Server
       i = 0
       tmpTlv = New DAPTlvInfo
       ' Old entries are cleared first, so after a stop the list holds only the containers decoded
-      ' before it. Each header read takes 18 characters at the current offset, and a shorter tail
-      ' makes Substring throw ArgumentOutOfRangeException.
+      ' before it. Each header read takes 18 characters at the current offset. Empty data decodes
+      ' to an empty list; a shorter tail returns False, or throws when WithExceptions is True.
       bRet = True
 
       'Clear old datas
       Me.List.Clear()
       'Decode Datenstream
       While i >= 0
+        If Data.Length - lenNull < 18 Then
+          If Data.Length = 0 Then Exit While
+          If WithExceptions = False Then
+            bRet = False
+            Exit While
+          End If
+        End If
         'Take infos out of package
         tmpTlv.GetInfos(Data.Substring(lenNull, 18))
         Select Case tmpTlv.TAGdec
@@ -127,6 +134,7 @@ Namespace Server
           lenNull = i
         Else
           'Exit loop -> error
+          bRet = False
           Exit While
         End If
       End While
