@@ -103,7 +103,7 @@ Namespace Server
       Me.List.Clear()
 
       'Decode Datenstream
-      While i >= 0
+      While i >= 0 AndAlso Data.Length - lenNull >= 18
         'Infos dazu aus dem Paket holen
         tmpTlv.GetInfos(Data.Substring(lenNull, 18))
 
@@ -133,6 +133,7 @@ Namespace Server
           lenNull = i
         Else
           'Exit loop -> error
+          bRet = False
           Exit While
         End If
       End While
