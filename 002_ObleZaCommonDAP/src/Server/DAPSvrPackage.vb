@@ -44,8 +44,10 @@ Public Class DAPSvrPackage
         ' We need a Byte()-const for the hashing
         Dim Data() As Byte = New ASCIIEncoding().GetBytes(allTLVstr)
         ' Calculate a hash of the packagestring
-        Dim md5obj As New MD5CryptoServiceProvider()
-        Dim hash As Byte() = md5obj.ComputeHash(Data)
+        Dim hash As Byte()
+        Using md5obj As New MD5CryptoServiceProvider()
+            hash = md5obj.ComputeHash(Data)
+        End Using
         ' Convert the hash to a string, take care of the startingzeros
         Dim strHash As String = "$"
         Dim intpos As Integer
@@ -176,8 +178,10 @@ Public Class DAPSvrPackage
 
     Private Function GetHashCodeOfData(ByRef Data() As Byte) As String
         ' Calculate a hash of the packagestring
-        Dim md5obj As New MD5CryptoServiceProvider()
-        Dim hash As Byte() = md5obj.ComputeHash(Data)
+        Dim hash As Byte()
+        Using md5obj As New MD5CryptoServiceProvider()
+            hash = md5obj.ComputeHash(Data)
+        End Using
         ' Convert the hash to a string, take care of the startingzeros
         Dim strHash As String = "$"
         Dim intpos As Integer
