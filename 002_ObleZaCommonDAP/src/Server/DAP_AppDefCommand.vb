@@ -243,6 +243,16 @@ Namespace Server
 
 		Public Overrides Sub Clear()
 			MyBase.Clear()
+			mClsName.Clear()
+			mclsBibl.Clear()
+			mclsVers.Clear()
+			mclsStart.Clear()
+			mClsEnd.Clear()
+			mClsSubSet.Clear()
+			mClsResType.Clear()
+			mClsAnnounce.Clear()
+			mclsParams.Clear()
+			mClsRight.Clear()
 		End Sub
 
 #End Region
