@@ -152,7 +152,7 @@ Namespace Server
     Public Overrides Function FromTLV(ByVal Data As String) As Boolean
       'Decode Data
       FromTLV = MyBase.FromTLV(Data)
-      DecodeData(Data)
+      DecodeData(New System.Text.ASCIIEncoding().GetString(MyBase.Value))
     End Function
 
     Public Overrides Function ToTLV() As String
@@ -380,7 +380,7 @@ Namespace Server
       'Decode Datenstream
       While i >= 0
         'Infos dazu aus dem Paket holen
-        tmpTlv.GetInfos(Data.Substring(lenNull, TLV_REDIRECTU))
+        tmpTlv.GetInfos(Data.Substring(lenNull, Math.Min(TLV_REDIRECTU, Data.Length - lenNull)))
 
         Select Case tmpTlv.TAGdec
 
