@@ -102,7 +102,7 @@ Namespace Server
         End Try
       End Get
       Set(ByVal Value As String)
-        Me.mClsCompName.Value = "" & Value.Trim()
+        Me.mClsCompName.Value = ("" & Value).Trim()
       End Set
     End Property
 
