@@ -220,9 +220,9 @@ Namespace TLV
 					Dim Len As Integer = TlvInf.LENdec + 18
 
 					[Next] = Start + Len
-					' Subtracting 17 means at least 18 characters must follow for another element
+					' Subtracting 18 means at least 18 characters must follow for another element
 					' to be read. A shorter tail is ignored.
-					If [Next] > Data.Length - 17 Then
+					If [Next] > Data.Length - 18 Then
 						[Next] = -1
 					End If
 
@@ -253,7 +253,7 @@ Namespace TLV
 					Dim Len As Integer = TlvInf.LENdec + 18
 
 					[Next] = Start + Len
-					If [Next] > Data.Length - 17 Then
+					If [Next] > Data.Length - 18 Then
 						[Next] = -1
 					End If
 
@@ -289,7 +289,7 @@ Namespace TLV
 					Dim Len As Integer = TlvInf.LENdec + 18
 
 					[Next] = Start + Len
-					If [Next] > Data.Length - 17 Then
+					If [Next] > Data.Length - 18 Then
 						[Next] = -1
 					End If
 
