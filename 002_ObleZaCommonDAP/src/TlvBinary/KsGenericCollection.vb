@@ -40,8 +40,7 @@ Namespace TlvBinary
                 Try
                     Return CType(List(Index), T)
                 Catch ex As Exception
-                    Dim Output As T
-                    Return Output
+                    Throw
                 End Try
             End Get
         End Property
