@@ -60,7 +60,12 @@ Namespace TlvBinary
 		Dim tmpArr(Info.TotLength - 1) As Byte
 		' Seeking moves the caller's stream; after Read its position lies behind this record.
 		DataStream.Position = Info.Start
-		DataStream.Read(tmpArr, 0, Info.TotLength)
+		Dim intRead As Integer = 0
+		Do While intRead < Info.TotLength
+			Dim intCount As Integer = DataStream.Read(tmpArr, intRead, Info.TotLength - intRead)
+			If intCount = 0 Then Throw New System.IO.EndOfStreamException()
+			intRead += intCount
+		Loop
 		FromTlvBytes(tmpArr)
 	End Sub
 	''' <summary>
