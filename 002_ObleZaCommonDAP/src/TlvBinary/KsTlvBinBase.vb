@@ -356,7 +356,7 @@ Namespace TlvBinary
 			'Als Letztes in den Headerblock(TAG) den Byte einfügen, der den Typ beschreibt
 			bytArrRes(8) = mBytTypId
 			'Spezielle Behandlung bei der Verwendung von Sub-TAGs:
-			If Not mDicTAGs Is Nothing Then
+			If mBytData Is Nothing AndAlso Not mDicTAGs Is Nothing Then
 				'Bis hierhin entsprechen die Längeninformationen des Container TAGs:
 				intOffset = CInt(mDicTAGs.GetTotalLength)
 				'Container TAG kann Nutzddaten haben oder auch nicht! Meist bei Arrays der Fall!
