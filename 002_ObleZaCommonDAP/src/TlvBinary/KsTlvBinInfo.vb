@@ -20,7 +20,9 @@ Namespace TlvBinary
         Private mBytTypId As Byte
 
         Public Sub New(ByVal Data() As Byte)
-            Me.FromTlvBytes(Data)
+            If Not Me.FromTlvBytes(Data) Then
+                Throw New ArgumentException("Invalid TLV data.", "Data")
+            End If
         End Sub
 
         ''' <summary>
