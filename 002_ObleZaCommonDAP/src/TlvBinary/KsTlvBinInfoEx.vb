@@ -25,23 +25,23 @@ Namespace TlvBinary
         Private mIntTotLen As Int32
 
         Public Sub New(ByRef Data() As Byte)
-            Me.FromTlvBytes(Data)
+            If Not Me.FromTlvBytes(Data) Then Throw New InvalidDataException("Incomplete TLV header.")
         End Sub
 
         Public Sub New(ByRef Data() As Byte, ByVal Start As Int32)
-            Me.FromTlvBytes(Data, Start)
+            If Not Me.FromTlvBytes(Data, Start) Then Throw New InvalidDataException("Incomplete TLV header.")
         End Sub
 
         Public Sub New(extBufferPos As Int32, ByRef data() As Byte)
             mIntStart = extBufferPos
-            Me.FromTlvBytes(data)
+            If Not Me.FromTlvBytes(data) Then Throw New InvalidDataException("Incomplete TLV header.")
         End Sub
 
         Public Sub New(ByRef DataStream As System.IO.FileStream, ByVal Start As Int32)
             Dim BytDat(HeaderLen - 1) As Byte
             DataStream.Position = Start
-            DataStream.Read(BytDat, 0, HeaderLen)
-            Me.FromTlvBytes(BytDat)
+            If DataStream.Read(BytDat, 0, HeaderLen) < HeaderLen Then Throw New InvalidDataException("Incomplete TLV header.")
+            If Not Me.FromTlvBytes(BytDat) Then Throw New InvalidDataException("Incomplete TLV header.")
             mIntStart = Start
         End Sub
 
@@ -49,8 +49,8 @@ Namespace TlvBinary
             Dim BytDat(HeaderLen - 1) As Byte
 
             DataStream.Position = Start
-            DataStream.Read(BytDat, 0, HeaderLen)
-            Me.FromTlvBytes(BytDat)
+            If DataStream.Read(BytDat, 0, HeaderLen) < HeaderLen Then Throw New InvalidDataException("Incomplete TLV header.")
+            If Not Me.FromTlvBytes(BytDat) Then Throw New InvalidDataException("Incomplete TLV header.")
             mIntStart = Start
         End Sub
 
