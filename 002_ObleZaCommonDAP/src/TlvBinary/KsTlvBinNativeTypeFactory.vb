@@ -150,7 +150,10 @@ Namespace TlvBinary
         ''' <returns></returns>
         Public Shared Function GetRefTypeTag(Of RefType As Class)(ByVal Data() As Byte) As RefType
             Dim TLVDat As New KsTlvBinBase(Data)
-            Return CType(CObj(TLVDat), RefType)
+            If TypeOf CObj(TLVDat) Is RefType Then Return CType(CObj(TLVDat), RefType)
+            Dim Tag As Object = Activator.CreateInstance(GetType(RefType))
+            Tag.FromTlvBytes(Data)
+            Return CType(Tag, RefType)
         End Function
 
     End Class
