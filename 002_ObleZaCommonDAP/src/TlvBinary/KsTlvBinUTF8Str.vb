@@ -411,7 +411,7 @@ Namespace TlvBinary
                 End If
 
             Catch ex As Exception
-
+                IsValid = False
             End Try
 
             Return IsValid
@@ -503,6 +503,8 @@ Namespace TlvBinary
         End Sub
 
         Public Sub New(ByVal TagID As Integer, ByVal Value As NativeType)
+            'Setze den Byte - Datentypen
+            mBytTypId = AnalyseType()
             'Setze den Tag - ID
             Me.TagID = TagID
 
@@ -584,7 +586,8 @@ Namespace TlvBinary
                             Return CType(CObj(BitConverter.ToInt64(GetDataBytes, 0)), NativeType)
 
                         Case TypeCode.SByte
-                            Return CType(CObj(GetDataBytes(0)), NativeType)
+                            Dim Wert As Byte = GetDataBytes(0)
+                            Return CType(CObj(CSByte(If(Wert > 127, CInt(Wert) - 256, CInt(Wert)))), NativeType)
 
                         Case TypeCode.Single
                             Return CType(CObj(BitConverter.ToSingle(GetDataBytes, 0)), NativeType)
@@ -656,7 +659,7 @@ Namespace TlvBinary
                             SetDataBytes(BitConverter.GetBytes(Wert))
 
                         Case TypeCode.SByte
-                            Dim Wert As Byte = Convert.ToByte(Value)
+                            Dim Wert As Byte = CByte(CInt(Convert.ToSByte(Value)) And &HFF)
                             Dim t(0) As Byte
                             t(0) = Wert
                             SetDataBytes(t)
@@ -831,6 +834,7 @@ Namespace TlvBinary
                     MS.Position = 0
                     SetDataBytes(MS.ToArray)
                 Catch ex As Exception
+                    Throw
                 Finally
                     MS.Close()
                 End Try
