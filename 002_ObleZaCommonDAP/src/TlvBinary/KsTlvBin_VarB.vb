@@ -817,10 +817,9 @@ Namespace TlvBinary
         Public Property ValueInt32() As Integer
             Get
                 Try
-                    ' No culture is passed here, so the current culture's number format applies,
-                    ' while the setter writes with InvariantCulture. Text such as "1.5", or values
+                    ' Parsing uses InvariantCulture, as the setter does. Text such as "1.5", or values
                     ' beyond Integer range such as "3000000000", end in the Catch and give 0.
-                    Return Integer.Parse(New System.Text.ASCIIEncoding().GetString(Me.GetDataBytes))
+                    Return Integer.Parse(New System.Text.ASCIIEncoding().GetString(Me.GetDataBytes), System.Globalization.CultureInfo.InvariantCulture)
                 Catch
                     Return 0
                 End Try
@@ -833,9 +832,9 @@ Namespace TlvBinary
         Public Property ValueInt64() As Long
             Get
                 Try
-                    ' As with ValueInt32, parsing uses the current culture and failures, including
+                    ' Parsing uses InvariantCulture, as the setter does, and failures, including
                     ' overflow past Long range, return 0.
-                    Return Long.Parse(New System.Text.ASCIIEncoding().GetString(Me.GetDataBytes))
+                    Return Long.Parse(New System.Text.ASCIIEncoding().GetString(Me.GetDataBytes), System.Globalization.CultureInfo.InvariantCulture)
                 Catch ex As Exception
                     Return 0L
                 End Try
