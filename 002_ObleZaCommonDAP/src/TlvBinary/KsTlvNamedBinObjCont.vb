@@ -86,7 +86,12 @@ Namespace TlvBinary
             Initialize()
             Dim BytData(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(BytData, 0, Info.TotLength)
+            Dim ReadTotal As Int32 = 0
+            Do While ReadTotal < Info.TotLength
+                Dim ReadCount As Int32 = DataStream.Read(BytData, ReadTotal, Info.TotLength - ReadTotal)
+                If ReadCount <= 0 Then Throw New EndOfStreamException()
+                ReadTotal += ReadCount
+            Loop
 
             FromTlvBytes(BytData)
         End Sub
@@ -146,7 +151,7 @@ Namespace TlvBinary
                     TagDict.GetTag(Of KsTlvBinArray)("Data").Value = MS.ToArray
 
                 Catch ex As Exception
-
+                    TagDict.GetTag(Of KsTlvBinArray)("Data").Value = Nothing
                 Finally
                     MS.Close()
                 End Try
