@@ -33,7 +33,7 @@ Namespace TlvBinary
 			Dim fi As New FileInfo(FileName)
 			Dim tmpFs As FileStream
 			If fi.Exists Then
-				tmpFs = New FileStream(FileName, FileMode.Open)
+				tmpFs = New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
 			Else
 				Throw New FileNotFoundException("Fehler beim Erstellen ein TlvStreamReader", FileName)
 			End If
@@ -107,16 +107,17 @@ Namespace TlvBinary
 		''' <returns>TlvNew(of TlvType)</returns>
 		Public Function ReadTLV(Of TlvType As New)(ByVal Info As KsTlvBinInfoEx) As TlvType
 			Try
-				' Always builds a KsTlvBinBase and casts it to TlvType. Any TlvType it cannot be
-				' cast to fails inside the Try, and the default of TlvType (Nothing) is returned.
-				Dim tmpTlv As New KsTlvBinBase
+				' Builds a TlvType and fills it as a KsTlvBinBase. A TlvType that is not a
+				' KsTlvBinBase fails inside the Try, and the default of TlvType (Nothing) is returned.
+				Dim tmpResult As New TlvType
+				Dim tmpTlv As KsTlvBinBase = CType(CObj(tmpResult), KsTlvBinBase)
 				Dim tmpData(Info.TotLength - 1) As Byte
 				' Reads the whole record, header included, and leaves the stream position right
 				' after it.
 				Me.MyStream.Position = Info.Start
 				Me.MyStream.Read(tmpData, 0, tmpData.Length)
 				tmpTlv.FromTlvBytes(tmpData)
-				Return CType(CObj(tmpTlv), TlvType)
+				Return tmpResult
 			Catch ex As Exception
 				Return Nothing
 			End Try
