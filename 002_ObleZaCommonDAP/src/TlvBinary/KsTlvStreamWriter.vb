@@ -97,7 +97,7 @@ Namespace TlvBinary
 			If Not Me.disposedValue Then
 				If disposing Then
 					If Me.MyStream IsNot Nothing Then
-						Me.MyStream.Flush()
+						If Me.MyStream.CanWrite Then Me.MyStream.Flush()
 						Me.MyStream.Close()
 						Me.MyStream.Dispose()
 					End If
