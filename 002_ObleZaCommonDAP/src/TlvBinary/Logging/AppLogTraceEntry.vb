@@ -31,6 +31,7 @@ Namespace TlvBinary.Logging
         ''' </summary>
         ''' <param name="Message">Fehlermeldung</param>
         Public Sub New(Message As String)
+            Initialize()
             TagID = 65025
             LogLevel = KsLogLevel.Trace
             Me.Message = Message
