@@ -154,8 +154,8 @@ Namespace TlvBinary.Logging
             Dim ToStringStr As String = ""
 
             ' The level is padded to two digits, so 3 prints as "03" and 12 as "12". ComputerName
-            ' and Message are joined with no separator between them.
-            ToStringStr = String.Concat(CType(LogLevel, Integer).ToString("00"), " -> ", [Date].ToString("dd/MM/yyyy HH:mm:ss.fff"), " ->> ", ProgID, " <<-  ", UserName, " - ", ComputerName, Message)
+            ' and Message are separated by " - ".
+            ToStringStr = String.Concat(CType(LogLevel, Integer).ToString("00"), " -> ", [Date].ToString("dd/MM/yyyy HH:mm:ss.fff"), " ->> ", ProgID, " <<-  ", UserName, " - ", ComputerName, " - ", Message)
 
             RaiseEvent ToStringRequest(Me, TheEvent)
 
