@@ -454,8 +454,11 @@ Namespace TlvBinary.Logging
                 ' Flush and Close run even after an error, so the file handle is released and the
                 ' bytes written so far are kept.
                 If Not StrmLogBook Is Nothing Then
-                    StrmLogBook.Flush()
-                    StrmLogBook.Close()
+                    Try
+                        StrmLogBook.Flush()
+                    Finally
+                        StrmLogBook.Close()
+                    End Try
                 End If
             End Try
         End Sub
@@ -742,11 +745,13 @@ Namespace TlvBinary.Logging
 
         ' Schreibt die noch nicht gespeicherten Einträge in die Datei
         Protected Overridable Sub Dispose(disposing As Boolean)
-            If Not Me.disposedValue Then
-                ' Pending entries are written on the first Dispose only. Later calls do nothing.
-                Call WriteToFile()
-            End If
-            Me.disposedValue = True
+            SyncLock Me
+                If Not Me.disposedValue Then
+                    ' Pending entries are written on the first Dispose only. Later calls do nothing.
+                    Call WriteToFile()
+                End If
+                Me.disposedValue = True
+            End SyncLock
         End Sub
 
         ' Dieser Code wird von Visual Basic hinzugefügt, um das Dispose-Muster richtig zu implementieren.
