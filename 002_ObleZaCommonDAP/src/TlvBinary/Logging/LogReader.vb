@@ -118,10 +118,10 @@ Namespace TlvBinary.Logging
 				fileInfo = New FileInfo(Me.FilePathName)
 
 				If Not fileInfo.Exists Then
-					mExcLast = New FileNotFoundException("Die angegebene Datei konnte nicht gefunden werden", FileName)
+					mExcLast = New FileNotFoundException("Die angegebene Datei konnte nicht gefunden werden", Me.FilePathName)
 					Return False
 				End If
-				fs = New FileStream(Me.FilePathName, FileMode.Open)
+				fs = New FileStream(Me.FilePathName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
 				fs.Position = 0
 
 				tlvInfoCol = New KsGenericCollection(Of KsTlvBinInfoEx)
