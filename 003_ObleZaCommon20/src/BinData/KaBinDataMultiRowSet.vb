@@ -271,15 +271,18 @@ Namespace BinData
                 End If
                 ' Einzelne Zeilen einlesen, bis Totallen erreicht ist
                 Dim myBinRowSet As KsBinDataRowSet = Nothing
-                Do
+                Do While Stream.Position < (posStart + totalLen)
                     myBinRowSet = New KsBinDataRowSet
                     If myBinRowSet.FromBytes(Stream) Then
-                        Me.Add(myBinRowSet)
+                        If Not Me.Add(myBinRowSet) Then
+                            FromBytes = False
+                            Exit Function
+                        End If
                     Else
                         FromBytes = False
                         Exit Function
                     End If
-                Loop While Stream.Position < (posStart + totalLen)
+                Loop
             Catch ex As Exception
                 FromBytes = False
             End Try
