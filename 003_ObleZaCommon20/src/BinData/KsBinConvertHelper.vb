@@ -374,7 +374,10 @@ Namespace BinData
                 ' stream, ReadBytes returns fewer bytes than requested instead of throwing.
                 Dim ibytes As Integer = w.ReadInt32
 
-                Text = Enc.GetString(w.ReadBytes(ibytes))
+                Dim data() As Byte = w.ReadBytes(ibytes)
+                If data.Length < ibytes Then FromStream = False : Exit Function
+
+                Text = Enc.GetString(data)
                 If Text Is Nothing Then Text = String.Empty
 
             Catch ex As Exception
@@ -389,6 +392,7 @@ Namespace BinData
         Private Function GetTxtSize(ByVal Text As String, ByVal Enc As Encoding) As Integer
             Try
                 If Enc Is Nothing Then Enc = _Utf8Enc
+                Text = String.Empty & Text
                 Return Enc.GetByteCount(Text) + 4
 
             Catch ex As Exception
