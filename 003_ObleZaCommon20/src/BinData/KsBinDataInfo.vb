@@ -134,8 +134,8 @@ Namespace BinData
                 Me._Len = -1
                 ReadData = False
             Finally
-                ' The position is restored only when GotoNext is false.
-                If BackPos > -1 And Not GotoNext Then
+                ' The position is restored when GotoNext is false or the read failed.
+                If BackPos > -1 And (Not GotoNext Or Not ReadData) Then
                     Try
                         Stream.Position = BackPos
                     Catch ex2 As Exception
