@@ -252,7 +252,7 @@ Public Class KsBinDataRow
             ' Assigned to the field directly, so a stored key keeps any surrounding whitespace.
             Me._MyKey = String.Empty & _Enc.GetString(bReader.ReadBytes(RowKeyLen))
             Dim oneField As KsBinNamedValue = Nothing
-            Do
+            Do While Stream.Position < Pos + PayloadRowLen
                 oneField = New KsBinNamedValue
                 If oneField.FromBytes(Stream) Then
                     ' The result of Add is not checked. A field whose name repeats one already
@@ -262,7 +262,7 @@ Public Class KsBinDataRow
                     ReturnValue = False
                     Exit Function
                 End If
-            Loop While Stream.Position < Pos + PayloadRowLen
+            Loop
             Return ReturnValue
         Catch ex As Exception
             Return False
