@@ -236,7 +236,7 @@ Namespace BinData
                 _MyName = String.Empty & _Enc.GetString(myReader.Readbytes(lenRowSetName))
                 ' Einzelne Zeilen einlesen, bis Totallen erreicht ist
                 Dim myBinRow As KsBinDataRow = Nothing
-                Do
+                Do While Stream.Position < (posStart + totalLen)
                     myBinRow = New KsBinDataRow()
                     If myBinRow.FromBytes(Stream) Then
                         Me.Add(myBinRow)
@@ -244,7 +244,7 @@ Namespace BinData
                         FromBytes = False
                         Exit Function
                     End If
-                Loop While Stream.Position < (posStart + totalLen)
+                Loop
             Catch ex As Exception
                 FromBytes = False
             End Try
