@@ -642,6 +642,7 @@ Public Class KsBinDistribDataCollection
       ' False.
       If IgnoreCase Then Key = Key.ToUpper
       ' Is key existing in the collection
+      SyncLock _MyObj
       If IgnoreCase Then
         For Each C As IKsDistDataItem In List
           If Key.Equals(C.ItemKey.ToUpper) Then
@@ -657,6 +658,7 @@ Public Class KsBinDistribDataCollection
           End If
         Next
       End If
+      End SyncLock
     Catch ex As Exception
     End Try
   End Function
@@ -747,9 +749,10 @@ Public Class KsBinDistribDataCollection
       Loop Until _StopWork
     Catch ex As Exception
       _Logger.AddEntryErr(ex, MyMthdNme)
+    Finally
+      ' Finish
+      _MyThread = Nothing
     End Try
-    ' Finish
-    _MyThread = Nothing
   End Sub
 
 #End Region
@@ -796,7 +799,11 @@ Public Class KsBinDistribDataCollection
           If WithOverride Then MyMode = FileMode.Truncate
         End If
         Do
-          OpenFile = _FileInfo.Open(MyMode, MyAccess, MyShare)
+          Try
+            OpenFile = _FileInfo.Open(MyMode, MyAccess, MyShare)
+          Catch ioex As IOException
+            OpenFile = Nothing
+          End Try
           TimeOut = DateTime.UtcNow.Subtract(Start).TotalMilliseconds > 500
           If OpenFile Is Nothing Then Threading.Thread.Sleep(2)
         Loop Until (OpenFile IsNot Nothing) Or TimeOut Or _StopWork
@@ -1002,6 +1009,9 @@ Public Class KsBinDistribDataCollection
         End If
       End If
       ' Lesen der Daten
+      If Typ = cFleTypeBin Then
+        If (_LastEdtPos > cHdrDataStart) And (_LastEdtPos <= LstPos) Then LstPos = _LastEdtPos Else LstPos = cHdrDataStart
+      End If
       MyFS.Position = LstPos
       ' Über Stream lesen
       ' BIN
@@ -1017,7 +1027,7 @@ Public Class KsBinDistribDataCollection
             If ContainsKey(MyCache.ItemKey) Then
               Me.Item(MyCache.ItemKey) = MyCache
             Else
-              Add(MyCache)
+              List.Add(MyCache)
             End If
           End SyncLock
         End If
