@@ -50,6 +50,8 @@ Namespace BinData
             Try
                 AddObject = True
                 If [Object] Is Nothing Then
+                    _ObjVal = Nothing
+                    _SerialMode = SerialType.NotSerializable
                     _AsmblInfo = String.Empty
                     _TypeInfoLong = String.Empty
                     _TypeInfoShrt = String.Empty
@@ -147,6 +149,7 @@ Namespace BinData
                 Select Case _SerialMode
                     Case SerialType.NotSerializable
                         _ObjVal = Nothing
+                        BinReader.ReadInt32() 'Payload len
                         Return True
                     Case Else
                         'Payload len
@@ -243,6 +246,7 @@ Namespace BinData
                             'Hand over current stream
                             LenWrite = .GetBytes(BinWriter.BaseStream)
                         End With
+                        If Not LenWrite Then Return False
 
                     Case SerialType.NetISerializalbe, SerialType.NettAttrbSerial
                         'Extract data to new stream
@@ -318,7 +322,10 @@ Namespace BinData
                 CreateObject = Nothing
                 Dim Asm As System.Reflection.Assembly = System.Reflection.Assembly.Load(_AsmblInfo)
                 If Not Asm Is Nothing Then
-                    CreateObject = Asm.CreateInstance(_TypeInfoLong, True)
+                    Dim ObjType As System.Type = Asm.GetType(_TypeInfoLong, False, True)
+                    If ObjType IsNot Nothing AndAlso GetType(IKsBinSerial).IsAssignableFrom(ObjType) Then
+                        CreateObject = Activator.CreateInstance(ObjType)
+                    End If
                 End If
             Catch ex As Exception
                 Return Nothing
