@@ -577,6 +577,7 @@ Partial Public Class KsBinValue
                     End If
                 Case KsBinDataValueType.DbNull
                     'Nichts Schreiben. DBNull hat keine Inhalte außer "Value". Sollte aber als feld angegeben werden 
+                    If Me.IsArray Then BW.Write(CType(_Value, DBNull()).Length) 'Längenfeld der Liste
                 Case KsBinDataValueType.Decimal
                     If Me.IsArray Then
                         For Each Val As Decimal In CType(_Value, Decimal())
@@ -645,6 +646,10 @@ Partial Public Class KsBinValue
                             .GetBytes(BW.BaseStream)
                         End With
                     End If
+                Case KsBinDataValueType.KsBinObject, KsBinDataValueType.KsBinNamedDataRow, KsBinDataValueType.KsBinRowset
+                    With CType(_Value, IKsBinSerial)
+                        .GetBytes(BW.BaseStream)
+                    End With
                 Case KsBinDataValueType.SByte
                     If Me.IsArray Then
                         For Each Val As SByte In CType(_Value, SByte())
