@@ -278,7 +278,7 @@ Namespace Data.DB
           ' times are printed as stored, without any conversion.
           sRes = " " & _InstanceID.PadRight(40) & " | " _
                       & _StartTime.ToString("dd/MM/yy HH:mm:ss.fff").PadRight(25) & " | " _
-                      & _LastAccess.ToString("dd/MM/yy HH.mm.ss.fff").PadRight(25) & " | " _
+                      & _LastAccess.ToString("dd/MM/yy HH:mm:ss.fff").PadRight(25) & " | " _
                       & _CnnDurTotal.TotalSeconds.ToString("#,##0.00").PadLeft(20) & " | " _
                       & _CnnDurLast.TotalSeconds.ToString("#,##0.00").PadLeft(20) & " |   " _
                       & KsStdHelper.BoolToString(_IsConn) & "   |   " _
@@ -560,8 +560,8 @@ Namespace Data.DB
         Dim ResLen As Integer = 0
 
         ' This is a fixed byte count added to the UTF-8 string sizes. It must be kept in step with
-        ' the non-string fields that GetBytes writes.
-        ResLen = 49
+        ' the non-string fields that GetBytes writes after the type tag; GetTotalLen adds the tag.
+        ResLen = 51
         With _TxtHdl
           ResLen += .GetSizeUTF8(_ProgName) +
                     .GetSizeUTF8(_InstanceID) +
