@@ -854,6 +854,8 @@ Public Class KsDbConnPool : Implements IDisposable
 				Coll.Clear()
 			Loop Until _StopWork
 		Catch ex As Exception
+			' An abort is raised again when this block ends, so the field is cleared here as well.
+			_MyThread = Nothing
 		End Try
 		' This is the only signal Stop, Dispose and IsWorking rely on to see that the thread has
 		' ended.
