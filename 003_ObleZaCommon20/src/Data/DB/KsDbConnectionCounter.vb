@@ -112,16 +112,18 @@ Public Class KsDbConnectionCounter
             If (Add And Remove) Then Exit Sub
             If (Not Add And Not Remove) Then
                 If (String.IsNullOrEmpty(ID)) Then
-                    If (IsConnect) Then
-                        _NoIdConn += 1
-                    Else
-                        _NoIdConn -= 1
-                    End If
-                    ' Unmatched disconnect reports leave the count at zero rather than negative.
-                    If (_NoIdConn < 0) Then
-                        _NoIdConn = 0
-                        Exit Sub
-                    End If
+                    SyncLock (_ConnDict)
+                        If (IsConnect) Then
+                            _NoIdConn += 1
+                        Else
+                            _NoIdConn -= 1
+                        End If
+                        ' Unmatched disconnect reports leave the count at zero rather than negative.
+                        If (_NoIdConn < 0) Then
+                            _NoIdConn = 0
+                            Exit Sub
+                        End If
+                    End SyncLock
                 Else
                     SyncLock (_ConnDict)
                         If (_ConnDict.ContainsKey(ID)) Then
@@ -133,10 +135,12 @@ Public Class KsDbConnectionCounter
             End If
             If (Add) Then
                 If (String.IsNullOrEmpty(ID)) Then
-                    _NoIdCnt += 1
-                    If (IsConnect) Then
-                        _NoIdConn += 1
-                    End If
+                    SyncLock (_ConnDict)
+                        _NoIdCnt += 1
+                        If (IsConnect) Then
+                            _NoIdConn += 1
+                        End If
+                    End SyncLock
                 Else
                     SyncLock (_ConnDict)
                         ' A repeated Add for the same ID only updates its state, so the ID is
@@ -155,11 +159,13 @@ Public Class KsDbConnectionCounter
             End If
             If (Remove) Then
                 If (String.IsNullOrEmpty(ID)) Then
-                    _NoIdCnt -= 1
-                    If (_NoIdCnt < 0) Then _NoIdCnt = 0
-                    ' Keeps the connected count of connections without an ID from exceeding their
-                    ' total count.
-                    If (_NoIdConn > _NoIdCnt) Then _NoIdConn = _NoIdCnt
+                    SyncLock (_ConnDict)
+                        _NoIdCnt -= 1
+                        If (_NoIdCnt < 0) Then _NoIdCnt = 0
+                        ' Keeps the connected count of connections without an ID from exceeding their
+                        ' total count.
+                        If (_NoIdConn > _NoIdCnt) Then _NoIdConn = _NoIdCnt
+                    End SyncLock
                 Else
                     SyncLock (_ConnDict)
                         If (_ConnDict.ContainsKey(ID)) Then
