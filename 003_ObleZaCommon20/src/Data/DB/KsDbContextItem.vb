@@ -157,6 +157,7 @@ Public Class KsDbContextItem
     ''' and every exception ends in Nothing.
     ''' </summary>
     Public Function NewConnection() As IKsDbServerConnection
+        Dim ConnRslt As IKsDbServerConnection = Nothing
         Try
             If (_ConnFactory Is Nothing) Then Return Nothing
             ' The factory gets this item's logger only if it has none of its own, so an existing
@@ -164,7 +165,6 @@ Public Class KsDbContextItem
             If ((_ConnFactory.LogEngine Is Nothing) And (Not _Logger.Logger Is Nothing)) Then
                 _ConnFactory.LogEngine = _Logger.Logger
             End If
-            Dim ConnRslt As IKsDbServerConnection = Nothing
             ' The overload that takes these settings is tried first. If it reports success but
             ' yields Nothing, the plain overload is used and its result is configured below from
             ' this item's properties.
@@ -252,6 +252,12 @@ Public Class KsDbContextItem
             End If
             Return ConnRslt
         Catch ex As Exception
+            If (Not ConnRslt Is Nothing) Then
+                Try
+                    ConnRslt.DisposeMe()
+                Catch
+                End Try
+            End If
             Return Nothing
         End Try
     End Function
