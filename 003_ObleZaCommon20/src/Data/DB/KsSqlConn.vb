@@ -201,7 +201,7 @@ Partial Public Class KsSqlConn : Implements IKsDbServerConnection, IDisposable
         Dim cxSrcName As String = KsStdHelper.GetSourceName(InstanceID)
         Dim cmdDbInfo As SqlCommand = Nothing
         Dim nCnnChkTimeOut As Integer
-        Dim rdrDbInfo As System.Data.Common.DbDataReader
+        Dim rdrDbInfo As System.Data.Common.DbDataReader = Nothing
         Dim ex As Exception
 
         Try
@@ -213,7 +213,8 @@ Partial Public Class KsSqlConn : Implements IKsDbServerConnection, IDisposable
             If nCnnChkTimeOut < 1 Then nCnnChkTimeOut = 1
 
             ' check current connection state - if not connected return false
-            If Not IsConnected Then
+            If Not HasDbConn Then
+                IsConnected = False
                 CheckConnection = False
                 Return CheckConnection
             End If
@@ -236,11 +237,15 @@ Partial Public Class KsSqlConn : Implements IKsDbServerConnection, IDisposable
                 End If
                 rdrDbInfo.Close()
             End With
+            IsConnected = CheckConnection
 
             ' If an error has occured or no databases were returned, return false
         Catch ex
             _Logger.AddEntryErr(ex, cxSrcName)
             CheckConnection = False
+        Finally
+            If rdrDbInfo IsNot Nothing Then rdrDbInfo.Close()
+            If cmdDbInfo IsNot Nothing Then cmdDbInfo.Dispose()
         End Try
     End Function
 
