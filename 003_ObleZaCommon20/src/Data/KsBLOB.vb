@@ -193,7 +193,7 @@ Namespace Data
                         ReDim mBff(Count - 1)
                         Data.Position = Offset
                         idx = Data.Read(mBff, 0, mBff.Length)
-                        _MS.Write(mBff, 0, mBff.Length)
+                        _MS.Write(mBff, 0, idx)
                         Return _MS.Position
                     End If
                 Else
@@ -285,7 +285,9 @@ Namespace Data
                         Count = CInt(_MS.Length - Start)
                         ReDim Data(Count - 1)
                         _MS.Position = Start
-                        Return _MS.Read(Data, 0, Count)
+                        rCnt = _MS.Read(Data, 0, Count)
+                        Position = _MS.Position
+                        Return rCnt
                     Else
                         ReDim Data(Count - 1)
                         _MS.Position = Start
@@ -433,7 +435,7 @@ Namespace Data
                         Position = mStrm.Position
                     End If
 
-                Loop Until mStrm.Position = mStrm.Length Or crlf > -1
+                Loop Until mStrm.Position >= mStrm.Length Or crlf > -1
 
                 Position = mStrm.Position
                 ' The returned count excludes the line break.
@@ -481,7 +483,7 @@ Namespace Data
                 Dim crlf As Integer = -1
                 Dim ctrLns As Integer = 0
                 Do
-                    srtPos = mStrm.Position
+                    If String.IsNullOrEmpty(mStr) Then srtPos = mStrm.Position
                     ctr = mStrm.Read(mBff, 0, mBff.Length)
                     mStr &= Enc.GetString(mBff, 0, ctr)
                     crlf = mStr.IndexOf(vbCrLf)
@@ -496,9 +498,10 @@ Namespace Data
                         mStr = String.Empty
                     End If
 
-                Loop Until mStrm.Position = mStrm.Length Or ctrLns >= LineCount
+                Loop Until mStrm.Position >= mStrm.Length Or ctrLns >= LineCount
 
                 LinesRead = ctrLns
+                Position = mStrm.Position
                 ' Removes the line break AppendLine put after the last line; any trailing empty
                 ' lines are trimmed with it.
                 Lines = sBdr.ToString().TrimEnd(vbCrLf.ToCharArray())
@@ -634,6 +637,7 @@ Namespace Data
                     ' //*********************
                     pvtCloseStrm(fStrm)
                 Else
+                    pvtCloseFile()
                     _FI.CopyTo(Destination)
                 End If
 
