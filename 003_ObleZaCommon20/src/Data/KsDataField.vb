@@ -180,6 +180,7 @@ Namespace Data
             Catch ex As Exception
               _ValueType = KsDataFieldValueType.UnknownOrEmpty
               _Data = String.Empty
+              HasError = True
             End Try
 
         End Select
