@@ -998,10 +998,9 @@ Namespace Data
 
                 If Not HasError Then
                     If IsBase64 Then
-                        ' ASCIIEncoding turns every character above 127 into '?', so such
-                        ' characters do not survive the Base64 form. FromDataLine also decodes
-                        ' with ASCII.
-                        Return System.Convert.ToBase64String(New System.Text.ASCIIEncoding().GetBytes(ReturnVal.ToString))
+                        ' The text is encoded as UTF-8, which gives the same bytes as ASCII for
+                        ' characters up to 127. FromDataLine also decodes with UTF-8.
+                        Return System.Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(ReturnVal.ToString))
                     Else
                         Return ReturnVal.ToString
                     End If
@@ -1034,7 +1033,7 @@ Namespace Data
 
                 Dim SourceReader As StringReader = Nothing
                 If IsBase64 Then
-                    SourceReader = New StringReader(Text.ASCIIEncoding.ASCII.GetString(Convert.FromBase64String(DataLine)))
+                    SourceReader = New StringReader(Text.Encoding.UTF8.GetString(Convert.FromBase64String(DataLine)))
                 Else
                     SourceReader = New StringReader(DataLine)
                 End If
