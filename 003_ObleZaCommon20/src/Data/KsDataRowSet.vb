@@ -606,7 +606,7 @@ Public Class KsDataRowSet
       ' open existing File
       Dim FI As New FileInfo(FilePathName)
       If FI.Exists Then
-        Fs = New FileStream(FilePathName, FileMode.Open)
+        Fs = New FileStream(FilePathName, FileMode.Open, FileAccess.Read, FileShare.Read)
       Else
         Return False
       End If
