@@ -154,7 +154,7 @@ Public Class KsMultiRowSetHandler
             ' Nothing is written when no sets are held, and the result is False.
             If Count < 1 Then Return False
             For Each tmpRowSet As KsDataRowSet In _RSColl
-                If Not tmpRowSet.ToDataStream(Strm) Then Return False
+                If Not tmpRowSet.ToDataStream(Strm, UseExtended) Then Return False
             Next
             Return True
         Catch ex As Exception
