@@ -109,16 +109,16 @@ Namespace Data.SqlServer
         End Property
 
         ''' <summary>
-        ''' Both values go through the property setters, so the ordering swap is applied after each
-        ''' of the two assignments.
+        ''' The current value is stored directly and the maximum goes through its property setter,
+        ''' so the ordering swap is applied once, after both values are in place.
         ''' </summary>
         Public Sub SetInfos(Crnt As Long, Max As Long, xAction As String)
-            ValueCurrent = Crnt
+            _Crnt = Crnt
             ValueMaximum = Max
             [Action] = xAction
         End Sub
         Public Sub SetInfos(Crnt As Long, Max As Long)
-            ValueCurrent = Crnt
+            _Crnt = Crnt
             ValueMaximum = Max
         End Sub
 
