@@ -175,7 +175,7 @@ Namespace Data.SqlServer
             ' Backs up one table into a new file: first the header block, then one "<DataRow>"
             ' block per row with one "index:value" line per column. On success it appends
             ' "filename : hash|rowcount" to tblHashcodes.TXT in the target folder. On any failure
-            ' or abort the target file is deleted in Finally and no hash line is written.
+            ' or abort after the file is created, it is deleted in Finally and no hash line is written.
             Dim xReturn As Boolean
             Dim xWriter As System.IO.StreamWriter = Nothing
             Dim xErrOccured As Boolean = False
@@ -224,6 +224,7 @@ Namespace Data.SqlServer
                 If TargetFile.Exists Then
                     AddLogEntry("ABBRUCH: Die Zieldatei """ & TargetFile.FullName & """ für die Tabelle """ & TableName & _
                                 """ existiert bereits")
+                    Return False
                 Else
                     If Not TargetFile.Directory.Exists Then
                         AddLogEntry("Erstelle Zielverzeichnis """ & TargetFile.Directory.FullName & """")
@@ -386,7 +387,11 @@ Namespace Data.SqlServer
                     If MakeFileHash(TargetFile, xHash) Then
                         Dim xHashFile As New System.IO.FileInfo _
                             (TargetFile.Directory.FullName & System.IO.Path.DirectorySeparatorChar & cHashFileName)
-                        AddFileHash(xHashFile, TargetFile.Name, xHash, xRowcount)
+                        If Not AddFileHash(xHashFile, TargetFile.Name, xHash, xRowcount) Then
+                            AddLogEntry("ABBRUCH: Hashcode konnte nicht gespeichert werden")
+                            xReturn = False
+                            Exit Try
+                        End If
                     Else
                         AddLogEntry("ABBRUCH: Hashcode konnte nicht erstellt werden")
                         xReturn = False
@@ -923,20 +928,24 @@ Namespace Data.SqlServer
                         If Not xDbInfo.ReadFromFile(xKdiFiles(0)) Then
                             AddLogEntry(New ApplicationException("FEHLER: Einlesen der DB-Info-Datei """ & xKdiFiles(0).FullName & """ fehlgeschlagen"))
                             xReturn = False
+                            If DisableTrigger Then _DbHandler.TriggerHandler(CNN, True)
                             Exit Try
                         End If
                         If Not pvtSetTablesToUse(xDbInfo) Then
                             AddLogEntry(New ApplicationException("Fehler beim setzen der zu bearbeitenden Tabellentypen!"))
                             xReturn = False
+                            If DisableTrigger Then _DbHandler.TriggerHandler(CNN, True)
                             Exit Try
                         Else
                             If xDbInfo.TblInfCount = 0 Then
                                 AddLogEntry("ABBRUCH: KEINE TABELLEN MEHR ZU BEARBEITEN (TYP-AUSSCHLUSS)")
                                 xReturn = False
+                                If DisableTrigger Then _DbHandler.TriggerHandler(CNN, True)
                                 Exit Try
                             End If
                         End If
                         Dim x As Integer
+                        xReturn = False
                         For x = 0 To xDbInfo.TblInfCount - 1
                             If xDbInfo.Item(x).TableName.ToUpper = TableName.ToUpper Then
                                 _InfoClass.SetInfos(x + 1, xDbInfo.TblInfCount + 1, _
@@ -947,6 +956,7 @@ Namespace Data.SqlServer
                                     xReturn = False
                                     Exit For
                                 End If
+                                xReturn = True
                                 Exit For
                             End If
 
@@ -954,6 +964,7 @@ Namespace Data.SqlServer
                     Else
                         AddLogEntry(New ApplicationException("ABBRUCH des Rückschreibens: Rohdaten-Rückschreibung fehlgeschlagen. Keine KDI-Datei."))
                         xReturn = False
+                        If DisableTrigger Then _DbHandler.TriggerHandler(CNN, True)
                         Exit Try
                     End If
                 Else
@@ -1374,6 +1385,7 @@ Namespace Data.SqlServer
                 If TblShtInf.TableFile.Exists Then
                     AddLogEntry("ABBRUCH: Die Zieldatei """ & TblShtInf.TableFile.FullName & """ für die Tabelle """ & _
                                 TblShtInf.GetLogInfoName & """ existiert bereits")
+                    Return False
                 Else
                     If Not TblShtInf.TableFile.Directory.Exists Then
                         AddLogEntry("Erstelle Zielverzeichnis """ & TblShtInf.TableFile.Directory.FullName & """")
@@ -1521,7 +1533,7 @@ Namespace Data.SqlServer
                                                 (KsDbBackupActionTypes.TableAction, "Schreibe Tabellendaten " & lngStep.ToString("#,##0"), _
                                                  lngStep, lngRowCount))
                 End If
-                TblShtInf.RowCount = lngStep
+                TblShtInf.RowCount = lngStep - 1
                 xReturn = True
                 Exit Try
             Catch xEx As Exception
@@ -1857,6 +1869,13 @@ Namespace Data.SqlServer
                         End Try
                     End If
                     xCmd.Transaction = Nothing
+                ElseIf xDataInfo.TableHasAutoIncr Then
+                    If Not _DbHandler.IdentityHandler(xCmd, xDataInfo.TableName, False) Then
+                        AddLogEntry(New ApplicationException("ABBRUCH des Rückschreibens: Rücksetzen des!"))
+                        xCmd.Dispose()
+                        xReturn = False
+                        Exit Try
+                    End If
                 End If
                 xCmd.Parameters.Clear()
                 xCmd.Dispose()
