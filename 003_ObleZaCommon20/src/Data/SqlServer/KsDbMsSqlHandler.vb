@@ -125,7 +125,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
             With CMD
                 .Connection = CNN
                 .CommandType = CommandType.Text
-                .CommandText = "SELECT * FROM " & TableName & " WHERE 0 = 1"
+                .CommandText = "SELECT * FROM " & QuoteIdentifier(TableName) & " WHERE 0 = 1"
                 Reader = .ExecuteReader()
             End With
             Result = New KsDbTableFileInfo
@@ -210,6 +210,11 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
                     Result = Stbl
                 End If
             Next
+            If Stbl Is Nothing Then
+                AddToLog("Es konnte kein Eintrag zur Tabelle in den Verbindungsschemata gefunden werden.")
+                Result = Nothing
+                Return False
+            End If
 
         Catch ex As Exception
             AddToLog(ex)
@@ -240,7 +245,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
             BackupRowCounter = True
             With CMD
                 .CommandType = CommandType.Text
-                .CommandText = "SELECT ISNULL(COUNT_BIG(*),0) FROM " & TableName
+                .CommandText = "SELECT ISNULL(COUNT_BIG(*),0) FROM " & QuoteIdentifier(TableName)
                 Reader = .ExecuteReader()
             End With
 
@@ -474,9 +479,9 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
             With CMD
                 .CommandType = CommandType.Text
                 If EnableIdentInsert Then
-                    .CommandText = "SET IDENTITY_INSERT " & TableName & " ON"
+                    .CommandText = "SET IDENTITY_INSERT " & QuoteIdentifier(TableName) & " ON"
                 Else
-                    .CommandText = "SET IDENTITY_INSERT " & TableName & " OFF"
+                    .CommandText = "SET IDENTITY_INSERT " & QuoteIdentifier(TableName) & " OFF"
                 End If
                 .ExecuteNonQuery()
             End With
@@ -608,7 +613,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = Date.ParseExact(Data, DateFmt, CI)
                 Case "datetimeoffset"
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.DateTimeOffset, Fld.Size)
-                    If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = Date.ParseExact(Data, DateFmt, CI)
+                    If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = DateTimeOffset.ParseExact(Data, DateFmt, CI)
                 Case "decimal"
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.Decimal, Fld.Size)
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = Decimal.Parse(Data, CI)
@@ -663,13 +668,16 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.TinyInt, Fld.Size)
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = Byte.Parse(Data, CI)
                 Case "uniqueidentifier"
-                    Dim guid As New Guid(Convert.FromBase64String(Data))
+                    Dim guid As Guid = If(IsNull, Nothing, New System.Guid(Convert.FromBase64String(Data)))
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.UniqueIdentifier, Fld.Size)
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = guid
                 Case "xml"
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.Xml, Fld.Size)
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(Data))
                 Case "udt", "structured", "sql_variant"
+                    AddToLog(New ApplicationException("Datentyp (""" & Fld.DbTypeName & """) wird nicht unterstützt!"))
+                    Return False
+                Case Else
                     AddToLog(New ApplicationException("Datentyp (""" & Fld.DbTypeName & """) wird nicht unterstützt!"))
                     Return False
             End Select
