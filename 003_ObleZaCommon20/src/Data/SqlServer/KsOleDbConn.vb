@@ -205,6 +205,8 @@ Namespace Data.SqlServer
 
                 End If
 
+                Return True
+
             Catch ex As Exception
                 ' Any exception from Add or from the callback ends with False.
                 Return False
@@ -270,8 +272,16 @@ Namespace Data.SqlServer
                 xSb = New OleDbConnectionStringBuilder
 
                 With xSb
-                    .DataSource = Me.InitialDatabase
-                    .Provider = Me.Server
+                    .Provider = "SQLOLEDB"
+                    .DataSource = Me.Server
+                    .Item("Initial Catalog") = Me.InitialDatabase
+                    If Me.IntegratedSecurity Then
+                        .Item("Integrated Security") = "SSPI"
+                    Else
+                        .Item("User ID") = Me.UserName
+                        .Item("Password") = Me.UserPassword
+                    End If
+                    If Me.ConnectionTimeOut > 0 Then .Item("Connect Timeout") = Me.ConnectionTimeOut
                 End With
 
                 '
