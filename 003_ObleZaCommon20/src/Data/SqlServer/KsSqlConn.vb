@@ -556,7 +556,7 @@ Partial Public Class KsSqlConn
             Return _Pwd
         End Get
         Set(ByVal Value As String)
-            _Pwd = (String.Empty & Value).Trim ' Ensure empty string 
+            _Pwd = (String.Empty & Value) ' Ensure empty string 
             ' when assigned Nothing
         End Set
     End Property
