@@ -480,7 +480,7 @@ Public Class KsSqlConnInfoItem
         Try
             Dim iret As Integer = 0
 
-            iret = 49
+            iret = 51
 
             With _TxtHdl
                 ' Each string adds whatever GetSizeUTF8 reports for it, so the length grows with
