@@ -825,11 +825,12 @@ Namespace Data.SqlServer
                     dctKeys.Clear()
                 Loop Until (_StopWork)
             Catch ex As Exception
+            Finally
+                ' Clearing _MyThread is the only signal to Stop, Dispose and IsWorking that the thread
+                ' has ended. An exception in the loop also ends the thread, and no message is
+                ' recorded.
+                _MyThread = Nothing
             End Try
-            ' Clearing _MyThread is the only signal to Stop, Dispose and IsWorking that the thread
-            ' has ended. An exception in the loop also ends the thread, and no message is
-            ' recorded.
-            _MyThread = Nothing
         End Sub
 
         Private _disposedValue As Boolean = False        ' So ermitteln Sie überflüssige Aufrufe
