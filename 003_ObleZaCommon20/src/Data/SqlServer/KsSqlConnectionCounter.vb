@@ -171,6 +171,7 @@ Public Class KsSqlConnectionCounter
                 If String.IsNullOrEmpty(ID) Then
                     _NoIdCnt -= 1
                     If _NoIdCnt < 0 Then _NoIdCnt = 0
+                    If IsConnect AndAlso _NoIdConn > 0 Then _NoIdConn -= 1
                     ' For unnamed connections the connected count may not exceed their total. For
                     ' example, 2 registered and 2 connected, then one removed, gives 1 and 1.
                     If _NoIdConn > _NoIdCnt Then _NoIdConn = _NoIdCnt
