@@ -134,6 +134,8 @@ Public Class KsBigTextFileHandler
     Public Sub CloseFile()
         pvtCloseFStrm(_FST)
         pvtCloseFStrm(_FSI)
+        _FST = Nothing
+        _FSI = Nothing
         _FileName = String.Empty
         _IdxFileName = String.Empty
     End Sub
@@ -157,19 +159,19 @@ Public Class KsBigTextFileHandler
             '-- only if filehandler-instance is empty --------
             If (_FST IsNot Nothing) Or (_FSI IsNot Nothing) Then Return False
             If Enc Is Nothing Then _Enc = New UTF8Encoding Else _Enc = Enc
-            ' Trim also removes CR and LF, so a separator made only of vbCr, vbLf or spaces ends
-            ' up empty and falls back to vbCrLf. Leading and trailing spaces of any separator are
+            ' Only spaces are trimmed, so a separator made only of spaces ends up empty and falls
+            ' back to vbCrLf. Leading and trailing spaces of any separator are
             ' dropped.
             If String.IsNullOrEmpty(SepStr) Then
                 _SepStr = vbCrLf
             Else
-                _SepStr = (String.Empty + SepStr).Trim
+                _SepStr = (String.Empty + SepStr).Trim(" "c)
                 If String.IsNullOrEmpty(_SepStr) Then _SepStr = vbCrLf
             End If
             '-- if no index file passed in, use default name --
             If String.IsNullOrEmpty(IndexFile) _
-                    Then IndexFile = Path.GetDirectoryName(FileName) & "\" & Path.GetFileNameWithoutExtension(FileName) & _
-                                                                                                        cLINEIDXFILEEXT
+                    Then IndexFile = Path.Combine(Path.GetDirectoryName(FileName), Path.GetFileNameWithoutExtension(FileName) & _
+                                                                                                        cLINEIDXFILEEXT)
             ' A missing text file is created, along with its directory. The file is always opened
             ' ReadWrite, so a read-only file makes OpenFile return False.
             Dim fiText As New FileInfo(FileName)
@@ -197,6 +199,9 @@ Public Class KsBigTextFileHandler
             fiIdx = Nothing
             Return True
         Catch ex As Exception
+            pvtCloseFStrm(_FST)
+            _FST = Nothing
+            _FileName = String.Empty
             Return False
         End Try
     End Function
@@ -207,8 +212,8 @@ Public Class KsBigTextFileHandler
     ''' <remarks>writes the index information into the index file of the class instance</remarks>
     Public Function MakeLineIndexFileFormInstance() As Long
         Try
-            ' The index name is always derived from the text file name here, whatever index name
-            ' OpenFile was given.
+            ' The index name is derived from the text file name here; an already open index keeps
+            ' the name it was opened with.
             Dim LineIdxFn As String = Path.GetDirectoryName(_FileName) & "\" & Path.GetFileNameWithoutExtension(_FileName) & _
                                                                                                             cLINEIDXFILEEXT
             If _FSI Is Nothing Then
@@ -227,13 +232,14 @@ Public Class KsBigTextFileHandler
                 fi = Nothing
             Else
                 ' An already open index stream is truncated and rewritten in place.
+                LineIdxFn = _IdxFileName
                 _FSI.Position = 0
                 _FSI.SetLength(0)
             End If
             ' Both streams stay open because the instance keeps using them for reads.
             Dim lRes As Long = pvtMakeLineIndexFile(_FST, _FSI, _SepStr, _Enc, True, True)
             If lRes > -1 Then
-                _LineCount = lRes \ 8
+                _LineCount = lRes
                 _IdxFileName = LineIdxFn
             Else
                 _LineCount = -1
@@ -265,12 +271,13 @@ Public Class KsBigTextFileHandler
             _IdxFileName = IdxFileName
             Dim lRes As Long = pvtMakeLineIndexFile(_FST, fSI, _SepStr, _Enc, True, True)
             If lRes > -1 Then
-                _LineCount = lRes \ 8
+                _LineCount = lRes
                 ' The previous index stream is closed and replaced only after the build succeeds;
                 ' on failure it stays in place.
                 pvtCloseFStrm(_FSI)
                 _FSI = fSI
             Else
+                pvtCloseFStrm(fSI)
                 _LineCount = -1
                 _IdxFileName = String.Empty
             End If
@@ -590,16 +597,18 @@ Public Class KsBigTextFileHandler
             msLine = New MemoryStream
             Dim iByte As Integer = 0
             Dim bHit As Boolean = False
+            Dim dec As Decoder = Enc.GetDecoder()
+            Dim cBuf(Enc.GetMaxCharCount(bBuf.Length) - 1) As Char
             Do
                 iCount = Strm.Read(bBuf, 0, bBuf.Length)
-                sLine &= Enc.GetString(bBuf, 0, iCount)
+                sLine &= New String(cBuf, 0, dec.GetChars(bBuf, 0, iCount, cBuf, 0))
                 iLineEnd = sLine.IndexOf(_SepStr)
             Loop Until (iCount < bBuf.Length) Or (iLineEnd > -1)
             If iLineEnd > -1 Then sLine = sLine.Substring(0, iLineEnd)
             ' The position is advanced by the re-encoded byte length of the line plus the
-            ' separator, so the next call starts at the following line. This holds only when the
-            ' decoded text encodes back to the same number of bytes.
-            Strm.Position = loSeekLine + Enc.GetByteCount(sLine & _SepStr)
+            ' separator when one was found, so the next call starts at the following line. This
+            ' holds only when the decoded text encodes back to the same number of bytes.
+            Strm.Position = loSeekLine + Enc.GetByteCount(sLine & If(iLineEnd > -1, _SepStr, String.Empty))
             '-- and put the work on it -----------------------
             Return sLine
         Catch ex As Exception
