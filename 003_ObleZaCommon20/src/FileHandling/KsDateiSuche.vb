@@ -18,9 +18,9 @@ Namespace FileHandling
 ''' ".." are never returned.
 ''' </summary>
 Public Class KsDateiSuche
-    Private Declare Unicode Function FindNextFile Lib "kernel32" (ByVal hFindFile As Integer, ByRef lpFindFileData As WIN32_FIND_DATA) As Boolean
-    Private Declare Unicode Function FindFirstFile Lib "kernel32" (ByVal lpFileName As String, ByRef lpFindFileData As WIN32_FIND_DATA) As Integer
-    Private Declare Function FindClose Lib "kernel32.dll" (ByVal hFindFile As Integer) As Boolean
+    Private Declare Unicode Function FindNextFile Lib "kernel32" (ByVal hFindFile As IntPtr, ByRef lpFindFileData As WIN32_FIND_DATA) As Boolean
+    Private Declare Unicode Function FindFirstFile Lib "kernel32" (ByVal lpFileName As String, ByRef lpFindFileData As WIN32_FIND_DATA) As IntPtr
+    Private Declare Function FindClose Lib "kernel32.dll" (ByVal hFindFile As IntPtr) As Boolean
     <DllImport("kernel32.dll", EntryPoint:="DeleteFile", CharSet:=CharSet.Unicode, SetLastError:=True)> Private Shared Function DeleteFile(ByVal path As String) As Boolean
     End Function
     
@@ -157,7 +157,7 @@ Public Class KsDateiSuche
                                     ByVal MaxAnz As Integer) As List(Of String)
 
         Dim StrLi As New List(Of String)
-        Dim hFile As Integer
+        Dim hFile As IntPtr
         Dim FileData As New WIN32_FIND_DATA
         Dim Such As String
 
@@ -172,7 +172,7 @@ Public Class KsDateiSuche
         Such = Ordner & SuchMaske
         hFile = FindFirstFile(Such, FileData)
 
-        If hFile <> cINVALID_HANDLE_VALUE Then
+        If hFile <> New IntPtr(cINVALID_HANDLE_VALUE) Then
             Do
                 ' FindFirstFile already filled FileData with the first entry, so the loop tests it
                 ' before FindNextFile is called.
@@ -223,7 +223,7 @@ Public Class KsDateiSuche
                                         ByVal MaxAnz As Integer) As List(Of FileInfo)
 
         Dim ObjLi As New List(Of FileInfo)
-        Dim hFile As Integer
+        Dim hFile As IntPtr
         Dim FileData As New WIN32_FIND_DATA
         Dim Such As String
 
@@ -234,7 +234,7 @@ Public Class KsDateiSuche
         Such = Ordner & SuchMaske
         hFile = FindFirstFile(Such, FileData)
 
-        If hFile <> cINVALID_HANDLE_VALUE Then
+        If hFile <> New IntPtr(cINVALID_HANDLE_VALUE) Then
             Do
                 If Not FileData.cFileName = "." AndAlso Not FileData.cFileName = ".." Then
                     If CBool(FileData.dwFileAttributes And FileAttributes.Directory) = False Then
@@ -267,7 +267,7 @@ Public Class KsDateiSuche
                                         ByVal SuchMaske As String) As Integer
 
         Dim i As Integer
-        Dim hFile As Integer
+        Dim hFile As IntPtr
         Dim FileData As New WIN32_FIND_DATA
         Dim Such As String
 
@@ -278,7 +278,7 @@ Public Class KsDateiSuche
         Such = Ordner & SuchMaske
         hFile = FindFirstFile(Such, FileData)
 
-        If hFile <> cINVALID_HANDLE_VALUE Then
+        If hFile <> New IntPtr(cINVALID_HANDLE_VALUE) Then
             Do
                 If Not FileData.cFileName = "." AndAlso Not FileData.cFileName = ".." Then
                     If CBool(FileData.dwFileAttributes And FileAttributes.Directory) = False Then
