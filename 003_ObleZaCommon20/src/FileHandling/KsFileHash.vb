@@ -201,7 +201,7 @@ Namespace FileHandling
         If _ThreadArbeitet Then Return False ' Exit wenn gerade gearbeitet wird
         If File Is Nothing Then Return False ' Exit wenn keine Datei angegeben wurde
         File.Refresh() : If Not File.Exists Then Return False ' Exit wenn Datei nicht existiert
-        _Datei = File : _HashMode = Mode : _Abbruch = False ' Datei merken, Hash-Modus setzen, Abbruch auf false setzen
+        _Datei = File : _HashMode = Mode : _Abbruch = False : _EreignFeuern = FireEvents : _ThreadArbeitet = True ' Datei merken, Hash-Modus setzen, Abbruch auf false setzen
         ' The worker reads _Datei and _HashMode, so both must be set before Start.
         _MyThread = New Thread(AddressOf BerechneHash) ' Erzeugen die neue Instanz zur asynch. Verarbeitung
         ' A background thread does not keep the process alive. A running hash simply ends with the
@@ -209,6 +209,7 @@ Namespace FileHandling
         _MyThread.IsBackground = True ' Ist nur im BackgroundModus ausführbar
         _MyThread.Start() ' Start der Verarbeitung 
       Catch ex As Exception ' §§ Fehler abfangen
+        If _MyThread Is Nothing OrElse Not _MyThread.IsAlive Then _ThreadArbeitet = False
         Return False
       End Try
     End Function
@@ -267,10 +268,11 @@ Namespace FileHandling
     Public Function HashFileSyncWithEvents(ByVal File As FileInfo, ByVal Mode As KsFileHashModes) As Boolean ' Methode: Dateihash synchron berechnen und dabei Events feuern, Rückgabe True wenn gestartet und damit vorlf. Sync. erfolgt ist
       If DoDisposing Then Throw New ObjectDisposedException(Me.GetType.Name, "Objekt ist bereits abgeräumt!")
       Dim MerkEv As Boolean = _EreignFeuern ' § Variable _EreignFeuern darf nur zur Laufzeit geändert werden
+      Dim LockGesetzt As Boolean = False ' Merker, ob der Lock von dieser Methode gesetzt wurde
       Try ' §§ Methode: Fehler abfangen
         HashFileSyncWithEvents = True : If Mode = KsFileHashModes.NoHash Then Return False ' Exit wenn kein Hash-Modus
         If _ThreadArbeitet Then Return False ' Exit wenn gerade gearbeitet wird
-        _ThreadArbeitet = True ' Akt. Lock setzen
+        _ThreadArbeitet = True : LockGesetzt = True ' Akt. Lock setzen
         If File Is Nothing Then Return False ' Exit wenn keine Datei angegeben wurde
         File.Refresh() : If Not File.Exists Then Return False ' Exit wenn Datei nicht existiert
         _Datei = File : _HashMode = Mode : _Abbruch = False : _EreignFeuern = True ' Datei merken, Hash-Modus setzen, Abbruch auf false setzen Events feuern zulassen
@@ -289,7 +291,8 @@ Namespace FileHandling
       Catch ex As Exception ' §§ Fehler abfangen
         Return False
       Finally ' §§ Fertig - Vars zurücksetzen
-        _ThreadArbeitet = False : _EreignFeuern = MerkEv ' Arbeit ist schon erledigt
+        If LockGesetzt Then _ThreadArbeitet = False
+        _EreignFeuern = MerkEv ' Arbeit ist schon erledigt
       End Try
     End Function
     Private Sub BerechneHash() ' Methode: Dateihash in Kontinuierlichen Schritten oder in Thread berechnen: 
@@ -442,9 +445,6 @@ Namespace FileHandling
           If _syncContext IsNot Nothing Then _syncContext.Send(New SendOrPostCallback(AddressOf RaiseMyEvents), New Object() {ArgsUsr}) _
         Else : RaiseMyEvents(ArgsUsr)
         End Using
-        ' Raises the same closing event a second time, now after the file has been closed.
-        If _syncContext IsNot Nothing Then _syncContext.Send(New SendOrPostCallback(AddressOf RaiseMyEvents), New Object() {ArgsUsr}) _
-      Else : RaiseMyEvents(ArgsUsr)
       Catch ex As Exception ' §§ Fehler abfangen
         ' This constructor leaves FileLength at -1, while the Error event in BerechneHash reports
         ' 0.
@@ -512,8 +512,6 @@ Namespace FileHandling
           If _syncContext IsNot Nothing Then _syncContext.Send(New SendOrPostCallback(AddressOf RaiseMyEvents), New Object() {ArgsUsr}) _
         Else : RaiseMyEvents(ArgsUsr)
         End Using
-        If _syncContext IsNot Nothing Then _syncContext.Send(New SendOrPostCallback(AddressOf RaiseMyEvents), New Object() {ArgsUsr}) _
-      Else : RaiseMyEvents(ArgsUsr)
       Catch ex As Exception ' §§ Fehler abfangen
         _HshBytes = {} : ArgsUsr = New KsFileHashProgressEventArgs(KsFileHashStates.Error, 0)
         If _syncContext IsNot Nothing Then _syncContext.Send(New SendOrPostCallback(AddressOf RaiseMyEvents), New Object() {ArgsUsr}) _
