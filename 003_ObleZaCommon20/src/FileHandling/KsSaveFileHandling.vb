@@ -392,7 +392,7 @@ Namespace FileHandling
         ''' <summary>
         ''' Returns the number of differing bytes, or -1 when busy, disposed, on a missing compare
         ''' file or on an error. A difference in length is not counted. The comparison runs only
-        ''' over the bytes read from the compare file.
+        ''' over the bytes read from both files.
         ''' </summary>
         Public Function CompareFile(ByVal FileToCompare As String, ByVal FireResultEvent As Boolean) As Long
             If IsBussy Or IsDisposed Then Return -1
@@ -429,10 +429,10 @@ Namespace FileHandling
                 tmpFStrm.Position = 0
                 _FleStrm.Position = 0
                 Do
-                    tmpReaded = _FleStrm.Read(tmpData, 0, cFileBuffer)
+                    Dim tmpFReaded As Integer = _FleStrm.Read(tmpData, 0, cFileBuffer)
                     tmpReaded = tmpFStrm.Read(tmpCmp, 0, cFileBuffer)
                     tmpStrmFLn += tmpReaded
-                    For tmpRdCnt As Integer = 0 To tmpReaded - 1
+                    For tmpRdCnt As Integer = 0 To Math.Min(tmpFReaded, tmpReaded) - 1
                         If tmpData(tmpRdCnt) <> tmpCmp(tmpRdCnt) Then
                             DiffBytes += 1
                             If FireResultEvent Then
@@ -550,6 +550,7 @@ Namespace FileHandling
                 End If
                 fInfo = Nothing
                 If Encrypt Then
+                    _FleStrm.Position = 0
                     Return pvtEnCryptFile(_FleStrm, tmpStrm, Pwd, False)
                 Else
                     Return pvtDeCryptFile(_FleStrm, tmpStrm, Pwd, False)
@@ -600,6 +601,7 @@ Namespace FileHandling
                     ' KeepSourceOpen True keeps the instance stream open for the optional wipe.
                     ' The crypt stream is closed by the call, so the size and hash read below see
                     ' the flushed file.
+                    _FleStrm.Position = 0
                     If Not pvtEnCryptFile(_FleStrm, tmpCryFStrm, Pwd, True) Then
                         tmpRt = False
                     Else
@@ -736,7 +738,7 @@ Namespace FileHandling
                         pvtCloseFStrm(tmpCryFStrm)
                         pvtCloseFStrm(tmpDatFStrm)
                         tmpCryFStrm = New FileStream(tmpCryPath, FileMode.Open, FileAccess.ReadWrite)
-                        tmpDatFStrm = New FileStream(tmpDatPath, FileMode.Open, FileAccess.ReadWrite)
+                        tmpDatFStrm = New FileStream(tmpDatPath, FileMode.Create, FileAccess.ReadWrite)
                         tmpRtrn = pvtDeCryptFile(tmpCryFStrm, tmpDatFStrm, Pwd, False)
                         If tmpRtrn = False Then
                             Return 11
@@ -848,6 +850,7 @@ Namespace FileHandling
                 Dim Data() As Byte = KsCryption.GetRndByteArray(cFileBuffer)
                 Dim StreamPartLn As Long = FS.Length
                 Dim tmpPartLn As Long = 0
+                FS.Position = 0
                 For cnt As Integer = 1 To _DelTimes
                     Do
                         ' Each write is capped at the bytes left before Length, so overwriting
