@@ -123,7 +123,7 @@ Namespace FileHandling
         Me._ChgeDte = DateTime.ParseExact(tmlnData.Substring(0, 19), "dd/MM/yyyy HH:mm:ss", Me._CI)
         Me._Vers = Me.ParseVers(tmlnData.Substring(20, 10))
         Me.User = tmlnData.Substring(30, 30)
-        Me.Comment = tmlnData.Substring(63)
+        Me.Comment = If(tmlnData.Length > 63, tmlnData.Substring(63), String.Empty)
 
         Return True
       Catch ex As Exception
