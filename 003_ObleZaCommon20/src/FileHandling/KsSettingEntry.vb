@@ -278,17 +278,20 @@ Namespace FileHandling
 
             Select Case True
               Case line.StartsWith("'") : Me._PreCmnds = Me.CommentPre & line.Substring(1) & vbCrLf : result = False
-              Case line.StartsWith("C") : Return Me.AddLine(Me.Decrypt(line, CryptEntry), HasError)
+              Case line.StartsWith("C")
+                Dim decLine As String = Me.Decrypt(line, CryptEntry)
+                If decLine = line Then HasError = True : Return False
+                Return Me.AddLine(decLine, CryptEntry, HasError)
               Case "ISBTDZO".Contains(line.Substring(0, 1))
                 Dim tmp As String = line.Substring(3)
                 Dim iEqu As Integer = tmp.IndexOf("=")
-                Dim ipsCm As Integer = tmp.IndexOf("'")
+                Dim ipsCm As Integer = tmp.IndexOf("    '", iEqu + 1)
                 Me.DataName = tmp.Substring(0, iEqu)
 
                 out = String.Empty
                 If ipsCm > 3 Then
                   Try
-                    Me.CommentPost = tmp.Substring(ipsCm + 1)
+                    Me.CommentPost = tmp.Substring(ipsCm + 5)
                   Catch ex As Exception
                     Me.CommentPost = String.Empty
                   End Try
