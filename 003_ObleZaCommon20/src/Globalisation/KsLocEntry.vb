@@ -45,7 +45,7 @@ Namespace Globalisation
                 value = String.Empty & value
                 ' A line break would split the entry across lines of the file, so such text is
                 ' kept Base64 encoded as type "M".
-                If value.IndexOf(vbNewLine) > -1 Then
+                If value.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf}) > -1 Then
                     _Type = "M"
                     _Data = Convert.ToBase64String(New System.Text.UTF8Encoding().GetBytes(value))
                 Else
