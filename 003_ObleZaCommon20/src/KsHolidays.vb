@@ -237,7 +237,7 @@ Public Class KsHolidays
                     End If
                 Next z2
             Case KsHolidayType.MariaEmp  ' Maria Empfängnis
-                Return (New Date(Year, 12, 6))
+                Return (New Date(Year, 12, 8))
             Case KsHolidayType.Weihnacht1  ' 1. Weihnachtstag
                 Return (New Date(Year, 12, 25))
             Case KsHolidayType.Weihnacht2  ' 2. Weihnachtstag
@@ -266,8 +266,8 @@ Public Class KsHolidays
         ' Iterate over all enum values
         For Each feiertag As Integer In [Enum].GetValues(GetType(KsHolidays.KsHolidayType))
             ' Skips Unbekannt, whose GetHoliday result is today's day and month and would
-            ' otherwise match.
-            If feiertag > 0 Then
+            ' otherwise match, and DeutEinheit before 1954, which has no date in those years.
+            If feiertag > 0 AndAlso Not (feiertag = KsHolidayType.DeutEinheit AndAlso CheckDate.Year < 1954) Then
                 ' Enum.GetValues returns the values in ascending order, so when two holidays share
                 ' a day only the smaller value is reported. May 1, 2008 was both Labour Day and
                 ' Ascension Day and yields ErsterMai. A November 1 that is a Sunday yields
@@ -340,6 +340,7 @@ Public Class KsHolidays
                                 If CheckDate.Year < 2019 Then Return KsHolidayType.Unbekannt
                                 Return feiert
                             Case Else
+                                If CheckDate.Year >= 2019 AndAlso CheckDate.Date = GetHoliday(CheckDate.Year, KsHolidayType.FrauenTag) Then Return KsHolidayType.FrauenTag
                                 Return KsHolidayType.Unbekannt
                         End Select
 
