@@ -248,12 +248,13 @@ Public Class KsStdHelper
         ' Bit numbers above 31 leave Flags unchanged; otherwise the mask is 2 to the power of
         ' FlgNbr, e.g. bit 3 gives 8.
         If FlgNbr > 31 Then Return False
-        Dim Mask As Integer = CInt(2 ^ FlgNbr)
+        Dim Mask As Integer = 1 << FlgNbr
         If State = True Then
             Flags = Flags Or Mask
         Else
             Flags = Flags And Not Mask
         End If
+        Return True
     End Function
     ''' <summary>Bool-"Flag" in Flag-Variable setzten</summary>
     ''' <param name="Flags">Variable in der die Flag-Bereiche codiert sind</param>
@@ -271,7 +272,7 @@ Public Class KsStdHelper
     Public Shared Function FlgState(ByVal Flags As Integer, ByVal FlgNbr As Byte) As Boolean
         ' Bit numbers above 31 report False instead of failing.
         If FlgNbr > 31 Then Return False
-        Dim Mask As Integer = CInt(2 ^ FlgNbr)
+        Dim Mask As Integer = 1 << FlgNbr
         Return (Flags And Mask) = Mask
     End Function
 
@@ -295,7 +296,7 @@ Public Class KsStdHelper
     Public Shared Function FlgHandle(ByRef Flags As Short, ByVal FlgNbr As Byte, ByVal State As Boolean) As Boolean
         ' Short flags hold bits 0 to 15; higher numbers leave Flags unchanged.
         If FlgNbr > 15 Then Return False
-        Dim Mask As Short = CShort(2 ^ FlgNbr)
+        Dim Mask As Short = CShort(1) << FlgNbr
         If State = True Then
             Flags = CShort(Flags Or Mask)
         Else
@@ -341,7 +342,7 @@ Public Class KsStdHelper
     Public Shared Function FlgHandle(ByRef Flags As Long, ByVal FlgNbr As Byte, ByVal State As Boolean) As Boolean
         ' Long flags hold bits 0 to 63; higher numbers leave Flags unchanged.
         If FlgNbr > 63 Then Return False
-        Dim Mask As Long = CLng(2 ^ FlgNbr)
+        Dim Mask As Long = 1L << FlgNbr
         If State = True Then
             Flags = Flags Or Mask
         Else
@@ -362,7 +363,7 @@ Public Class KsStdHelper
     Public Shared Function FlgState(ByVal Flags As Long, ByVal FlgNbr As Byte) As Boolean
         ' Bit numbers above 63 report False for Long flags.
         If FlgNbr > 63 Then Return False
-        Dim Mask As Long = CLng(2 ^ FlgNbr)
+        Dim Mask As Long = 1L << FlgNbr
         Return (Flags And Mask) = Mask
     End Function
 
@@ -470,7 +471,7 @@ Public Class KsStdHelper
             Do While i < Offset + Length
                 b = 0
                 DataByte5Count = 0
-                Do While (i < Data.Length) And (DataByte5Count < 5)
+                Do While (i < Offset + Length) And (DataByte5Count < 5)
                     ' Up to 5 bytes (40 bits) are packed big-endian into one Long, first byte
                     ' highest. A Long is needed because 40 bits do not fit into an Integer.
                     b = b << 8
@@ -492,7 +493,7 @@ Public Class KsStdHelper
                 Next
             Next
             'Aufbereiten / Filler / Pad
-            Dim ByteCount As Integer = CInt(Math.Ceiling(((Data.Length Mod 5) * 8) / 5))
+            Dim ByteCount As Integer = CInt(Math.Ceiling(((Length Mod 5) * 8) / 5))
             ' Remainders map to significant characters: 1 byte gives 2, 2 give 4 (3.2 rounded
             ' up), 3 give 5 (4.8), 4 give 7 (6.4). Remainder 0 means the last group was full,
             ' so all 8 characters stay and no padding follows.
@@ -582,6 +583,7 @@ Public Class KsStdHelper
             ' alphabet. Otherwise data characters would be deleted. This matches the encoder,
             ' which never emits such a separator.
             If (Not String.IsNullOrEmpty(GroupSep)) And (Not ("=" & Chars).Contains(GroupSep)) Then Data = Data.Replace(GroupSep, "")
+            Data = Data.TrimEnd(cBASE32Pad.ToCharArray)
             ' Empty or all-padding input gives an empty array, not Nothing.
             If Data.Length = 0 Then Return New Byte(-1) {}
             Dim i As Integer = 0
@@ -595,7 +597,9 @@ Public Class KsStdHelper
                     ' value is its position in the chosen alphabet, so decoding must use the
                     ' same alphabet as encoding.
                     b = b << 5
-                    b = b Or Chars.IndexOf(Data.Chars(i))
+                    Dim Idx As Integer = Chars.IndexOf(Data.Chars(i))
+                    If Idx < 0 Then Throw New FormatException()
+                    b = b Or Idx
                     i += 1
                     DataByteCount += 1
                 Loop
