@@ -433,7 +433,7 @@ Public Class KsStdInstHelper
         Try
 
             Dim RetVal As Stream = Nothing
-            HexStrToData(DataStr, RetVal)
+            If Not HexStrToData(DataStr, RetVal) Then Return Nothing
             Return RetVal
 
         Catch ex As Exception
