@@ -164,6 +164,7 @@ Public Class KsSystemHelper
 
         Try
 
+            _MyProcess.Refresh()
             Return (_MyProcess.WorkingSet64)
 
         Catch ex As Exception
@@ -180,6 +181,7 @@ Public Class KsSystemHelper
 
             ' The / operator divides in floating point, so the fraction is kept: 52,953,088 bytes
             ' give 50.5.
+            _MyProcess.Refresh()
             Return New Decimal(_MyProcess.WorkingSet64 / 1048576) '1024^2
 
         Catch ex As Exception
