@@ -53,9 +53,24 @@ Public Class KsSystemRemoteHelper
         ' Unlike the name constructor, this one throws when no process has the ID. GetProcessById
         ' raises an ArgumentException and nothing here catches it.
         _MyProcess = Process.GetProcessById(ProcessID)
-        _PrcCntr = New PerformanceCounter("Process", "% Processor Time", _MyProcess.ProcessName, True)
+        _PrcCntr = New PerformanceCounter("Process", "% Processor Time", GetInstanceName(_MyProcess), True)
 
     End Sub
+
+    'finds the counter instance name ("name" or "name#n") that belongs to the given process
+    Private Shared Function GetInstanceName(ByVal Prc As Process) As String
+        For Each Inst As String In New PerformanceCounterCategory("Process").GetInstanceNames()
+            If Inst = Prc.ProcessName OrElse Inst.StartsWith(Prc.ProcessName & "#") Then
+                Try
+                    Using IdCntr As New PerformanceCounter("Process", "ID Process", Inst, True)
+                        If CInt(IdCntr.RawValue) = Prc.Id Then Return Inst
+                    End Using
+                Catch ex As InvalidOperationException
+                End Try
+            End If
+        Next
+        Return Prc.ProcessName
+    End Function
 
     'gets computer's available RAM (physical + virtual)
     Public Function GetRamAvailable() As ULong
@@ -162,6 +177,7 @@ Public Class KsSystemRemoteHelper
 
         Try
 
+            _MyProcess.Refresh()
             Return (_MyProcess.WorkingSet64)
 
         Catch ex As Exception
@@ -177,6 +193,7 @@ Public Class KsSystemRemoteHelper
         Try
 
             ' Floating-point division keeps the fraction: 157,286,400 bytes give 150.
+            _MyProcess.Refresh()
             Return New Decimal(_MyProcess.WorkingSet64 / 1048576) '1024^2
 
         Catch ex As Exception
@@ -221,6 +238,7 @@ Public Class KsSystemRemoteHelper
     Public Function GetPrcRamUsedPerc() As Integer
 
         Try
+            _MyProcess.Refresh()
             Dim Nbr As Double = CType(_MyProcess.WorkingSet64 * 100, Double)
             Dim Tot As Double = CType(_CompInfo.TotalPhysicalMemory, Long)
             Dim BuffNbr As Decimal = Nbr / Tot
