@@ -139,7 +139,8 @@ Namespace Logging
                     If Excpt IsNot Nothing Then
                         _StdLog.AddException(Excpt)
                     Else
-                        AddTrnspMsg(Message, Link)
+                        If Not String.IsNullOrEmpty(Link) Then Message &= " --> Link: """ & Link & """"
+                        _StdLog.AddTrace(Message)
                     End If
                 End If
             Catch ex As Exception
@@ -159,7 +160,8 @@ Namespace Logging
                     If Excpt IsNot Nothing Then
                         _StdLog.AddException(Source, Excpt)
                     Else
-                        AddTrnspMsg(Message, Link, Source)
+                        If Not String.IsNullOrEmpty(Link) Then Message &= " --> Link: """ & Link & """"
+                        _StdLog.AddTrace(Source, Message)
                     End If
                 End If
             Catch ex As Exception
