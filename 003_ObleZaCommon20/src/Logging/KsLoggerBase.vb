@@ -192,6 +192,7 @@ Namespace Logging
       Try
         ' Only one worker per instance; a second call returns False.
         If _MyThread IsNot Nothing Then Return False
+        _ThreadStop = False
         _MyThread = New Thread(AddressOf ThreadWork)
         _MyThread.IsBackground = True
         _MyThread.Start()
@@ -219,7 +220,11 @@ Namespace Logging
           loc_Diff = loc_CrntTime.Subtract(loc_StartTime)
           loc_DiffMSec = loc_Diff.TotalMilliseconds
         Loop Until loc_Test Or loc_DiffMSec > 1500
-        If _MyThread IsNot Nothing Then _MyThread.Abort()
+        If _MyThread IsNot Nothing Then
+          _MyThread.Abort()
+          _MyThread = Nothing
+        End If
+        Return True
       Catch ex As Exception
       End Try
     End Function
@@ -281,6 +286,7 @@ Namespace Logging
         End SyncLock
         swStream.Flush()
         fsMyFile.Flush()
+        _LastWrite = Now
       Catch ex As Exception
         WriteData = False
       Finally
