@@ -333,7 +333,7 @@ Namespace Logging
                     _Ende = DateTime.UtcNow.Subtract(_StartZeit).TotalMilliseconds > 1000
                     System.Threading.Thread.Sleep(10)
                 Loop Until (_MyThread Is Nothing) Or _Ende
-                If (_MyThread IsNot Nothing) And Not _Ende Then
+                If (_MyThread IsNot Nothing) Then
                     ' Thread beenden
                     _MyThread.Abort()
 
