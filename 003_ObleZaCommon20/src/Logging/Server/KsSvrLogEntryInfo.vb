@@ -9,6 +9,7 @@ Namespace Logging.Server
         End Sub
         Public Sub New(ByVal InfoText As String)
             MyBase.New()
+            Format = "UTF"
             EntryType = "INF"
             Text = InfoText
         End Sub
