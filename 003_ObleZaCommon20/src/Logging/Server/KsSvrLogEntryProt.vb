@@ -9,6 +9,8 @@ Namespace Logging.Server
         End Sub
         Public Sub New(ByVal InfoText As String)
             MyBase.New()
+            Format = "UTF"
+            EntryType = "PRT"
             Text = InfoText
         End Sub
         '
