@@ -181,7 +181,7 @@ Namespace Logging.Server
       Me.ResponseMsg = xRespMsg
       Me.DataLen = xDataLen
       ' Data is copied only from a genuine request entry. Otherwise command, link, ID and protocol
-      ' stay empty and the start stays at the 1900 default.
+      ' stay empty and the start equals the end, so the handling time is zero.
       If xRequest IsNot Nothing AndAlso xRequest.IsRequest Then
         Me.ConnProt = xRequest.ConnProt
         Me.Command = xRequest.Command
@@ -194,6 +194,8 @@ Namespace Logging.Server
         Else
           Me.HandlingStartUTC = xRequest.HandlingStartUTC
         End If
+      Else
+        Me.HandlingStartUTC = Me.HandlingEndUTC
       End If
     End Sub ' New
 #End Region
@@ -348,8 +350,8 @@ Namespace Logging.Server
       Try
         If Me._IsReqst = True Then Return New TimeSpan(0)
         SortData()
-        ' Runs after SortData, so an unset 1900 value has already moved into the start field and
-        ' this check yields zero rather than a span of a century.
+        ' Runs after SortData, which leaves an unset 1900 value in its own field, so this check
+        ' yields zero rather than a span of a century.
         If Me._StrtHdl.Year < 2000 Or Me._EndePrc.Year < 2000 Then
           Return New TimeSpan(0)
         End If
@@ -441,8 +443,8 @@ Namespace Logging.Server
         Me.Context = cContext
 
         With oHdl
-          ' Orders the timestamps before writing, so a stored entry always has start <= process
-          ' end <= handling end.
+          ' Orders the set timestamps before writing, so in a stored entry the set values keep
+          ' start <= process end <= handling end.
           Call Me.SortData()
           bTrg.BoolVal = .SetValOfObjString(rObj, cNmeCnnSrc, Me._Source)
           bTrg.BoolVal = .SetValOfObjString(rObj, cNmeCnnCmd, Me._Command)
@@ -524,22 +526,24 @@ Namespace Logging.Server
 
 #Region "Private Methoden"
     ''' <summary>
-    ''' Sorts the three timestamps ascending and writes them back, so afterwards HandlingStartUTC
-    ''' &lt;= ProcessEndUTC &lt;= HandlingEndUTC. This changes the stored fields, not just a copy.
-    ''' An unset 1900 default always sorts to the front: with only start 10:00 and end 10:05 set,
-    ''' start becomes 1900, process end becomes 10:00 and handling end stays 10:05.
+    ''' Sorts the set timestamps ascending and writes them back, so afterwards the set values keep
+    ''' HandlingStartUTC &lt;= ProcessEndUTC &lt;= HandlingEndUTC. This changes the stored fields, not just a copy.
+    ''' An unset 1900 default stays in its own field: with only start 10:00 and end 10:05 set,
+    ''' start stays 10:00, process end stays unset and handling end stays 10:05.
     ''' </summary>
     Private Sub SortData()
       Dim iIdx As Integer
       Dim lList As List(Of Date)
 
       lList = New List(Of Date)()
-      lList.Add(Me._StrtHdl)
-      lList.Add(Me._EndePrc)
-      lList.Add(Me._EndeHdl)
+      If Me._StrtHdl.Year >= 2000 Then lList.Add(Me._StrtHdl)
+      If Me._EndePrc.Year >= 2000 Then lList.Add(Me._EndePrc)
+      If Me._EndeHdl.Year >= 2000 Then lList.Add(Me._EndeHdl)
       lList.Sort()
       iIdx = 0
       For Each myDate As Date In lList
+        If iIdx = 0 AndAlso Me._StrtHdl.Year < 2000 Then iIdx = 1
+        If iIdx = 1 AndAlso Me._EndePrc.Year < 2000 Then iIdx = 2
         Select Case iIdx
           Case 0 : Me._StrtHdl = myDate
           Case 1 : Me._EndePrc = myDate
