@@ -176,7 +176,7 @@ Public Class KsSvrLogInfoItem
                     ToString = Me._Source
                 Case StringItems.ToURLparams
                     MaxLen = 0
-                    ToString = "FILE=" & Me._FileName & "&IDX=" & Me._MyIdx.ToString & "&ADR=" & Me._ProtAddress.ToString
+                    ToString = "FILE=" & System.Uri.EscapeDataString(Me._FileName) & "&IDX=" & Me._MyIdx.ToString & "&ADR=" & Me._ProtAddress.ToString
                 Case StringItems.Type
                     ToString = Me._Typ
             End Select
