@@ -95,7 +95,7 @@ Namespace Logging.Server
                 ' If the index is missing or unreadable, the dates keep the default set by Close.
                 Dim it As New KsSvrLogIndexItem
                 If (Me.GetIndexObj(0, it)) Then _MinDate = it.DateUTC
-                If (Me.GetIndexObj(_ItemCount, it)) Then _MaxDate = it.DateUTC
+                If (Me.GetIndexObj(_ItemCount - 1, it)) Then _MaxDate = it.DateUTC
 
             Catch ex As Exception
                 OpenLog = False
@@ -190,10 +190,12 @@ Namespace Logging.Server
                             ' timestamps is reported. The cost grows with the number of records
                             ' sharing that timestamp.
                             chk -= 1
+                            If (chk < 0) Then Exit Do
                             If Not (tmpObj.FromStream(_FSI, chk, _FileName)) Then _
                             GetFirstIndexOfDate = False : Exit Function
                         Loop
                         'Der letzte (also der um 1 tiefere) wäre der Richtige
+                        If Not (tmpObj.FromStream(_FSI, chk + 1, _FileName)) Then GetFirstIndexOfDate = False : Exit Function
                         FoundIDX = chk + 1
                         Found = True
                         Result = tmpObj
@@ -211,12 +213,13 @@ Namespace Logging.Server
                 If (Found = False) Then
                     If (tmpObj.DateUTC > DateUTC) Then
                         'Das gefundene Datum ist größer als das gesuchte, daher zurück, um **minimal** ein kleineres und damit kleiner gleiches zu finden
-                        Do Until (tmpObj.DateUTC <= DateUTC)
+                        Do Until (tmpObj.DateUTC < DateUTC)
                             chk -= 1
+                            If (chk < 0) Then Exit Do
                             If Not (tmpObj.FromStream(_FSI, chk, _FileName)) Then _
                             GetFirstIndexOfDate = False : Exit Function
                         Loop
-                        ' Re-reads chk + 1, so Result holds the first record later than DateUTC
+                        ' Re-reads chk + 1, so Result holds the first record not earlier than DateUTC
                         ' rather than the earlier record where the walk stopped.
                         If Not (tmpObj.FromStream(_FSI, chk + 1, _FileName)) Then GetFirstIndexOfDate = False : Exit Function
                         FoundIDX = chk + 1
@@ -231,9 +234,9 @@ Namespace Logging.Server
                             If Not (tmpObj.FromStream(_FSI, chk, _FileName)) Then _
                         GetFirstIndexOfDate = False : Exit Function
                         Loop
-                        ' FoundIDX and Result are only set when a record later than DateUTC is
+                        ' FoundIDX and Result are only set when a record not earlier than DateUTC is
                         ' reached.
-                        If (tmpObj.DateUTC > DateUTC) Then
+                        If (tmpObj.DateUTC >= DateUTC) Then
                             FoundIDX = chk
                             Result = tmpObj
                         End If
@@ -411,7 +414,7 @@ Namespace Logging.Server
 
                 'Falls das gesuchte Interval nicht innerhalb dieser Datei liegen kann, falls also der höchste Wert niedriger
                 'als der Beginn unseres gesuchten Intervals ist, oder der niedrigste größer als das Ende, dann kann die Datei gar nicht passen
-                If (MaxDate < StartUTC Or MinDate > StartUTC) Then
+                If (MaxDate < StartUTC Or MinDate > EndUTC) Then
 
                     GetDataLines = True
                     Exit Function
@@ -510,7 +513,7 @@ Namespace Logging.Server
 
                 'Falls das gesuchte Interval nicht einmal von oder bis ungefähr innerhalb dieser Datei liegen kann, falls also der höchste Wert niedriger
                 'als der Beginn unseres gesuchten Intervals ist, oder der niedrigste größer als das Ende, dann kann die Datei gar nicht passen
-                If Not (((MinDate >= StartUTC) And (MinDate <= EndUTC)) Or ((MaxDate >= StartUTC) And (MaxDate <= EndUTC))) Then _
+                If Not ((MinDate <= EndUTC) And (MaxDate >= StartUTC)) Then _
                 GetDataLines = False : Exit Function
 
                 'Die Datei könnte also passende Daten enthalten
@@ -921,12 +924,12 @@ Namespace Logging.Server
 
 
         ''' <summary>
-        ''' Counts whole index records, for example (300 + 1) \ 30 = 10 and (299 + 1) \ 30 = 10.
+        ''' Counts whole index records, for example 300 \ 30 = 10 and 299 \ 30 = 9.
         ''' With no index stream open the Catch returns -1.
         ''' </summary>
         Private Function GetMaxItems() As Int64
             Try
-                GetMaxItems = (_FSI.Length + 1) \ cIndexLen
+                GetMaxItems = _FSI.Length \ cIndexLen
             Catch ex As Exception
                 GetMaxItems = -1
             End Try
@@ -1026,9 +1029,9 @@ Namespace Logging.Server
 
         ' IDisposable
         Protected Overridable Sub Dispose(disposing As Boolean)
-            _Disposing = True
             If Not Me.disposedValue Then
                 Me.Close()
+                _Disposing = True
                 ' Close handles only the log and index streams, so the detail file is closed here
                 ' separately.
                 Me.CloseFiles(_FSInfo, Nothing, Nothing)
