@@ -616,6 +616,7 @@ Namespace Logging.Server
             Dim oEntr As KsSvrLogEntryData
             Dim eData() As Byte
             Dim eLen As Integer
+            Dim ePos As Long
             Try
                 AddEntryXData = True
                 ' This is the same 10 MiB (10,485,760 bytes) limit as cMaxDataLen, written out
@@ -633,11 +634,13 @@ Namespace Logging.Server
                     .DataIsInput = IsInp
                     .DataGuid = GID
                     .DataType = DataType
+                    ePos = Data.Position
                     Data.Position = Start
                     ' A Length of 0 gives an empty buffer, an empty payload and DataEnd = Start -
                     ' 1.
                     ReDim eData(Length - 1)
                     eLen = Data.Read(eData, 0, eData.Length)
+                    Data.Position = ePos
                     ' Length becomes the number of bytes actually read, so DataEnd reflects what
                     ' was logged, not what was asked for. Example: Start 100 and Length 50 on a
                     ' 120-byte stream reads 20 bytes, so DataEnd is 119.
