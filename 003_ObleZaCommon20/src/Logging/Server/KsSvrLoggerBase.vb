@@ -121,7 +121,7 @@ Public Class KsSvrLoggerBase
             If value < 0 Then
                 value = 0
             End If
-            _MaxLogs = 0
+            _MaxLogs = value
         End Set
     End Property
     Public Property MaxLogItemsAsDayCount() As Boolean
@@ -168,6 +168,7 @@ Public Class KsSvrLoggerBase
             If _MyThread IsNot Nothing Then
                 Return False
             End If
+            _ThreadStop = False
             _MyThread = New Thread(AddressOf ThreadWork)
             _MyThread.IsBackground = True
             _MyThread.Start()
@@ -197,6 +198,7 @@ Public Class KsSvrLoggerBase
             If _MyThread IsNot Nothing Then
                 _MyThread.Abort()
             End If
+            Return True
         Catch ex As Exception
             '   nur noch aufräumen
         End Try
@@ -363,7 +365,7 @@ Public Class KsSvrLoggerBase
             If (_MaxLogs > 0) And _MaxLogsAsDayCount Then
                 If _DelDate.Date < DateTime.UtcNow.Date Then
                     'erst alte Dateinamen löschen
-                    Dim DIorg As New DirectoryInfo(_Directory)
+                    Dim DIorg As New DirectoryInfo(If(String.IsNullOrEmpty(_Directory), ".", _Directory))
                     Dim FIA() As FileInfo = DIorg.GetFiles("*" & _FileExtension)
                     Dim FoundDate As String = String.Empty
                     Dim CmpDate As String = DateTime.UtcNow.Date.AddDays(-1D).ToString("yyyy\_MM\_dd")
@@ -402,7 +404,7 @@ Public Class KsSvrLoggerBase
             If (_MaxLogs > 0) And Not _MaxLogsAsDayCount Then
                 If _DelDate.Date < DateTime.UtcNow.Date Then
                     'erst alte Dateinamen löschen
-                    Dim DIorg As New DirectoryInfo(_Directory)
+                    Dim DIorg As New DirectoryInfo(If(String.IsNullOrEmpty(_Directory), ".", _Directory))
                     Dim FIA() As FileInfo = DIorg.GetFiles("*" & _FileExtension)
                     ' The names carry zero-padded date and hour, so ascending name order is oldest
                     ' first for one base name.
@@ -439,8 +441,10 @@ Public Class KsSvrLoggerBase
         If Not Me._disposedValue Then
             ' The thread is aborted first, so the final WriteData below runs only on the disposing
             ' thread.
-            If Me._MyThread IsNot Nothing Then
-                Me._MyThread.Abort()
+            Dim t As Thread = Me._MyThread
+            If t IsNot Nothing Then
+                t.Abort()
+                t.Join()
             End If
             WriteData()
         End If
