@@ -114,9 +114,10 @@ Namespace Misc
       _Name = Name
       _IsUser = xIsUser
       Try
-        ' Built from FileName alone, and _FullFileName stays empty until a setter runs. An empty
-        ' FileName makes the FileInfo constructor throw, leaving _FI Nothing.
-        _FI = New IO.FileInfo(FileName)
+        ' Built from DirectoryName and FileName, as the setters do. An empty full name makes the
+        ' FileInfo constructor throw, leaving _FI Nothing.
+        _FullFileName = DirectoryName & FileName
+        _FI = New IO.FileInfo(_FullFileName)
       Catch ex As Exception
         _FI = Nothing
       End Try
