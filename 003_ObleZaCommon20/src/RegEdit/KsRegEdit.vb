@@ -89,10 +89,12 @@ Public Class KsRegEdit
                 If IsUser Then
                     ' CreateSubKey hands back a writable key. Reopening makes the returned key
                     ' follow the requested Write flag.
-                    Registry.CurrentUser.CreateSubKey(Key)
+                    RKey = Registry.CurrentUser.CreateSubKey(Key)
+                    If RKey IsNot Nothing Then RKey.Close()
                     RKey = Registry.CurrentUser.OpenSubKey(Key, Write)
                 Else
-                    Registry.LocalMachine.CreateSubKey(Key)
+                    RKey = Registry.LocalMachine.CreateSubKey(Key)
+                    If RKey IsNot Nothing Then RKey.Close()
                     RKey = Registry.LocalMachine.OpenSubKey(Key, Write)
                 End If
             End If
@@ -1035,9 +1037,8 @@ Public Class KsRegEdit
                 ' call returns.
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1063,9 +1064,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1091,9 +1091,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1119,9 +1118,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1147,9 +1145,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1175,9 +1172,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1223,9 +1219,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1253,9 +1248,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1284,9 +1278,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1315,9 +1308,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1346,9 +1338,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
@@ -1377,9 +1368,8 @@ Public Class KsRegEdit
             If RKey IsNot Nothing Then
                 If _FlushData Then
                     RKey.Flush()
-                Else
-                    RKey.Close()
                 End If
+                RKey.Close()
             End If
         End Try
     End Function
