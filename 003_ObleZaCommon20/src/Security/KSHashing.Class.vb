@@ -204,10 +204,11 @@ Public Class KsHashing
 
             IsOk = True
 
-            Dim md5Mgd As New MD5CryptoServiceProvider
+            Using md5Mgd As New MD5CryptoServiceProvider
 
             ' MD5 gives 16 bytes, so 24 Base64 characters.
             GetMD5Hash = Convert.ToBase64String(md5Mgd.ComputeHash(Data))
+            End Using
 
         Catch ex As Exception
 
@@ -236,9 +237,10 @@ Public Class KsHashing
 
             IsOk = True
 
-            Dim md5Mgd As New MD5CryptoServiceProvider
+            Using md5Mgd As New MD5CryptoServiceProvider
 
             GetMD5Hash = Convert.ToBase64String(md5Mgd.ComputeHash(Data, OffSet, Count))
+            End Using
 
         Catch ex As Exception
 
