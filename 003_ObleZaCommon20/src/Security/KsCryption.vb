@@ -29,7 +29,7 @@ Namespace Security
     Public Shadows Function Encrypt(ByVal Data As String) As Byte()
       Try
         _LastExcept = Nothing
-        Return EncryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Me._Key)
+        Return _EncryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Me._Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -40,7 +40,7 @@ Namespace Security
     Public Shadows Function Encrypt(ByVal Data() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return EncryptData(Data, Me._Key)
+        Return _EncryptData(Data, Me._Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -50,7 +50,7 @@ Namespace Security
     Public Shadows Function Encrypt(ByVal Data As MemoryStream) As Byte()
       Try
         _LastExcept = Nothing
-        Return EncryptData(Data.ToArray, Me._Key)
+        Return _EncryptData(Data.ToArray, Me._Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -61,7 +61,7 @@ Namespace Security
     Public Shadows Function Encrypt(ByVal Data As String, ByVal Key() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return EncryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Key)
+        Return _EncryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -72,7 +72,7 @@ Namespace Security
     Public Shadows Function Encrypt(ByVal Data() As Byte, ByVal Key() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return EncryptData(Data, Key)
+        Return _EncryptData(Data, Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -82,7 +82,7 @@ Namespace Security
     Public Shadows Function Encrypt(ByVal Data As MemoryStream, ByVal Key() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return EncryptData(Data.ToArray, Key)
+        Return _EncryptData(Data.ToArray, Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -153,7 +153,7 @@ Namespace Security
     Public Shadows Function Decrypt(ByVal Data As String) As Byte()
       Try
         _LastExcept = Nothing
-        Return DecryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Me._Key)
+        Return _DecryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Me._Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -163,7 +163,7 @@ Namespace Security
     Public Shadows Function Decrypt(ByVal Data() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return DecryptData(Data, Me._Key)
+        Return _DecryptData(Data, Me._Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -173,7 +173,7 @@ Namespace Security
     Public Shadows Function Decrypt(ByVal Data As MemoryStream) As Byte()
       Try
         _LastExcept = Nothing
-        Return DecryptData(Data.ToArray, Me._Key)
+        Return _DecryptData(Data.ToArray, Me._Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -183,7 +183,7 @@ Namespace Security
     Public Shadows Function Decrypt(ByVal Data As String, ByVal Key() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return DecryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Key)
+        Return _DecryptData(New System.Text.UnicodeEncoding().GetBytes(Data), Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -193,7 +193,7 @@ Namespace Security
     Public Shadows Function Decrypt(ByVal Data() As Byte, ByVal Key() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return DecryptData(Data, Key)
+        Return _DecryptData(Data, Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -203,7 +203,7 @@ Namespace Security
     Public Shadows Function Decrypt(ByVal Data As MemoryStream, ByVal Key() As Byte) As Byte()
       Try
         _LastExcept = Nothing
-        Return DecryptData(Data.ToArray, Key)
+        Return _DecryptData(Data.ToArray, Key)
       Catch ex As Exception
         Me._LastExcept = ex
         Return New Byte() {}
@@ -235,8 +235,6 @@ Namespace Security
         End If
 
         Array.Copy(Key, DesaltKey, DesaltKeyLen)
-        'tausche die ersten Salt-Bytes gegen die Inhalte des Salt-Keys aus
-        Array.Copy(Key, 0, SaltedInitVector, 0, SaltedInitVector.Length)
 
         'In die Entschlüsselungsklasse schieben
         oRM.Key = DesaltKey 'Key
@@ -424,7 +422,12 @@ Namespace Security
     Public Shared Function CryptData(ByVal DataUTF8 As String, ByVal KeyUTF8 As String, ByVal KeyIsBase64 As Boolean, ByVal Encrypt As Boolean, ByVal ResultAsBase64 As Boolean) As String
       Try
         Dim TempUTF8 As New System.Text.UTF8Encoding
-        Dim PlainData As Byte() = TempUTF8.GetBytes(DataUTF8)
+        Dim PlainData As Byte()
+        If Encrypt Then
+          PlainData = TempUTF8.GetBytes(DataUTF8)
+        Else
+          PlainData = Convert.FromBase64String(DataUTF8)
+        End If
         Dim KeySrc As Byte()
         If KeyIsBase64 Then
           ' Daten von Base64 nach Byte-Array umsetzen
@@ -444,7 +447,7 @@ Namespace Security
           If ResultAsBase64 Then
             Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
           Else
-            Return TempUTF8.GetString(EncryptData(PlainData, KeySrc))
+            Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
           End If
         Else
           'Ergebnis des Entschlüsselungsalgorithmus
@@ -495,7 +498,7 @@ Namespace Security
           If ResultAsBase64 Then
             Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
           Else
-            Return TempUTF8.GetString(EncryptData(PlainData, KeySrc))
+            Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
           End If
         Else
           'Ergebnis des Entschlüsselungsalgorithmus
@@ -719,6 +722,7 @@ Namespace Security
       Dim Prov As New RNGCryptoServiceProvider()
       Dim Data(0) As Byte
       Prov.GetBytes(Data)
+      Prov.Dispose()
 
       Return Data(0)
     End Function
@@ -727,6 +731,7 @@ Namespace Security
       Dim Prov As New RNGCryptoServiceProvider()
       Dim Data(3) As Byte
       Prov.GetBytes(Data)
+      Prov.Dispose()
 
       Return BitConverter.ToUInt32(Data, 0)
     End Function
@@ -735,6 +740,7 @@ Namespace Security
       Dim Prov As New RNGCryptoServiceProvider()
       Dim Data(7) As Byte
       Prov.GetBytes(Data)
+      Prov.Dispose()
 
       Return BitConverter.ToUInt64(Data, 0)
     End Function
@@ -744,6 +750,7 @@ Namespace Security
       Dim Prov As New RNGCryptoServiceProvider()
       Dim Data(0 To NumberOfByte - 1) As Byte
       Prov.GetBytes(Data)
+      Prov.Dispose()
 
       Return Data
     End Function
