@@ -56,7 +56,7 @@ Namespace Security.xTEA
         ''' von 16 Elementen abbildet.
         ''' </summary>
         ''' <value>Ein Array aus 4 Elementen.</value>
-        ''' <returns>Ein Array aus 4 Elementen, welches den Schlüssel enthält, oder Einträge mit 0, sofern die Konvertierung ggf. fehlschlug, bzw. der Wert nicht initialisiert wurde.</returns>
+        ''' <returns>Ein Array aus 4 Elementen, welches den Schlüssel enthält, oder Einträge mit 0, sofern der Wert nicht initialisiert wurde.</returns>
         ''' <remarks>Lt. Definition handelt es sich um einen "128bit key", der als 4x32bit Integer-Array dargestellt wird. Die Klasse stellt
         ''' Hilfsfunktionen zur Verfügung, welche bei der Konvertierung dieses Array (Key) in einen Stringwert mit Base64-Kodierung und
         ''' entsprechend zurück bei der Konvertierung aus einem Base64-kodierten String in ein Array (Key) arbeiten. Die Routinen
@@ -70,7 +70,7 @@ Namespace Security.xTEA
                 If value Is Nothing Then
                     _Key = {0, 0, 0, 0}
                 ElseIf value.Length <> 4 Then
-                    _Key = {0, 0, 0, 0}
+                    Throw New ArgumentException("Schlüssel hat eine verkehrte Länge (" & value.Length.ToString & " Elemente), gefordert sind 4", "value")
                 Else
                     _Key = value
                 End If
@@ -290,8 +290,9 @@ Namespace Security.xTEA
         Public Function CreateNewRandomKeyByte() As Byte()
             Try
                 Dim nKey(15) As Byte
-                Dim cRng As New RNGCryptoServiceProvider
-                cRng.GetBytes(nKey)
+                Using cRng As New RNGCryptoServiceProvider
+                    cRng.GetBytes(nKey)
+                End Using
                 Return nKey
             Catch ex As Exception
                 Return {}
