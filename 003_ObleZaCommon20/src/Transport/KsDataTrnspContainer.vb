@@ -293,14 +293,17 @@ Namespace Transport
             Try
                 If Encrypt And (_CryptHdl = cIsNotCrypt Or _CryptHdl = cIsDecrypted) Then
                     PayLoad = Nothing
-                    ' The default delegate writes the hash of the plaintext into CryptionHash. VB
-                    ' copies ByRef property arguments back after the call. That stored hash is
-                    ' what a later decrypt is checked against, and it makes IsCrypted true.
-                    If _dlgtCrypt(Key, _Data.ToArray, PayLoad, CryptionHash, CryptionType, True) Then
+                    ' The default delegate writes the hash of the plaintext into a local copy,
+                    ' which is stored in CryptionHash only once the ciphertext is in place. That
+                    ' stored hash is what a later decrypt is checked against, and it makes
+                    ' IsCrypted true.
+                    Dim strCrHsh As String = CryptionHash
+                    If _dlgtCrypt(Key, _Data.ToArray, PayLoad, strCrHsh, CryptionType, True) Then
                         ' AddData runs before the state becomes cIsEncrypted because AddData
                         ' refuses all writes once that state is set. The ciphertext replaces the
                         ' whole payload.
                         If AddData(PayLoad, True) Then
+                            CryptionHash = strCrHsh
                             _CryptHdl = cIsEncrypted
                             ' HashCode is recomputed over the ciphertext, so HashCode always
                             ' describes the stored bytes while CryptionHash describes the
@@ -315,13 +318,15 @@ Namespace Transport
                 ElseIf Not Encrypt And (_CryptHdl = cIsNotCrypt Or _CryptHdl = cIsEncrypted) Then
                     Cyphr = Nothing
                     If _dlgtCrypt(Key, _Data.ToArray, Cyphr, CryptionHash, CryptionType, False) Then
+                        Dim intPrvHdl As Integer = _CryptHdl
+                        _CryptHdl = cIsDecrypted
                         If AddData(Cyphr, True) Then
                             'Ok
-                            _CryptHdl = cIsDecrypted
                             ' Clearing CryptionHash makes IsCrypted false again.
                             CryptionHash = String.Empty
                             Return MakeHash()
                         Else
+                            _CryptHdl = intPrvHdl
                             Return False
                         End If
                     Else
