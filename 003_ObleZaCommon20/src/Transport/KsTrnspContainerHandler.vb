@@ -1392,7 +1392,9 @@ Public Class KsTrnspContainerHandler
         ' Enqueue returning False means the name was not taken. Such a file is moved to the
         ' unknown folder only when it is not a transport container. Otherwise it stays in the base
         ' folder for a later scan.
-        If Not _MyQueue.Enqueue(myFil) Then
+        If _MyQueue.Enqueue(myFil) Then
+          I32AddCounter += 1
+        Else
           Try
             Dim myItem As New FileInfo(myFil)
             If Not KsDataTrnspContainer.IsTransportContainer(myItem) Then
@@ -1458,7 +1460,7 @@ Public Class KsTrnspContainerHandler
                                         BaseDir, ErrDir, TimeOutDir, MiscDir, UnknownDir)
           ' - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - -
         Case KsTrnspContainerActions.CallUnknownHandler
-          Return _dlgtHdlContTme.Invoke(Container, _
+          Return _dlgtHdlContUnk.Invoke(Container, _
                                         BaseDir, ErrDir, TimeOutDir, MiscDir, UnknownDir)
           ' - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - -
         Case KsTrnspContainerActions.RequeueContainer
@@ -1499,7 +1501,7 @@ Public Class KsTrnspContainerHandler
       _Logger.AddError(ex, srcMthd)
       ' - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - -
       If Not NextAction = KsTrnspContainerActions.CallErrorHandler Then
-        NextAction = KsTrnspContainerActions.CallErrorHandler
+        Return KsTrnspContainerActions.CallErrorHandler
       Else
         Return KsTrnspContainerActions.InternalError
       End If
