@@ -149,7 +149,13 @@ Namespace Transport
          Else
             shdMyInstanceCounter = 1
          End If
+         _MyInstanceNo = shdMyInstanceCounter
       End Sub
+
+      ''' <summary>
+      ''' Number of this instance, taken from the shared counter at construction
+      ''' </summary>
+      Private _MyInstanceNo As Long = 0
 
       Public Property MpxName As String
          Get
@@ -194,11 +200,12 @@ Namespace Transport
 
       Public ReadOnly Property ThreadIsWorking As Boolean
          Get
-            If _MyThread Is Nothing Then Return False
+            Dim CurThrd As Thread = _MyThread
+            If CurThrd Is Nothing Then Return False
             ' Any of the stop-type flags makes the thread count as not working. Unstarted covers a
             ' created thread whose Start has not run yet. WaitSleepJoin is not in the mask, so a
             ' worker inside Thread.Sleep still counts as working.
-            If _MyThread.ThreadState And cThrdStopMask Then Return False
+            If CurThrd.ThreadState And cThrdStopMask Then Return False
             Return True
          End Get
       End Property
@@ -329,9 +336,8 @@ Namespace Transport
             InfoMpx = New KsTrnspContainerHandlerInfoItem
             InfoMpx.IsMultiplexer = True
             If String.IsNullOrEmpty(MpxName) Then
-               ' Uses the shared counter's current value, that is the number of instances created
-               ' so far.
-               InfoMpx.HandlerName = "Multiplexer" & shdMyInstanceCounter.ToString
+               ' Uses the shared counter's value taken when this instance was created.
+               InfoMpx.HandlerName = "Multiplexer" & _MyInstanceNo.ToString
             Else
                InfoMpx.HandlerName = MpxName
             End If
@@ -460,6 +466,7 @@ Namespace Transport
                         System.DateTime.UtcNow.ToString(cFmtFileName) & cFileExt
                NewFileInfo = New FileInfo(TmpStr)
                MaxCount -= 1
+               If NewFileInfo.Exists Then Thread.Sleep(1)
             Loop Until Not NewFileInfo.Exists Or MaxCount < 1
             '-> If file doesn't exists: Write file
             If Not NewFileInfo.Exists Then
