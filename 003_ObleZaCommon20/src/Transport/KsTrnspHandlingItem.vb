@@ -464,8 +464,8 @@ Namespace Transport
 
                 ' ToSerialString writes one "Name:value" line per field. Any reader of this text
                 ' must split on the first colon only.
-                xSerialData.AppendLine(cNmeBegin & ":" & Me._Begin.ToString(cFmtDate))
-                xSerialData.AppendLine(cNmeEnd & ":" & Me._End.ToString(cFmtDate))
+                xSerialData.AppendLine(cNmeBegin & ":" & Me._Begin.ToString(cFmtDate, Me._CI))
+                xSerialData.AppendLine(cNmeEnd & ":" & Me._End.ToString(cFmtDate, Me._CI))
                 xSerialData.AppendLine(cNmeResCode & ":" & Me._ResCode.ToString)
                 xSerialData.AppendLine(cNmeProcess & ":" & Me._Process)
                 xSerialData.AppendLine(cNmeDescrpt & ":" & Convert.ToBase64String(Me._Enc.GetBytes(Me._Descrpt)))
