@@ -81,6 +81,7 @@ Namespace DateAndTime
             ' set, and the empty flag stays as it was. Otherwise the control is marked empty and
             ' holds MaxValue or MinValue according to EmptyIsMaxVal.
             value = value.Date
+            If value >= _dteMinVal AndAlso value <= _dteMaxVal Then _booIsEmpty = False
             If value < _dteMinVal Then
                 If _BooEmptyIsToday = True Then
                     value = Today
@@ -281,7 +282,16 @@ Namespace DateAndTime
                 ' The text is always rewritten with _StrFormat, so a typed shortcut is replaced by
                 ' the formatted date. Empty input shows the formatted MinValue, MaxValue or today
                 ' rather than a blank box.
-                _DteValue = StringToVal(value, blnOK)
+                ' The formatted date that an empty box holds keeps it empty; text that is no date
+                ' empties the box like blank input.
+                If value.Trim <> _DteValue.ToString(_StrFormat) Then _booIsEmpty = False
+                Dim dteTemp As Date = StringToVal(value, blnOK)
+                If blnOK Then
+                    _DteValue = dteTemp
+                Else
+                    Me.Text = ""
+                    Exit Property
+                End If
             End If
             MyBase.Text = _DteValue.ToString(_StrFormat)
         End Set
@@ -446,6 +456,7 @@ Namespace DateAndTime
                 Valid = False
             End If
         End If
+        Valid = False
     End Function
     Private Sub ValueCheck(ByVal value As Date)
         ' While the control is marked empty, the text is cleared, the stored value is left
