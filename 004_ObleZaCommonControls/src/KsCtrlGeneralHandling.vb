@@ -20,14 +20,13 @@ Public Class KsCtrlGeneralHandling
     ''' </summary>
     Public Shared Function ClassifyKsControls(ByVal Parent As Control) As Boolean
         Dim lowesttabindex, highesttabindex As Integer
-        ' Since TabIndex is never negative, lowest stays 0 and highest becomes the largest index:
+        ' Lowest becomes the smallest and highest the largest index:
         ' children at 0, 3 and 7 give first 0 and last 7.
-        lowesttabindex = 0
+        lowesttabindex = Integer.MaxValue
         highesttabindex = 0
 
-        'lowesttabindex wird hier mit 0 gleichgesetzt, da bei vielen Controls in Windows 
-        'die "intern" nicht sichtbar und somit nicht via Tab "anwählbar" sind, TabIndex "0" hat,
-        'Man also vermeiden will das dieses Control als "Erstes" erkannt wird.. 
+        'lowesttabindex wird hier mit Integer.MaxValue vorbelegt, damit der niedrigste
+        'TabIndex der direkt zugehörigen Controls ermittelt wird, auch wenn dieser nicht "0" ist.
 
         Dim ctrl, parentobject As Control
         Dim ksctrlOb As IKsControlHandler
