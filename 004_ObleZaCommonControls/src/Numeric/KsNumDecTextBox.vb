@@ -314,15 +314,21 @@ Namespace Numeric
 
         ''' <summary>
         ''' Me.Text runs the Text setter, which reparses the typed text into mDecValue before
-        ''' ValueCheck rounds, checks and reformats it. If ValueCheck throws, MyBase.OnValidated is
-        ''' skipped and Validated is not raised.
+        ''' ValueCheck rounds, checks and reformats it. If ValueCheck rejects the value as out of
+        ''' range, the previous value and its text are restored.
         ''' </summary>
         Protected Overrides Sub OnValidated(ByVal e As System.EventArgs)
             ' Do rounding and show result
+            Dim OldVal As Decimal = mDecValue
 
             ' Feststellen und ggf. korrigieren
-            Me.Text = MyBase.Text
-            ValueCheck(mDecValue)
+            Try
+                Me.Text = MyBase.Text
+                ValueCheck(mDecValue)
+            Catch ex As ArgumentOutOfRangeException
+                mDecValue = OldVal
+                MyBase.Text = ValToString(mDecValue)
+            End Try
 
             MyBase.OnValidated(e)
         End Sub
@@ -332,35 +338,35 @@ Namespace Numeric
 #Region "Private methods"
 
         ''' <summary>
-        ''' Rounds to Decimals places by scaling through Double, so the result carries Double
-        ''' precision. CDec throws OverflowException when the scaled value leaves the Decimal range,
-        ''' e.g. above about 7.9E26 with two places.
+        ''' Rounds to Decimals places by scaling with a power of ten. ToHeigher scales through
+        ''' Double, so its result carries Double precision. OverflowException is thrown when the
+        ''' scaled value leaves the Decimal range, e.g. above about 7.9E26 with two places.
         ''' </summary>
         Private Function RoundVal(ByVal Tmp As Decimal) As Decimal
 
             Select Case mEnmRoundMode
-                ' Adds half a step before truncating. With 2 places, 0.125 gives 12.5 + 0.5 = 13,
+                ' Rounds half a step away from zero. With 2 places, 0.125 gives 12.5, rounded to 13,
                 ' so 0.13.
                 Case KsNumTBRoundMode.Business
-                    Tmp = CDec(Fix(System.Convert.ToDouble(Tmp) * System.Math.Pow(10, mIntDecStell) + 0.5))
-                    Tmp = CDec(System.Convert.ToDouble(Tmp) / System.Math.Pow(10, mIntDecStell))
+                    Tmp = Decimal.Round(Tmp * CDec(System.Math.Pow(10, mIntDecStell)), 0, System.MidpointRounding.AwayFromZero)
+                    Tmp = Tmp / CDec(System.Math.Pow(10, mIntDecStell))
                     Return Tmp
                 Case KsNumTBRoundMode.ClipOnly
                     ' Truncates toward zero: 0.129 gives 12.9, then 12, so 0.12.
-                    Tmp = CDec(Fix(System.Convert.ToDouble(Tmp) * System.Math.Pow(10, mIntDecStell)))
-                    Tmp = CDec(System.Convert.ToDouble(Tmp) / System.Math.Pow(10, mIntDecStell))
+                    Tmp = Decimal.Truncate(Tmp * CDec(System.Math.Pow(10, mIntDecStell)))
+                    Tmp = Tmp / CDec(System.Math.Pow(10, mIntDecStell))
                     Return Tmp
                 Case KsNumTBRoundMode.Mathematical
                     Return Tmp
                 Case KsNumTBRoundMode.ToHeigher
                     ' A scaled fraction of 0.1 or more rounds up. 0.125 gives 13.4, so 0.13, while
                     ' 0.1205 gives 12.95, so 0.12.
-                    Tmp = CDec(Fix(System.Convert.ToDouble(Tmp) * System.Math.Pow(10, mIntDecStell) + 0.9))
+                    Tmp = CDec(System.Math.Floor(System.Convert.ToDouble(Tmp) * System.Math.Pow(10, mIntDecStell) + 0.9))
                     Tmp = CDec(System.Convert.ToDouble(Tmp) / System.Math.Pow(10, mIntDecStell))
                     Return Tmp
                 Case KsNumTBRoundMode.ToSmaler
-                    Tmp = CDec(Fix(System.Convert.ToDouble(Tmp) * System.Math.Pow(10, mIntDecStell)))
-                    Tmp = CDec(System.Convert.ToDouble(Tmp) / System.Math.Pow(10, mIntDecStell))
+                    Tmp = Decimal.Truncate(Tmp * CDec(System.Math.Pow(10, mIntDecStell)))
+                    Tmp = Tmp / CDec(System.Math.Pow(10, mIntDecStell))
                     Return Tmp
             End Select
 
