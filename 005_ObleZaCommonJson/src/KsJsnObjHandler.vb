@@ -78,6 +78,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjBinary = False
             End With
         Catch ex As Exception
             GetValOfObjBinary = False
@@ -135,6 +136,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjBinary = False
             End With
         Catch ex As Exception
             GetValOfObjBinary = False
@@ -174,6 +176,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjDouble = False
             End With
         Catch ex As Exception
             GetValOfObjDouble = False
@@ -211,6 +214,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjDecimal = False
             End With
         Catch ex As Exception
             GetValOfObjDecimal = False
@@ -248,6 +252,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjInt08 = False
             End With
         Catch ex As Exception
             GetValOfObjInt08 = False
@@ -283,6 +288,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjInt16 = False
             End With
         Catch ex As Exception
             GetValOfObjInt16 = False
@@ -318,6 +324,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjInt32 = False
             End With
         Catch ex As Exception
             GetValOfObjInt32 = False
@@ -353,6 +360,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjInt64 = False
             End With
         Catch ex As Exception
             GetValOfObjInt64 = False
@@ -391,6 +399,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjSInt08 = False
             End With
         Catch ex As Exception
             GetValOfObjSInt08 = False
@@ -426,6 +435,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjUInt16 = False
             End With
         Catch ex As Exception
             GetValOfObjUInt16 = False
@@ -461,6 +471,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjUInt32 = False
             End With
         Catch ex As Exception
             GetValOfObjUInt32 = False
@@ -496,6 +507,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjUInt64 = False
             End With
         Catch ex As Exception
             GetValOfObjUInt64 = False
@@ -533,6 +545,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjBool = False
             End With
         Catch ex As Exception
             GetValOfObjBool = False
@@ -572,6 +585,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjString = False
             End With
         Catch ex As Exception
             GetValOfObjString = False
@@ -607,6 +621,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                GetValOfObjSingle = False
             End With
         Catch ex As Exception
             GetValOfObjSingle = False
@@ -648,6 +663,7 @@ Public Class KsJsnObjHandler
                     End If
                     Exit Try
                 End If
+                GetValOfObjJsObject = False
             End With
         Catch ex As Exception
             GetValOfObjJsObject = False
@@ -719,6 +735,7 @@ Public Class KsJsnObjHandler
                     End If
                     Exit Try
                 End If
+                GetValOfObjJsArray = False
             End With
         Catch ex As Exception
             GetValOfObjJsArray = False
@@ -735,7 +752,7 @@ Public Class KsJsnObjHandler
     ''' <returns>true/false</returns>
     Public Function GetValOfObjNULL(ByVal JsnObj As KsJsnObject, ByVal ElementName As String, ByRef IsNull As Boolean) As Boolean
 
-        ' False means the element is missing or the lookup threw. It does not mean "not null";
+        ' False means the element is missing, is not a plain value, or the lookup threw. It does not mean "not null";
         ' that answer comes back through IsNull.
         Try
             GetValOfObjNULL = True
@@ -750,7 +767,9 @@ Public Class KsJsnObjHandler
                         ' IsNull is read for any KsJsnValue, whatever its ValueType.
                         IsNull = .IsNull
                     End With
+                    Exit Try
                 End If
+                GetValOfObjNULL = False
             End With
         Catch ex As Exception
             GetValOfObjNULL = False
@@ -802,6 +821,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjBinary = False
             End With
         Catch ex As Exception
             SetValOfObjBinary = False
@@ -843,6 +863,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjBinary = False
             End With
         Catch ex As Exception
             SetValOfObjBinary = False
@@ -883,6 +904,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjDouble = False
             End With
         Catch ex As Exception
             SetValOfObjDouble = False
@@ -920,6 +942,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjDecimal = False
             End With
         Catch ex As Exception
             SetValOfObjDecimal = False
@@ -959,6 +982,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjInt08 = False
             End With
         Catch ex As Exception
             SetValOfObjInt08 = False
@@ -996,6 +1020,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjInt16 = False
             End With
         Catch ex As Exception
             SetValOfObjInt16 = False
@@ -1033,6 +1058,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjInt32 = False
             End With
         Catch ex As Exception
             SetValOfObjInt32 = False
@@ -1070,6 +1096,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjInt64 = False
             End With
         Catch ex As Exception
             SetValOfObjInt64 = False
@@ -1107,6 +1134,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjSInt08 = False
             End With
         Catch ex As Exception
             SetValOfObjSInt08 = False
@@ -1144,6 +1172,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjUInt16 = False
             End With
         Catch ex As Exception
             SetValOfObjUInt16 = False
@@ -1181,6 +1210,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjUInt32 = False
             End With
         Catch ex As Exception
             SetValOfObjUInt32 = False
@@ -1218,6 +1248,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjUInt64 = False
             End With
         Catch ex As Exception
             SetValOfObjUInt64 = False
@@ -1257,6 +1288,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjBool = False
             End With
         Catch ex As Exception
             SetValOfObjBool = False
@@ -1296,6 +1328,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjString = False
             End With
         Catch ex As Exception
             SetValOfObjString = False
@@ -1335,6 +1368,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjSingle = False
             End With
         Catch ex As Exception
             SetValOfObjSingle = False
@@ -1403,6 +1437,7 @@ Public Class KsJsnObjHandler
                         Exit Try
                     End With
                 End If
+                SetValOfObjDate = False
             End With
         Catch ex As Exception
             SetValOfObjDate = False
@@ -1443,6 +1478,7 @@ Public Class KsJsnObjHandler
                     End If
                     Exit Try
                 End If
+                SetValOfObjJsObject = False
             End With
         Catch ex As Exception
             SetValOfObjJsObject = False
@@ -1480,6 +1516,7 @@ Public Class KsJsnObjHandler
                     End If
                     Exit Try
                 End If
+                SetValOfObjJsArray = False
             End With
         Catch ex As Exception
             SetValOfObjJsArray = False
@@ -1513,7 +1550,9 @@ Public Class KsJsnObjHandler
                         ' its name is kept.
                         .IsNull = True
                     End With
+                    Exit Try
                 End If
+                SetValOfObjJsNULL = False
             End With
         Catch ex As Exception
             SetValOfObjJsNULL = False
