@@ -438,9 +438,9 @@ Public Class KsJsnObjTools01
                                          ByVal Result As KsJsnObject) As Boolean
         Try
             MakeObjOfType = True
-            ' Result is passed ByVal, so this new instance and whatever FromJson puts into it
-            ' stay local to the call. The caller's reference is not changed.
-            Result = New KsJsnObject
+            ' Result is passed ByVal, so the caller's instance is filled in place. A new
+            ' instance made when Result is Nothing stays local to the call.
+            If Result Is Nothing Then Result = New KsJsnObject
             '
             Dim JsonText As String = String.Empty
             If Source.ToJson(JsonText, False) Then
@@ -459,9 +459,9 @@ Public Class KsJsnObjTools01
                                          ByVal Result As KsJsnObject) As Boolean
         Try
             MakeObjOfType = True
-            ' As in the overload above, Result is ByVal and the new object does not reach the
-            ' caller.
-            Result = New KsJsnObject
+            ' As in the overload above, Result is ByVal and the caller's instance is filled
+            ' in place.
+            If Result Is Nothing Then Result = New KsJsnObject
             '
             Dim JsonText As String = String.Empty
             If Source.ToJsonText(JsonText, False) Then
