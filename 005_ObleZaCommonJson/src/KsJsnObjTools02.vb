@@ -418,10 +418,12 @@ Public Class KsJsnObjTools02
     ' --- convert objekt to json object
     <MethodImpl(MethodImplOptions.Synchronized)>
     Public Shared Function MakeObjOfType(ByVal Source As IKsJsnConvert, ByVal Result As KsJsnObject) As Boolean
-        ' Source is written as compact text and parsed into a new KsJsnObject.
+        ' Source is written as compact text and parsed into Result, or into a new KsJsnObject when Result is Nothing.
         Try
             MakeObjOfType = True
-            Result = New KsJsnObject()
+            If Result Is Nothing Then
+                Result = New KsJsnObject()
+            End If
             Dim JsnString As String = String.Empty
 
             If Source.ToJson(JsnString, False) Then
@@ -443,7 +445,9 @@ Public Class KsJsnObjTools02
         ' Same as above, starting from an IKsJsnItem.
         Try
             MakeObjOfType = True
-            Result = New KsJsnObject()
+            If Result Is Nothing Then
+                Result = New KsJsnObject()
+            End If
             Dim JsnString As String = String.Empty
 
             If Source.ToJsonText(JsnString, False) Then
