@@ -85,7 +85,13 @@ Public Class KsJsnParser
             Dim JsnObj As IKsJsnConvert = Nothing
 
             ' GetNextElement must set NextIndx past StrIndx, or this loop never advances.
-            Do While StrIndx < JsnString.Length AndAlso StrHlp.GetNextElement(JsnString, StrIndx, JsnObj, NextIndx)
+            Do While StrIndx < JsnString.Length
+                If Not StrHlp.GetNextElement(JsnString, StrIndx, JsnObj, NextIndx) Then
+                    If JsnString.Substring(StrIndx).Trim().Length > 0 Then
+                        Return False
+                    End If
+                    Exit Do
+                End If
                 If TypeOf (JsnObj) Is KsJsnArray Then
                     _JsnList.Add(JsnObj)
                 ElseIf TypeOf (JsnObj) Is KsJsnElement Then
