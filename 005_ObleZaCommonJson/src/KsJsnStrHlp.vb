@@ -83,7 +83,7 @@ Public Class KsJsnStrHlp
                         End Select
                         ' Simple characters can be added directly
                     Case Else
-                        sb.Append(Chr(Asc(crtChar)))
+                        sb.Append(crtChar)
                         crtPos = crtPos + 1
                 End Select
             End While
@@ -184,6 +184,8 @@ Public Class KsJsnStrHlp
                         Dim lastAsc As Integer
                         Do
                             Select Case JsnString.Substring(Pos, 1)
+                                Case """"
+                                    Pos = FindStringEnd(JsnString, Pos)
                                 Case "{"
                                     openObjects = openObjects + 1
                                 Case "}"
@@ -231,6 +233,8 @@ Public Class KsJsnStrHlp
                         Dim crtBegin As Integer = Pos
                         Do
                             Select Case JsnString.Substring(Pos, 1)
+                                Case """"
+                                    Pos = FindStringEnd(JsnString, Pos)
                                 Case "["
                                     openArrays = openArrays + 1
                                 Case "]"
@@ -267,9 +271,9 @@ Public Class KsJsnStrHlp
                         Dim endPos As Integer = (-1)
                         Pos = Pos + 1
                         While Pos < JsnString.Length
-                            ' A quote directly after a backslash is taken as escaped. Only the one
-                            ' preceding character is checked.
-                            If (JsnString.Substring(Pos, 1) = """") AndAlso JsnString.Substring(Pos - 1, 1) <> "\" Then
+                            ' A quote ends the text only when it is the closing quote found by
+                            ' skipping each escape pair from the opening quote.
+                            If (JsnString.Substring(Pos, 1) = """") AndAlso FindStringEnd(JsnString, startPos) = Pos Then
                                 ' Pos is left on the closing quote, which the next loop starts
                                 ' from.
                                 endPos = Pos
@@ -330,6 +334,7 @@ Public Class KsJsnStrHlp
                                 If isElement Then
                                     ' The caller expects to start the next search here
                                     If colonPos < 0 Then colonPos = Pos - 1
+                                    If colonPos > JsnString.Length - 1 Then colonPos = JsnString.Length - 1
                                     JsnObj = New KsJsnElement()
                                     ' The slice from the key's opening quote through the end of
                                     ' the value goes to KsJsnElement. Example: for "a":1,"b":2 the
@@ -379,11 +384,11 @@ Public Class KsJsnStrHlp
                         ' Skip blanks
                         Pos = Pos + 1
 
-                    ' The strict < check means a constant ending exactly at the end of the text is
-                    ' not matched here and goes to the numeric scan instead.
+                    ' The <= check lets true and null match when they end the text; false still
+                    ' needs one character after it.
                     Case Else
                         ' Handle constants
-                        If Pos + 4 < JsnString.Length Then
+                        If Pos + 4 <= JsnString.Length Then
                             ' TRUE
                             If JsnString.Substring(Pos, 4) = "true" Then
                                 JsnObj = New KsJsnValue()
@@ -491,6 +496,8 @@ Public Class KsJsnStrHlp
                         Dim lastAsc As Integer
                         Do
                             Select Case JsnString.Substring(Pos, 1)
+                                Case """"
+                                    Pos = FindStringEnd(JsnString, Pos)
                                 Case "{"
                                     openObjects = openObjects + 1
                                 Case "}"
@@ -770,6 +777,23 @@ Public Class KsJsnStrHlp
             JsnObj = Nothing
             Return False
         End Try
+    End Function
+
+    ' Returns the position of the quote that closes the string opening at Pos,
+    ' or the text length when it is not closed.
+    Private Shared Function FindStringEnd(ByVal JsnString As String, ByVal Pos As Integer) As Integer
+        Pos = Pos + 1
+        While Pos < JsnString.Length
+            Select Case JsnString.Substring(Pos, 1)
+                Case "\"
+                    Pos = Pos + 2
+                Case """"
+                    Return Pos
+                Case Else
+                    Pos = Pos + 1
+            End Select
+        End While
+        Return JsnString.Length
     End Function
 
 End Class
