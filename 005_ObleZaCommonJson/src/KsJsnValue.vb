@@ -527,7 +527,7 @@ Public Class KsJsnValue
             Dim tmpOut As String = _RawData.Trim("""".ToCharArray)
 
             If String.IsNullOrEmpty(Format) Then
-                Result = Date.ParseExact(_RawData, "O" _
+                Result = Date.ParseExact(tmpOut, "O" _
                                          , CultureInfo.InvariantCulture())
             Else
                 ' Format names are matched without regard to case. An unknown name is used
@@ -699,18 +699,28 @@ Public Class KsJsnValue
             Dim Buffer As New StringBuilder
             Dim bgelesen As Integer = -1
 
-            ' The scan advances byte by byte until the end of the stream or a comma (byte 44).
+            ' The scan advances byte by byte until the end of the stream or a comma (byte 44)
+            ' outside a string.
             ' In UTF-8 the byte 44 never occurs inside a multi-byte character, so comparing
             ' raw bytes cannot split a character.
+            Dim InString As Boolean = False
+            Dim Escaped As Boolean = False
             Do
                 bgelesen = Stream.ReadByte()
-            Loop Until bgelesen = -1 Or bgelesen = 44
+                If Escaped Then
+                    Escaped = False
+                ElseIf InString And bgelesen = 92 Then
+                    Escaped = True
+                ElseIf bgelesen = 34 Then
+                    InString = Not InString
+                End If
+            Loop Until bgelesen = -1 Or (bgelesen = 44 And Not InString)
             ' Das ist ein Komma ist meistens das Ende von Value im
             ' Falle eines Arrays oder Object. Die Zeichencodierung
             ' in einem UTF8-Stream ist binär besser vergleichbar...
 
             If bgelesen = -1 Then
-                EndPos = Stream.Position + 1
+                EndPos = Stream.Position
             Else
                 EndPos = Stream.Position
             End If
@@ -728,7 +738,11 @@ Public Class KsJsnValue
             Stream.Read(RohArr, 0, AnzByte)
 
             ' The bytes are always decoded as UTF-8, whatever encoding the writer used.
-            Dim Rohtxt As String = System.Text.Encoding.UTF8.GetString(RohArr)
+            Dim AnzTxt As Integer = AnzByte
+            If bgelesen = 44 Then
+                AnzTxt = AnzByte - 1
+            End If
+            Dim Rohtxt As String = System.Text.Encoding.UTF8.GetString(RohArr, 0, AnzTxt)
 
             Return FromJson(Rohtxt)
 
