@@ -253,7 +253,9 @@ Public Class KsJsnValueConverter
                 ' the sentinel date.
                 If tmpVal.ValueType = KsJsnValueTypes.String Then
                     Dim dtm As DateTime
-                    tmpVal.ToDateTime(Format, dtm)
+                    If Not tmpVal.ToDateTime(Format, dtm) Then
+                        Return #1/1/1900#
+                    End If
                     If bolUTC Then
                         ' Building from Ticks keeps the clock reading and changes only Kind,
                         ' with no offset conversion. A parsed 09:00 Local becomes 09:00 Utc,
