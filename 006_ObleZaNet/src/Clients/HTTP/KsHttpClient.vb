@@ -952,7 +952,7 @@ Namespace Clients.HTTP
                 Else
                     ' Control if connection should be disconnected
                     If _TcpCnnData.ConnDuration > 0 AndAlso _
-                       DateTime.UtcNow.Subtract(_xConn.ConnBegin).TotalSeconds - _TcpCnnData.ConnDuration <= 0 Then
+                       DateTime.UtcNow.Subtract(_xConn.ConnBegin).TotalSeconds - _TcpCnnData.ConnDuration > 0 Then
                         _Logger.AddSysMsg("Connectionduration exceeded, will disconnect now!", srcNme)
 
                         _xConn.Disconnect()
@@ -1075,7 +1075,7 @@ Namespace Clients.HTTP
             ConnectionErrror = True
             Return False
         Finally
-            If Request IsNot Nothing Then Request.Dispose()
+            If Request IsNot Nothing AndAlso Not SendRequestAsync Then Request.Dispose()
             Try
                 If _xConn IsNot Nothing AndAlso _xConn.IsConnected Then
                     HandleConnState(KsHttpConnStates.Idle)
@@ -1087,7 +1087,7 @@ Namespace Clients.HTTP
                     Else
                         ' Control if connection should be disconnected
                         If _TcpCnnData.ConnDuration > 0 AndAlso
-                           DateTime.UtcNow.Subtract(_xConn.ConnBegin).TotalSeconds - _TcpCnnData.ConnDuration <= 0 Then
+                           DateTime.UtcNow.Subtract(_xConn.ConnBegin).TotalSeconds - _TcpCnnData.ConnDuration > 0 Then
                             _Logger.AddSysMsg("Connectionduration exceeded, will disconnect now!", srcNme)
 
                             _xConn.Disconnect()
@@ -1384,8 +1384,8 @@ Namespace Clients.HTTP
 
                     ' Control if connection should be closed
 
-                    If Not (_thrdResp.KeepAlive And _thrdResp.KeepAlive) Then
-                        If Not _thrdResp.KeepAlive Then
+                    If Not (_thrdResp.KeepAlive And _thrdRqst.KeepAlive) Then
+                        If Not _thrdRqst.KeepAlive Then
                             _Logger.AddTrnspMsg("Request asks server to close after response!", _thrdRqst.TotalURI, srcNme)
                         End If
                         If Not _thrdResp.KeepAlive Then
@@ -1435,6 +1435,7 @@ FinishIt:
                 ' reach the variable the caller passed ByRef.
                 _thrdResultDlgt(_thrdRqst, _thrdResp, GenError)
             End If
+            If _thrdRqst IsNot Nothing Then _thrdRqst.Dispose()
         Catch ex As Exception
             _Logger.AddError(ex, srcNme & "[2]: ")
         End Try
@@ -1501,6 +1502,7 @@ FinishIt:
 
                 If RqstChunked Then
                     ' Request with chunked content
+                    If dataBuff.Length < cBffSize Then ReDim dataBuff(cBffSize - 1)
 
                     ' Create header and send it
                     If Not Rqst.HeaderValue(KsHttpHeaderFields.TransferEncoding).ToLower.Equals("chunked") Then
@@ -1678,6 +1680,7 @@ FinishIt:
 
         Catch ex As Exception
             _Logger.AddTrnspMsg("Sending-error!", TranspID, ex, srcNme)
+            _IsTransmitting = False
 
             Disconnect(False)
 
@@ -1703,6 +1706,7 @@ FinishIt:
         Dim srcNme As String = KsStdHelper.GetSourceName(_instanceID)
 
         Dim GenError As Exception
+        Dim PingRqst As KsHttpRequest = Nothing
 
         Try
             pvtHasConnection = True
@@ -1711,7 +1715,6 @@ FinishIt:
             ' and we will expect a response from server
 
 
-            Dim PingRqst As KsHttpRequest = Nothing
             Dim PingRsp As KsHttpResponse = Nothing
 
             ' This check sends through the Sender and Receiver delegates it is given, not through
@@ -1756,6 +1759,7 @@ FinishIt:
 
             If dataFnsh Then
                 PingRqst.Dispose()
+                PingRqst = Nothing
                 Return False
             End If
 
@@ -1828,6 +1832,8 @@ FinishIt:
             _Logger.AddError(ex, srcNme)
             Except = ex
             Return False
+        Finally
+            If PingRqst IsNot Nothing Then PingRqst.Dispose()
         End Try
     End Function
 #End Region
