@@ -41,8 +41,8 @@ Namespace Data.Dex3
       Try
         FromStream = True
         xRd = New IO.BinaryReader(Stream)
-        xPSt = Stream.Position
         If Len < 0 Then Len = xRd.ReadInt32
+        xPSt = Stream.Position
         xSLen = 0
         '
         UserName = _TxtHlp.ReadStringUTF8(xRd.BaseStream)
