@@ -444,7 +444,7 @@ Namespace Data.Dex3
                 ' The character count is only a shortcut; the loop cuts characters from the end
                 ' until the UTF-8 form is at most cPayLdLen bytes. Example: 600 characters "ä" are
                 ' 1200 bytes and end as 512 characters, 1024 bytes.
-                If _PayloadType.Length > cPayLdLen \ 2 Then ' aus suff. Gruenden BASE64 Faktor 2
+                If _PayloadType.Length > cPayLdLen \ 4 Then ' UTF-8: bis zu 4 Byte je Zeichen
                     Dim Enc As New System.Text.UTF8Encoding
                     While Enc.GetByteCount(_PayloadType) > cPayLdLen
                         _PayloadType = _PayloadType.Substring(0, _PayloadType.Length - 1)
@@ -780,7 +780,7 @@ Namespace Data.Dex3
         Private _txtHlp As New KsBinConvertHelper()
 
         Public Sub New(ByVal IsServer As Boolean)
-            If IsServer Then _PackageType = KsDx3PackageTypes.ProgressSvr Else _PackageType = KsDx3PackageTypes.ProgressClt
+            If IsServer Then _PackageType = KsDx3PackageTypes.ErrorSvr Else _PackageType = KsDx3PackageTypes.ErrorClt
         End Sub
         Public Sub New(ByVal IsServer As Boolean, ByVal ErrNr As Int32, ByVal ErrMsg As String)
             If IsServer Then _PackageType = KsDx3PackageTypes.ErrorSvr Else _PackageType = KsDx3PackageTypes.ErrorClt
