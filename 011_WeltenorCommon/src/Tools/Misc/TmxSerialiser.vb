@@ -124,7 +124,7 @@ Namespace Tools.Misc
                 Case System.TypeCode.SByte
                     Dim Temp(0) As Byte
 
-                    Temp(0) = Convert.ToByte(Data)
+                    Temp(0) = CByte(CInt(Convert.ToSByte(Data)) And &HFF)
 
                     Return Temp
 
@@ -214,7 +214,7 @@ Namespace Tools.Misc
                 Case System.TypeCode.SByte
                     Dim Temp(0) As Byte
 
-                    Temp(0) = CType(Data, Byte)
+                    Temp(0) = CByte(CInt(CType(Data, SByte)) And &HFF)
 
                     Return Temp
 
