@@ -133,5 +133,14 @@ Namespace P002_Dap
             Assert.Equal(3, decoded.fctData.BytesTotal)
             Assert.Equal(2, decoded.fctData.BytesEnd)
         End Sub
+
+        <Fact>
+        Public Sub AsciiTlvStream_WithTailShorterThanHeader_EndsAfterLastElement()
+            Dim element As String = "00000001" & "0A" & "0000000A" & "Fahrer0001"
+            Dim data As String = element & New String("0"c, 17)
+            Dim nextPos As Integer = 0
+            Assert.Equal(element, TLV.TLV_Factory.GetDATAofStream(data, 0, nextPos))
+            Assert.Equal(-1, nextPos)
+        End Sub
     End Class
 End Namespace
