@@ -217,7 +217,7 @@ Public Class KsSqlConnInfoItem
                 ' Durations are shown in seconds with two decimals, padded to 20 characters.
                 txt = " " & _InstanceID.PadRight(40) & " | " _
         & _StartTime.ToString("dd/MM/yy HH:mm:ss.fff").PadRight(25) & " | " _
-        & _LastAccess.ToString("dd/MM/yy HH.mm.ss.fff").PadRight(25) & " | " _
+        & _LastAccess.ToString("dd/MM/yy HH:mm:ss.fff").PadRight(25) & " | " _
         & _CnnDurTotal.TotalSeconds.ToString("#,##0.00").PadLeft(20) & " | " _
         & _CnnDurLast.TotalSeconds.ToString("#,##0.00").PadLeft(20) & " |   " _
         & KsStdHelper.BoolToString(_IsConn) & "   |   " _
