@@ -120,7 +120,7 @@ Public Class KsMultiRowSetHandler
             Dim IsSuccess As Boolean = False
             Dim fi As FileInfo = New FileInfo(FilePathName)
             If fi.Exists Then
-                Strm = New FileStream(FilePathName, FileMode.Open)
+                Strm = New FileStream(FilePathName, FileMode.Open, FileAccess.Read, FileShare.Read)
             Else
                 Return False
             End If
