@@ -747,7 +747,7 @@ Namespace Data
                 Dim xFI As New IO.FileInfo(FilePathName)
                 ' A missing file returns False and leaves the current rows and name untouched.
                 If xFI.Exists = True Then
-                    xFs = New IO.FileStream(FilePathName, IO.FileMode.Open)
+                    xFs = New IO.FileStream(FilePathName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
                 Else
                     Return False
                 End If
