@@ -734,7 +734,7 @@ Namespace Data
                 Dim fInfo As New FileInfo(FilePathName)
                 ' A missing file returns False and leaves the current rows and name untouched.
                 If fInfo.Exists = True Then
-                    oStream = New FileStream(FilePathName, FileMode.Open)
+                    oStream = New FileStream(FilePathName, FileMode.Open, FileAccess.Read, FileShare.Read)
                 Else
                     Return False
                 End If
