@@ -138,7 +138,7 @@ Namespace Data
             Try
                 Dim fi As New FileInfo(FilePathName)
                 If fi.Exists Then
-                    Strm = New FileStream(FilePathName, FileMode.Open)
+                    Strm = New FileStream(FilePathName, FileMode.Open, FileAccess.Read, FileShare.Read)
                 Else
                     ' A missing file returns False without throwing.
                     Return False
