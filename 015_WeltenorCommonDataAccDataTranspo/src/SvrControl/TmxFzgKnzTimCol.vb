@@ -145,7 +145,7 @@ Namespace SvrControl
                     Exit Function
                 End If
 
-                FS = New FileStream(FilePathName, FileMode.Open)
+                FS = New FileStream(FilePathName, FileMode.Open, FileAccess.Read, FileShare.Read)
                 SR = New StreamReader(FS, New UTF8Encoding)
                 Dim Line As String = Nothing
 
