@@ -333,9 +333,9 @@ Namespace Data
 
             If Not HasError Then
                If IsBase64 Then
-                  ' ASCII encoding turns every character above 127 into '?', so such text does not
-                  ' survive the round trip.
-                  Return Convert.ToBase64String(New Text.ASCIIEncoding().GetBytes(Result.ToString))
+                  ' UTF-8 gives the same bytes as ASCII for characters up to 127; FromDataLine
+                  ' also decodes with UTF-8.
+                  Return Convert.ToBase64String(New Text.UTF8Encoding().GetBytes(Result.ToString))
                Else
                   Return Result.ToString
                End If
@@ -362,7 +362,7 @@ Namespace Data
          Try
             Dim DecodeReader As IO.StringReader = Nothing
             If IsBase64 Then
-               DecodeReader = New IO.StringReader(New Text.ASCIIEncoding().GetString(Convert.FromBase64String(DataLine)))
+               DecodeReader = New IO.StringReader(New Text.UTF8Encoding().GetString(Convert.FromBase64String(DataLine)))
             Else
                DecodeReader = New IO.StringReader(DataLine)
             End If
