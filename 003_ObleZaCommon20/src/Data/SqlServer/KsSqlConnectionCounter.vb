@@ -132,11 +132,13 @@ Public Class KsSqlConnectionCounter
                 If String.IsNullOrEmpty(ID) Then
                     ' Connections with an empty ID are not tracked one by one, only through
                     ' _NoIdCnt and _NoIdConn. The connected count is clamped at zero.
-                    If IsConnect Then _NoIdConn += 1 Else _NoIdConn -= 1
-                    If _NoIdConn < 0 Then
-                        _NoIdConn = 0
-                        Exit Try
-                    End If
+                    SyncLock _ConnDict
+                        If IsConnect Then _NoIdConn += 1 Else _NoIdConn -= 1
+                        If _NoIdConn < 0 Then
+                            _NoIdConn = 0
+                            Exit Try
+                        End If
+                    End SyncLock
                 Else
                     SyncLock _ConnDict
                         If _ConnDict.ContainsKey(ID) Then
@@ -149,8 +151,10 @@ Public Class KsSqlConnectionCounter
 
             If Add Then
                 If String.IsNullOrEmpty(ID) Then
-                    _NoIdCnt += 1
-                    If IsConnect Then _NoIdConn += 1
+                    SyncLock _ConnDict
+                        _NoIdCnt += 1
+                        If IsConnect Then _NoIdConn += 1
+                    End SyncLock
                 Else
                     SyncLock _ConnDict
                         ' A repeated Add for a known ID only updates its state, so each ID is
@@ -169,12 +173,14 @@ Public Class KsSqlConnectionCounter
 
             If Remove Then
                 If String.IsNullOrEmpty(ID) Then
-                    _NoIdCnt -= 1
-                    If _NoIdCnt < 0 Then _NoIdCnt = 0
-                    If IsConnect AndAlso _NoIdConn > 0 Then _NoIdConn -= 1
-                    ' For unnamed connections the connected count may not exceed their total. For
-                    ' example, 2 registered and 2 connected, then one removed, gives 1 and 1.
-                    If _NoIdConn > _NoIdCnt Then _NoIdConn = _NoIdCnt
+                    SyncLock _ConnDict
+                        _NoIdCnt -= 1
+                        If _NoIdCnt < 0 Then _NoIdCnt = 0
+                        If IsConnect AndAlso _NoIdConn > 0 Then _NoIdConn -= 1
+                        ' For unnamed connections the connected count may not exceed their total. For
+                        ' example, 2 registered and 2 connected, then one removed, gives 1 and 1.
+                        If _NoIdConn > _NoIdCnt Then _NoIdConn = _NoIdCnt
+                    End SyncLock
                 Else
                     SyncLock _ConnDict
                         If _ConnDict.ContainsKey(ID) Then
