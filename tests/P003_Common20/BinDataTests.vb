@@ -48,6 +48,15 @@ Namespace P003_Common20
             Assert.False(New KsBinDataRowSet().FromBytes(Bytes, 0))
         End Sub
 
+        <Fact>
+        Public Sub RowSet_WithoutRows_ReadsBack()
+            Dim RowSet As New KsBinDataRowSet With {.RowSetName = "Leer"}
+            Dim Back As New KsBinDataRowSet
+            Assert.True(Back.FromBytes(RowSet.GetBytes(), 0))
+            Assert.Equal("Leer", Back.RowSetName)
+            Assert.Equal(0, Back.Count)
+        End Sub
+
     End Class
 
 End Namespace
