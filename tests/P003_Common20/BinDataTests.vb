@@ -1,5 +1,6 @@
 Imports Xunit
 Imports ObleZa.Common20.BinData
+Imports ObleZa.Common20.Data
 
 Namespace P003_Common20
 
@@ -55,6 +56,16 @@ Namespace P003_Common20
             Assert.True(Back.FromBytes(RowSet.GetBytes(), 0))
             Assert.Equal("Leer", Back.RowSetName)
             Assert.Equal(0, Back.Count)
+        End Sub
+
+        <Fact>
+        Public Sub DataRow_Base64_KeepsUmlautKey()
+            Dim Row As New KsDataRow With {.RowKey = "Müller"}
+            Assert.True(Row.AddField("Nr", 7))
+            Dim Back As New KsDataRow
+            Assert.True(Back.FromDataLine(Row.ToDataLine(True, True), True))
+            Assert.Equal("Müller", Back.RowKey)
+            Assert.Equal("7", Back("Nr").FieldRawData)
         End Sub
 
     End Class
