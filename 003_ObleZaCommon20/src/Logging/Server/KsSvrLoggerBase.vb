@@ -197,6 +197,7 @@ Public Class KsSvrLoggerBase
             Loop
             If _MyThread IsNot Nothing Then
                 _MyThread.Abort()
+                _MyThread = Nothing
             End If
             Return True
         Catch ex As Exception
