@@ -1292,6 +1292,13 @@ Namespace Data.SqlServer
                         End Try
                     End If
                     Cmd.Transaction = Nothing
+                ElseIf TableInfo.TableHasAutoIncr Then
+                    If Not _DbHandler.IdentityHandler(Cmd, TableName, False) Then
+                        AddLogEntry(New ApplicationException("ABBRUCH des Rückschreibens: Rücksetzen des!"))
+                        Cmd.Dispose()
+                        xReturn = False
+                        Exit Try
+                    End If
                 End If
 
                 Cmd.Parameters.Clear()
