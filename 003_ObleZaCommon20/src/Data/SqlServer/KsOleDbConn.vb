@@ -647,7 +647,7 @@ Namespace Data.SqlServer
                 Return Me._Pwd
             End Get
             Set(ByVal value As String)
-                Me._Pwd = ("" & value).Trim
+                Me._Pwd = ("" & value)
             End Set
         End Property
 
