@@ -72,7 +72,7 @@ Namespace Data.SqlServer
                 Return Me._PassWord
             End Get
             Set(ByVal value As String)
-                Me._PassWord = ("" & value).Trim
+                Me._PassWord = ("" & value)
             End Set
         End Property
 
