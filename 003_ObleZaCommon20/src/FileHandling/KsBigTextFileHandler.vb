@@ -214,8 +214,8 @@ Public Class KsBigTextFileHandler
         Try
             ' The index name is derived from the text file name here; an already open index keeps
             ' the name it was opened with.
-            Dim LineIdxFn As String = Path.GetDirectoryName(_FileName) & "\" & Path.GetFileNameWithoutExtension(_FileName) & _
-                                                                                                            cLINEIDXFILEEXT
+            Dim LineIdxFn As String = Path.Combine(Path.GetDirectoryName(_FileName), Path.GetFileNameWithoutExtension(_FileName) & _
+                                                                                                            cLINEIDXFILEEXT)
             If _FSI Is Nothing Then
                 Dim fi As New FileInfo(LineIdxFn)
                 If fi.Exists Then
