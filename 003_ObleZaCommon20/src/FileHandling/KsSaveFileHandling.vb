@@ -553,6 +553,7 @@ Namespace FileHandling
                     _FleStrm.Position = 0
                     Return pvtEnCryptFile(_FleStrm, tmpStrm, Pwd, False)
                 Else
+                    _FleStrm.Position = 0
                     Return pvtDeCryptFile(_FleStrm, tmpStrm, Pwd, False)
                 End If
             Catch ex As Exception
