@@ -43,7 +43,7 @@ Public Class KsSystemRemoteHelper
         ' counter with no category. The per-process getters then return -1 and HasProcess is
         ' False.
         If Not _MyProcess Is Nothing Then
-            _PrcCntr = New PerformanceCounter("Process", "% Processor Time", _MyProcess.ProcessName, True)
+            _PrcCntr = New PerformanceCounter("Process", "% Processor Time", GetInstanceName(_MyProcess), True)
         End If
 
     End Sub
