@@ -83,8 +83,8 @@ Namespace Data.Dex3
       Try
         FromStream = True
         xRd = New IO.BinaryReader(Stream)
-        xPSt = Stream.Position
         If Len < 0 Then Len = xRd.ReadInt32
+        xPSt = Stream.Position
         _Minimum = xRd.ReadInt64()
         _Maximum = xRd.ReadInt64()
         _Value = xRd.ReadInt64()
