@@ -413,7 +413,7 @@ Namespace JSON
       Try
         Dim Text As String = String.Empty
         MakeObjOfType = True
-        Result = New KsJsnObject
+        If Result Is Nothing Then Result = New KsJsnObject
 
         If Source.ToJson(Text, False) = True Then
           MakeObjOfType = Result.FromJson(Text)
@@ -432,7 +432,7 @@ Namespace JSON
       Try
         Dim Text As String = String.Empty
         MakeObjOfType = True
-        Result = New KsJsnObject
+        If Result Is Nothing Then Result = New KsJsnObject
 
         If Source.ToJsonText(Text, False) = True Then
           MakeObjOfType = Result.FromJson(Text)
