@@ -39,6 +39,7 @@ Namespace JSON
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjDouble = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjDouble = False
@@ -65,6 +66,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjDecimal = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjDecimal = False
@@ -96,6 +98,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjInt32 = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjInt32 = False
@@ -125,6 +128,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjInt64 = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjInt64 = False
@@ -155,6 +159,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjBool = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjBool = False
@@ -184,6 +189,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjString = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjString = False
@@ -219,6 +225,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjDate = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjDate = False
@@ -255,6 +262,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjJsObject = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjJsObject = False
@@ -286,6 +294,7 @@ LExit:
                         GoTo LExit
                     End If
                 End If
+                GetValOfObjJsArray = False
                 Elem = Nothing
             Catch ex As Exception
                 GetValOfObjJsArray = False
@@ -311,6 +320,8 @@ LExit:
                     ' here.
                     IsNull = V.IsNull
                     V = Nothing
+                Else
+                    GetValOfObjNULL = False
                 End If
                 Elem = Nothing
             Catch ex As Exception
@@ -349,6 +360,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjDouble = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -376,6 +388,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjDecimal = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -406,6 +419,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjInt32 = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -433,6 +447,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjInt64 = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -464,6 +479,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjBool = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -495,6 +511,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjString = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -530,6 +547,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjDate = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -563,6 +581,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjJsObject = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -594,6 +613,7 @@ LExit:
                             GoTo LExit
                         End If
                     End If
+                    SetValOfObjJsArray = False
                     Elem = Nothing
                 End If
             Catch ex As Exception
@@ -621,6 +641,8 @@ LExit:
                         ' setters reject it if its ValueType no longer matches.
                         V.IsNull = True
                         V = Nothing
+                    Else
+                        SetValOfObjJsNULL = False
                     End If
                     Elem = Nothing
                 End If
