@@ -53,6 +53,11 @@ Namespace P004_Controls
                     Assert.True(box.ValueIsEmpty)
                     Assert.Equal("", box.Text)
                     Assert.Equal(New Date(1900, 1, 1), box.Value)
+                    ' A date typed into the empty box is taken.
+                    box.Text = "1503"
+                    box.Validate()
+                    Assert.False(box.ValueIsEmpty)
+                    Assert.Equal(New Date(Today.Year, 3, 15), box.Value)
                 End Using
             Finally
                 Threading.Thread.CurrentThread.CurrentCulture = OldCulture
