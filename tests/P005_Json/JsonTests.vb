@@ -65,6 +65,17 @@ Namespace P005_Json
             Assert.False(New KsJsnArray().FromJson("[""a"":1]"))
         End Sub
 
+        <Fact>
+        Public Sub NestedObjectWithBraceInTextParses()
+            Dim Obj As New KsJsnObject
+            Dim Txt As String = "{""o"":{""t"":""x}y""},""n"":2}"
+            Assert.True(Obj.FromJson(Txt))
+            Assert.Equal(2, Obj.ItemCount)
+            Dim Back As String = String.Empty
+            Assert.True(Obj.ToJson(Back, False))
+            Assert.Equal(Txt, Back)
+        End Sub
+
     End Class
 
 End Namespace
