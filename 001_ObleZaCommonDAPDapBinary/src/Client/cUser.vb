@@ -72,7 +72,7 @@ Namespace Client
             Dim bytData(Info.TotLength - 1) As Byte
 
             DataStream.Position = Info.Start
-            DataStream.Read(bytData, 0, Info.TotLength)
+            If DataStream.Read(bytData, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
 
             MyBase.FromTlvBytes(bytData)
 
@@ -85,7 +85,7 @@ Namespace Client
             Dim bytData(Info.TotLength - 1) As Byte
 
             DataStream.Position = Info.Start
-            DataStream.Read(bytData, 0, Info.TotLength)
+            If DataStream.Read(bytData, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
 
             MyBase.FromTlvBytes(bytData)
 
