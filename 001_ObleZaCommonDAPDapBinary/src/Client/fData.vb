@@ -87,7 +87,7 @@ Namespace Client
         ' Sets an absolute position, so the stream's earlier position is discarded and left after
         ' this element.
         DataStream.Position = Info.Start
-        DataStream.Read(mData, 0, Info.TotLength)
+        If DataStream.Read(mData, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
         MyBase.FromTlvBytes(mData)
     End Sub
     Public Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
@@ -95,7 +95,7 @@ Namespace Client
         Initialize()
         Dim mData(Info.TotLength - 1) As Byte
         DataStream.Position = Info.Start
-        DataStream.Read(mData, 0, Info.TotLength)
+        If DataStream.Read(mData, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
         MyBase.FromTlvBytes(mData)
     End Sub
 
