@@ -51,7 +51,7 @@ Namespace Client
             Initialize()
             Dim byTemp(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(byTemp, 0, Info.TotLength)
+            If DataStream.Read(byTemp, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
             FromTlvBytes(byTemp)
         End Sub
 
@@ -59,7 +59,7 @@ Namespace Client
             Initialize()
             Dim byTemp(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(byTemp, 0, Info.TotLength)
+            If DataStream.Read(byTemp, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
             FromTlvBytes(byTemp)
         End Sub
 
