@@ -33,7 +33,7 @@ Namespace Client
             Initialize()
             Dim byTemp(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(byTemp, 0, Info.TotLength)
+            If DataStream.Read(byTemp, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
             FromTlvBytes(byTemp)
         End Sub
 
@@ -41,7 +41,7 @@ Namespace Client
             Initialize()
             Dim byTemp(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(byTemp, 0, Info.TotLength)
+            If DataStream.Read(byTemp, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
             FromTlvBytes(byTemp)
         End Sub
 
