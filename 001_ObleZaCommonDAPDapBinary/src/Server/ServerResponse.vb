@@ -74,7 +74,7 @@ Namespace Server
       Dim x As Byte() = New Byte(Info.TotLength - 1) {}
       ' Reading leaves the stream position just past this element.
       DataStream.Position = Info.Start
-      DataStream.Read(x, 0, Info.TotLength)
+      If DataStream.Read(x, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
       MyBase.FromTlvBytes(x)
     End Sub
 
@@ -83,7 +83,7 @@ Namespace Server
       Initialize()
       Dim x As Byte() = New Byte(Info.TotLength - 1) {}
       DataStream.Position = Info.Start
-      DataStream.Read(x, 0, Info.TotLength)
+      If DataStream.Read(x, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
       MyBase.FromTlvBytes(x)
     End Sub
 #End Region
