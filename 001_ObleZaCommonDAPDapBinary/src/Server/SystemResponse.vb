@@ -112,7 +112,7 @@ Namespace Server
             Dim tmpTlvVal(Info.TotLength - 1) As Byte
 
             DataStream.Position = Info.Start
-            DataStream.Read(tmpTlvVal, 0, Info.TotLength)
+            If DataStream.Read(tmpTlvVal, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             MyBase.FromTlvBytes(tmpTlvVal)
 
