@@ -1,3 +1,5 @@
+Imports System.Runtime.Serialization
+
 Namespace GeneralExceptions
 ''' <summary>
 ''' Raised when a factory call reports that it could not read an element of the package. BASEMSG is
@@ -26,6 +28,10 @@ Public Class DAPPackageDecodeException : Inherits DAPBaseException
 
     Public Sub New(ByVal Message As String, ByVal [Function] As String, ByVal InnerException As System.Exception)
         MyBase.New(Message, [Function], InnerException)
+    End Sub
+
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        MyBase.New(info, context)
     End Sub
 
     Public Overrides Function ToString() As String
