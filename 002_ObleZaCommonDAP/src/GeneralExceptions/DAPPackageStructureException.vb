@@ -1,3 +1,5 @@
+Imports System.Runtime.Serialization
+
 Namespace GeneralExceptions
 ''' <summary>
 ''' Signals a client data package whose structure isn't correct. BASEMSG is used only by the
@@ -26,6 +28,10 @@ Public Class DAPPackageStructureException : Inherits DAPBaseException
 
     Public Sub New(ByVal Message As String, ByVal [Function] As String, ByVal InnerException As System.Exception)
         MyBase.New(Message, [Function], InnerException)
+    End Sub
+
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        MyBase.New(info, context)
     End Sub
 
     Public Overrides Function ToString() As String
