@@ -1,3 +1,5 @@
+Imports System.Runtime.Serialization
+
 Namespace GeneralExceptions
 ''' <summary>
 ''' Raised when a decoded element has a tag or data type the decoder does not accept. BASEMSG is
@@ -26,6 +28,10 @@ Public Class DAPUnexpectedTypeException : Inherits DAPBaseException
 
     Public Sub New(ByVal Message As String, ByVal [Function] As String, ByVal InnerException As System.Exception)
         MyBase.New(Message, [Function], InnerException)
+    End Sub
+
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        MyBase.New(info, context)
     End Sub
 
     ''' <summary>
