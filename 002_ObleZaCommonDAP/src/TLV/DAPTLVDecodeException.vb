@@ -1,3 +1,5 @@
+Imports System.Runtime.Serialization
+
 Namespace TLV
 	''' <summary>
 	''' Raised by TLV_Factory when a header or payload can't be turned into an element. The inner
@@ -31,6 +33,10 @@ Namespace TLV
 
 		Public Sub New(ByVal Message As String, ByVal [Function] As String, ByVal InnerException As Exception)
 			MyBase.New(Message, [Function], InnerException)
+		End Sub
+
+		Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+			MyBase.New(info, context)
 		End Sub
 
 #End Region
