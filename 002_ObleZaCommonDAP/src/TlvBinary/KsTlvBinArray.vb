@@ -77,7 +77,7 @@ Namespace TlvBinary
 	Public Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
 		Dim tmpArr(Info.TotLength - 1) As Byte
 		DataStream.Position = Info.Start
-		DataStream.Read(tmpArr, 0, Info.TotLength)
+		If DataStream.Read(tmpArr, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
 		FromTlvBytes(tmpArr)
 	End Sub
 	''' <summary>
