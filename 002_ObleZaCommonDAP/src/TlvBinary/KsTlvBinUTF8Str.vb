@@ -47,7 +47,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -55,7 +55,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -122,7 +122,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -130,7 +130,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -197,7 +197,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -205,7 +205,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -313,7 +313,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -321,7 +321,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -530,7 +530,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
 
@@ -541,7 +541,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
 
@@ -801,7 +801,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
@@ -809,7 +809,7 @@ Namespace TlvBinary
         Public Sub New(ByRef DataStream As MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim NeededBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(NeededBytes, 0, Info.TotLength)
+            If DataStream.Read(NeededBytes, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(NeededBytes)
         End Sub
