@@ -65,7 +65,7 @@ Namespace TlvBinary
 		Dim tmpArr(Info.TotLength - 1) As Byte
 		' Seeking moves the caller's stream; after Read its position lies behind this record.
 		DataStream.Position = Info.Start
-		DataStream.Read(tmpArr, 0, Info.TotLength)
+		If DataStream.Read(tmpArr, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
 		FromTlvBytes(tmpArr)
 	End Sub
 	''' <summary>
@@ -78,7 +78,7 @@ Namespace TlvBinary
 		MyBase.New()
 		Dim tmpArr(Info.TotLength - 1) As Byte
 		DataStream.Position = Info.Start
-		DataStream.Read(tmpArr, 0, Info.TotLength)
+		If DataStream.Read(tmpArr, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
 		FromTlvBytes(tmpArr)
 	End Sub
 	''' <summary>
