@@ -44,9 +44,9 @@ Namespace TlvBinary
             ' Position is set before reading, so the caller's stream is left positioned after the
             ' bytes read, not where it was.
             DataStream.Position = Info.Start
-            ' Read may return fewer than TotLength bytes at the end of the stream. Any bytes not
-            ' filled stay zero in InfoBytes.
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            ' Read returns fewer than TotLength bytes only at the end of the stream, and that throws
+            ' EndOfStreamException.
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
@@ -54,7 +54,7 @@ Namespace TlvBinary
             ' Same as the FileStream overload: the MemoryStream position moves to the end of the
             ' bytes read.
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -109,13 +109,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -167,13 +167,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -223,13 +223,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -280,13 +280,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -337,13 +337,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -399,13 +399,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -474,13 +474,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -532,13 +532,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -590,13 +590,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -654,13 +654,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -711,13 +711,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -771,13 +771,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
@@ -875,13 +875,13 @@ Namespace TlvBinary
         Sub New(ByRef DataStream As System.IO.FileStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
         Sub New(ByRef DataStream As System.IO.MemoryStream, ByVal Info As KsTlvBinInfoEx)
             Dim InfoBytes(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(InfoBytes, 0, Info.TotLength)
+            If DataStream.Read(InfoBytes, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
             Me.FromTlvBytes(InfoBytes)
         End Sub
 
