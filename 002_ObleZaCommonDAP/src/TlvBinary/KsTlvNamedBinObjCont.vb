@@ -106,7 +106,7 @@ Namespace TlvBinary
             Initialize()
             Dim BytData(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            DataStream.Read(BytData, 0, Info.TotLength)
+            If DataStream.Read(BytData, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(BytData)
         End Sub
