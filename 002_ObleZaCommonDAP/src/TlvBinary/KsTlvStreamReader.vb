@@ -115,7 +115,7 @@ Namespace TlvBinary
 				' Reads the whole record, header included, and leaves the stream position right
 				' after it.
 				Me.MyStream.Position = Info.Start
-				Me.MyStream.Read(tmpData, 0, tmpData.Length)
+				If Me.MyStream.Read(tmpData, 0, tmpData.Length) < tmpData.Length Then Throw New EndOfStreamException()
 				tmpTlv.FromTlvBytes(tmpData)
 				Return tmpResult
 			Catch ex As Exception
