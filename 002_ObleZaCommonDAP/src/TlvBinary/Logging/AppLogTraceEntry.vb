@@ -196,7 +196,7 @@ Namespace TlvBinary.Logging
             ' This moves the caller's stream. After the read it sits behind the bytes just
             ' consumed, not where the caller left it.
             DataStream.Position = Info.Start
-            DataStream.Read(MyData, 0, Info.TotLength)
+            If DataStream.Read(MyData, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
             FromTlvBytes(MyData)
         End Sub
 
@@ -213,7 +213,7 @@ Namespace TlvBinary.Logging
             ' Same as the FileStream overload. The position is set absolutely from Info.Start, so
             ' records can be read in any order.
             DataStream.Position = Info.Start
-            DataStream.Read(MyData, 0, Info.TotLength)
+            If DataStream.Read(MyData, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
             FromTlvBytes(MyData)
         End Sub
 
