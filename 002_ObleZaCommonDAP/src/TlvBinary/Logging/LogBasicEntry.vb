@@ -401,7 +401,7 @@ Namespace TlvBinary.Logging
             Dim TmpByte(0 To Info.TotLength - 1) As Byte
 
             DataStream.Position = CLng(Info.Start)
-            DataStream.Read(TmpByte, 0, Info.TotLength)
+            If DataStream.Read(TmpByte, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
 
             Me.FromTlvBytes(TmpByte)
         End Sub
@@ -412,7 +412,7 @@ Namespace TlvBinary.Logging
             Dim TmpByte(0 To Info.TotLength - 1) As Byte
 
             DataStream.Position = CLng(Info.Start)
-            DataStream.Read(TmpByte, 0, Info.TotLength)
+            If DataStream.Read(TmpByte, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
 
             Me.FromTlvBytes(TmpByte)
         End Sub
@@ -612,7 +612,7 @@ Namespace TlvBinary.Logging
             Dim TmpByte(0 To Info.TotLength - 1) As Byte
 
             DataStream.Position = CLng(Info.Start)
-            DataStream.Read(TmpByte, 0, Info.TotLength)
+            If DataStream.Read(TmpByte, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
 
             Me.FromTlvBytes(TmpByte)
         End Sub
@@ -623,7 +623,7 @@ Namespace TlvBinary.Logging
             Dim TmpByte(0 To Info.TotLength - 1) As Byte
 
             DataStream.Position = CLng(Info.Start)
-            DataStream.Read(TmpByte, 0, Info.TotLength)
+            If DataStream.Read(TmpByte, 0, Info.TotLength) < Info.TotLength Then Throw New IO.EndOfStreamException()
 
             Me.FromTlvBytes(TmpByte)
         End Sub
