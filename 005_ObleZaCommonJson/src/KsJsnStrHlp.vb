@@ -269,18 +269,10 @@ Public Class KsJsnStrHlp
                         ' Handle JSON text elements
                         Dim startPos As Integer = Pos
                         Dim endPos As Integer = (-1)
-                        Pos = Pos + 1
-                        While Pos < JsnString.Length
-                            ' A quote ends the text only when it is the closing quote found by
-                            ' skipping each escape pair from the opening quote.
-                            If (JsnString.Substring(Pos, 1) = """") AndAlso FindStringEnd(JsnString, startPos) = Pos Then
-                                ' Pos is left on the closing quote, which the next loop starts
-                                ' from.
-                                endPos = Pos
-                                Exit While
-                            End If
-                            Pos = Pos + 1
-                        End While
+                        ' The text ends at the closing quote found by skipping each escape pair from
+                        ' the opening quote. Pos is left on it, which the next loop starts from.
+                        Pos = FindStringEnd(JsnString, startPos)
+                        If Pos < JsnString.Length Then endPos = Pos
 
                         ' Handle cases when the text is not the last element in the List
                         If (endPos > startPos) Then
