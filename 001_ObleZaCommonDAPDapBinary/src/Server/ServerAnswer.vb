@@ -120,13 +120,7 @@ Namespace Server
             ' Setting Position moves the caller's stream, which is left just after the bytes that
             ' were read.
             DataStream.Position = Info.Start
-            Dim tmpRead As Integer = 0
-            Dim tmpCnt As Integer
-            Do While tmpRead < Info.TotLength
-                tmpCnt = DataStream.Read(tmpTlvVal, tmpRead, Info.TotLength - tmpRead)
-                If tmpCnt = 0 Then Throw New EndOfStreamException()
-                tmpRead += tmpCnt
-            Loop
+            If DataStream.Read(tmpTlvVal, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             MyBase.FromTlvBytes(tmpTlvVal)
 

@@ -129,12 +129,7 @@ Namespace Server
 
             ' This moves the caller's stream position and leaves it after the bytes read.
             DataStream.Position = Info.Start
-            Dim tmpRead As Integer = 0
-            Do While tmpRead < Info.TotLength
-                Dim tmpCount As Integer = DataStream.Read(tmpTlvVal, tmpRead, Info.TotLength - tmpRead)
-                If tmpCount = 0 Then Throw New EndOfStreamException()
-                tmpRead += tmpCount
-            Loop
+            If DataStream.Read(tmpTlvVal, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             MyBase.FromTlvBytes(tmpTlvVal)
 

@@ -92,14 +92,7 @@ Namespace Server
 
             ' The caller's stream is repositioned and ends up after the bytes read.
             DataStream.Position = Info.Start
-            Dim tmpRead As Integer = 0
-            Do While tmpRead < Info.TotLength
-                Dim tmpCount As Integer = DataStream.Read(tmpTlvVal, tmpRead, Info.TotLength - tmpRead)
-                If tmpCount <= 0 Then
-                    Throw New EndOfStreamException()
-                End If
-                tmpRead += tmpCount
-            Loop
+            If DataStream.Read(tmpTlvVal, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             MyBase.FromTlvBytes(tmpTlvVal)
 

@@ -60,12 +60,7 @@ Namespace TlvBinary
 		Dim tmpArr(Info.TotLength - 1) As Byte
 		' Seeking moves the caller's stream; after Read its position lies behind this record.
 		DataStream.Position = Info.Start
-		Dim intRead As Integer = 0
-		Do While intRead < Info.TotLength
-			Dim intCount As Integer = DataStream.Read(tmpArr, intRead, Info.TotLength - intRead)
-			If intCount = 0 Then Throw New System.IO.EndOfStreamException()
-			intRead += intCount
-		Loop
+		If DataStream.Read(tmpArr, 0, Info.TotLength) < Info.TotLength Then Throw New System.IO.EndOfStreamException()
 		FromTlvBytes(tmpArr)
 	End Sub
 	''' <summary>

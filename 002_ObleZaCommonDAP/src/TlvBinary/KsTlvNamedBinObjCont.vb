@@ -86,12 +86,7 @@ Namespace TlvBinary
             Initialize()
             Dim BytData(Info.TotLength - 1) As Byte
             DataStream.Position = Info.Start
-            Dim ReadTotal As Int32 = 0
-            Do While ReadTotal < Info.TotLength
-                Dim ReadCount As Int32 = DataStream.Read(BytData, ReadTotal, Info.TotLength - ReadTotal)
-                If ReadCount <= 0 Then Throw New EndOfStreamException()
-                ReadTotal += ReadCount
-            Loop
+            If DataStream.Read(BytData, 0, Info.TotLength) < Info.TotLength Then Throw New EndOfStreamException()
 
             FromTlvBytes(BytData)
         End Sub
