@@ -471,7 +471,11 @@ Namespace Data.Dex3
                 End With
 
                 ' set the datatype
-                ProcDataTypePayloadRqst = DataType
+                If _IsRequester Then
+                    ProcDataTypePayloadRqst = DataType
+                Else
+                    ProcDataTypePayloadResp = DataType
+                End If
 
                 If _IsRequester Then
                     ' A requester sends the file as its request and a server as its response. The
@@ -483,7 +487,7 @@ Namespace Data.Dex3
                 End If
 
             Catch ex As Exception
-                _LastExcpt = Nothing
+                _LastExcpt = ex
                 Return False
             End Try
         End Function
@@ -498,7 +502,7 @@ Namespace Data.Dex3
                 Dim f As New FileInfo(File)
                 Return SetLocResourceAsDataSource(f, DataType)
             Catch ex As Exception
-                _LastExcpt = Nothing
+                _LastExcpt = ex
                 Return False
             End Try
         End Function
@@ -1055,7 +1059,7 @@ Namespace Data.Dex3
                             fStrm.Write(lclData, 0, lclData.Length)
                             fStrm.Flush()
                         Catch ex As Exception
-                            _LastExcpt = Nothing
+                            _LastExcpt = ex
                             Return False
                         Finally
                             With New FileHelp()
@@ -1084,7 +1088,7 @@ Namespace Data.Dex3
                             fStrm.Write(lclData, 0, lclData.Length)
                             fStrm.Flush()
                         Catch ex As Exception
-                            _LastExcpt = Nothing
+                            _LastExcpt = ex
                             Return False
                         Finally
                             With New FileHelp()
@@ -1238,7 +1242,7 @@ Namespace Data.Dex3
                 ' calculate the value for what
                 ' will be send per package
                 ' begrenzt auf die angegebene Paketsize
-                Dim readlng As Integer = (_PackageSize - 2048)
+                Dim readlng As Integer = Math.Max(_PackageSize - 2048, 1)
                 Dim readbff(readlng - 1) As Byte
                 Dim readcnt As Integer = 0
                 Dim readpos As Long = 0
@@ -2016,7 +2020,18 @@ Namespace Data.Dex3
                 DataStream = fShrd
 
             Catch ex As Exception
-                _LastExcpt = Nothing
+                _LastExcpt = ex
+                If fShrd IsNot Nothing Then
+                    Dim tfn As String = fShrd.Name
+                    Try
+                        fShrd.Close()
+                    Catch
+                    End Try
+                    Try
+                        File.Delete(tfn)
+                    Catch
+                    End Try
+                End If
                 Return False
             Finally
                 fShrd = Nothing
