@@ -226,7 +226,7 @@ Namespace Data.Http
                 Dim MsgText As String = String.Empty
                 Dim xlocType As String = _ErrType
                 Dim xlocMsg As String = _Msg
-                Dim xlocStyle As MsgBoxStyle = MsgBoxStyle.Information
+                Dim xlocStyle As MsgBoxStyle = _DlgStyle
                 Dim xlocTitl As String = Title
                 Dim xlocSource As String = _Src
                 If String.IsNullOrEmpty(xlocMsg) Then xlocMsg = "No message"
@@ -240,9 +240,11 @@ Namespace Data.Http
                     ' This changes the stored DialogStyle, so later calls to ToData or GetBytes
                     ' carry Critical instead of OK-only.
                     If _DlgStyle = MsgBoxStyle.OkOnly Then _DlgStyle = MsgBoxStyle.Critical
+                    xlocStyle = _DlgStyle
                     MsgText = "Source: " & xlocSource & vbNewLine & vbNewLine & "Message:" & vbNewLine & "================" & vbNewLine & xlocMsg
                 Else
                     If String.IsNullOrEmpty(xlocTitl) Then xlocTitl = "Servermessage"
+                    If xlocStyle = MsgBoxStyle.OkOnly Then xlocStyle = MsgBoxStyle.Information
                     If Not String.IsNullOrEmpty(xlocSource) Then MsgText = xlocSource & vbNewLine & vbNewLine
                     MsgText &= xlocMsg
                 End If
