@@ -252,8 +252,8 @@ Namespace Data.Http
 
 
 		''' <summary>
-		''' This uses a fixed 1024 divisor and a six-step cap whatever Base is passed. A failure
-		''' returns 0.
+		''' Returns how often the largest magnitude can be divided by Base before it falls below
+		''' Base, capped at six steps. A failure returns 0.
 		''' </summary>
 		Public Function GetTotalFactor(ByVal Base As Integer) As Integer
 			Try
@@ -266,8 +266,8 @@ Namespace Data.Http
 
 				Do
 					Idx = Idx + 1
-					Tmp = Max \ Math.Pow(1024, Idx)
-				Loop While Not (Tmp <= Max Or Idx = 6)
+					Tmp = Max \ Math.Pow(Base, Idx)
+				Loop While Not (Tmp < Base Or Idx = 6)
 
 				Return Idx
 			Catch ex As Exception
