@@ -44,11 +44,12 @@ Namespace Data.Http
         _URL = ("" & URL).Trim
         _UseSSL = _URL.ToUpper.StartsWith("HTTPS://")
         xstr = String.Empty
-        If _UseSSL Then
-          xstr = _URL.Substring(8)
-        Else : xstr = _URL.Substring(7)
+        xHelp = _URL.IndexOf("://")
+        If xHelp < 0 OrElse _URL.IndexOfAny(New Char() {"/"c, "?"c, "#"c}) < xHelp Then
+          xstr = _URL
+        Else : xstr = _URL.Substring(xHelp + 3)
         End If
-        xHelp = xstr.IndexOf("/")
+        xHelp = xstr.IndexOfAny(New Char() {"/"c, "?"c, "#"c})
         If xHelp < 0 Then
           _HOST = xstr
         Else : _HOST = xstr.Substring(0, xHelp)
