@@ -658,7 +658,7 @@ Partial Public Class KsHttpMessageBase
 
     ''' <summary>
     ''' Copies the whole payload from offset 0 into File. It creates the directory if needed or
-    ''' truncates an existing file, and the stream position is restored afterwards. Fails while the
+    ''' truncates an existing file when OverwriteExisting is set, and the stream position is restored afterwards. Fails while the
     ''' data is incomplete.
     ''' </summary>
     Public Function WriteToFile(ByVal File As FileInfo, ByVal PayloadOnly As Boolean, ByVal OverwriteExisting As Boolean) As Boolean
@@ -674,6 +674,7 @@ Partial Public Class KsHttpMessageBase
                 If Not File.Directory.Exists Then File.Directory.Create()
                 fs = File.Create
             Else
+                If Not OverwriteExisting Then Throw New ApplicationException("File """ & File.FullName & """ already exists")
                 'open and truncate file
                 fs = File.Open(FileMode.Truncate)
             End If
@@ -748,6 +749,7 @@ Partial Public Class KsHttpMessageBase
                 If Not File.Directory.Exists Then File.Directory.Create()
                 fs = File.Create
             Else
+                If Not OverwriteExisting Then Throw New ApplicationException("File """ & File.FullName & """ already exists")
                 'open and truncate file
                 fs = File.Open(FileMode.Truncate)
             End If
@@ -835,6 +837,8 @@ Partial Public Class KsHttpMessageBase
                 Me._HdrStream = New MemoryStream
             End If
             Me.InitHeaders()
+            Me._HeaderComplete = False
+            Me._DataComplete = False
 
             'Remove empfangene daten
             If Not Me.ResetDataStream Then
@@ -1296,10 +1300,10 @@ Partial Public Class KsHttpMessageBase
                 Me._IsRequest = True
                 splt(0) = splt(0).ToUpper.Trim(padels)
                 Me._Method = KsHttpMethods.Unknown
-                ' Only entries 1 to 8 (CONNECT to TRACE) are compared; other methods stay Unknown.
+                ' All entries after UNKNOWN are compared; a name not in the table stays Unknown.
                 ' The index is stored as the enum value, so sMethodNames must follow the order of
                 ' KsHttpMethods.
-                For intRun As Integer = 1 To 8
+                For intRun As Integer = 1 To sMethodNames.Length - 1
                     If sMethodNames(intRun) = splt(0) Then
                         Me._Method = intRun
                         Exit For
@@ -1705,14 +1709,14 @@ Partial Public Class KsHttpMessageBase
                         End If
                     Else
                         'handle Semicolon-Data
-                        If Not String.IsNullOrEmpty(semiCol) Then
+                        If semiCol.StartsWith("KsPROGR=") Then
 
                             'incoming process-prgr- und -msg-chunks parsen und auswerten
-                            If semiCol.StartsWith("KsPROGR=") And (Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing)) Then
+                            If semiCol.StartsWith("KsPROGR=") Then
                                 ' A zero-size chunk with a KsPROGR extension carries only progress
                                 ' and has no data block.
                                 prgChnk = New KsHttpPrgrChnk
-                                If prgChnk.FromData(semiCol) Then
+                                If (Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing)) AndAlso prgChnk.FromData(semiCol) Then
                                     Dim DoAbort As Boolean = False
                                     Dim args As KsHttpChnkPrgsEventArgs
                                     Dim kilo As KsHttpChnkPrgr
@@ -1739,9 +1743,11 @@ Partial Public Class KsHttpMessageBase
 
                                 End If
 
-                                ' Drop the size line and its CRLF (chnkLine + 2 bytes) and keep
-                                ' the rest. chnkLen is 0, so the loop ends here and the rest is
-                                ' parsed on the next call.
+                                ' Drop the size line and its CRLF (chnkLine + 2 bytes), and the empty
+                                ' line that closes the zero-size chunk when it follows, and keep
+                                ' the rest. When bytes remain, chnkLen is set to their count so
+                                ' the loop parses them in the next pass.
+                                If chnkStrng.Substring(chnkLine + 2).StartsWith(ControlChars.CrLf) Then chnkLine += 2
                                 If (Me._ChunkStream.Length - (chnkLine + 2)) > 0 Then
                                     Dim rest(0 To Me._ChunkStream.Length - (chnkLine + 2) - 1) As Byte
                                     Dim red As Integer
@@ -1751,6 +1757,7 @@ Partial Public Class KsHttpMessageBase
                                     Me._ChunkStream.Dispose()
                                     Me._ChunkStream = New MemoryStream
                                     Me._ChunkStream.Write(rest, 0, red)
+                                    chnkLen = red
                                 Else
                                     Me._ChunkStream.Close()
                                     Me._ChunkStream.Dispose()
@@ -1761,7 +1768,7 @@ Partial Public Class KsHttpMessageBase
                             End If
 
                         Else
-                            ' This is the terminating zero-size chunk without an extension. strg
+                            ' This is the terminating zero-size chunk without a KsPROGR extension. strg
                             ' taken from chnkLine begins with the CRLF after "0"; a second CRLF
                             ' (empty trailer) marks the body complete.
                             If chnkLen = 0 Then
@@ -1830,6 +1837,12 @@ Partial Public Class KsHttpMessageBase
                 Me._DtaStream = Nothing
                 Me._DtaStream = New MemoryStream
                 If Not (Me._TmpFile Is Nothing) Then
+                    Try
+                        Me._TmpFile.Refresh()
+                        If Me._TmpFile.Exists Then Me._TmpFile.Delete()
+                    Catch ex As Exception
+
+                    End Try
                     Me._TmpFile = Nothing
                 End If
             End If
@@ -1865,6 +1878,12 @@ Partial Public Class KsHttpMessageBase
                     End Try
                 End With
                 If Not Me._TmpRawDataFile Is Nothing Then
+                    Try
+                        Me._TmpRawDataFile.Refresh()
+                        If Me._TmpRawDataFile.Exists Then Me._TmpRawDataFile.Delete()
+                    Catch ex As Exception
+
+                    End Try
                     Me._TmpRawDataFile = Nothing
                 End If
                 Me._RawStream = Nothing
