@@ -25,17 +25,17 @@ Namespace Data.Http
 
     Public Sub New()
       MyBase.New()
-      _IsRequest = True
+      _IsRequest = False
     End Sub
 
     Public Sub New(ByVal xTmpPath As String)
       MyBase.New(xTmpPath)
-      _IsRequest = True
+      _IsRequest = False
     End Sub
 
     Public Sub New(ByVal xTmpPath As String, ByVal TraceRaw As Boolean)
       MyBase.New(xTmpPath, TraceRaw)
-      _IsRequest = True
+      _IsRequest = False
     End Sub
 
 #Region " KsHttpMessageBase Angestuerungen "
