@@ -81,7 +81,7 @@ Namespace Data
         Return _RemConnDuration
       End Get
       Set(value As Integer)
-        If value < 0 Then value = 0
+        If value < -1 Then value = -1
         _RemConnDuration = value
       End Set
     End Property
@@ -239,7 +239,7 @@ Namespace Data
     Public Sub FlagSet(ByVal FlagNr As Integer)
       Try
         If FlagNr < 0 Or FlagNr > 31 Then Exit Sub
-        _Flags = _Flags Or CInt(2 ^ FlagNr)
+        _Flags = _Flags Or (1 << FlagNr)
       Catch ex As Exception
       End Try
     End Sub
@@ -248,7 +248,7 @@ Namespace Data
     Public Sub FlagUnset(ByVal FlagNr As Integer)
       Try
         If FlagNr < 0 Or FlagNr > 31 Then Exit Sub
-        _Flags = _Flags And (Not CInt(2 ^ FlagNr))
+        _Flags = _Flags And (Not (1 << FlagNr))
       Catch ex As Exception
       End Try
     End Sub
@@ -265,7 +265,7 @@ Namespace Data
     Public Function FlagIsSet(ByVal FlagNr As Integer) As Boolean
       Dim xHelp As Integer
       Try
-        xHelp = CInt(2 ^ FlagNr)
+        If FlagNr = 31 Then xHelp = Integer.MinValue Else xHelp = CInt(2 ^ FlagNr)
         Return (_Flags And xHelp) = xHelp
       Catch ex As Exception
       End Try
