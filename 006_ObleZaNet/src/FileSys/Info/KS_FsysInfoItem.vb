@@ -308,10 +308,10 @@ Namespace FileSys.Info
         Private Function CalcLength() As Integer
             Try
                 CalcLength = 0
-                ' The fixed part is counted as 8 + 16 + 24 bytes, 24 being the three dates of 8
+                ' The fixed part is counted as 8 + 20 + 24 bytes, 24 being the three dates of 8
                 ' bytes each. Each string adds what GetSizeUTF8 reports for it.
                 CalcLength += 8
-                CalcLength += 16
+                CalcLength += 20
                 CalcLength += 24
                 CalcLength += _HlpText.GetSizeUTF8(_FullName)
                 CalcLength += _HlpText.GetSizeUTF8(_Name)
@@ -413,9 +413,12 @@ Namespace FileSys.Info
                 ' The alias is always replaced, even by Nothing.
                 _Alias = BaseDirAlias
 
-                ' The entry must lie under the base directory, tested as a case-insensitive prefix
-                ' of the full names.
-                If (_InfoObj.FullName.ToUpper.StartsWith(_BaseDir.FullName.ToUpper) = False) Then
+                ' The entry must be the base directory or lie under it, tested case-insensitively
+                ' on the full names up to a directory separator.
+                Dim BaseUp As String = _BaseDir.FullName.TrimEnd(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar).ToUpper
+                Dim ItemUp As String = _InfoObj.FullName.TrimEnd(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar).ToUpper
+                If (ItemUp <> BaseUp AndAlso ItemUp.StartsWith(BaseUp & IO.Path.DirectorySeparatorChar) = False _
+                    AndAlso ItemUp.StartsWith(BaseUp & IO.Path.AltDirectorySeparatorChar) = False) Then
                     SetData = False
                     Exit Function
                 End If
@@ -487,10 +490,10 @@ Namespace FileSys.Info
                 Select Case True
                     ' The second argument selects the Dex3 hash instead of the standard one.
                     Case xHashType.ToUpper.Equals(cHashStd.ToUpper)
-                        HashFile = hshFsys.MakeFileHash(_InfoObj, False, False, ProgrDlgt, -1, _FileHash)
+                        HashFile = hshFsys.MakeFileHash(_InfoObj, False, False, ProgrDlgt, Interval, _FileHash)
 
                     Case xHashType.ToUpper.Equals(cHashDx3.ToUpper)
-                        HashFile = hshFsys.MakeFileHash(_InfoObj, True, False, ProgrDlgt, -1, _FileHash)
+                        HashFile = hshFsys.MakeFileHash(_InfoObj, True, False, ProgrDlgt, Interval, _FileHash)
 
                     ' An unknown hash name fails and clears the hash state below.
                     Case Else
