@@ -430,6 +430,7 @@ Namespace Forwarding
                     ' === Item konnte nicht geschrieben werden ===
                     If Item.HasLastException Then Throw Item.LastException
                     _Logger.AddEntryErr("Forward-item not written!", "KsHttpForwarder20.AddForwardItem")
+                    AddForwardItem = False
                 Else
                     ' === Item konnte geschrieben werden => Statistik ===
                     _StatItmsEmpf(0) += 1
@@ -487,10 +488,10 @@ Namespace Forwarding
                             _LogEng.StartLogger()
                         End If
                     Else
-                        ' Without any logger, an own engine is created in the System log folder
-                        ' and started before the thread begins.
+                        ' Without any logger, an own engine is created in the System log folder,
+                        ' when that folder exists, and started before the thread begins.
                         InitSysLogger()
-                        _LogEng.StartLogger()
+                        If _LogEng IsNot Nothing Then _LogEng.StartLogger()
                     End If
                     _MyThread.Start()
                 End SyncLock
@@ -805,6 +806,7 @@ Namespace Forwarding
             Catch tae As System.Threading.ThreadAbortException
                 ' === Logging ===
                 _Logger.AddEntryErr(tae, "KsHttpForwarder20.DoWork")
+                System.Threading.Thread.ResetAbort()
             Catch ex As Exception
                 ' === Logging ===
                 _Logger.AddEntryErr(ex, "KsHttpForwarder20.DoWork")
@@ -873,6 +875,7 @@ Namespace Forwarding
                 Dim SndRetryTime As Date = Nothing
                 Dim SndLatency As TimeSpan = Nothing
                 Dim SndException As Exception = Nothing
+                Dim SndReachable As Boolean = False
 
                 ' === Datei aktualisieren ===
                 FI.Refresh()
@@ -999,7 +1002,7 @@ Namespace Forwarding
                                                 .NextTry = SndRetryTime
                                             Else
                                                 .NextTry = SndRetryTime
-                                                .Tryings = -1
+                                                .Tryings -= 1
                                                 If .Tryings < 0 Then .Tryings = 0
                                             End If
                                             _StatSndgFehl(0) += 1
@@ -1025,7 +1028,8 @@ Namespace Forwarding
                                 End If
                             Else
                                 ' === Die Verbindung konnte JETZT nicht hergestellt werden ===
-                                If _HttpConn.IsServerReachable Then
+                                SndReachable = _HttpConn.IsServerReachable
+                                If SndReachable Then
                                     ' === Server reachable => Reconnection-Error => Versuchen einen neuen Versuch zu starten ===
                                     .Tryings -= 1 : If .Tryings < 0 Then .Tryings = 0
                                     ' A server that is reachable but whose send failed uses up one
@@ -1083,7 +1087,7 @@ Namespace Forwarding
 
                                     ' === Retry the try ===
                                     SndResult = New KsHttpResponse
-                                    .Tryings += 1
+                                    If SndReachable Then .Tryings += 1
                                     ' HttpConn was passed ByRef with _HttpConn, so this resend
                                     ' already uses the connection just created above.
                                     If HttpConn.SendRequest(SndRequest, SndResult) Then
@@ -1120,7 +1124,7 @@ Namespace Forwarding
                                                         .NextTry = FwdSndTime
                                                     Else
                                                         .NextTry = FwdSndTime
-                                                        .Tryings = -1
+                                                        .Tryings -= 1
                                                         If .Tryings < 0 Then .Tryings = 0
                                                     End If
                                                     _StatSndgFehl(0) += 1
@@ -1191,7 +1195,8 @@ Namespace Forwarding
                 ' removed by their link text. A link that used up its attempts only marks the file
                 ' for the fail folder. A removal that fails is logged and leaves that link in the
                 ' item.
-                For Each uID As Integer In FwdSndList
+                For uPos As Integer = FwdSndList.Count To 1 Step -1
+                    Dim uID As Integer = CInt(FwdSndList(uPos))
                     If FwdItm.Link(uID).Tryings < 0 Then
                         ' === Sendeversuch erfolgreich ===
                         If Not FwdItm.RemoveLink(FwdItm.Link(uID).Link) Then
@@ -1829,7 +1834,7 @@ Namespace Forwarding
                     System.Globalization.CultureInfo.InvariantCulture)
                 ' === Umwandeln in UTC ===
                 If Not rsltDate.Kind = DateTimeKind.Utc Then
-                    rsltDate = rsltDate.ToUniversalTime
+                    rsltDate = Date.SpecifyKind(rsltDate, DateTimeKind.Utc)
                     ' === Test ob Datum in der Vergangenheit liegt ===
                     If rsltDate < Date.UtcNow Then
                         ' === Mindestens 60 Sekunden in der Zukunft ablegen ===
@@ -1887,7 +1892,7 @@ Namespace Forwarding
                 End If
                 ' === Wenn neue logeng => Als Logger setzen! ===
                 If InitStartLogger Then
-                    If _StartLogger And Not _LogEng.IsWorking And Not _LogEng.IsDisposed Then _LogEng.StartLogger()
+                    If _StartLogger AndAlso _LogEng IsNot Nothing AndAlso Not _LogEng.IsWorking AndAlso Not _LogEng.IsDisposed Then _LogEng.StartLogger()
                     ' === Logger setzen - Intern ===
                     _Logger.Logger = _LogEng
                 End If
