@@ -284,6 +284,7 @@ Public Class KsHttpFwd20Item
         FI.Delete()
       End If
     End Try
+    If Result Then Me.SetFileData(FI)
     Return Result
   End Function
   ''' <summary>
@@ -313,7 +314,7 @@ Public Class KsHttpFwd20Item
         Throw New ApplicationException("No linkitems for this object!")
       End If
       'Neue Datei erzeugen
-      FS = New System.IO.StreamWriter(Me._MyFile.Open(System.IO.FileMode.Truncate, System.IO.FileAccess.Write, System.IO.FileShare.None))
+      FS = New System.IO.StreamWriter(New System.IO.MemoryStream())
       If FS Is Nothing Then
         Throw New ApplicationException("No fileaccess available!")
       End If
@@ -347,6 +348,10 @@ Public Class KsHttpFwd20Item
       'Nutzlast eintragen
       FS.WriteLine(cTknPayLoad)
       FS.Write(System.Convert.ToBase64String(Me._xDta))
+      FS.Flush()
+      Using FO As System.IO.FileStream = Me._MyFile.Open(System.IO.FileMode.Truncate, System.IO.FileAccess.Write, System.IO.FileShare.None)
+        DirectCast(FS.BaseStream, System.IO.MemoryStream).WriteTo(FO)
+      End Using
     Catch ex As System.Exception
       'Fehlerbehandlung
       Me._LastExcept = ex
@@ -472,6 +477,10 @@ Public Class KsHttpFwd20Item
                   Case CurLine.StartsWith(cNmeCntLen) : Me.ContentLength = Long.Parse(CurLine.Substring(cNmeCntLen.Length))
                   Case CurLine.StartsWith(cNmeCntTyp) : Me.ContentType = CurLine.Substring(cNmeCntTyp.Length)
                   Case CurLine.StartsWith(cNmeCntTag) : Me.ContentETAG = CurLine.Substring(cNmeCntTag.Length)
+                  Case Else
+                    If Not Me.ReadAddDataLine(CurLine) Then
+                      Throw New ApplicationException("Can not parse additional data!", Me._LastExcept)
+                    End If
                 End Select
               End If
               ' Link lines count only inside the LINK block and while the data block is either not
