@@ -126,7 +126,7 @@ Namespace Forwarding
      tTimeOut = Date.UtcNow.Subtract(tDate).TotalMilliseconds > 1000
      Threading.Thread.Sleep(10)
     Loop Until _MyThread Is Nothing Or tTimeOut
-    If Not _MyThread Is Nothing And Not tTimeOut Then
+    If Not _MyThread Is Nothing And tTimeOut Then
      _MyThread.Abort()
      tDate = Date.UtcNow
      tTimeOut = False
@@ -199,15 +199,17 @@ Namespace Forwarding
     Loop Until _StopWork Or _disposedValue Or _Disposing
    Catch ex As Exception
     _Logger.AddEntryErr(ex, "KsHttpFwdTrnspLogger.DoWork")
+    ' An abort from Stop or Dispose is reset, so the lines below still clear the thread reference.
+    If TypeOf ex Is Threading.ThreadAbortException Then Threading.Thread.ResetAbort()
    Finally
     LogStreamClose()
    End Try
-   ' Stop and Dispose poll for this reference becoming Nothing as the sign that the worker has
-   ' ended.
-   _MyThread = Nothing
    ' Clearing the flag lets Start run again. After dispose the flag stays set, so no new worker
    ' starts.
    If Not (_disposedValue Or _Disposing) Then _StopWork = False
+   ' Stop and Dispose poll for this reference becoming Nothing as the sign that the worker has
+   ' ended.
+   _MyThread = Nothing
   End Sub
 
   Private Function LogStreamClose() As Boolean
