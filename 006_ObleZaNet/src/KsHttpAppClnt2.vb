@@ -700,8 +700,7 @@ Public Class KsHttpAppClnt2
                     Return False
                 End If
             End If
-            'Mark this request as handled
-            _RqstHndl = True
+            'The request is marked as handled by HandleRequest
             'Prepare the result
             If _MyRqst IsNot Nothing Then
                 _MyRqst.Dispose()
@@ -759,8 +758,8 @@ Public Class KsHttpAppClnt2
     <MethodImpl(MethodImplOptions.Synchronized)>
     Public Function ServerPing() As Boolean
         Dim sName As String = Common20.KsStdHelper.GetSourceName
-        Dim tgRTO As Int32 = _XConn.ReceiveTimeOut 'Define a temporary buffer for _XConn.ReceiveTimeOut
-        Dim tgSTO As Int32 = _XConn.SendTimeOut 'Define a temporary buffer for _XConn.SendTimeOut
+        Dim tgRTO As Int32 = If(_XConn IsNot Nothing, _XConn.ReceiveTimeOut, _RecvTimeOut) 'Define a temporary buffer for _XConn.ReceiveTimeOut
+        Dim tgSTO As Int32 = If(_XConn IsNot Nothing, _XConn.SendTimeOut, _SendTimeOut) 'Define a temporary buffer for _XConn.SendTimeOut
         Try
             'Initialize
             ServerPing = True
@@ -852,14 +851,14 @@ Public Class KsHttpAppClnt2
     End Function
     Public Function ServerConnState(ByRef State As KsTcpConnInfo) As Boolean
         Dim sName As String = Common20.KsStdHelper.GetSourceName
-        Dim tgRTO As Int32 = _XConn.ReceiveTimeOut 'Define a temporary buffer for _XConn.ReceiveTimeOut
-        Dim tgSTO As Int32 = _XConn.SendTimeOut 'Define a temporary buffer for _XConn.SendTimeOut
+        Dim tgRTO As Int32 = If(_XConn IsNot Nothing, _XConn.ReceiveTimeOut, _RecvTimeOut) 'Define a temporary buffer for _XConn.ReceiveTimeOut
+        Dim tgSTO As Int32 = If(_XConn IsNot Nothing, _XConn.SendTimeOut, _SendTimeOut) 'Define a temporary buffer for _XConn.SendTimeOut
         Try
             'Initialize
             ServerConnState = True
             State = Nothing
             'Only when the worker thread isn't runnung ping the worker...
-            If _StopWork Or IsDisposed Or IsDisposing Or String.IsNullOrEmpty(_LinkExtPING) Or _RqstHndl Or Not IsConnected Then
+            If _StopWork Or IsDisposed Or IsDisposing Or String.IsNullOrEmpty(_LinkExtConnInfo) Or _RqstHndl Or Not IsConnected Then
                 Return False
             Else
                 StartWorker()
@@ -938,10 +937,11 @@ Public Class KsHttpAppClnt2
             ' The busy flag enforces one request at a time on the single connection. The server
             ' aborts the connection on parallel requests.
             _RqstHndl = True
+            _HasResult = False
             If SendRequest() Then
                 'Handel / receive response
                 If ReceiveResponse() Then
-                    'Nothing to do
+                    _HasResult = True
                 Else
                     tgDiscon = True
                 End If
@@ -1146,7 +1146,9 @@ Public Class KsHttpAppClnt2
                                 ' progress delegate set on _MyResp instead.
                                 If Not _MyResp.HeaderValue(KsHttpHeaderFields.TransferEncoding).ToLower.Equals("chunked") Then
                                     'Only for "old" messages we can handle the progress in this routin.. chunked messages will handled in "chunk-callbacks"
-                                    Me.EventControlRespInp(Me, 2, 0, _MyResp.ContentLenI64, tgSum, _RecvMsg, _StopWork)
+                                    Dim tgAbort As Boolean = False
+                                    Me.EventControlRespInp(Me, 2, 0, _MyResp.ContentLenI64, tgSum, s, tgAbort)
+                                    _StopWork = _StopWork Or tgAbort
                                 End If
                             Else
                                 'Header processing still running ...
@@ -1388,7 +1390,7 @@ Public Class KsHttpAppClnt2
                 RaiseEvent Connection(Me, New KsTcpConnectEventArgs(False, False, #1/1/1900#, Now.ToUniversalTime()))
             End If
         End Try
-        If tgError Then
+        If tgError AndAlso _XConn IsNot Nothing Then
             _XConn.Disconnect()
         End If
         ' Clearing the thread reference makes IsReady true again, lets StartWorker create a new
