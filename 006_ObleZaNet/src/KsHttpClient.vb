@@ -83,10 +83,10 @@ Public Class KsHttpClient : Implements IDisposable
             _MyThread = New System.Threading.Thread(AddressOf ThreadSend)
             ' A background thread does not keep the process alive on exit.
             _MyThread.IsBackground = True
-            _MyThread.Start()
             If Not IsDisposing Then
                 _StopWork = False
             End If
+            _MyThread.Start()
         Catch ex As Exception
             _Logger.AddException("KsHttpClient.SendRequest(2)", ex)
             PRet = False
