@@ -409,10 +409,10 @@ Public Class KsHttpClient2 : Implements IDisposable
                     End If
                 End With
             End If
-            ' From here on the client owns the request. The previous one is disposed now, and this
-            ' one is disposed at the next call or at Dispose, so a caller must not reuse a request
-            ' after a later call.
-            If _MyRqst IsNot Nothing Then _MyRqst.Dispose()
+            ' From here on the client owns the request. The previous one, unless it is this same
+            ' object, is disposed now, and this one is disposed at the next call or at Dispose, so
+            ' a caller must not reuse a request after a later call.
+            If _MyRqst IsNot Nothing AndAlso _MyRqst IsNot Request Then _MyRqst.Dispose()
             _MyRqst = Request
             If SendRequest() Then
                 _ServerReachable = True
@@ -720,6 +720,7 @@ Public Class KsHttpClient2 : Implements IDisposable
                                     ' Client side breaks down communication by an self-initiated disconnect (via Logout) or by running shutdown procedures.
                                     _ServerReachable = False
                                     _XConn.Dispose()
+                                    _XConn = Nothing
                                     RetryConnErr = True
                                 Case 10060   '  A connection attempt failed because the connected party did not properly respond after a period of time, or established connection failed because connected host has failed to respond
                                     ' Server side stopped (gracefully) by an controlled shutdown or otherwise more TimeConnectPrblm 
@@ -778,7 +779,7 @@ Public Class KsHttpClient2 : Implements IDisposable
         End Try
         ' Same on the receive side: after an error or a stop, bytes left from this response must
         ' not be read as part of a later one.
-        If _StopWork Or RetryConnErr Then _XConn.Disconnect()
+        If (_StopWork Or RetryConnErr) AndAlso _XConn IsNot Nothing Then _XConn.Disconnect()
     End Function
 
 #End Region ' Send and receive functions
