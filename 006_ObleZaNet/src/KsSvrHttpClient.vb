@@ -99,8 +99,8 @@ Public Class KsSvrHttpClient
         Try
             SendRequest = True
             ' Refused while a request is running, during or after disposal, or once Abort was set.
-            ' _StopWork is only cleared after a successful start below, so after Abort every later
-            ' call is refused.
+            ' _StopWork is cleared after a successful start below and when the worker finishes,
+            ' so after Abort only calls made while the worker still runs are refused.
             If _MyThread IsNot Nothing _
                 Or _StopWork _
                 Or IsDisposing _
@@ -108,6 +108,7 @@ Public Class KsSvrHttpClient
                 Return False
             End If
             _MyRqst = Request
+            _HasResult = False
             _MyThread = New Thread(New ThreadStart(AddressOf ThreadSend))
             _MyThread.IsBackground = True
             _MyThread.Start()
@@ -368,7 +369,7 @@ Public Class KsSvrHttpClient
             End If
 
             'finally set Result...
-            _HasResult = True
+            _HasResult = _MyTrnsm.RecCompl Or _TcpClient.ReturnCode <> KsTcpReturnCodes.Accepted
         Catch ex As Exception
             ' On an exception the connection is discarded, so the next request opens a fresh one.
             _HasResult = False
@@ -388,9 +389,13 @@ Public Class KsSvrHttpClient
             Catch ex As Exception
                 _Logger.AddEntryErr(ex, "KsHttpClient.ThreadSend")
             End Try
+            _TcpClient = Nothing
         End If
 
         'Threadfunction finishes here...
+        If Not (IsDisposed Or IsDisposing) Then
+            _StopWork = False
+        End If
         _MyThread = Nothing
     End Sub
 #End Region
