@@ -633,6 +633,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
                                 LastReceiveTime = _ActTransStart
                                 _TotalRequests += 1
                             End If
+                            LastReceiveFinished = .RecCompl
                         End If
 
                         If .ReadyToRead Then
@@ -918,6 +919,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
                                 LastReceiveTime = _ActTransStart
                                 _TotalRequests += 1
                             End If
+                            LastReceiveFinished = .RecCompl
                         End If
 
                         If .ReadyToRead Then
@@ -1112,6 +1114,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
             If Not ar.AsyncWaitHandle.WaitOne(_ConnTimeOut, False) Then
                 Throw New ApplicationException("Can not connect in time!")
             End If
+            NewConn.Client.EndConnect(ar)
 
             _ConnStartUTC = DateTime.UtcNow
             _ConnEndUTC = #1/1/2100#   'Default-time
