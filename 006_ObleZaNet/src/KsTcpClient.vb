@@ -332,7 +332,7 @@ Public Class KsTcpClient
 
     If Not _MyThread Is Nothing Then
       Try
-        ' Once set, _StopWork stays True in this class, so every later Start call returns False.
+        ' _StopWork stays True until the worker has ended, then Stop clears it for the next Start.
         _StopWork = True
         Dim SW As DateTime = Date.UtcNow
         ' Polls every 10 ms for up to 1 second for the worker to clear _MyThread, then aborts it
@@ -375,6 +375,7 @@ Public Class KsTcpClient
     ' Runs even when no worker exists, so Stop always ends with a disconnect event when FireEvents
     ' is set and not disposing.
     Disconnect()
+    If _MyThread Is Nothing Then _StopWork = False
 
   End Function
 
@@ -635,9 +636,9 @@ Public Class KsTcpClient
 
             StepCnt = 20
 
-            ' SwupFirst is never changed, so this fires on every pass where RecCompl is False.
-            ' Each such pass restarts the transfer clock and the soft-timeout watch and counts one
-            ' more request.
+            ' SwupFirst holds RecCompl from the previous pass, so this fires once when RecCompl
+            ' turns False. That pass restarts the transfer clock and the soft-timeout watch and
+            ' counts one more request.
             If .RecCompl <> SwupFirst Then
               If Not .RecCompl Then
                 ' === Resett Receive start ===================================================
@@ -646,6 +647,7 @@ Public Class KsTcpClient
                 _TotalRequests += 1
               End If
             End If
+            SwupFirst = .RecCompl
 
             If .ReadyToRead Then
               Dim RecVal As Integer = 0
@@ -653,8 +655,8 @@ Public Class KsTcpClient
               Do While _StopWork = False And DiscRaised = False And .RecCompl = False And ConnectionClosed = False
                 StepCnt = 21
                 ' A read that exceeds ReceiveTimeout throws, and the worker ends through the catch
-                ' blocks below. A return of 0 records nothing and the loop re-checks its
-                ' conditions.
+                ' blocks below. A return of 0 means the peer closed the connection, which ends
+                ' the loops.
                 RecVal = _NwStream.Read(DataBuffer, 0, DataBuffer.Length)
                 If RecVal > 0 Then
 
@@ -674,8 +676,8 @@ Public Class KsTcpClient
                   SwRecAct = CDec(RcVRate)
                   ' Guards against division by zero when two reads land in the same millisecond.
                   If SwRecAct = 0D Then SwRecAct = 0.001D
-                  .LastRecRate = CDec(SendSize * 1000) / SwRecAct
-                  .LastRecBytes = SendSize
+                  .LastRecRate = CDec(RecVal * 1000) / SwRecAct
+                  .LastRecBytes = RecVal
                   ' === Calculate current average  ==========================================
                   .TotalRecBytes += RecVal
                   SwRecAct = CDec(Date.UtcNow.Subtract(_ActTransStart).TotalMilliseconds)
@@ -696,6 +698,8 @@ Public Class KsTcpClient
                     _Logger.AddTrace(cProcName, "Can't write data to receiver-object!")
                     Throw New ApplicationException("Can't write data to receiver-object!")
                   End If
+                Else
+                  DiscRaised = True
                 End If
 
                 ' === Exit if waiting for completion is not requested =====================
@@ -977,6 +981,7 @@ Public Class KsTcpClient
                 _TotalRequests += 1
               End If
             End If
+            SwupFirst = .RecCompl
 
             If .ReadyToRead Then
               Dim RecVal As Integer = 0
@@ -999,8 +1004,8 @@ Public Class KsTcpClient
                   ' === Calculate last receiving rate ======================================
                   SwRecAct = CDec(RcVRate)
                   If SwRecAct = 0D Then SwRecAct = 0.001D
-                  .LastRecRate = CDec(SendSize * 1000) / SwRecAct
-                  .LastRecBytes = SendSize
+                  .LastRecRate = CDec(RecVal * 1000) / SwRecAct
+                  .LastRecBytes = RecVal
                   ' === Calculate current average  ==========================================
                   .TotalRecBytes += RecVal
                   SwRecAct = CDec(Date.UtcNow.Subtract(_ActTransStart).TotalMilliseconds)
@@ -1016,6 +1021,8 @@ Public Class KsTcpClient
                     _Logger.AddTrace(cProcName, "Can't write data to receiver-object!")
                     Throw New ApplicationException("Can't write data to receiver-object!")
                   End If
+                Else
+                  DiscRaised = True
                 End If
 
                 ' === Exit if waiting for completion is not requested =====================
