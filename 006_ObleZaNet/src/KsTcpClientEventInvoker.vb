@@ -179,8 +179,12 @@ Public Class KsTcpClientEventInvoker
 				Dim xIAsyncResult As IAsyncResult = Nothing
 				' set target data into controls
 				If (Not _TargetChk Is Nothing) Then
-					_IntMode = 0					' => set check or text control
-					xIAsyncResult = _TargetChk.BeginInvoke(New MethodInvoker(AddressOf Me.SetData))
+					_IntMode = 0					' => set check, text or button control
+					If (TypeOf _TargetChk Is Button) Then
+						xIAsyncResult = _TargetChk.BeginInvoke(New MethodInvoker(AddressOf Me.SetButton))
+					Else
+						xIAsyncResult = _TargetChk.BeginInvoke(New MethodInvoker(AddressOf Me.SetData))
+					End If
 				  While Not xIAsyncResult.IsCompleted
 					Thread.Sleep(10)
 				  End While
