@@ -26,6 +26,8 @@ Public Class KsTcpStdHelper
 
             ' Prüfen, ob die Dictionary noch leer ist und ggf. einlesen.
 
+            SyncLock _sDictMime
+
             If _sDictMime.Count = 0 Then
 
                 ' The table is loaded on first use. If the file is missing or yields no
@@ -46,6 +48,8 @@ Public Class KsTcpStdHelper
                 Return _sDictMime(ext)
 
             End If
+
+            End SyncLock
 
             Return String.Empty
 
@@ -298,7 +302,7 @@ Public Class KsTcpStdHelper
         Try
 
             ' Clearing first makes each load a full replacement. If reading fails midway, the
-            ' entries read so far remain.
+            ' table is emptied again so that the next lookup reloads it.
             _sDictMime.Clear()
 
             ' Datei vorbereiten (Zu lesende Datei).
@@ -337,12 +341,14 @@ Public Class KsTcpStdHelper
 
                     arrLine = strLine.Split(New Char() {"|"c})
                     ' Expected line format is "extension|type", e.g. ".txt|text/plain". Keys
-                    ' are lowercased to match the lowercased lookup. A line without "|" throws
-                    ' at arrLine(1) and ends the load through the outer Catch.
+                    ' are lowercased to match the lowercased lookup. A line without "|" is
+                    ' skipped.
                     arrLine(0) = arrLine(0).ToLower()
 
                     ' A repeated extension takes the type from its last line in the file.
-                    If _sDictMime.ContainsKey(arrLine(0)) Then
+                    If arrLine.Length < 2 Then
+
+                    ElseIf _sDictMime.ContainsKey(arrLine(0)) Then
 
                         _sDictMime(arrLine(0)) = arrLine(1)
 
@@ -361,6 +367,7 @@ Public Class KsTcpStdHelper
 
             ' Der Dictionry bereits geleert worden, da hier ein 
             ' explizites überschreiben der Daten stattfindet.
+            _sDictMime.Clear()
 
         Finally
 
