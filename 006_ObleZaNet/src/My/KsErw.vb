@@ -35,10 +35,10 @@ Friend Module ModMyErw
         End If
         ' A code added twice makes Add throw. The empty Catch then leaves the table filled only up
         ' to that entry, and the Nothing check above keeps it from being rebuilt.
+        Dim tmpMsg As New Dictionary(Of Integer, String)
         Try
             ' Mitteilungsliste erstellen
-            _Dex3Msg = New Dictionary(Of Integer, String)
-            With _Dex3Msg
+            With tmpMsg
                 .Add(403, "Verboten oder Zugriff nicht zulässig")
 
                 .Add(500, "Allg. Verarbeitunsfehler")
@@ -92,6 +92,8 @@ Friend Module ModMyErw
             End With
         Catch ex As Exception
 
+        Finally
+            _Dex3Msg = tmpMsg
         End Try
 
     End Sub
