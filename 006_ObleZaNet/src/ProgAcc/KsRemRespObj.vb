@@ -275,21 +275,22 @@ Namespace ProgAcc
         Dim xTitle As String = Title
         Dim xType As String = _ErrType
         Dim txt As String = _Msg
-        Dim xStyle As MsgBoxStyle = MsgBoxStyle.Information
+        Dim xStyle As MsgBoxStyle = _DlgStyle
         Dim Src As String = _Src
         Dim xMsg As String = String.Empty
 
         If (String.IsNullOrEmpty(txt)) Then txt = "No message"
-        If (String.IsNullOrEmpty(_Src)) Then _Src = "Source not set"
+        If (String.IsNullOrEmpty(Src)) Then Src = "Source not set"
 
         If (_ErrNr <> 0) Then
           If (String.IsNullOrEmpty(xType)) Then xType = "unknown"
           If (String.IsNullOrEmpty(xTitle)) Then xTitle = "ERROR " + _ErrNr.ToString + ", type: " + xType
-          If (_DlgStyle = MsgBoxStyle.OkOnly) Then _DlgStyle = MsgBoxStyle.Critical
+          If (xStyle = MsgBoxStyle.OkOnly) Then xStyle = MsgBoxStyle.Critical
 
-          xMsg = "Source: " + _Src + vbCrLf + vbCrLf + "Message:" + vbCrLf + "================" + vbCrLf + txt
+          xMsg = "Source: " + Src + vbCrLf + vbCrLf + "Message:" + vbCrLf + "================" + vbCrLf + txt
         Else
           If (String.IsNullOrEmpty(xTitle)) Then xTitle = "Servermessage"
+          If (xStyle = MsgBoxStyle.OkOnly) Then xStyle = MsgBoxStyle.Information
           If (Not String.IsNullOrEmpty(_Src)) Then xMsg = _Src + vbCrLf + vbCrLf
           xMsg += txt
         End If
