@@ -69,10 +69,10 @@ Public Class KsNtpClient
     End Property
 
     ''' <summary>
-    ''' Schalter, der angibt, ob die halbe Requestzeit von der Netzwerkzeit abgezogen werden soll.
+    ''' Schalter, der angibt, ob die halbe Requestzeit zur Netzwerkzeit addiert werden soll.
     ''' </summary>
-    ''' <value>True: Netzwerkzeit um halbe Requestdauer reduzieren; False: Zeiterfassung 1 : 1</value>
-    ''' <returns>True: Netzwerkzeit um halbe Requestdauer reduzieren; False: Zeiterfassung 1 : 1</returns>
+    ''' <value>True: Netzwerkzeit um halbe Requestdauer erhöhen; False: Zeiterfassung 1 : 1</value>
+    ''' <returns>True: Netzwerkzeit um halbe Requestdauer erhöhen; False: Zeiterfassung 1 : 1</returns>
     ''' <remarks>Empfohlen ist der Status "True". Der Fehler sollte aber unter normalen Umständen vernachlässigbar sein.</remarks>
     Public Property TimeCorrection() As Boolean
         Get
@@ -159,7 +159,7 @@ Public Class KsNtpClient
         ' Timestamps are counted from this date. Its Kind is Unspecified, which ToLocalTime treats
         ' as UTC.
         _BaseDateTime = New DateTime(1900, 1, 1)
-        _TimeCorrection = True ' Standardmäßig die halbe Request-Dauer von der Antwortzeit abziehen!
+        _TimeCorrection = True ' Standardmäßig die halbe Request-Dauer zur Antwortzeit addieren!
         _DefaultNtpSvr = KsNtpClient.DEFAULT_NTP_SERVER
     End Sub
 
@@ -250,9 +250,15 @@ Public Class KsNtpClient
         Dim rcvBuf As Byte() = New Byte(NTP_PAKETSIZE - 1) {}
         ' Header byte of the request. The remaining 47 bytes stay zero.
         rcvBuf(0) = &H1B
-        ' Only the first resolved address is used. The socket is IPv4, so that address must be an
-        ' IPv4 address.
-        Dim remoteEndPoint As IPEndPoint = New IPEndPoint(ntpserverip(0), NTP_PORT)
+        ' The first resolved IPv4 address is used, because the socket is IPv4.
+        Dim targetIp As IPAddress = ntpserverip(0)
+        For Each addr As IPAddress In ntpserverip
+            If addr.AddressFamily = AddressFamily.InterNetwork Then
+                targetIp = addr
+                Exit For
+            End If
+        Next
+        Dim remoteEndPoint As IPEndPoint = New IPEndPoint(targetIp, NTP_PORT)
         Dim socket As Socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
         Try
 
@@ -300,8 +306,8 @@ Public Class KsNtpClient
 
         ' Spargeschwindigkeit des Servers einberechnen:
         If _TimeCorrection Then
-            ' Half the measured round trip: a request of 80 ms subtracts 40 ms from the result.
-            Dim tdiff As New TimeSpan((_ReqTime.Ticks \ 2) * -1L)
+            ' Half the measured round trip: a request of 80 ms adds 40 ms to the result.
+            Dim tdiff As New TimeSpan(_ReqTime.Ticks \ 2)
             erg = erg.Add(tdiff)
         End If
 
