@@ -173,7 +173,7 @@ Namespace Data.Dex3
 
         ' Repositioning is skipped when the stream is about to be closed, cannot seek, or its
         ' original position was never read.
-        If (OriStreamPos > -1) And Reposition And Stream.CanSeek And (Not CloseStream) Then
+        If (OriStreamPos > -1) AndAlso Reposition AndAlso Stream.CanSeek AndAlso (Not CloseStream) Then
           Try : Stream.Position = OriStreamPos
           Catch Ex1 As Exception
             _Logger.AddError(Ex1, KsStdHelper.GetSourceName(_InstanceID & " [Positionieren]"))
@@ -325,7 +325,7 @@ Namespace Data.Dex3
 
       Finally
 
-        If (OriStreamPos > -1) And Reposition And Stream.CanSeek And (Not CloseStream) Then
+        If (OriStreamPos > -1) AndAlso Reposition AndAlso Stream.CanSeek AndAlso (Not CloseStream) Then
           Try : Stream.Position = OriStreamPos
           Catch Ex1 As Exception
             _Logger.AddError(Ex1, KsStdHelper.GetSourceName(_InstanceID & " [Positionieren]"))
