@@ -119,8 +119,8 @@ Namespace TCP.HTTP
           URL = URL.Substring(0, P1)
         End If
 
-        P1 = URL.IndexOf("/")
-        ' P1 < 1 covers both a missing '/' and a '/' right after the scheme. The whole rest then
+        P1 = URL.IndexOfAny(New Char() {"/"c, "?"c})
+        ' P1 < 1 covers both a missing '/' or '?' and one right after the scheme. The whole rest then
         ' counts as host part, and Path defaults to "/".
         If (P1 < 1) Then
           Path = "/" : Query = String.Empty
@@ -133,6 +133,7 @@ Namespace TCP.HTTP
             Try : Query = Path.Substring(P1 + 1) : Catch : Query = String.Empty : End Try
             Path = Path.Substring(0, P1)
           End If
+          If (Path.Length = 0) Then Path = "/"
         End If
 
         P1 = HostLine.IndexOf("@")
@@ -278,7 +279,7 @@ Namespace TCP.HTTP
           URL = URL.Substring(0, P1)
         End If
 
-        P1 = URL.IndexOf("/")
+        P1 = URL.IndexOfAny(New Char() {"/"c, "?"c})
         If (P1 < 1) Then
           Path = "/" : Query = String.Empty
           HostLine = URL
@@ -289,6 +290,7 @@ Namespace TCP.HTTP
             Try : Query = Path.Substring(P1 + 1) : Catch : Query = String.Empty : End Try
             Path = Path.Substring(0, P1)
           End If
+          If (Path.Length = 0) Then Path = "/"
         End If
 
         P1 = HostLine.IndexOf("@")
