@@ -417,7 +417,7 @@ Namespace TCP
         If Bff < 1 Then
           Value = 0
         ElseIf Bff < 1 OrElse Bff > 1024 Then
-          Value = 124
+          Value = Bff
         End If
         _BffSizeSnd = Value
       End Set
@@ -432,7 +432,7 @@ Namespace TCP
         If Bff < 1 Then
           Value = 0
         ElseIf Bff < 1 OrElse Bff > 1024 Then
-          Value = 124
+          Value = Bff
         End If
         _BffSizeRec = Value
       End Set
@@ -481,14 +481,15 @@ Namespace TCP
           WrkHttpEndpoint = "HTTP://"
         End If
         WrkHttpEndpoint &= Host
-        If Port = 0 Then
+        Dim WrkPort As Integer = Port
+        If WrkPort = 0 Then
           If UseSSL Then
-            Port = 443 ' HTTPS 
+            WrkPort = 443 ' HTTPS 
           Else
-            Port = 80  ' HTTP 
+            WrkPort = 80  ' HTTP 
           End If
         End If
-        WrkHttpEndpoint &= ":" & Port.ToString & "/"
+        WrkHttpEndpoint &= ":" & WrkPort.ToString & "/"
         '
         Dim BaseLink As String = HttpBaseLink
         ' rimuovo eventuale "/" iniziale
