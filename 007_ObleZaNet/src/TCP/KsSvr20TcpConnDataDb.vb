@@ -353,7 +353,7 @@ Namespace TCP
                 If BffSze < 1 Then
                     Value = 0
                 ElseIf BffSze >= 1 AndAlso BffSze <= 1024 Then
-                    Value = 124
+                    Value = 1024
                 End If
                 _BffSizeSnd = Value
             End Set
@@ -368,7 +368,7 @@ Namespace TCP
                 If BffSze < 1 Then
                     Value = 0
                 ElseIf BffSze >= 1 AndAlso BffSze <= 1024 Then
-                    Value = 124
+                    Value = 1024
                 End If
                 _BffSizeRec = Value
             End Set
@@ -405,14 +405,15 @@ Namespace TCP
                     sRet = "HTTP://"
                 End If
                 sRet &= Host
-                If Port = 0 Then
+                Dim urlPort As Int32 = Port
+                If urlPort = 0 Then
                     If UseSSL Then
-                        Port = 443
+                        urlPort = 443
                     Else
-                        Port = 80
+                        urlPort = 80
                     End If
                 End If
-                sRet &= ":" & Port.ToString & "/"
+                sRet &= ":" & urlPort.ToString & "/"
 
                 Dim strBaseLink As String = HttpBaseLink
                 If Not String.IsNullOrEmpty(strBaseLink) Then
@@ -598,6 +599,16 @@ Namespace TCP
 
                         Case cPrmCnnChkTyp.ToLower
                             Me.TcpConnCheckType = CType(nmValue, KsBinValue).ValueInt32
+
+                        Case cPrmCnnTlsType.ToLower
+                            Try
+                                _ConnTlsType = CType(nmValue, KsBinValue).ValueInt32
+                            Catch ex As Exception
+                                _ConnTlsType = KsTcpTlsTypes.TLS
+                            End Try
+
+                        Case cPrmCnnChkCertRevoc.ToLower
+                            _ConnChkCertRevoc = CType(nmValue, KsBinValue).ValueBool
                     End Select
                 Next
 
