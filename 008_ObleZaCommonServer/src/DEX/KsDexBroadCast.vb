@@ -447,6 +447,7 @@ Namespace DEX
                                         ' Merker aktualisieren
                                         State = RequestMsg.AddReceivedData(Me._Enc.GetString(Buffer, 0, NoBytes))
                                         ' Daten annehmen
+                                        Me._LastActionTime = Now
                                         If Not (Me._TotalValues Is Nothing) Then Me._TotalValues.ReceivedBytes(NoBytes)
                                         ' Total-Values-Update
                                     Else
@@ -560,7 +561,7 @@ Namespace DEX
                                                             ' Aus der Liste der freien Kanaele loesen
                                                             Me._Connected = True
                                                             ' Merken der Verbindung 
-                                                            Me._ConnID = RequestMsg.ConnID
+                                                            If RequestMsg.ConnID.Length > 0 Then Me._ConnID = RequestMsg.ConnID Else Me._ConnID = RequestMsg.DataIso8859
                                                             Dim CSMsg As New KsDexConnStateMsg
                                                             With CSMsg
                                                                 ' The remaining lifetime is counted from object
@@ -733,12 +734,12 @@ Namespace DEX
 
                                     ' Gegebenenfalls Daten versenden
                                     If Not (Request Is Nothing) Then
-                                        ' With a certificate, a new SslStream is built on the same
-                                        ' NetworkStream and a server handshake runs before every
-                                        ' outgoing message, replacing the stream used for later
-                                        ' reads. A failed handshake is logged and rethrown, so the
-                                        ' handler below closes the connection.
-                                        If Not (Me._X509Cert Is Nothing) Then
+                                        ' With a certificate and no SslStream yet, a new SslStream
+                                        ' is built on the same NetworkStream and a server handshake
+                                        ' runs before the outgoing message. A failed handshake is
+                                        ' logged and rethrown, so the handler below closes the
+                                        ' connection.
+                                        If Not (Me._X509Cert Is Nothing) AndAlso (NetSSlStream Is Nothing) Then
                                             Try
                                                 NetSSlStream = New SslStream(NetStream)
                                                 NetSSlStream.AuthenticateAsServer(Me._X509Cert, False, SslProtocols.Tls Or SslProtocols.Tls11 Or SslProtocols.Tls12, True)
@@ -824,7 +825,7 @@ Namespace DEX
                                                                 LastActionTime = Now
                                                                 ' Letzte feststellbare Aktivitaet
                                                                 Me._LastActionTime = Now
-                                                            Loop Until ((NoBytes < Buffer.Length) Or (State = KsMsgReceiveState.Ready) Or (State = KsMsgReceiveState.Corrupt) Or Me._StopWork = True)
+                                                            Loop Until ((NoBytes = 0) Or (State = KsMsgReceiveState.Ready) Or (State = KsMsgReceiveState.Corrupt) Or (State = KsMsgReceiveState.FaultySize) Or Me._StopWork = True)
 
                                                         Else
                                                             Do
@@ -838,7 +839,7 @@ Namespace DEX
                                                                 LastActionTime = Now
                                                                 ' Letzte feststellbare Aktivitaet 
                                                                 Me._LastActionTime = Now
-                                                            Loop Until ((NoBytes < Buffer.Length) Or (State = KsMsgReceiveState.Ready) Or (State = KsMsgReceiveState.Corrupt) Or Me._StopWork = True)
+                                                            Loop Until ((NoBytes = 0) Or (State = KsMsgReceiveState.Ready) Or (State = KsMsgReceiveState.Corrupt) Or (State = KsMsgReceiveState.FaultySize) Or Me._StopWork = True)
                                                         End If
 
                                                         Collected = True
