@@ -544,7 +544,7 @@ Namespace DEX
                     Me._Logger.AddTraficEntryDex("SSL-Connection. Try to authenticate")
                     Try
                         SslStrm = New SslStream(myStream, False)
-                        SslStrm.AuthenticateAsServer(Me._X509Cert, False, SslProtocols.Tls, True)
+                        SslStrm.AuthenticateAsServer(Me._X509Cert, False, SslProtocols.Tls Or SslProtocols.Tls11 Or SslProtocols.Tls12, True)
                         Me._Logger.AddTraficEntryDex("SSL-Connection. Authentification succuessful")
                     Catch ex2 As Exception
                         Dim msg2 As String = "KsDexControlChannel.DoWork.SslAuthenfication: [" & ex2.GetType.ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex2.Message)
@@ -559,6 +559,7 @@ Namespace DEX
                         Catch
                         End Try
                         SslStrm = Nothing
+                        FatalError = True
                     End Try
                 End If
 
@@ -651,6 +652,7 @@ Namespace DEX
                                                 Else
                                                     Resp = New KsDexResponse
                                                     If Req.ConnID.Length > 0 Then
+                                                        SyncLock _ChannelDict
                                                         If _ChannelDict.ContainsKey(Req.ConnID) Then
                                                             With Resp
                                                                 .RemoteEP = _AdressIP
@@ -672,6 +674,7 @@ Namespace DEX
                                                                 End With
                                                             End SyncLock
                                                         End If
+                                                        End SyncLock
 
                                                     Else
                                                         With Resp
@@ -749,8 +752,6 @@ Namespace DEX
                                                     If _Params.GenFireTraceEvents > 1 Then RaiseEvent ConnectionEvent(Me, New KsSvrConnEventArgs(Me._AdressIP & " " & Resp.ReturnMessage & " (ConnID: " & Req.ConnID & ")", 2))
 
                                                 Else
-                                                End If
-
                                                 Resp = New KsDexResponse
                                                 With Resp
                                                     .ReturnCode = IsUserOk(_UserData, Req)
@@ -759,6 +760,7 @@ Namespace DEX
                                                 If Resp.ReturnCode = 1 Then
                                                     _UserID = Req.UserID
                                                     If Not _BroadCast Is Nothing Then _BroadCast.UserID = _UserID
+                                                End If
                                                 End If
                                                 request_handled = True
                                                 Dim msg As String = "Connection: User """ & _UserID & """ tried login. Result: " & Resp.ReturnCode.ToString & " - " & Resp.ReturnMessage
@@ -1103,8 +1105,6 @@ Namespace DEX
 
                 Me._Logger.AddTraceEntryDex("Connection: Try disconnect normaly")
                 If _Params.GenFireTraceEvents > 1 Then RaiseEvent ConnectionEvent(Me, New KsSvrConnEventArgs(Me._AdressIP & " Connection: Try disconnect normaly", 2))
-
-                If Not _TotalValues Is Nothing Then _TotalValues.ConnClosed()
 
                 If SslStrm Is Nothing Then
                     Try
