@@ -174,12 +174,11 @@ Public Class KsDexLogger
                 ' "-->" marks a login and "<--" a logout; the status is the response ReturnCode
                 ' followed by its message.
                 logentry = " --> User: """ & Request.UserID & """, Status: " & Response.ReturnCode.ToString & " - " & Response.ReturnMessage
-                ' The AddUserLog result is not assigned, so True here means the command matched,
-                ' not that the entry was queued.
-                AddUserLog(logentry)
+                ' The AddUserLog result is assigned, so True here means the entry was queued.
+                AddUserEntry = AddUserLog(logentry)
             ElseIf Request.Command = "dex_userlogout" Then
                 logentry = " <-- User: """ & Request.UserID & """, Status: " & Response.ReturnCode.ToString & " - " & Response.ReturnMessage
-                AddUserLog(logentry)
+                AddUserEntry = AddUserLog(logentry)
             Else
                 AddUserEntry = False
                 Exit Function
@@ -195,7 +194,7 @@ Public Class KsDexLogger
     ''' <returns>True if entry was successfully added to the logging queue, otherwise false</returns>
     ''' <param name="Data">Message-Data as string</param>
     Public Function AddUserEntry(ByVal Data As String) As Boolean Implements IKsDexLogger.AddUserEntry
-        ' Unlike the two-argument overload, the text is passed through without a command check and
+        ' Unlike the two-argument overload, the text is passed through without a command check;
         ' the AddUserLog result is returned.
         Return AddUserLog(Data)
     End Function
