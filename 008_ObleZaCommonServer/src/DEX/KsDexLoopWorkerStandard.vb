@@ -106,6 +106,7 @@ Namespace DEX
                 End If
             Catch ex As Exception
                 ' Loggers assigned before the exception stay wired even though False is returned.
+                _LastExcept = ex
                 SetConfigData = False
             End Try
 
@@ -173,6 +174,7 @@ Namespace DEX
                 GetUsers = _UserData
             Catch ex As Exception
                 ' Errors keep whatever list was last loaded instead of clearing it.
+                _LastExcept = ex
                 If _UserData Is Nothing Then
                     _UserData = New Dictionary(Of String, IKsDexUser)
                 End If
