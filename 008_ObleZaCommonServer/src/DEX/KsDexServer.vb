@@ -268,6 +268,7 @@ Public Class KsDexServer
 
     Public Function KillServer() As Boolean Implements IKsSvrControl.KillServer
         MyBase.Stop()
+        KillServer = True
     End Function
 
     Public ReadOnly Property Protocol() As String Implements IKsSvrControl.Protocol
@@ -298,6 +299,7 @@ Public Class KsDexServer
                 _Settings = CType(ConfigFileObj, KsSvrDexSvrConfig)
                 If _Settings.ReadData Then
                     MyBase.ThreadLogFileName = _Settings.ServerThreadLogFileName
+                    _StopWork = False
                     MyBase.Start(_Settings.ServerIsBackgroundWork)
                 Else
                     StartServer = False
@@ -317,7 +319,10 @@ Public Class KsDexServer
             _InitTime = Now
             _Settings = New KsSvrDexSvrConfig(ConfigFile)
             StartServer = _Settings.ReadData
-            MyBase.Start(_Settings.ServerIsBackgroundWork)
+            If StartServer Then
+                _StopWork = False
+                MyBase.Start(_Settings.ServerIsBackgroundWork)
+            End If
         Catch ex As Exception
             StartServer = False
         End Try
@@ -336,7 +341,10 @@ Public Class KsDexServer
             If File.Exists Then
                 _Settings = New KsSvrDexSvrConfig(ConfigFile)
                 StartServer = _Settings.ReadData
-                MyBase.Start(_Settings.ServerIsBackgroundWork)
+                If StartServer Then
+                    _StopWork = False
+                    MyBase.Start(_Settings.ServerIsBackgroundWork)
+                End If
             Else
                 StartServer = False
             End If
@@ -362,11 +370,13 @@ Public Class KsDexServer
         ' The flag is raised before any waiting, so the work loop in DoWork can leave and run its
         ' shutdown while this method polls IsCompleted.
         _StopWork = True
+        StopServer = True
         If MaxStopTime >= 0 Then
             Dim NowTime As DateTime = Now
             Do While Not MyBase.IsCompleted
                 If Now.Subtract(NowTime).TotalSeconds >= MyStopTime Then Exit Do
             Loop
+            StopServer = MyBase.IsCompleted
         End If
     End Function
 
@@ -484,7 +494,10 @@ Public Class KsDexServer
                                 _Settings.MainLogger.AddTraceEntry("MAIN WORK SUB LoopWorker-Excption. Excption: " & _LoopWorker.LastException.Message)
                             End If
                         Else
-                            If _LoopWorker.ExitLoop Then _Settings.MainLogger.AddTraceEntry("MAIN WORK SUB LoopWorker gives order to exit loop")
+                            If _LoopWorker.ExitLoop Then
+                                _Settings.MainLogger.AddTraceEntry("MAIN WORK SUB LoopWorker gives order to exit loop")
+                                Exit Do
+                            End If
                         End If
                     End If
                     'Test if listeners are alive ///////////////////////////////////
