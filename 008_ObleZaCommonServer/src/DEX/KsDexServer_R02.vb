@@ -322,6 +322,7 @@ Namespace DEX
 
                     If _Settings.ReadData = True Then
                         MyBase.ThreadLogFileName = _Settings.ServerThreadLogFileName
+                        _StopWork = False
                         MyBase.Start(_Settings.ServerIsBackgroundWork)
                     Else
                         StartServer = False
@@ -349,7 +350,10 @@ Namespace DEX
 
                 StartServer = _Settings.ReadData
 
-                MyBase.Start(_Settings.ServerIsBackgroundWork)
+                If StartServer = True Then
+                    _StopWork = False
+                    MyBase.Start(_Settings.ServerIsBackgroundWork)
+                End If
             Catch ex As Exception
                 StartServer = False
                 Exit Try
@@ -374,7 +378,10 @@ Namespace DEX
 
                     StartServer = _Settings.ReadData
 
-                    MyBase.Start(_Settings.ServerIsBackgroundWork)
+                    If StartServer = True Then
+                        _StopWork = False
+                        MyBase.Start(_Settings.ServerIsBackgroundWork)
+                    End If
                 Else
                     StartServer = False
                 End If
@@ -405,8 +412,9 @@ Namespace DEX
 
             If MaxStopTime >= 0 Then
                 Dim stopTime As Date = Now
-                ' Polls the base thread's IsCompleted with no sleep between checks.
-                Do While MyBase.IsCompleted = False
+                ' Polls the base thread's IsCompleted until it completes or MaxStopSecs have passed.
+                Do While MyBase.IsCompleted = False And Now.Subtract(stopTime).TotalSeconds < MaxStopSecs
+                    System.Threading.Thread.Sleep(200)
                 Loop
             End If
         End Function
@@ -540,9 +548,8 @@ Namespace DEX
                             _Users = _LoopWorker.GetUsers
                         End If
 
-                        ' A False result ends the loop only when the worker also reports an
-                        ' exception and ExitLoop; with ExitLoop but no exception the order is
-                        ' logged and the loop goes on.
+                        ' A False result ends the loop when the worker reports ExitLoop; an
+                        ' exception without ExitLoop is logged and the loop goes on.
                         If _LoopWorker.LoopFunction = False Then
                             If Not _LoopWorker.LastException Is Nothing Then
                                 If _LoopWorker.ExitLoop = True Then
@@ -554,6 +561,7 @@ Namespace DEX
                             Else
                                 If _LoopWorker.ExitLoop = True Then
                                     _MainLogWrp.AddTraceEntryDex("MAIN WORK SUB LoopWorker gives order to exit loop")
+                                    Exit Do
                                 End If
                             End If
                         End If
