@@ -184,10 +184,12 @@ Namespace DEX
         ''' is ignored.
         ''' </summary>
         Public Overrides Sub Start()
+            _StopWork = False
             MyBase.Start(True)
         End Sub
 
         Public Overloads Overrides Sub Start(ByVal AsBackgroundThread As Boolean)
+            _StopWork = False
             MyBase.Start(True)
         End Sub
 #End Region
@@ -264,6 +266,7 @@ Namespace DEX
 
         Public Function StartWork() As Boolean Implements IKsDexBroadCaster.StartWork
             Start()
+            Return True
         End Function
 
         ''' <summary>
@@ -283,6 +286,7 @@ Namespace DEX
 
         Public Function StopWork() As Boolean Implements IKsDexBroadCaster.StopWork
             [Stop]()
+            Return IsCompleted
         End Function
 
         Public WriteOnly Property TaskSleepTime() As Integer Implements IKsDexBroadCaster.TaskSleepTime
