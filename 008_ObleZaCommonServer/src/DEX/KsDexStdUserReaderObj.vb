@@ -95,7 +95,9 @@ Namespace DEX
                     ' the internal dictionary. User objects must be serializable.
                     Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
                     Dim ms As New System.IO.MemoryStream
-                    bf.Serialize(ms, Me._UserData)
+                    SyncLock Me._UserData
+                        bf.Serialize(ms, Me._UserData)
+                    End SyncLock
                     ms.Position = 0
                     Return DirectCast(bf.Deserialize(ms), System.Collections.Generic.Dictionary(Of String, IKsDexUser))
                 Catch ex As Exception
