@@ -1,5 +1,6 @@
 Imports System.Net.Sockets
 Imports System.Text
+Imports System.Linq
 Imports System.Threading
 Imports System.Security.Cryptography.X509Certificates
 
@@ -267,7 +268,7 @@ Namespace DEX2
                                 If bytesRead > 0 Then
                                     _BytesRec += bytesRead
                                     _LastActionTime = Now
-                                    ReqCollector.AddReceivedData(readBuff)
+                                    ReqCollector.AddReceivedData(readBuff.Take(bytesRead).ToArray())
                                     If Not _TotalValues Is Nothing Then
                                         _TotalValues.ReceivedBytes(bytesRead)
                                     End If
@@ -305,7 +306,6 @@ Namespace DEX2
 
                                 Catch ex As System.Exception
                                     Dim ErrMsg As String
-                                    sslStream = Nothing
                                     exitmainloop = True
                                     ErrMsg = String.Concat("KsDx2Connection.DoWork: SslException ""Init SSL-Conn"": [", ex.GetType.ToString, "] ", KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
                                     If Not ex.InnerException Is Nothing Then
@@ -323,6 +323,7 @@ Namespace DEX2
                                     Catch ex2 As Exception
 
                                     End Try
+                                    sslStream = Nothing
                                 End Try
 
                             End If
@@ -342,7 +343,7 @@ Namespace DEX2
                                         If bytesRead > 0 Then
                                             _BytesRec += bytesRead
                                             _LastActionTime = Now
-                                            ReqCollector.AddReceivedData(readBuff)
+                                            ReqCollector.AddReceivedData(readBuff.Take(bytesRead).ToArray())
                                             If Not _TotalValues Is Nothing Then
                                                 _TotalValues.ReceivedBytes(bytesRead)
                                             End If
@@ -509,8 +510,8 @@ Namespace DEX2
                                             ' rethrown and ends the connection through the outer
                                             ' catch. Quicker failures are retried after a 20 ms
                                             ' pause.
+                                            tStart = Now
                                             Do
-                                                tStart = Now
                                                 Try
                                                     sslStream.Write(writeBuff, 0, BuffusedSize)
                                                     sslStream.Flush()
@@ -527,7 +528,7 @@ Namespace DEX2
                                                         Me.ThreadSleep(20)
                                                     End If
                                                 End Try
-                                            Loop While Now.Subtract(tStart).TotalMilliseconds <= 1000
+                                            Loop
 
                                             ' A chunk shorter than the buffer marks the end of the
                                             ' data. A length that is an exact multiple of 131072
@@ -564,8 +565,8 @@ Namespace DEX2
                                             Do
                                                 BuffusedSize = DataToSend.Read(writeBuff, 0, writeBuff.Length)
 
+                                                tStart = Now
                                                 Do
-                                                    tStart = Now
                                                     Try
                                                         netStream.Write(writeBuff, 0, BuffusedSize)
                                                         netStream.Flush()
@@ -582,7 +583,7 @@ Namespace DEX2
                                                             Me.ThreadSleep(20)
                                                         End If
                                                     End Try
-                                                Loop While Now.Subtract(tStart).TotalMilliseconds <= 1000
+                                                Loop
 
                                                 If BuffusedSize < writeBuff.Length Then
                                                     Exit Do
