@@ -107,7 +107,7 @@ Namespace DEX2
                             End With
                         Case TypeOf DataObj Is KsDx2IsAlive
                         Case TypeOf DataObj Is KsDx2TaskStates
-                            With CType(DataObj, KsDx2DataPoll)
+                            With CType(DataObj, KsDx2TaskStates)
                                 LogCnt &= ", TaskID: """ & .TaskID & """"
                             End With
                         Case TypeOf DataObj Is KsDx2TaskAbort
@@ -121,7 +121,7 @@ Namespace DEX2
                             End With
                     End Select
                 End If
-                Return AddDataLog(LogCnt)
+                Return AddTrafic(LogCnt)
             Catch ExA As Exception
                 Return False
             End Try
