@@ -96,6 +96,7 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
     End Property
 
     Public Function Connect() As Boolean
+        If _TcpConn Is Nothing = False Then Disconnect()
         ' The private Connect returns Nothing on failure, so IsConnected is then False.
         _TcpConn = Connect(_Host, _Port)
         Return (Me.IsConnected)
@@ -318,12 +319,13 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
                     .SendTimeout = _SendTimeOut
                     _ConnRes = Nothing
                     _ConnRes = Retval.Client.BeginConnect(HostName, Port, Nothing, Nothing)
-                    ' WaitOne is true when the attempt finishes, even if it failed, so success is
-                    ' decided by Connected. On timeout the throw leads to teardown and a Nothing
+                    ' WaitOne is true when the attempt finishes, even if it failed, so EndConnect
+                    ' raises any connect error. On timeout the throw leads to teardown and a Nothing
                     ' result, with the cause kept in _LastExcpt.
                     If _ConnRes.AsyncWaitHandle.WaitOne(_ConnTimeOut, False) = False Then
                         Throw New ApplicationException("Can not connect in time!")
                     End If
+                    Retval.Client.EndConnect(_ConnRes)
                     _IsConn = .Connected
                 End With
                 Return Retval
@@ -385,6 +387,7 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
             End If
         Catch ex As Exception
             _LastExcpt = ex
+            _IsConn = False
             Return False
         End Try
     End Function
@@ -454,8 +457,8 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
 
                 StartTime = System.DateTime.UtcNow
                 ' No data is queued yet, so poll every 10 ms for about 250 ms. Each Read may block
-                ' up to the socket ReceiveTimeout. True with Received = 0 means nothing arrived in
-                ' that window.
+                ' up to the socket ReceiveTimeout. A Read that returns 0 means the server closed
+                ' the connection.
                 Do
                     System.Threading.Thread.Sleep(10)
                     If _StopWork = False Then
@@ -466,6 +469,10 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
                 Loop Until (Received > 0) Or System.DateTime.UtcNow.Subtract(StartTime).TotalMilliseconds > 250 Or _StopWork
                 ' A stop request returns False even if bytes were read in the last pass.
                 If _StopWork Then Return False
+                If Received = 0 Then
+                    _IsConn = False
+                    Return False
+                End If
             End If
         Catch ex As Exception
             _LastExcpt = ex
