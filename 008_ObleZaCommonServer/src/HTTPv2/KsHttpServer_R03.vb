@@ -341,6 +341,9 @@ Namespace HTTPv2
                 _LstnIP = _Settings.MainLocalIP
                 _LstnPrt = _Settings.MainLocalPort
                 _LstnSSL = _Settings.MainUseSSL
+                If Not _Listener Is Nothing AndAlso Not _Listener.IsDisposed Then
+                    _Listener.Dispose()
+                End If
                 _Listener = New KsSvrTcpListener(_Settings.MainLogger, System.Net.IPAddress.Parse(_LstnIP), _LstnPrt, _LstnSSL)
                 If Not _Listener.Start Then
                     _Logger.AddErrorEntry(sSrc, New ApplicationException("Can not start listener - Start server is aborted!"))
@@ -711,6 +714,11 @@ Namespace HTTPv2
                     Catch ex As Exception
                         _Logger.AddErrorEntry(sSrc, ex)
                     End Try
+                End If
+
+                ' Listener beenden
+                If Not _Listener Is Nothing AndAlso Not _Listener.IsDisposed Then
+                    _Listener.Dispose()
                 End If
 
                 ' WorkerFactory stoppen
