@@ -55,6 +55,7 @@ Namespace HTTPv2
 			_Settings = Settings
 			_Logger.LoggerHttp = xLogEng
 			_TcpConn = TcpConn
+			_UseSSL = UseSSL
 
 			If (_TcpConn IsNot Nothing) Then
 				_InstanceID = _TcpConn.Client.RemoteEndPoint.ToString
@@ -414,13 +415,13 @@ Namespace HTTPv2
 					_MsgReceiveState = 0
 					Do
 						' Receive data
-						If TcpReceive(_TempBuff, 0, _ReceivedBytes) Then
+						If TcpReceive(_TempBuff, 0, _ReceivedBytes) AndAlso _ReceivedBytes > 0 Then
 							' The parser receives the bytes as Base64 text, not raw bytes.
 							If _ReceivedBytes > 0 Then _MsgReceiveState = _NewRequest.AddReceivedData(Convert.ToBase64String(_TempBuff, 0, _ReceivedBytes))
 						Else
 							Dim _TimeSpan As TimeSpan = DateTime.UtcNow.Subtract(_StartTime)
 							' GenActionTimeOut is compared with TotalSeconds, so it is in seconds.
-							' It is checked only when TcpReceive returns False, and it is measured
+							' It is checked only when TcpReceive returns False or no bytes, and it is measured
 							' from connect or from the last handled request.
 							If _TimeSpan.TotalSeconds > _ActionTimeout Then
 								_DelayBase = True
@@ -616,7 +617,9 @@ Namespace HTTPv2
 				End If
 
 				' Data already buffered is read at once. Otherwise reads are retried every 10 ms
-				' until bytes arrive, 250 ms pass, or a stop is requested.
+				' until bytes arrive, 250 ms pass, or a stop is requested. Without SSL a read is
+				' tried only when the socket is readable; the TLS stream may hold decrypted bytes the
+				' socket no longer shows, so with SSL it is always read.
 				If _TcpConn.Available > 0 Then
 					Received = _WorkStream.Read(Data, Offset, Data.Length)
 					_TotalBytesRec += Received
@@ -624,9 +627,10 @@ Namespace HTTPv2
 					If Not _ConnStreamer Is Nothing Then _ConnStreamer.InpAppendData(Convert.ToBase64String(Data, Offset, Received), True)
 				Else
 					Dim _TimeBefore As DateTime = DateTime.UtcNow
+					Received = 0
 					Do
 						Thread.Sleep(10)
-						If Not _StopWork Then
+						If (Not _StopWork) AndAlso (_UseSSL OrElse _TcpConn.Client.Poll(0, SelectMode.SelectRead)) Then
 							Received = _WorkStream.Read(Data, Offset, Data.Length)
 							_TotalBytesRec += Received
 							If Not _ConnStreamer Is Nothing Then _ConnStreamer.InpAppendData(Convert.ToBase64String(Data, Offset, Received), True)
