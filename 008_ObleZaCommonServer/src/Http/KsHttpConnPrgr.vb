@@ -602,7 +602,6 @@ Namespace Http
                                                          True)
                            _Logger.AddTraceEntryHTTP(LSt & "SSL-Stream initalized")
                         Catch ex As Exception
-                           LSSLStrm = Nothing
                            LEndConn = True
                            Dim LSt22 As String = "KsHttpConnection.DoWork.SslException ""Init SSL-Conn"": " _
                               & "[" & ex.GetType.ToString & "] " _
@@ -624,6 +623,7 @@ Namespace Http
                            Catch
 
                            End Try
+                           LSSLStrm = Nothing
                         End Try
                      End If
 
