@@ -83,7 +83,7 @@ Namespace Http
             _TcpClient = Client
             _Worker = Worker
             If LogFiles IsNot Nothing Then
-                _Worker.Logger = LogFiles
+                If _Worker IsNot Nothing Then _Worker.Logger = LogFiles
                 _LogMachine = LogFiles
             End If
             _RemAdressEP = _TcpClient.Client.RemoteEndPoint.ToString
@@ -109,7 +109,7 @@ Namespace Http
             _TcpClient = Client
             _Worker = Worker
             If LogFiles IsNot Nothing Then
-                _Worker.Logger = LogFiles
+                If _Worker IsNot Nothing Then _Worker.Logger = LogFiles
                 _LogMachine = LogFiles
             End If
             _RemAdressEP = _TcpClient.Client.RemoteEndPoint.ToString
@@ -136,7 +136,7 @@ Namespace Http
             _TcpClient = Client
             _Worker = Worker
             If LogFiles IsNot Nothing Then
-                _Worker.Logger = LogFiles
+                If _Worker IsNot Nothing Then _Worker.Logger = LogFiles
                 _LogMachine = LogFiles
             End If
             _RemAdressEP = _TcpClient.Client.RemoteEndPoint.ToString
@@ -163,7 +163,7 @@ Namespace Http
             _TcpClient = Client
             _Worker = Worker
             If LogFiles IsNot Nothing Then
-                _Worker.Logger = LogFiles
+                If _Worker IsNot Nothing Then _Worker.Logger = LogFiles
                 _LogMachine = LogFiles
             End If
             _RemAdressEP = _TcpClient.Client.RemoteEndPoint.ToString
@@ -229,10 +229,11 @@ Namespace Http
         ''' <remarks></remarks>
         Public ReadOnly Property CurrentRequest() As KsHttpRequest
             Get
-                If _ExtReq Is Nothing Then Return Nothing
+                Dim req As KsHttpRequest = _ExtReq
+                If req Is Nothing Then Return Nothing
 
-                SyncLock _ExtReq
-                    Return _ExtReq.MyClone
+                SyncLock req
+                    Return req.MyClone
                 End SyncLock
 
             End Get
@@ -428,7 +429,7 @@ Namespace Http
 
                     _Logger.AddTraceEntryHTTP(ConnLogPre + "Connection: Start open SSL!")
                     sslStream = New Net.Security.SslStream(nwStream, False)
-                    sslStream.AuthenticateAsServer(_X509Cert, False, System.Security.Authentication.SslProtocols.Tls, True)
+                    sslStream.AuthenticateAsServer(_X509Cert, False, System.Security.Authentication.SslProtocols.Tls12 Or System.Security.Authentication.SslProtocols.Tls11 Or System.Security.Authentication.SslProtocols.Tls, True)
                     sendStream = sslStream
 
                     _Logger.AddTraceEntryHTTP(ConnLogPre + "Connection: SSL opened!")
@@ -711,6 +712,7 @@ Namespace Http
                                     If _ConnStreamer IsNot Nothing Then : _ConnStreamer.OutAppendData(bytesSend, lenr) : End If
 
                                     If _TotalValues IsNot Nothing Then _TotalValues.SentBytes(lenr)
+                                    _BytesSent += lenr
 
                                     lenr = 0
                                     _LastActionTime = DateTime.UtcNow
@@ -728,6 +730,7 @@ Namespace Http
                                         If _ConnStreamer IsNot Nothing Then : _ConnStreamer.OutAppendData(byteData, lenr) : End If
 
                                         If _TotalValues IsNot Nothing Then _TotalValues.SentBytes(lenr)
+                                        _BytesSent += lenr
 
                                     Loop Until (lenr < 1024 * 1024 Or DateTime.UtcNow.Subtract(_LastActionTime).TotalSeconds > _Params.GenActionTimeOut)
 
@@ -776,6 +779,7 @@ Namespace Http
                                     If _ConnStreamer IsNot Nothing Then : _ConnStreamer.OutAppendData(bytesSend, lenr) : End If
 
                                     If _TotalValues IsNot Nothing Then _TotalValues.SentBytes(lenr)
+                                    _BytesSent += lenr
 
                                     _LastActionTime = DateTime.UtcNow
                                 Else
@@ -788,6 +792,7 @@ Namespace Http
                                     If _ConnStreamer IsNot Nothing Then : _ConnStreamer.OutAppendData(bytesSend, lenr) : End If
 
                                     If _TotalValues IsNot Nothing Then _TotalValues.SentBytes(lenr)
+                                    _BytesSent += lenr
 
                                     lenr = 0
                                     _LastActionTime = DateTime.UtcNow
@@ -805,6 +810,7 @@ Namespace Http
                                         If _ConnStreamer IsNot Nothing Then : _ConnStreamer.OutAppendData(byteData, lenr) : End If
 
                                         If _TotalValues IsNot Nothing Then _TotalValues.SentBytes(lenr)
+                                        _BytesSent += lenr
 
                                     Loop Until (lenr < 1024 * 1024 Or DateTime.UtcNow.Subtract(_LastActionTime).TotalSeconds > _Params.GenActionTimeOut)
 
@@ -1026,6 +1032,7 @@ CLOSING_CONN:
                             If Not _StopSend Then
                                 errPhase = 2
                                 Received = WorkStream.Read(Data, offset, Data.Length)
+                                If Received = 0 Then Return False
                                 If Received > 0 Then _LastActionTime = DateTime.UtcNow
                                 _BytesRec += Received
                             End If
