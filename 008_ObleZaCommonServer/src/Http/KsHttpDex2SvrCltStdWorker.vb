@@ -93,7 +93,7 @@ Namespace Http
                         Else
                             ' Only POST accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "GET"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
                         End If
                     Case "/DEX2/IsAlive"
                         If Request.Method = KsHttpMethods.KsPOST Then
@@ -111,7 +111,7 @@ Namespace Http
                         Else
                             ' Only POST accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "GET"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
                         End If
                     Case "/DEX2/ConnOpen"
                         If Request.Method = KsHttpMethods.KsPUT Then
@@ -134,9 +134,9 @@ Namespace Http
                                 SetDxRespToHttpResp(TmpResp, Resp)
                             End If
                         Else
-                            ' Only POST accept methode
+                            ' Only PUT accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "PUT"
                         End If
                     Case "/DEX2/POLL"
                         If Request.Method = KsHttpMethods.KsPUT Then
@@ -160,9 +160,9 @@ Namespace Http
                                 SetDxRespToHttpResp(TmpResp, Resp)
                             End If
                         Else
-                            ' Only POST accept methode
+                            ' Only PUT accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "PUT"
                         End If
                     Case "/DEX2/Request"
                         If Request.Method = KsHttpMethods.KsPUT Then
@@ -178,9 +178,9 @@ Namespace Http
                                 End If
                             End If
                         Else
-                            ' Only POST accept methode
+                            ' Only PUT accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "PUT"
                         End If
                     Case "/DEX2/TaskAbort"
                         If Request.Method = KsHttpMethods.KsPUT Then
@@ -204,9 +204,9 @@ Namespace Http
                                 SetDxRespToHttpResp(TmpResp, Resp)
                             End If
                         Else
-                            ' Only POST accept methode
+                            ' Only PUT accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "PUT"
                         End If
                     Case "/DEX2/TastStates"
                         If Request.Method = KsHttpMethods.KsPOST Then
@@ -248,9 +248,9 @@ Namespace Http
                             End If
                             ' --- Header erledigt -> resp ist o.k.
                         Else
-                            ' Only POST accept methode
+                            ' Only PUT accept methode
                             KsHttpHelpers.SetHttpStatus(Resp, 405)
-                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "POST"
+                            Resp.Headers(KsHttpHeaderFields.KsAllow) = "PUT"
                         End If
                     Case "DEX/REQUEST"
                         Resp = ExtendedDEXMethods(Request)
@@ -276,7 +276,7 @@ Namespace Http
 
         Public ReadOnly Property HasException() As Boolean Implements IKsHttpWorker.HasException
             Get
-                Return _LastExt Is Nothing
+                Return Not _LastExt Is Nothing
             End Get
         End Property
 
@@ -909,7 +909,7 @@ Namespace Http
                             Return ErrResp.Status
                         Else
                             Dim ErrResp As New KsDx2Response
-                            If UsrChk.IsCryptFailed Or Not UsrChk.IsCrypted Then
+                            If UsrChk.IsCryptFailed Or (Not UsrChk.IsCrypted And Not _CryptObj Is Nothing) Then
                                 If Not Work Then _Logger.AddUserEntry(Dx2Base.UserID, LogIn, "419 - cryption failed", "")
                                 KsDx2Helpers.SetDx2Status(ErrResp, 419)
                                 SetDxRespToHttpResp(ErrResp, Resp)
@@ -949,7 +949,7 @@ Namespace Http
                             ' --- Abbrechen (Error detected)
                             Return ErrResp.Status
                         Else
-                            If DexObj.IsCryptFailed Or Not DexObj.IsCrypted Then
+                            If DexObj.IsCryptFailed Or (Not DexObj.IsCrypted And Not _CryptObj Is Nothing) Then
                                 Dim ErrResp As New KsDx2Response
                                 KsDx2Helpers.SetDx2Status(ErrResp, 419)
                                 SetDxRespToHttpResp(ErrResp, Resp)
