@@ -294,7 +294,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
 
          StartServer = _Settings.ReadData()
 
-         MyBase.Start(_Settings.ServerIsBackgroundWork)
+         If StartServer Then MyBase.Start(_Settings.ServerIsBackgroundWork)
 
       Catch ex As Exception
          StartServer = False
@@ -314,7 +314,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
             _Settings = New KsSvrHttpSvrConfig(ConfigFile)
             StartServer = _Settings.ReadData()
 
-            MyBase.Start(_Settings.ServerIsBackgroundWork)
+            If StartServer Then MyBase.Start(_Settings.ServerIsBackgroundWork)
          Else
             StartServer = False
          End If
@@ -339,12 +339,13 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
       _StopWork = True
 
       ' A negative MaxStopTime only raises the stop flag and returns at once. Zero or positive
-      ' blocks until the base thread reports completion.
+      ' blocks until the base thread reports completion or StoppWaitTime seconds have passed.
       If MaxStopTime >= 0 Then
          Dim BegOfStop As Date = Now
-         Do Until MyBase.IsCompleted
+         Do Until MyBase.IsCompleted Or Now.Subtract(BegOfStop).TotalSeconds > StoppWaitTime
          Loop
       End If
+      StopServer = MyBase.IsCompleted
    End Function
 
 #End Region
@@ -387,7 +388,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
          '          *********** WORKER START *********** WORKER START *********** WORKER START *********** WORKER START *********** WORKER START *********** WORKER START *********** WORKER START *********** WORKER START *********** WORKER START *** 
          If _MainConnWorkerFact Is Nothing Then
             _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - Start - No Workerfactory! Can't start working. Abort server!")
-            Exit Sub
+            Throw New System.InvalidOperationException("No workerfactory")
          End If
 
          With _MainConnWorkerFact
@@ -413,7 +414,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
                      _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - Start - Waited for external tasks " & Now.Subtract(BgnOfWty).TotalSeconds.ToString("0.00") & " seconds")
                   Else
                      _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - Start - Wait more then 30 seconds for workerfactory-start. Waiting aborted. Stop Server")
-                     Exit Sub
+                     Throw New System.InvalidOperationException("Workerfactory not started within 30 seconds")
                   End If
                End If
             End If
@@ -665,7 +666,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
                         ' The listener object is kept after an overload stop rather than set to
                         ' Nothing, so IsDisposed marks "stopped for TCP load" and the branch below
                         ' uses it to know a restart is due.
-                        If Not _MainListenerMainChannel2.IsDisposed Then
+                        If Not _MainListenerMainChannel2 Is Nothing AndAlso Not _MainListenerMainChannel2.IsDisposed Then
                            If Not _ConWatchDoc Is Nothing Then
                               _ConWatchDoc.IsOverLoadBreak = True
                            End If
@@ -695,10 +696,10 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
                         End If
                      Else
                         i_WhereIsWork = 1400
-                        If Not _MainListenerMainChannel2 Is Nothing Then
-                           ' Only a listener disposed by the overload branch is recreated here; a
-                           ' running listener is left alone once the load triggers clear.
-                           If _MainListenerMainChannel2.IsDisposed Then
+                        ' Only a listener disposed by the overload branch, or lost by a failed
+                        ' idle-error restart, is recreated here; a running listener is left alone
+                        ' once the load triggers clear.
+                        If _MainListenerMainChannel2 Is Nothing OrElse _MainListenerMainChannel2.IsDisposed Then
                               Dim s_LastStr As String = "MAIN WORK SUB [Loop] - Can restart Mainlistener after Tcp-Overload. TOTAL_COUNT: " & _NetstatTrig.TotalConnTrigCounter.ToString & " of " & _NetstatTrig.TotalConnUpperTriggerLevel.ToString & _
                                                         ", TIME_WAIT: " & _NetstatTrig.TimeWaitConnectionTriggerCounter.ToString & " of " & _NetstatTrig.TimeWaitConnUpperTriggerLevel.ToString & " -> Totaltrigger: " & _NetstatTrig.TotalConnectionTrigger.ToString & _
                                                         ", TIME-WAIT-Trigger: " & _NetstatTrig.TimeWaitConnectionTrigger.ToString
@@ -735,7 +736,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
                                           Try
                                              _ConWatchDoc.Dispose()
                                           Catch exx As Exception
-                                             _MainLogWrp.AddTraceEntryHTTP("DISPOSE-ERROR Watchdog after NETSTAT-Overload: " & MakeExceptTree(ex))
+                                             _MainLogWrp.AddTraceEntryHTTP("DISPOSE-ERROR Watchdog after NETSTAT-Overload: " & MakeExceptTree(exx))
                                           End Try
                                        End If
 
@@ -747,7 +748,6 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
                               Catch ex As Exception
                                  _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB [Loop] - LISTENER RESTART-EXCEPTION -> " & ex.Message)
                               End Try
-                           End If
                         End If
                      End If
 
