@@ -286,6 +286,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
 
   Public Function KillServer() As Boolean Implements IKsSvrControl.KillServer
     Call Me.Stop()
+    KillServer = True
   End Function
 
   ReadOnly Property Protocol() As String Implements IKsSvrControl.Protocol
@@ -312,10 +313,11 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
       _InitTime = Now
       If ConfigFileObj Is Nothing Then StartServer = False : Exit Function
 
-      If TypeOf ConfigFileObj Is KsSvrDexSvrConfig Then
+      If TypeOf ConfigFileObj Is KsSvrHttpSvrConfig Then
         _Settings = DirectCast(ConfigFileObj, KsSvrHttpSvrConfig)
         If _Settings.ReadData Then
           MyBase.ThreadLogFileName = _Settings.ServerThreadLogFileName
+          _StopWork = False
           Call Me.Start(_Settings.ServerIsBackgroundWork)
         Else
           StartServer = False
@@ -337,7 +339,10 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
       _InitTime = Now
       _Settings = New KsSvrHttpSvrConfig(ConfigFile)
       StartServer = _Settings.ReadData
-      Call Me.Start(_Settings.ServerIsBackgroundWork)
+      If StartServer Then
+        _StopWork = False
+        Call Me.Start(_Settings.ServerIsBackgroundWork)
+      End If
     Catch ex As Exception
       StartServer = False
     End Try
@@ -355,7 +360,10 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
       If fileData.Exists Then
         _Settings = New KsSvrHttpSvrConfig(CnfFile)
         StartServer = _Settings.ReadData
-        Call Me.Start(_Settings.ServerIsBackgroundWork)
+        If StartServer Then
+          _StopWork = False
+          Call Me.Start(_Settings.ServerIsBackgroundWork)
+        End If
       Else
         StartServer = False
       End If
@@ -366,8 +374,8 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
 
   ''' <summary>
   ''' MaxStopTime 0 takes ServerShutDownTime from the settings, or 15 when there are no settings.
-  ''' Any negative value returns without waiting. Zero or positive blocks until the work thread
-  ''' reports completion.
+  ''' Any negative value returns without waiting. Zero or positive waits until the work thread
+  ''' reports completion or that time has passed.
   ''' </summary>
   Public Function StopServer(ByVal MaxStopTime As Integer) As Boolean Implements IKsSvrControl.StopServer
     Dim MaxStpTime As Integer = 15
@@ -381,9 +389,10 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
     'If MaxStopTime = -1 then we don't wait until stop the server.
     If MaxStopTime >= 0 Then
       LastTime = Now
-      Do Until Me.IsCompleted
+      Do Until Me.IsCompleted Or Now.Subtract(LastTime).TotalSeconds > MaxStpTime
       Loop
     End If
+    StopServer = Me.IsCompleted
 
   End Function
 
@@ -763,7 +772,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
                 ' The stop runs only while the main listener is not yet disposed, so later
                 ' overloaded checks do not stop it again. The main and control listeners are
                 ' stopped here; the broadcast listener keeps running.
-                If (Not _MainListenerMainChannel2.IsDisposed) Then
+                If _MainListenerMainChannel2 IsNot Nothing AndAlso (Not _MainListenerMainChannel2.IsDisposed) Then
                   If LastWorkWatchdog IsNot Nothing Then
                     LastWorkWatchdog.IsOverLoadBreak = True
                   End If
@@ -814,11 +823,10 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
                 End If
               Else
                 LoopPosition = 1400
-                ' A restart needs both triggers clear and a disposed main listener. It recreates
+                ' A restart needs both triggers clear and a disposed or missing main listener. It recreates
                 ' the main listener, and the control and broadcast listeners when configured. The
                 ' watchdog is then reset, or created if none exists.
-                If _MainListenerMainChannel2 IsNot Nothing Then
-                  If _MainListenerMainChannel2.IsDisposed Then
+                If _MainListenerMainChannel2 Is Nothing OrElse _MainListenerMainChannel2.IsDisposed Then
                     ConnCtrlNetStat_StateString = String.Concat(
                                   "MAIN WORK SUB [Loop] - Can restart Mainlistener after Tcp-Overload. TOTAL_COUNT: ",
                                   ConnStatNetStat.TotalConnTrigCounter.ToString,
@@ -857,7 +865,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
                             Try
                               LastWorkWatchdog.Dispose()
                             Catch ex2 As Exception
-                              _MainLogWrp.AddTraceEntryHTTP("DISPOSE-ERROR Watchdog after NETSTAT-Overload: " + MakeExceptTree(ex))
+                              _MainLogWrp.AddTraceEntryHTTP("DISPOSE-ERROR Watchdog after NETSTAT-Overload: " + MakeExceptTree(ex2))
                             End Try
                           End If
                           LastWorkWatchdog = Nothing
@@ -887,7 +895,6 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
                       _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB [Loop] - LISTENER RESTART-EXCEPTION -> " + ex.Message)
                     End Try
                   End If
-                End If
               End If
               ConnNETSTAT_Force = Now
             End If
@@ -912,6 +919,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
             Else
               If _LoopWorker.ExitLoop Then
                 _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB LoopWorker gives order to exit loop")
+                Exit While
               End If
             End If
           End If
