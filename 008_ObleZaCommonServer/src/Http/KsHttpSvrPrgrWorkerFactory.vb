@@ -104,6 +104,7 @@ Namespace Http
                             _Logger.AddTraceEntry("KsHttpSvrPrgrWorkerFactory.StartFactory: Can't start factory, old thread not complete finished!")
                             StartFactory = False
                         Else
+                            _StopWork = False
                             _MyThread = New Threading.Thread(AddressOf FactoryWork)
                             ' A background thread does not keep the process alive on exit.
                             _MyThread.IsBackground = True
@@ -116,6 +117,7 @@ Namespace Http
                         StartFactory = False
                     Else
                         StartFactory = True
+                        _StopWork = False
                         FactoryWork()
                     End If
                 End If
@@ -228,15 +230,21 @@ Namespace Http
                         End If
                     Next
                     If (_WorkCntCrnt > _MaxWorkerAllowed) Then
-                        For Each WorkID As String In BussyWorkIDs
+                        For Each WorkID As String In FreeWorkIDs
                             _WrkDict.Remove(WorkID)
                         Next
+                        _WorkCntCrnt = _WrkDict.Count
+                        _WorkCntBussy = 0
+                        _WorkCntFree = 0
+                        BussyWorkIDs.Clear()
+                        FreeWorkIDs.Clear()
                         For Each Work In _WrkDict.Values
                             If (Work.IsBussy) Then
                                 _WorkCntBussy += 1
                                 BussyWorkIDs.Add(Work.WorkerID)
                             Else
                                 _WorkCntFree += 1
+                                FreeWorkIDs.Add(Work.WorkerID)
                             End If
                         Next
                     End If
