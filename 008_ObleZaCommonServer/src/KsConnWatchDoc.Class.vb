@@ -122,8 +122,8 @@ Friend Class KsConnWatchDoc
 
     ''' <summary>
     ''' Signals the worker through _StopWork and polls every 10 ms for about 2 s. If the thread has
-    ''' not ended by then, it falls back to Thread.Abort. On every path that doesn't throw,
-    ''' _MyThread is Nothing afterwards.
+    ''' not ended by then, it falls back to Thread.Abort. On every path that doesn't throw and
+    ''' ends the thread, _MyThread is Nothing afterwards.
     ''' </summary>
     Friend Sub [Stop]()
         Try
@@ -146,13 +146,14 @@ Friend Class KsConnWatchDoc
                         ' Abort raises ThreadAbortException in the worker, whose Catch logs it and
                         ' sets the state to Error.
                         _MyThread.Abort()
+                        StartStop = Now()
                         Do
                             Thread.Sleep(10)
                             NowStop = Now()
                             TSpanStop = NowStop.Subtract(StartStop)
-                        Loop While Not TSpanStop.TotalMilliseconds > 1000 And Not (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Stopped And Not (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Aborted
-                        If Not (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Stopped Or (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Aborted Then _Logger.AddTraceEntry("KsConnWatchDoc.Stop: FAILURE at stop thread! Threadstate: """ & _MyThread.ThreadState.ToString() & """")
-                        _MyThread = Nothing
+                        Loop While Not TSpanStop.TotalMilliseconds > 1000 And Not (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Stopped And Not (_MyThread.ThreadState And ThreadState.Aborted) = ThreadState.Aborted
+                        If Not (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Stopped Or (_MyThread.ThreadState And ThreadState.Aborted) = ThreadState.Aborted Then _Logger.AddTraceEntry("KsConnWatchDoc.Stop: FAILURE at stop thread! Threadstate: """ & _MyThread.ThreadState.ToString() & """")
+                        If (_MyThread.ThreadState And ThreadState.Stopped) = ThreadState.Stopped Then _MyThread = Nothing
                     End If
                 Catch ex As Exception
                     _Logger.AddTraceEntry("KsConnWatchDoc.Stop: Exception on threadstop -> [" & ex.GetType().ToString() & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
@@ -207,6 +208,7 @@ Friend Class KsConnWatchDoc
             ' One timeout value serves both directions.
             _SendTimeOut = TimeOut : _RecTimeOut = TimeOut
             _Logger.AddTraceEntry("KsConnWatchDoc.Start: Set parameters, will start thread")
+            _StopWork = False
             _MyThread = New Thread(New Threading.ThreadStart(AddressOf WatchDoc))
             ' A background thread does not keep the process alive on shutdown.
             _MyThread.IsBackground = True : _MyThread.Start()
@@ -275,6 +277,7 @@ Friend Class KsConnWatchDoc
         Try
             Do
                 If _CheckImm And Not _Breaked And Not _OverLoadBreak Then
+                    _CheckImm = False
                     ' _LastCheck moves only when CheckConn returns True. On False it stays, so the
                     ' scheduled check remains due.
                     If CheckConn() Then _LastCheck = Now()
@@ -347,6 +350,7 @@ Friend Class KsConnWatchDoc
                     ' Connect failures are swallowed here and show only in the state. No log entry
                     ' is written.
                     _WdState = WatchDocState.IdleError
+                    .Close()
                 End Try
             End With
             Return Result
