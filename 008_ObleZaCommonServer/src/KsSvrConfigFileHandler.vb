@@ -52,7 +52,7 @@ Public Class KsSvrConfigFileHandler
 
                 If _fi.Exists Then
 
-                    _fstr = New FileStream(_FileNamePath, FileMode.Open)
+                    _fstr = New FileStream(_FileNamePath, FileMode.Open, FileAccess.Read)
                     _strRead = New StreamReader(_fstr)
                     Dim _line As String = Nothing
                     ' The cache is cleared only once the file has opened. A missing file keeps the
@@ -162,7 +162,7 @@ Public Class KsSvrConfigFileHandler
 
                 If _fi.Exists Then
 
-                    fstIn = New FileStream(_FileNamePath, FileMode.Open)
+                    fstIn = New FileStream(_FileNamePath, FileMode.Open, FileAccess.Read, FileShare.Read)
                     Dim mstTemp As New MemoryStream
                     Dim abyBuffer(2047) As Byte
                     Dim nCurrent As Integer = 0
