@@ -266,7 +266,7 @@ Public Class KsSvrDexSvrConfig
 			_MainConnParams.DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("MainChnl_RequiresLoggedInUser")
 			' Server-Logging
 			_MainConnParams.LogDataIncoming = _FileHandler.GetBoolEntry("MainChnl_LogDataIncoming")
-			_MainConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("MainChnl_LogDataIncoming")
+			_MainConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("MainChnl_LogDataOutgoing")
 			' eintrag in den logger
 			_MainLog.AddTraceEntry("CONFIG-INIT: Main-connection parameters set")
 
@@ -295,7 +295,7 @@ Public Class KsSvrDexSvrConfig
 			_BrdCstConnParams.DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("BrdCstChnl_RequiresLoggedInUser")
 			' Server-Logging
 			_BrdCstConnParams.LogDataIncoming = _FileHandler.GetBoolEntry("BrdCstChnl_LogDataIncoming")
-			_BrdCstConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("BrdCstChnl_LogDataIncoming")
+			_BrdCstConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("BrdCstChnl_LogDataOutgoing")
 			' eintrag in den logger
 			_MainLog.AddTraceEntry("CONFIG-INIT: Broadcast-connection parameters set")
 
@@ -310,7 +310,7 @@ Public Class KsSvrDexSvrConfig
 			_SvrCtrlConnParams.GenExternWorkerTimeOut = _FileHandler.GetInt32Entry("SvrCtrlChnl_ExternWorkerTimeOut")
 			_SvrCtrlConnParams.GenFireTraceEvents = _FileHandler.GetInt32Entry("SvrCtrlChnl_FireTraceEvents")
 
-			_SvrCtrlConnParams.DexAsyncMode = _FileHandler.GetInt32Entry("SvrCtrkChnl_AsyncMode")
+			_SvrCtrlConnParams.DexAsyncMode = _FileHandler.GetInt32Entry("SvrCtrlChnl_AsyncMode")
 			_SvrCtrlConnParams.DexIsBroadCastChannel = _FileHandler.GetBoolEntry("SvrCtrlChnl_IsBroadCastChannel")
 			_SvrCtrlConnParams.DexOnlyConnWithBroadCast = _FileHandler.GetBoolEntry("SvrCtrlChnl_OnlyConnWithBrdCst")
 			_SvrCtrlConnParams.DexBroadCastOnlyWithUser = _FileHandler.GetBoolEntry("SvrCtrlChnl_BroadCastOnlyWithUser")
@@ -324,7 +324,7 @@ Public Class KsSvrDexSvrConfig
 			_SvrCtrlConnParams.DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("SvrCtrlChnl_RequiresLoggedInUser")
 			' Server-Logging
 			_SvrCtrlConnParams.LogDataIncoming = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogDataIncoming")
-			_SvrCtrlConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogDataIncoming")
+			_SvrCtrlConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogDataOutgoing")
 			' eintrag in den logger
 			_MainLog.AddTraceEntry("CONFIG-INIT: Servercontrol-connection parameters set")
 
@@ -353,7 +353,7 @@ Public Class KsSvrDexSvrConfig
 			_SvrBrdCstConnParams.DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("SvrBrdCstChnl_RequiresLoggedInUser")
 			' Server-Logging
 			_SvrBrdCstConnParams.LogDataIncoming = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogDataIncoming")
-			_SvrBrdCstConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogDataIncoming")
+			_SvrBrdCstConnParams.LogDataOutgoing = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogDataOutgoing")
 			_MainLog.AddTraceEntry("CONFIG-INIT: Server-broadcast-connection parameters set")
 			' Each plug-in assembly loads in its own Try. A missing or broken file is only logged
 			' and leaves its field Nothing, and ReadData still succeeds. An empty path skips the
@@ -916,7 +916,7 @@ Public Class KsSvrDexSvrConfig
 				If _FileHandler.GetStringEntry("BrdCstObject").ToLower.Equals("standard") Then
 					Caster = New KsDexStdBroadCaster
 				Else
-					Caster = _SvrBrdCstAsm.CreateInstance(_FileHandler.GetStringEntry("BrdCstObject"))
+					Caster = _WrkBrdCstAsm.CreateInstance(_FileHandler.GetStringEntry("BrdCstObject"))
 				End If
 			Catch ex As Exception
 				Caster = Nothing
