@@ -286,7 +286,7 @@ Public Class KsSvrHttpSvrConfig
                 .DexLogTraficOutgoHeartbeats = _FileHandler.GetBoolEntry("MainChnl_LogTraficOutHeartBeats")
                 .DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("MainChnl_RequiresLoggedInUser")
                 .LogDataIncoming = _FileHandler.GetBoolEntry("MainChnl_LogDataIncoming")
-                .LogDataOutgoing = _FileHandler.GetBoolEntry("MainChnl_LogDataIncoming")
+                .LogDataOutgoing = _FileHandler.GetBoolEntry("MainChnl_LogDataOutgoing")
                 _PartDataDir = _FileHandler.GetStringEntry("MainChnl_PartDataDir")
                 .BlobAutoUseRec = _FileHandler.GetBoolEntry("MainChnl_UseBlobsRec")
                 .BlobAutoUseSend = _FileHandler.GetBoolEntry("MainChnl_UseBlobsSend")
@@ -324,7 +324,7 @@ Public Class KsSvrHttpSvrConfig
                 .DexLogTraficOutgoHeartbeats = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogTraficOutHeartBeats")
                 .DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("SvrCtrlChnl_RequiresLoggedInUser")
                 .LogDataIncoming = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogDataIncoming")
-                .LogDataOutgoing = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogDataIncoming")
+                .LogDataOutgoing = _FileHandler.GetBoolEntry("SvrCtrlChnl_LogDataOutgoing")
                 .BlobAutoUseRec = _FileHandler.GetBoolEntry("SvrCtrlChnl_UseBlobsRec")
                 .BlobAutoUseSend = _FileHandler.GetBoolEntry("SvrCtrlChnl_UseBlobsSend")
                 .BlobSwitchLevelRec = _FileHandler.GetInt32Entry("SvrCtrlChnl_BlobRecLevel")
@@ -361,7 +361,7 @@ Public Class KsSvrHttpSvrConfig
                 .DexLogTraficOutgoHeartbeats = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogTraficOutHeartBeats")
                 .DexRequiresLoggedInUser = _FileHandler.GetBoolEntry("SvrBrdCstChnl_RequiresLoggedInUser")
                 .LogDataIncoming = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogDataIncoming")
-                .LogDataOutgoing = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogDataIncoming")
+                .LogDataOutgoing = _FileHandler.GetBoolEntry("SvrBrdCstChnl_LogDataOutgoing")
                 .BlobAutoUseRec = _FileHandler.GetBoolEntry("SvrBrdCstChnl_UseBlobsRec")
                 .BlobAutoUseSend = _FileHandler.GetBoolEntry("SvrBrdCstChnl_UseBlobsSend")
                 .BlobSwitchLevelRec = _FileHandler.GetInt32Entry("SvrBrdCstChnl_BlobRecLevel")
@@ -522,10 +522,11 @@ Public Class KsSvrHttpSvrConfig
             ''' ****************************************************************************************
             If _FileHandler.GetBoolEntry("Main_UseSSL") Then
                 Try
-                    ' If the file or password is rejected, the exception is swallowed and the main
-                    ' channel has no certificate, with nothing written to the log.
+                    ' If the file or password is rejected, the exception is logged and the main
+                    ' channel has no certificate.
                     _MainX509 = New X509Certificate2(_FileHandler.GetStringEntry("Main_CertFile"), _FileHandler.GetStringEntry("Main_CertPwd"))
                 Catch ex As Exception
+                    _MainLog.AddTraceEntry("CONFIG-INIT: Exception on creating ""Main-X509-Certificate"": " & ex.Message)
                     _MainX509 = Nothing
                 End Try
             End If
