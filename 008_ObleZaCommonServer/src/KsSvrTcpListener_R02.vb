@@ -147,13 +147,13 @@ Public Class KsSvrTcpListener_R02
             _StopListen = True
             If _Listener IsNot Nothing Then
                 Try
-                    _Listener.Stop()
-                    _Logger.AddTraceEntry("KsSvrTcpListener_R02.Stop: Listener stopped")
                     Thread.Sleep(5)
                     Dim _Start As Date = Now
                     Do
                         Dim i As Integer = 1
                     Loop While Not (Not _Listener.Pending Or Now.Subtract(_Start).TotalMilliseconds > 200)
+                    _Listener.Stop()
+                    _Logger.AddTraceEntry("KsSvrTcpListener_R02.Stop: Listener stopped")
                     ' Clearing the reference makes a later Stop or Dispose skip this block.
                     _Listener = Nothing
                     _Logger.AddTraceEntry("KsSvrTcpListener_R02.Stop: Listener released")
@@ -195,7 +195,12 @@ Public Class KsSvrTcpListener_R02
                 ' Handlers run on the accept callback thread before the next accept is
                 ' started, so a slow handler delays accepting further clients. The listener
                 ' keeps no reference to the new TcpClient; closing it is up to the handlers.
-                RaiseEvent NewClient(Me, New KsSvrListenerEventArgs(_ListenerType, NewClnt))
+                Try
+                    RaiseEvent NewClient(Me, New KsSvrListenerEventArgs(_ListenerType, NewClnt))
+                Catch
+                    NewClnt.Close()
+                    Throw
+                End Try
                 If _StopListen Or disposedValue = True Then _Logger.AddTraceEntry("KsSvrTcpListener_R02.AcceptClientsAsync: Listener accecpted !!!! client @[" & _InstanceID & "] even if disposed or stopped")
                 ' Only one accept is outstanding at a time. A new one is started only after a
                 ' client was handled and only while StopListen is False.
@@ -205,11 +210,21 @@ Public Class KsSvrTcpListener_R02
                 End If
             End If
         Catch ex As ObjectDisposedException
-            _LoopErrMsg = "KsSvrTcpListener_R02.AcceptClientsAsync: Exception@[" & _InstanceID & "]  -> [" & ex.GetType().ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message)
             _Logger.AddTraceEntry("KsSvrTcpListener_R02.AcceptClientsAsync: Exception@[" & _InstanceID & "]  -> [" & ex.GetType().ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
-            _LoopErrOccurred = True
-            RaiseEvent CatchedException(Me, New KsSvrCatchedExceptionEventArgs("Listener_R2.AcceptClientsAsync", ex))
+            If _StopListen = False AndAlso disposedValue = False Then
+                _LoopErrMsg = "KsSvrTcpListener_R02.AcceptClientsAsync: Exception@[" & _InstanceID & "]  -> [" & ex.GetType().ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message)
+                _LoopErrOccurred = True
+                RaiseEvent CatchedException(Me, New KsSvrCatchedExceptionEventArgs("Listener_R2.AcceptClientsAsync", ex))
+            End If
         Catch ex As Exception
+            If _StopListen = False AndAlso disposedValue = False Then
+                Try
+                    Dim ReSrv As Net.Sockets.TcpListener = CType(Ar.AsyncState, Net.Sockets.TcpListener)
+                    If ReSrv IsNot Nothing Then ReSrv.BeginAcceptTcpClient(AddressOf AcceptClientsAsync, ReSrv)
+                Catch exRearm As Exception
+                    _Logger.AddTraceEntry("KsSvrTcpListener_R02.AcceptClientsAsync: Exception@[" & _InstanceID & "]  -> [" & exRearm.GetType().ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(exRearm.Message))
+                End Try
+            End If
             _LoopErrMsg = "KsSvrTcpListener_R02.AcceptClientsAsync: Exception@[" & _InstanceID & "]  -> [" & ex.GetType().ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message)
             _Logger.AddTraceEntry("KsSvrTcpListener_R02.AcceptClientsAsync: Exception@[" & _InstanceID & "]  -> [" & ex.GetType().ToString & "] " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
             _LoopErrOccurred = True
