@@ -174,9 +174,9 @@ Public Class KsSvrTcpListener : Inherits KsSvrThreadWrapperBase
       _LoopLastAction = Now
       Do Until _StopListen
         ' A new accept is started only at the beginning or after the previous one delivered a
-        ' client, so at most one accept is pending. After an Exception state the loop keeps
-        ' running but starts no further accept.
-        If _myState = ListenStates.AcceptFinished Or _myState = ListenStates.Initialized Then
+        ' client, so at most one accept is pending. After an Exception state a new accept is
+        ' started as well.
+        If _myState = ListenStates.AcceptFinished Or _myState = ListenStates.Initialized Or _myState = ListenStates.Exception Then
 
           ' BeginAsyncAccept raises StartAccept and then WaitForFinish before it returns, so
           ' _myState has already left AcceptFinished/Initialized when the next loop pass checks
@@ -354,9 +354,9 @@ Public Class KsSvrTcpListener : Inherits KsSvrThreadWrapperBase
         _NewClient = Nothing
         ' The listener is passed as the state object so the callback can end the accept on the
         ' same instance.
-        Dim state As IAsyncResult = Listener.BeginAcceptTcpClient(AddressOf AsyncAccept, Listener)
-
         RaiseEvent StateChange(ListenStates.WaitForFinish)
+
+        Dim state As IAsyncResult = Listener.BeginAcceptTcpClient(AddressOf AsyncAccept, Listener)
 
         Return state
       Catch ex As Exception
@@ -368,12 +368,13 @@ Public Class KsSvrTcpListener : Inherits KsSvrThreadWrapperBase
     End Function
 
     Friend Sub AsyncAccept(ByVal ar As IAsyncResult)
+      Dim XClient As Net.Sockets.TcpClient = Nothing
       Try
         _LastEx = Nothing
         Dim Listener As Net.Sockets.TcpListener = CType(ar.AsyncState, Net.Sockets.TcpListener)
         ' If the listener is stopped while an accept is pending, the callback still runs and
         ' EndAcceptTcpClient throws, which is reported as the Exception state.
-        Dim XClient As Net.Sockets.TcpClient = Listener.EndAcceptTcpClient(ar)
+        XClient = Listener.EndAcceptTcpClient(ar)
         _NewClient = XClient
         If Not _NewClient Is Nothing Then
           _xLogger.AddTraceEntry("KsSvrTcpListener.AcceptConns.AsyncAccept: Got new Client -> " & _NewClient.Client.RemoteEndPoint.ToString)
@@ -383,6 +384,7 @@ Public Class KsSvrTcpListener : Inherits KsSvrThreadWrapperBase
         RaiseEvent StateChange(ListenStates.AcceptFinished)
       Catch ex As Exception
         _xLogger.AddTraceEntry("KsSvrTcpListener.AcceptConns.AsyncAccept: Exception -> " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
+        If XClient IsNot Nothing Then XClient.Close()
         _NewClient = Nothing
         _LastEx = ex
         RaiseEvent StateChange(ListenStates.Exception)
