@@ -18,10 +18,12 @@ Namespace TCP
                 Dim IfFound As Boolean = False
                 Dim IpGlobProps As IPGlobalProperties = IPGlobalProperties.GetIPGlobalProperties()
                 Dim ConnTcpInfos() As TcpConnectionInformation = IpGlobProps.GetActiveTcpConnections()
-                Dim Count As Integer = 0 : Dim SearchMe As String = Clt.Client.RemoteEndPoint.ToString().ToLower()
+                Dim Count As Integer = 0 : Dim RemoteEp As System.Net.IPEndPoint = CType(Clt.Client.RemoteEndPoint, System.Net.IPEndPoint)
+                Dim RemoteAddr As System.Net.IPAddress = If(RemoteEp.Address.IsIPv4MappedToIPv6, RemoteEp.Address.MapToIPv4(), RemoteEp.Address)
+                Dim SearchMe As String = RemoteAddr.ToString().ToLower() & ":" & RemoteEp.Port.ToString()
                 Dim CurString As String = String.Empty
                 For Each Info As TcpConnectionInformation In ConnTcpInfos
-                    CurString = Info.RemoteEndPoint.Address.ToString().ToLower() & ":" & Info.RemoteEndPoint.Port.ToString()
+                    CurString = If(Info.RemoteEndPoint.Address.IsIPv4MappedToIPv6, Info.RemoteEndPoint.Address.MapToIPv4(), Info.RemoteEndPoint.Address).ToString().ToLower() & ":" & Info.RemoteEndPoint.Port.ToString()
                     If SearchMe.Equals(CurString) _
                                                 Then Result = Info.State : IfFound = True : Exit For
                 Next
