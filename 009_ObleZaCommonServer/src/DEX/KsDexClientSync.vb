@@ -348,10 +348,10 @@ Public Class KsDexClientSync
 
 #Region "Connection / Disconnect"
     Public Function ConnectToServer(ByVal AdressIP As String, ByVal Port As Integer, ByVal BrdCstAdressIP As String, ByVal BrdCstPort As Integer, ByVal ConnTimeOut As Integer) As Boolean
-        ConnectToServer(AdressIP, Port, BrdCstAdressIP, BrdCstPort, UseSsl, ConnTimeOut)
+        Return ConnectToServer(AdressIP, Port, BrdCstAdressIP, BrdCstPort, UseSsl, ConnTimeOut)
     End Function
     Public Function ConnectToServer(ByVal AdressIP As String, ByVal Port As Integer, ByVal BrdCstAdressIP As String, ByVal BrdCstPort As Integer) As Boolean
-        ConnectToServer(AdressIP, Port, BrdCstAdressIP, BrdCstPort, UseSsl)
+        Return ConnectToServer(AdressIP, Port, BrdCstAdressIP, BrdCstPort, UseSsl)
     End Function
     ''' <summary>
     ''' 30 seconds is the connect timeout when none is given.
@@ -373,9 +373,13 @@ Public Class KsDexClientSync
         End If
         If ConnectToServer(AdressIP, Port, UseSSL, ConnTimeOut) Then
             Try
+                ConnectToServer = _Connected
                 WriteLog("DCLT - Start open Broadcast")
                 Dim myArg As KsSvrClientProgressEventArgs = Nothing
                 Dim myWaitTime As Integer = 0
+                If Not _BroadCastChannel Is Nothing Then
+                    _BroadCastChannel.Stop(2)
+                End If
                 _BroadCastChannel = New KsDexTcpSyncBroadCastChannel("BC" & BrdCstAdressIP & ":" & BrdCstPort.ToString,
                                                                       _LogFileName,
                                                                       BrdCstAdressIP,
@@ -398,7 +402,7 @@ Public Class KsDexClientSync
                             If myArg.Abort Then Exit Do
                         End If
                         Threading.Thread.Sleep(5)
-                    Loop Until .ReadyForData Or (Now.Subtract(locStart).TotalSeconds > myWaitTime)
+                    Loop Until .ReadyForData Or (Now.Subtract(locStart).TotalSeconds > ConnTimeOut)
 
                     ' myArg is still Nothing if the channel became ready before the first
                     ' whole-second change, so the abort check has to guard against Nothing.
@@ -547,7 +551,11 @@ Public Class KsDexClientSync
             Me.UseSsl = UseSSL
             ' A new control channel is created on every connect. It receives the ConnID and SSL
             ' choice at construction.
+            If Not _ControlChannel Is Nothing Then
+                _ControlChannel.Stop(2)
+            End If
             _ControlChannel = New KsDexTcpSynchControlChannel("CC" & AdressIP & ":" & Port.ToString, _LogFileName, AdressIP, Port, _ConnID, UseSSL)
+            _SendReady = False
             _ControlChannel.Start()
             WriteLog("DCLT - Start main-channel")
             Dim locStart As Date = Now
@@ -669,6 +677,8 @@ Public Class KsDexClientSync
                             _ControlChannel.Stop(2)
                             _ControlChannel = Nothing
                         End If
+                        _SendChannelUnlocked = False
+                        _Connected = False
                         Return True
                     Catch ex As Exception
                         _LastRetCode = -131
