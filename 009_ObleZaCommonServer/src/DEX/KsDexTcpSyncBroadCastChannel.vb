@@ -299,7 +299,7 @@ Friend Class KsDexTcpSyncBroadCastChannel
                                     ' character and a chunk boundary never splits a character.
                                     _msgState = LastMessage.AddReceivedData(_Enc.GetString(data, 0, LastReadCount))
                                     If _msgState = KsMsgReceiveState.FirstHeaderReadReady Then
-                                        LastTotalDataLen = LastTotalDataLen * 1
+                                        LastTotalDataLen = Math.Abs(LastTotalDataLen)
                                         FireProgEvent(DataRec, LastMessage.DataLen + LastTotalDataLen, False, False)
                                     End If
                                     _LastActionTime = Now
@@ -668,11 +668,12 @@ Friend Class KsDexTcpSyncBroadCastChannel
     End Sub
 
     Private Sub CloseConn()
-        If Not _tcpChannel Is Nothing Then
+        Dim tcpLock As TcpClient = _tcpChannel
+        If Not tcpLock Is Nothing Then
             ' Each close step sits in its own Finally, so later steps still run if an earlier one
             ' throws, and the field is always cleared. An exception from any step still reaches
             ' the caller after the remaining steps have run.
-            SyncLock _tcpChannel
+            SyncLock tcpLock
                 Try
                     _States = KsDexClntChannelStates.xClosingConn
                     _SoftConn = False
