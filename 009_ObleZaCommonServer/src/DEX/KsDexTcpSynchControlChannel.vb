@@ -244,9 +244,9 @@ Namespace DEX
         Dim Zeit As TimeSpan
         Do
           Zeit = Now.Subtract(Start)
-        Loop Until Zeit.TotalMilliseconds > 1500.0R Or _States = KsDexClntChannelStates.WaitForWork
+        Loop Until Zeit.TotalMilliseconds > 1500.0R Or (_States = KsDexClntChannelStates.WaitForWork And _Request Is Nothing)
         SyncLock Request
-          If _States = KsDexClntChannelStates.WaitForWork Then
+          If _States = KsDexClntChannelStates.WaitForWork AndAlso _Request Is Nothing Then
             ' The worker sends the object returned by MyClone, not the caller's instance.
             _Request = Request.MyClone
             _AddStatesResult = _States
@@ -299,6 +299,7 @@ Namespace DEX
                 WriteLog("DCLT - TCC ""DoWork"" - SSL-stream established")
               Catch ex As Exception
                 WriteLog("DCLT - TCC ""DoWork"" - SSL-stream NOT established ERROR [" & ex.GetType.ToString & "] -- " & ex.Message)
+                Throw
               End Try
             End If
             Dim intZw As Boolean = False
@@ -336,22 +337,23 @@ Namespace DEX
                     End If
                     _BytesRec += LenRead
                     TotalRecLen += LenRead
-                    ' TotalLen stays at or below zero and collects the negated byte count. After
-                    ' reads of 1024 and 300 bytes it is -1324.
+                    ' Until the length check passes, TotalLen stays at or below zero and collects the
+                    ' negated byte count. After reads of 1024 and 300 bytes it is -1324.
                     If TotalLen <= 0 Then TotalLen -= LenRead
                     ' Code page 1252 is single-byte, so decoding each 1024-byte chunk on its own
                     ' never splits a character.
                     ReceiveState = _Response.AddReceivedData(_Enc.GetString(BytesReceived, 0, LenRead))
                     If ReceiveState = KsMsgReceiveState.LenCheckOK Then
-                      TotalLen = TotalLen * 1
+                      TotalLen = Math.Abs(TotalLen)
                       Me.FireProgEvent(TotalRecLen, _Response.DataLen + TotalLen, False, False)
                     End If
                     _LastActionTime = Now
                   Else
-                    Me.ThreadSleep(1)
+                    _CloseConn = True
+                    Exit Do
                   End If
-                  ' The inner loop ends only on a completed reply, an error state or _StopWork. A
-                  ' zero-length read just sleeps 1 ms and reads again.
+                  ' The inner loop ends on a completed reply, an error state, _StopWork or a
+                  ' zero-length read, which means the server closed the connection.
                   If ReceiveState = KsMsgReceiveState.ReceiveCompleted Or _
                             ReceiveState = KsMsgReceiveState.ReceiveCompletedLenError Then
                     WriteLog("DCLT - TCC ""DoWork"" - Datareceived complete")
@@ -364,7 +366,7 @@ Namespace DEX
               If Not intZw Then
                 _Response = Nothing
                 ' The year check skips the Date default (year 1) that _StartTimeWait4Resp holds
-                ' until the first request is written.
+                ' before the first request is written and after each handled reply.
                 If (_ServerWorkTimeOut > 0) And (_StartTimeWait4Resp.Year > 1999) Then
                   Dim Zeit2 As TimeSpan = Now.Subtract(_StartTimeWait4Resp)
                   ' The wait is measured in seconds from the last send. The limit is 60 unless the
@@ -547,6 +549,7 @@ Namespace DEX
                 ' and restarts the idle timer used for heartbeats.
                 If (_States <> KsDexClntChannelStates.xClosingConn) And (_States <> KsDexClntChannelStates.ResponseWaiting) Then
                   _LastActionTime = Now
+                  _StartTimeWait4Resp = Nothing
                   _States = KsDexClntChannelStates.WaitForWork
                 End If
                 intZw = False
@@ -560,12 +563,14 @@ Namespace DEX
                       If Zeit4Heart.TotalSeconds > _HeartBeatInterv * 0.66 Then
                         ' Heartbeats are never inserted while a request is being sent or a reply
                         ' is awaited.
-                        If (_States = KsDexClntChannelStates.WaitForWork) Or (_States = KsDexClntChannelStates.DataAnalyzing) Or (_States = KsDexClntChannelStates.ResponseReturning) Then
-                          _States = KsDexClntChannelStates.RequestSending
-                          WriteLog("DCLT - TCC ""DoWork"" - Prepare heartbeats")
-                          _Request = GetHeartBeatRequest(_AckHeartBeats)
-                          _LastSendHeartBeatID = _Request.RequestID
-                        End If
+                        SyncLock Me
+                          If (_Request Is Nothing) AndAlso ((_States = KsDexClntChannelStates.WaitForWork) Or (_States = KsDexClntChannelStates.DataAnalyzing) Or (_States = KsDexClntChannelStates.ResponseReturning)) Then
+                            _States = KsDexClntChannelStates.RequestSending
+                            WriteLog("DCLT - TCC ""DoWork"" - Prepare heartbeats")
+                            _Request = GetHeartBeatRequest(_AckHeartBeats)
+                            _LastSendHeartBeatID = _Request.RequestID
+                          End If
+                        End SyncLock
                       End If
                     End If
                   Else
