@@ -59,7 +59,7 @@ Public Class KsHttpClnt30
 
     Private _UseSSL As Boolean                = False    ' Nur bei Client. bei Server ist diese Property R/O. und wird über Parameter festgelegt
     ''' <summary>
-    ''' Milliseconds waited in Disconnect before Shutdown. Also passed to Socket.Close.
+    ''' Milliseconds waited in Disconnect before Shutdown. Also passed to Socket.Close, rounded up to whole seconds.
     ''' </summary>
     Private _LingerTime As Integer = 1000
     Private _ReceiveTimeOut As Integer                = 3000    ' Timeout Lesen von Netzwerk-Stream
@@ -233,7 +233,7 @@ Public Class KsHttpClnt30
         Dim RecData() As Byte
         Dim Recd As Integer
         Dim RcvState As KsMsgReceiveState
-        Dim Resp As KsHttpResponse
+        Dim Resp As KsHttpResponse = Nothing
         Dim Excpt As Exception
 
         Try
@@ -373,6 +373,7 @@ Public Class KsHttpClnt30
                 _TcpConn.ReceiveTimeout = _ReceiveTimeOut
                 _TcpConn.SendTimeout = _SendTimeOut
             End If
+            If Resp Is Nothing = False Then Resp.Dispose()
             _IsSending = False
             _IsReceiving = False
         End Try
@@ -528,6 +529,8 @@ Public Class KsHttpClnt30
 
         Catch ex As Exception
             SendRqst = False
+        Finally
+            _IsSending = False
         End Try
     End Function
 
@@ -626,7 +629,7 @@ Public Class KsHttpClnt30
                 If _Disposing = True Then
                     _TcpConn.Client.Close()
                 Else
-                    _TcpConn.Client.Close(_LingerTime)
+                    _TcpConn.Client.Close(CInt(System.Math.Ceiling(_LingerTime / 1000.0)))
                 End If
             Catch ex As Exception
                 MyLastExcpt = ex
@@ -995,6 +998,8 @@ Public Class KsHttpClnt30
                 Else
                     '  Hier wurden anscheinend Daten gelesen. BytesRead tempData BASE64 codiert!!
                     rcvState = mResp.AddReceivedData(System.Convert.ToBase64String(TotRecvBuffer, 0, BytesRecvd))
+                    ' Read returns 0 only after the peer has closed, so an incomplete message stays incomplete.
+                    If BytesRecvd = 0 And rcvState <> KsMsgReceiveState.Complete Then rcvState = KsMsgReceiveState.CorruptData
                 End If
             Loop While rcvState <> KsMsgReceiveState.CorruptData And rcvState <> KsMsgReceiveState.Complete And ExternStop() = False
 
