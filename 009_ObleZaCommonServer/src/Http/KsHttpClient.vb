@@ -169,10 +169,11 @@ Public Class KsHttpClient
 
     Public Property UseSSL() As Boolean
         Get
-            Return _UseSSL
+            Return _HttpConn.UseSSL
         End Get
         Set(ByVal value As Boolean)
             _UseSSL = value
+            _HttpConn.UseSSL = value
         End Set
     End Property
 
