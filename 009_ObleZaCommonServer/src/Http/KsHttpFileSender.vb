@@ -597,7 +597,7 @@ Namespace Http
 
                 ' The file is opened before connecting. If the connect fails, this stream stays
                 ' open until the next SendFile or Dispose.
-                _DataStrm = File.Open(FileMode.Open, FileAccess.ReadWrite)
+                _DataStrm = File.Open(FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
 
                 ' Calculation request
 
@@ -813,6 +813,10 @@ Namespace Http
                 End If
 
                 _StopWork = True
+
+                If _MyThread Is Nothing Then
+                    _StopWork = False
+                End If
 
                 Dim tStartedAt As Date = Date.UtcNow
                 Dim tNowTime As Date
@@ -1126,6 +1130,7 @@ Namespace Http
                     Dim tMsg As String = tDuration.ToString
 
                     _RetCode = -3
+                    _RetMsg = "Timeout"
 
                 ElseIf tCRState = KsMsgReceiveState.ContentCorrect Or tCRState = KsMsgReceiveState.ContentTooLong Then
 
@@ -1139,6 +1144,7 @@ Namespace Http
                     ' -4 means receiving stopped without a complete or over-long message and
                     ' without a stop request.
                     _RetCode = -4
+                    _RetMsg = String.Empty
 
                 End If
 
@@ -1175,7 +1181,7 @@ Namespace Http
 
                     Catch ex2 As Exception
 
-                        _Logger.AddErrorEntry(tHdr, ex)
+                        _Logger.AddErrorEntry(tHdr, ex2)
 
                     End Try
 
@@ -1289,7 +1295,7 @@ Namespace Http
                         ' starts at the stream position reached by the reads below.
                         If tPos + 20971520 < _DataStrm.Length Then
 
-                            tEndPos = tPos + 20971520
+                            tEndPos = tPos + 20971520 - 1
 
                             tRange = "bytes=" + tPos.ToString + "-" + (tPos + 20971520 - 1).ToString
 
@@ -1297,7 +1303,7 @@ Namespace Http
 
                             tEndPos = _DataStrm.Length - 1
 
-                            tRange = "bytes=" + tPos.ToString + "-" + (tEndPos - 1).ToString
+                            tRange = "bytes=" + tPos.ToString + "-" + tEndPos.ToString
 
                         End If
 
