@@ -14,7 +14,7 @@ Namespace Http
 #Region "   Privatevariables for Properties"
         Private _MyUserAgent As String = "OBLEZA HTTP-Client Progresshandling, Vers.: " & _
             System.Reflection.Assembly.GetAssembly(Me.GetType()).GetName().Version().ToString(4)
-        Private _TimeOut As Integer = 5000
+        Private _TimeOut As Integer = 5
         Private _WaitTimePrgr1 As Integer = 500
         Private _WaitTimePrgr2 As Integer = 2000
         ''' <summary>
@@ -458,6 +458,8 @@ Namespace Http
                     _rData = Nothing
                 End If
                 _ErrData = String.Empty
+                _PrgErrObj = Nothing
+                _SndExcept = Nothing
                 _HttpReturnCode = 0
                 _HttpReturnMsg = String.Empty
                 _ReturnCode = 0
@@ -542,9 +544,9 @@ Namespace Http
                 ret = 1
                 If _tcpSender Is Nothing Then
                     ' Created only when none exists, so the timeout, linger time and hold time of
-                    ' the first job stay in force for later jobs. HttpTimeOut is passed for both
-                    ' timeout arguments.
-                    _tcpSender = New KsHttpTcpClient(HttpTimeOut, HttpTimeOut, LingerTime)
+                    ' the first job stay in force for later jobs. HttpTimeOut (seconds) is passed
+                    ' in milliseconds for both timeout arguments.
+                    _tcpSender = New KsHttpTcpClient(HttpTimeOut * 1000, HttpTimeOut * 1000, LingerTime)
                     _tcpSender.ConnectionHoldTime = ConnectionHoldTime
                 End If
 
@@ -644,6 +646,7 @@ Namespace Http
                     ' above zero. Otherwise it is disposed after every job.
                     If Not KeepAlive Or ConnectionHoldTime = 0 Then
                         If _tcpSender IsNot Nothing Then _tcpSender.Dispose()
+                        _tcpSender = Nothing
                     End If
                 Catch ex As Exception
                 End Try
