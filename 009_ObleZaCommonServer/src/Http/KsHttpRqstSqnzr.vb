@@ -370,6 +370,8 @@ Namespace Http
                                     If NI.ItemState = KsHttpRqstSqnzrItemState.Retry Then
                                         AddItem(NI)
                                     End If
+                                Else
+                                    NI.InternalState = KsHttpRqstSqnzrItemState.ReadyFailure
                                 End If
                             End SyncLock
                         End If
