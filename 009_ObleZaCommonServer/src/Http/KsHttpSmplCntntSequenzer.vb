@@ -75,11 +75,13 @@ Public Class KsHttpSmplCntntSequenzer
     End Sub
 
     Public Sub New(xUseResp As Boolean, xURL As String, xUsrAgent As String)
+        UseResponses = xUseResp
         URL = xURL
         UserAgent = xUsrAgent
     End Sub
 
     Public Sub New(xUseResp As Boolean, xURL As String, xUsrAgent As String, xItmRetries As Integer, xTimeOut As Integer)
+        UseResponses = xUseResp
         URL = xURL
         UserAgent = xUsrAgent
         ItemRetries = xItmRetries
@@ -482,13 +484,15 @@ Public Class KsHttpSmplCntntSequenzer
             ' Only one worker per instance. A new thread is started only after the previous one
             ' has stopped.
             If _Thrd Is Nothing Then
-                ' Nothing here clears _StopWork. After StopThread, a new thread reads and rewrites
-                ' the content file and ends without sending, and AddItem keeps returning False.
+                ' _StopWork is cleared, so a worker started after StopThread sends again and
+                ' AddItem accepts items again.
+                _StopWork = False
                 _Thrd = New Thread(AddressOf DoWork)
                 _Thrd.Start()
                 Return True
             Else
                 If (_Thrd.ThreadState And ThreadState.Stopped) = ThreadState.Stopped Then
+                    _StopWork = False
                     _Thrd = Nothing
                     _Thrd = New Thread(AddressOf DoWork)
                     _Thrd.Start()
@@ -730,10 +734,12 @@ Public Class KsHttpSmplCntntSequenzer
 
                                         ' R records which step threw for the log: 1 disconnect, 2
                                         ' dispose, 3 clear.
-                                        R = 1
-                                        _TcpSender.TcpDisConn(False)
-                                        R = 2
-                                        _TcpSender.Dispose()
+                                        If Not _TcpSender Is Nothing Then
+                                            R = 1
+                                            _TcpSender.TcpDisConn(False)
+                                            R = 2
+                                            _TcpSender.Dispose()
+                                        End If
                                         R = 3
                                         _TcpSender = Nothing
 
@@ -783,11 +789,13 @@ Public Class KsHttpSmplCntntSequenzer
                             If exitSend Or _SendContent.RemainTries = 0 Then
                                 _SendContent.AddTry(_ReturnCode, _ReturnMsg, _ReturnedType, _ReturnedData)
                                 If UseResponses Then
-                                    If _RespColl.ContainsKey(_SendContent.InstanceID) Then
-                                        _RespColl(_SendContent.InstanceID) = _SendContent
-                                    Else
-                                        _RespColl.Add(_SendContent.InstanceID, _SendContent)
-                                    End If
+                                    SyncLock _RespColl
+                                        If _RespColl.ContainsKey(_SendContent.InstanceID) Then
+                                            _RespColl(_SendContent.InstanceID) = _SendContent
+                                        Else
+                                            _RespColl.Add(_SendContent.InstanceID, _SendContent)
+                                        End If
+                                    End SyncLock
                                 End If
 
                                 WriteUnsent(_SendContent.ToDataString)
@@ -800,6 +808,7 @@ Public Class KsHttpSmplCntntSequenzer
                                     _ItemQueue.Enqueue(_SendContent)
                                 End SyncLock
                             End If
+                            _SendContent = Nothing
                         End If
                     End If
 
@@ -888,6 +897,8 @@ Public Class KsHttpSmplCntntSequenzer
             Do
                 SltNam = 4
                 Dim cRtn As KsHttpResponse = Nothing
+                _ReturnedData = String.Empty
+                _ReturnedType = String.Empty
 
                 ' POST always sends a body. PUT sends one only with Content present. Every other
                 ' method, and PUT without content, goes through the URL-only overload.
@@ -935,7 +946,7 @@ Public Class KsHttpSmplCntntSequenzer
                     End If
 
                 Else
-                    ' This path leaves _ReturnedData and _ReturnedType untouched.
+                    ' This path does not fill _ReturnedData and _ReturnedType.
                     If _TcpSender.SendRequest(U, cRtn) Then
                         If Not cRtn Is Nothing Then
                             SltNam = 13
@@ -1550,7 +1561,7 @@ Public Class KsHttpSmplCntntSequenzer
         Dim sr As StreamReader = Nothing
 
         Try
-            If FileContent.Length = 0 Then
+            If String.IsNullOrEmpty(FileName) Then
                 IsOk = False
                 Return Rtn
             End If
