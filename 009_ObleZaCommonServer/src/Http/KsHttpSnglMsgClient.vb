@@ -497,6 +497,7 @@ Public Class KsHttpSnglMsgClient
             ' taken from xTimeOut after clamping.
             If xURL.Length > 0 Then URL = xURL
             If xMethod.Length > 0 Then HttpMethod = xMethod
+            _MyState = KSMsgHndlgStates.Connecting
             Select Case _ExtraThread
                 Case -1
                     SendDataHttp()
@@ -515,7 +516,7 @@ Public Class KsHttpSnglMsgClient
             ' A stored exception also aborts the thread started just before, so no send continues
             ' after a failed start.
             If Not _SndExcept Is Nothing And Not _Thrd Is Nothing Then _Thrd.Abort()
-            _MyState = KSMsgHndlgStates.Ready
+            If _Thrd Is Nothing OrElse Not _Thrd.IsAlive Then _MyState = KSMsgHndlgStates.Ready
         End Try
     End Function
     ''' <summary>Threadstate. Returns the CLR-Classes State, if extra thread was started by sending process.</summary>
@@ -564,7 +565,7 @@ Public Class KsHttpSnglMsgClient
         If _MyState = KSMsgHndlgStates.Ready Or _MyState = KSMsgHndlgStates.Initialized Then
             _MyState = KSMsgHndlgStates.Initialized
             _Url = String.Empty
-            _Method = "GET"
+            _Method = "GET" : _MethodEnum = KsHttpMethods.Get
             _Content = New KSSimpleContent
             _ReturnCode = 0 : _ReturnMsg = String.Empty
             _ReturnedContent = Nothing : _ReturnedData = String.Empty : _ReturnedType = String.Empty
@@ -636,6 +637,12 @@ Public Class KsHttpSnglMsgClient
                         ' string property unchanged.
                         _ReturnedData = Convert.ToBase64String(CType(tcpHttpResp, KsHttpMessageBase).ContentBinary)
                         _ReturnedType = CType(tcpHttpResp, KsHttpMessageBase).ContentType
+                        If (String.Empty & _ReturnedType).Trim.ToLower = KSSimpleContent.HttpContentTypeS.ToLower Or (String.Empty & _ReturnedType).Trim.ToLower = "x-application/TmxSmpl01".ToLower Then
+                            _ReturnedContent = New KSSimpleContent : _ReturnedContent.UserPwd = Me.UserPwd
+                            If Not _ReturnedContent.FromContentString(CType(tcpHttpResp, KsHttpMessageBase).ContentISO8859_1) Then _ReturnedContent = Nothing
+                        Else
+                            _ReturnedContent = Nothing
+                        End If
                     Else
                         ' The send counted as done but gave no response object, so the sender's
                         ' own code and message are reported.
@@ -657,7 +664,7 @@ Public Class KsHttpSnglMsgClient
             Try
                 ' The sender is disposed unless KeepAlive is True and ConnectionHoldTime is above
                 ' zero. Only then can the connection outlive this send.
-                If Not KeepAlive Or ConnectionHoldTime = 0 Then If Not _tcpSender Is Nothing Then _tcpSender.Dispose()
+                If Not KeepAlive Or ConnectionHoldTime = 0 Then If Not _tcpSender Is Nothing Then _tcpSender.Dispose() : _tcpSender = Nothing
             Catch ex As Exception
             End Try
             ' The time span covers all attempts, from the first connect to the end of the last
