@@ -37,6 +37,7 @@ Friend Class KsHttpTcpAsyncClient
     Private _SndPrg As TmxProgressData
     Private _RecPrg As TmxProgressData
     Private _UseSSL As Boolean = False
+    Private _SslStream As System.Net.Security.SslStream
 
 #End Region
 #Region " Events"
@@ -253,6 +254,7 @@ Friend Class KsHttpTcpAsyncClient
                     _RecPrg.Current = 0 : _RecPrg.Total = 0
                     _SndPrg.Current = 0 : _SndPrg.Total = 0
                     RespReceived = False
+                    RespState = KsMsgReceiveState.ReceivingMsgIncomplete
                     ' Readers of RespDataState see ReceivedDataNotValid for as long as a request
                     ' is in progress. The final state is copied in after receiving ends.
                     _RespState = KsHttpClntChannelStates.ReceivedDataNotValid
@@ -305,12 +307,17 @@ Friend Class KsHttpTcpAsyncClient
 
                         MemStream.Close()
                     Else
-                        ' A new SslStream wraps the network stream for each request. _Adress is
+                        ' An SslStream wraps the network stream once per connection and is reused
+                        ' for kept-alive requests. _Adress is
                         ' the host name used when the server certificate is checked in
                         ' ValidateSslServerCert.
-                        ssl = New SslStream(MyStream, False, AddressOf ValidateSslServerCert)
+                        ssl = _SslStream
                         Try
-                            ssl.AuthenticateAsClient(_Adress)
+                            If ssl Is Nothing Then
+                                ssl = New SslStream(MyStream, False, AddressOf ValidateSslServerCert)
+                                ssl.AuthenticateAsClient(_Adress)
+                                _SslStream = ssl
+                            End If
 
                             Do
                                 NumBytesRead = MemStream.Read(Buffer, 0, Buffer.Length)
@@ -332,7 +339,7 @@ Friend Class KsHttpTcpAsyncClient
                             'Zusätzlich den Quell- und Zielpuffer leeren. 
                             ssl.Flush()
                         Catch ex As Exception
-
+                            Throw
                         End Try
                     End If                    'Nun auf die Response warten
                     _ClassState = KsHttpClntChannelStates.WaitForResponse
@@ -373,7 +380,7 @@ Friend Class KsHttpTcpAsyncClient
                             RespState = _Response.AddReceivedData(Convert.ToBase64String(ReadBuffer, 0, AnzLesen))
 
                             If RespState = KsMsgReceiveState.ReceivingMsgIncomplete Then
-                                BytesRestToRec = BytesRestToRec * 1
+                                BytesRestToRec = System.Math.Abs(BytesRestToRec)
                                 FireProgEvent(BytesMsgRec, _Response.ContentLength + BytesRestToRec, False, Nothing)
 
                                 'Hier werden auch Bytes'en eingetragen, die zu einem n"achsten Response gehören.'
@@ -407,6 +414,7 @@ Friend Class KsHttpTcpAsyncClient
                     ' request always opens a fresh TcpClient.
                     If _ClassState = KsHttpClntChannelStates.ReceivingTimeOut Then
                         CloseConn()
+                        _ClassState = KsHttpClntChannelStates.ReceivingTimeOut
                         RaiseEvent TimeOutEvent(Me, New EventArgs)
                     Else
                         Select Case RespState
@@ -420,9 +428,9 @@ Friend Class KsHttpTcpAsyncClient
                     End If
                     _RespState = _ClassState
 
-                    ' The connection stays open if either the request or the response asks for
-                    ' keep-alive. It is closed only when neither does.
-                    If Not (_Request.KeepAlive Or _Response.KeepAlive) Then CloseConn()
+                    ' The connection stays open only if both the request and the response ask for
+                    ' keep-alive. It is closed when either does not.
+                    If Not (_Request.KeepAlive AndAlso _Response.KeepAlive) Then CloseConn()
 
                     ' Clearing _Request marks the worker as free. Until then SendRequest refuses
                     ' new requests.
@@ -431,10 +439,15 @@ Friend Class KsHttpTcpAsyncClient
 
                 If _LoopSleepTime > 0 Then MyBase.ThreadSleep(_LoopSleepTime)
             End While
+            CloseConn()
 
         Catch ex As Exception
             ' Any uncaught exception, for example a failed connect, ends the whole work loop. No
             ' further requests are processed after that.
+            Try
+                CloseConn()
+            Catch
+            End Try
             _ClassState = KsHttpClntChannelStates.xError
         End Try
 
@@ -487,6 +500,7 @@ Friend Class KsHttpTcpAsyncClient
                             Finally
                                 _ClassState = KsHttpClntChannelStates.ConnectionClosed
                                 _tcpChannel = Nothing
+                                _SslStream = Nothing
                             End Try
                         End Try
                     End Try
