@@ -825,6 +825,10 @@ Public Class KsHttpTcpClient
                     ' on the wire. TcpClient.Connected alone only reflects the outcome of the last
                     ' operation.
                     Me._TcpConn.Client.Send(xBuffer, 0, System.Net.Sockets.SocketFlags.None)
+                    ' A readable socket with no data waiting means the peer has closed it.
+                    If Me._TcpConn.Client.Poll(0, SelectMode.SelectRead) AndAlso Me._TcpConn.Client.Available = 0 Then
+                        Return False
+                    End If
                     SendLock = False
                     Return True
                 Catch err As System.Net.Sockets.SocketException
@@ -875,6 +879,7 @@ Public Class KsHttpTcpClient
                 If Not (RetVja Is Nothing) Then
                     Try
                         RetVja.Client.Shutdown(Net.Sockets.SocketShutdown.Both)
+                    Catch shEx As Exception
                     Finally
                         Try
                             RetVja.Client.Close()
