@@ -46,7 +46,7 @@ _Int32Hdl = Convert.ToInt32(_BytesHandled * _Factor)
 _Int32Tot = Convert.ToInt32(_BytesTotal * _Factor)
 End If
 If _Int32Hdl > _Int32Tot Then _Int32Hdl = _Int32Tot
-_Sending = True
+_Sending = Sending
 End Sub
 Public Sub New(Handled As Long, Total As Long, Diff As Integer)
 MyBase.New()
@@ -83,7 +83,7 @@ _Int32Tot = Convert.ToInt32(_BytesTotal * _Factor)
 End If
 If _Int32Hdl > _Int32Tot Then _Int32Hdl = _Int32Tot
 BytesDiff = Diff
-_Sending = True
+_Sending = Sending
 End Sub
 Public ReadOnly Property BytesTotal As Long
 Get
