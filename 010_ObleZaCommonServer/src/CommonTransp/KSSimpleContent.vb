@@ -236,6 +236,7 @@ Public Class KSSimpleContent
             Try
                 ret = _DataCol.Item(Index)
             Catch ex As Exception
+                Throw
             End Try
             Return ret
         End Get
@@ -447,7 +448,7 @@ Public Class KSSimpleContent
             Dim ix As Integer = 0
             Do
                 line = sr.ReadLine
-                If Not String.IsNullOrEmpty(line) Then
+                If line IsNot Nothing Then
                     ix += 1
 
                     Select Case ix
@@ -564,7 +565,7 @@ Public Class KSSimpleContent
         db.CopyTo(hako, 0)
         Array.Copy(db, 0, hako, 20, 12)
 
-        If CryptType = cCRPTSTANDARD Then
+        If CryptType = cCRPTSTANDARD OrElse CryptType.Length = 0 Then
             Return Convert.ToBase64String(KsSvrCrypt.EncryptData((Data), (hako)))
         Else
             Return CustomEncrpt(Data, db, CryptType)
@@ -599,7 +600,7 @@ Public Class KSSimpleContent
         db.CopyTo(hako, 0)
         Array.Copy(db, 0, hako, 20, 12)
 
-        If CryptType = cCRPTSTANDARD Then
+        If CryptType = cCRPTSTANDARD OrElse CryptType.Length = 0 Then
             Try
 
                 Return Convert.ToBase64String(KsSvrCrypt.DecryptData((Data), (hako)))
@@ -639,7 +640,7 @@ Public Class KSSimpleContent
         db.CopyTo(hako, 0)
         Array.Copy(db, 0, hako, 20, 12)
 
-        If CryptType = cCRPTSTANDARD Then
+        If CryptType = cCRPTSTANDARD OrElse CryptType.Length = 0 Then
             Try
 
                 Return KsSvrCrypt.DecryptData((Data), (hako))
@@ -1119,7 +1120,11 @@ Public Class KSSimpleContent
                                 Case 3
                                     CopyCryptType = ue.GetString(Convert.FromBase64String(line))
                                 Case 5
-                                    ServerKey = line
+                                    If line.Equals(".") Then
+                                        ServerKey = String.Empty
+                                    Else
+                                        ServerKey = line
+                                    End If
 
                             End Select
 
