@@ -172,9 +172,9 @@ Public Class KsDexHelpers
             Try
                 FI = New System.IO.FileInfo(FileNamePath)
                 If FI.Exists Then
-                    ' FileStream(path, FileMode) opens with read-write access, so a read-only file
-                    ' or one held by another writer ends with IsOk = False.
-                    FS = New System.IO.FileStream(FileNamePath, IO.FileMode.Open)
+                    ' The file is opened for reading only and shares read and write access with
+                    ' other handles.
+                    FS = New System.IO.FileStream(FileNamePath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                     ' Laden der Datei, ggf. MemoryStream anlegen (kann auch resigned, expandiert werden)
                     Dim MS As New System.IO.MemoryStream()
                     Dim Buffer As Byte() = New Byte(2047) {}
@@ -224,7 +224,7 @@ Public Class KsDexHelpers
             Try
                 FI = New System.IO.FileInfo(FileNamePath)
                 If FI.Exists Then
-                    FS = New System.IO.FileStream(FileNamePath, IO.FileMode.Open)
+                    FS = New System.IO.FileStream(FileNamePath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
                     ' Laden der Datei, ggf. MemoryStream anlegen (kann auch resigned, expandiert werden)
                     Dim MS As New System.IO.MemoryStream()
                     ' New Byte(ByteSum) has ByteSum + 1 elements, so UpTo is inclusive: From = 0,
