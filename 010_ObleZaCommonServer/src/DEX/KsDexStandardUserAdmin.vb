@@ -520,10 +520,8 @@ Public Class KsDexStandardUserAdmin
                 ms.Position = 0
                 Return DirectCast(bf.Deserialize(ms), Dictionary(Of String, IKsDexUser))
             Catch ex As Exception
-                ' On failure the internal dictionary is emptied, and that same instance is
-                ' returned, not a copy.
-                _UserData = New Dictionary(Of String, IKsDexUser)
-                Return _UserData
+                ' On failure a new empty dictionary is returned and the internal one is kept.
+                Return New Dictionary(Of String, IKsDexUser)
             End Try
         End Get
     End Property
@@ -539,8 +537,7 @@ Public Class KsDexStandardUserAdmin
                 ms.Position = 0
                 Return DirectCast(bf.Deserialize(ms), Dictionary(Of String, IKsDexUserAdmin))
             Catch ex As Exception
-                _UserAdminData = New Dictionary(Of String, IKsDexUserAdmin)
-                Return _UserAdminData
+                Return New Dictionary(Of String, IKsDexUserAdmin)
             End Try
         End Get
     End Property
