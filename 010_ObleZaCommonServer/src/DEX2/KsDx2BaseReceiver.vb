@@ -151,6 +151,7 @@ Public Class KsDx2BaseReceiver
             If Me._FormatErr Or Me._IsComplete Then Return False
             If Not Me.Receiving And Not Me.IsComplete Then
                 Me._Receiving = True
+                Me.ChkOkStart = False
                 Me._RecData = String.Empty
                 Me._IsComplete = False
             End If
@@ -161,6 +162,7 @@ Public Class KsDx2BaseReceiver
                     Me.ChkOkStart = True
                     If Not Me._RecData.StartsWith("$$Dx2Start$$") Then
                         Me.FormatErr = True
+                        Return False
                     End If
                 End If
             End If
