@@ -70,9 +70,9 @@ Public Class KsDx2DataPartDict
       Dim pEndBefore As ULong = Nothing
       Dim pStartBefore As ULong = Nothing
       Dim MyDataPart As KsDx2DataPart
-      ' Values are walked in Dictionary order, not sorted by DataStart, so chunks added out of
-      ' order can fail the check.
-      For Each MyDataPart In Values
+      ' Values are walked sorted by DataStart, so the order in which chunks were added does not
+      ' matter.
+      For Each MyDataPart In SortedValues()
         ' Both zero means "no chunk seen yet". A chunk spanning 0 to 0 keeps them zero, so the
         ' chunk after it is not checked.
         If (pStartBefore = 0) And (pEndBefore = 0) Then
@@ -95,6 +95,16 @@ Public Class KsDx2DataPartDict
     End Try
   End Function
 
+  Private Function SortedValues() As Generic.List(Of KsDx2DataPart)
+    Dim MyKeys As New Generic.List(Of ULong)(Keys)
+    MyKeys.Sort()
+    Dim MyList As New Generic.List(Of KsDx2DataPart)
+    For Each MyKey As ULong In MyKeys
+      MyList.Add(Item(MyKey))
+    Next MyKey
+    Return MyList
+  End Function
+
   Public Function GetTotalData(ByRef MS As IO.MemoryStream) As Boolean
     Try
       ' Nothing gets a new stream, returned through ByRef. An existing stream is written at its
@@ -104,7 +114,7 @@ Public Class KsDx2DataPartDict
       End If
       Dim AsciiEncoding As New Text.ASCIIEncoding
       Dim byResult As Byte()
-      For Each MyDataPart As KsDx2DataPart In Values
+      For Each MyDataPart As KsDx2DataPart In SortedValues()
         If _DataIsBase64 Then
           ' Bad Base64 in any chunk returns False, but bytes from earlier chunks are already in
           ' the stream.
@@ -129,7 +139,7 @@ Public Class KsDx2DataPartDict
     Try
       Dim sBuffr As New Text.StringBuilder
       ' Joins the raw text and ignores _DataIsBase64. Result is unchanged on failure.
-      For Each MyDataPart As KsDx2DataPart In Values
+      For Each MyDataPart As KsDx2DataPart In SortedValues()
         sBuffr.Append(MyDataPart.Data)
       Next MyDataPart
       Result = sBuffr.ToString
