@@ -226,6 +226,7 @@ Namespace DEX2
                                 If CryptionObj.GetEncodedData(dtStr, True) Then
                                     .AppendLine("Content:" & dtStr)
                                     .AppendLine("CryptChk:" & CryptionObj.GetCodeChkData(CheckContent))
+                                    _IsEncoded = True
                                 Else
                                     Return (False)
                                 End If
@@ -236,7 +237,7 @@ Namespace DEX2
                             Return (False)
                         End If
                     Else
-                        .AppendLine("Content:")
+                        .AppendLine("Content:" & CheckContent)
                     End If
                     .AppendLine("IsCrypted:" & _IsCrypted)
                     .AppendLine("§§Dx2End§§")
