@@ -73,6 +73,7 @@ Namespace DEX2
                         Case 2 : _WrikrID = (String.Empty & Str(Tmp))
                     End Select
                 Next
+                If _End >= _start Then _mSecs = CInt(_End.Subtract(_start).TotalMilliseconds)
                 Return (True)
             Catch ex As Exception
                 Return (False)
