@@ -329,7 +329,7 @@ Namespace DEX2
           Dim TOBJ As KsDx2TaskObj = Nothing
           For Each TOBJ In Me
             If (TOBJ.RequestDataComplete = True) And (TOBJ.IsInProgress = False) And (TOBJ.TaskInfo.TaskIsReady = False) Then
-              If TypeOf TOBJ Is KsDx2TaskObj Then
+              If Not TypeOf TOBJ Is KsDx2TaskObjProxy Then
                 Return True
               End If
             End If
