@@ -167,6 +167,7 @@ Public Class KsDx2TskControler
         Try
             ' Only one monitor thread may exist; DoTaskWork clears _MyTask when it exits.
             If Not (_MyTask Is Nothing) Then Return False
+            _stop = False
             _MyTask = New System.Threading.Thread(AddressOf DoTaskWork)
             _MyTask.IsBackground = True
             _MyTask.Start()
@@ -198,10 +199,12 @@ Public Class KsDx2TskControler
             Loop Until _MyTask Is Nothing Or _
                 Now.Subtract(_sdt).TotalMilliseconds > 1500
 
-            If _MyTask IsNot Nothing Then _MyTask.Abort()
+            Dim _thr As System.Threading.Thread = _MyTask
+            If _thr IsNot Nothing Then _thr.Abort()
             ' Abort does not clear _MyTask, so the result is False whenever the monitor had to be
             ' aborted.
             Dim _ret As Boolean = _MyTask Is Nothing
+            _MyTask = Nothing
             Try
                 SyncLock _HndlerDict
                     Dim _lstrem As New Collection
