@@ -116,6 +116,7 @@ Public Class KsDx2TskMultiplexer : Implements IDisposable
         End If
         _TskColl.Add(CnnTskColl, CnnTskColl.ConnID)
       End SyncLock
+      Return True
 
     Catch ex As Exception
       Return False
