@@ -71,8 +71,8 @@ Namespace Data
         ''' <param name="Line">line to add</param>
         ''' <remarks></remarks>
         Public Sub New(ByVal NameOfRowset As String, ByVal Line As String)
-            RowSetName = NameOfRowset
             FromDataLine(Line, Nothing)
+            If String.IsNullOrEmpty(_RowSetName) Then RowSetName = NameOfRowset
         End Sub
 
         ''' <summary>
