@@ -46,6 +46,15 @@ Namespace Http
         ''' </summary>
         Public Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
             MyBase.New(info, context)
+            For Each entry As System.Runtime.Serialization.SerializationEntry In info
+                If entry.Name = "StdPort" Then StdPort = CInt(entry.Value)
+            Next
+        End Sub
+
+        <System.Security.SecurityCritical()> _
+        Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+            MyBase.GetObjectData(info, context)
+            info.AddValue("StdPort", _StdPort)
         End Sub
 
 #End Region
@@ -128,6 +137,7 @@ Namespace Http
                                         If Not Integer.TryParse(sBinLine.Substring(cSTDPORTTOKKEN.Length, sBinLine.Length - cSTDPORTTOKKEN.Length).Trim, _StdPort) Then
                                             _StdPort = 80
                                         End If
+                                        StdPort = _StdPort
                                     End If
                                 Else
                                     If Not sTrimLine.ToLower.StartsWith(cSTDPORTTOKKEN.ToLower) Then
@@ -136,6 +146,7 @@ Namespace Http
                                         If Not Integer.TryParse(sTrimLine.Substring(cSTDPORTTOKKEN.Length, sTrimLine.Length - cSTDPORTTOKKEN.Length).Trim, _StdPort) Then
                                             _StdPort = 80
                                         End If
+                                        StdPort = _StdPort
                                     End If
                                 End If
 
