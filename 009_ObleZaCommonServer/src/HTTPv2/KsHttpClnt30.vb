@@ -336,12 +336,12 @@ Public Class KsHttpClnt30
                 ReDim RecData(2047)
                 Recd = 0
                 Do
-                    ' Recd is 0 when nothing arrived in the wait. The loop then keeps polling
-                    ' until Complete, CorruptData or an external stop.
                     If TcpReceive(RecData, 0, Recd) = False Then
                         RcvState = KsMsgReceiveState.CorruptData
                     Else
                         RcvState = Resp.AddReceivedData(System.Convert.ToBase64String(RecData, 0, Recd))
+                        ' Read returns 0 only after the peer has closed, so an incomplete ping answer stays incomplete.
+                        If Recd = 0 And RcvState <> KsMsgReceiveState.Complete Then RcvState = KsMsgReceiveState.CorruptData
                     End If
                 Loop While RcvState <> KsMsgReceiveState.Complete And RcvState <> KsMsgReceiveState.CorruptData And ExternStop() = False
 
