@@ -774,7 +774,7 @@ Public Class KsHttpSmplCntntSequenzer
                                     Try
                                         ' Same constructor arguments as in SendDataHttp. Keep the
                                         ' two in step.
-                                        _TcpSender = New KsHttpTcpClient(_TimeOut, _TimeOut, 2000)
+                                        _TcpSender = New KsHttpTcpClient(_TimeOut * 1000, _TimeOut * 1000, 2000)
                                         _TcpSender.ConnectionHoldTime = ConnHoldTime
                                     Catch ex As Exception
                                         _Logger.AddTraceEntryHTTP("KsHttpSmplCntntSequenzer.DoWork: UNEXPECTED ERROR ON RECONNECTION! -> " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
@@ -849,7 +849,7 @@ Public Class KsHttpSmplCntntSequenzer
             Return _TimeOut
         End Get
         Set(value As Integer)
-            ' Seconds, clamped to 5..120. Used for both client timeouts.
+            ' Seconds, clamped to 5..120. Used in milliseconds for both client timeouts.
             Select Case value
                 Case < 5
                     _TimeOut = 5
@@ -879,7 +879,7 @@ Public Class KsHttpSmplCntntSequenzer
             ' Created on first use and reused across items while KeepAlive is on and ConnHoldTime
             ' > 0.
             If _TcpSender Is Nothing Then
-                _TcpSender = New KsHttpTcpClient(_TimeOut, _TimeOut, 2000)
+                _TcpSender = New KsHttpTcpClient(_TimeOut * 1000, _TimeOut * 1000, 2000)
                 _TcpSender.ConnectionHoldTime = ConnHoldTime
             End If
 
