@@ -1886,7 +1886,7 @@ Namespace Http
                         _TcpConn.Client.Shutdown(Sockets.SocketShutdown.Both)
                     Finally
                         Try
-                            _TcpConn.Client.Close(_LingerTime)
+                            _TcpConn.Client.Close(CInt(System.Math.Ceiling(_LingerTime / 1000.0)))
                         Finally
                             Try
                                 _TcpConn.Client.Disconnect(Reuse)
