@@ -240,6 +240,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
 
    Public Function KillServer() As Boolean Implements IKsSvrControl.KillServer
       MyBase.Stop()
+      KillServer = True
    End Function
 
    ReadOnly Property Protocol As String Implements IKsSvrControl.Protocol
@@ -264,13 +265,14 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
             Exit Function
          End If
 
-         ' Only a KsSvrDexSvrConfig is accepted. The thread starts only if ReadData succeeds; any
+         ' Only a KsSvrHttpSvrConfig is accepted. The thread starts only if ReadData succeeds; any
          ' other type, or Nothing, returns False without starting.
-         If TypeOf ConfigFileObj Is KsSvrDexSvrConfig Then
+         If TypeOf ConfigFileObj Is KsSvrHttpSvrConfig Then
             _Settings = ConfigFileObj
             If _Settings.ReadData() Then
                MyBase.ThreadLogFileName = _Settings.ServerThreadLogFileName
 
+               _StopWork = False
                MyBase.Start(_Settings.ServerIsBackgroundWork)
             Else
                StartServer = False
@@ -294,7 +296,10 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
 
          StartServer = _Settings.ReadData()
 
-         If StartServer Then MyBase.Start(_Settings.ServerIsBackgroundWork)
+         If StartServer Then
+            _StopWork = False
+            MyBase.Start(_Settings.ServerIsBackgroundWork)
+         End If
 
       Catch ex As Exception
          StartServer = False
@@ -314,7 +319,10 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
             _Settings = New KsSvrHttpSvrConfig(ConfigFile)
             StartServer = _Settings.ReadData()
 
-            If StartServer Then MyBase.Start(_Settings.ServerIsBackgroundWork)
+            If StartServer Then
+               _StopWork = False
+               MyBase.Start(_Settings.ServerIsBackgroundWork)
+            End If
          Else
             StartServer = False
          End If
@@ -334,8 +342,7 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
       ' absolute value of MaxStopTime if it is nonzero. For example, -30 gives 30.
       If Not MaxStopTime = 0 Then StoppWaitTime = Math.Abs(MaxStopTime)
 
-      ' DoWork's main loop and its wait loops poll this flag. It is never reset here, so a stopped
-      ' instance leaves its loop immediately.
+      ' DoWork's main loop and its wait loops poll this flag. StartServer clears it again.
       _StopWork = True
 
       ' A negative MaxStopTime only raises the stop flag and returns at once. Zero or positive
