@@ -248,13 +248,14 @@ Namespace Http2w
 
         Public ReadOnly Property CurrentRequest As KsHttpRequest
             Get
-                If _ExtReq Is Nothing Then
+                Dim req As KsHttpRequest = _ExtReq
+                If req Is Nothing Then
                     Return Nothing
                 Else
                     ' Returns a clone taken under the request object's lock, so callers never hold
                     ' the live request.
-                    SyncLock _ExtReq
-                        Return _ExtReq.MyClone
+                    SyncLock req
+                        Return req.MyClone
                     End SyncLock
                 End If
             End Get
