@@ -345,7 +345,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
         If Not _MyThread Is Nothing Then
             Dim TempLastTime As DateTime
             Try
-                ' _StopWork is never cleared, so a stopped instance refuses every later Start.
+                ' _StopWork stays True until the worker has ended, then Stop clears it for the next Start.
                 _StopWork = True
                 TempLastTime = DateTime.UtcNow
                 Do
@@ -389,6 +389,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
         End If
         'Make sure connection is closed
         Disconnect()
+        If _MyThread Is Nothing Then _StopWork = False
 
     End Function
 
@@ -686,6 +687,8 @@ Public Class KsSvrTcpClient : Implements IDisposable
                                         Throw New ApplicationException("Can't write data to receiver-object!")
                                     End If
 
+                                Else
+                                    TransError = True
                                 End If
                                 If Not (.WaitForCompelte And Not .RecCompl) Then Exit Do
 
@@ -961,6 +964,8 @@ Public Class KsSvrTcpClient : Implements IDisposable
                                         Throw New ApplicationException("Can't write data to receiver-object!")
                                     End If
 
+                                Else
+                                    TransError = True
                                 End If
                                 If Not (.WaitForCompelte And Not .RecCompl) Then Exit Do
 
