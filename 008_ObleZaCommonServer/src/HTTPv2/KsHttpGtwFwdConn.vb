@@ -246,7 +246,7 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
                 Else
                     ' Close with a timeout lets queued data still be sent; during Dispose the
                     ' socket closes without it.
-                    _TcpConn.Client.Close(_LingerTime)
+                    _TcpConn.Client.Close(CInt(System.Math.Ceiling(_LingerTime / 1000.0)))
                 End If
             Catch ex As Exception
                 _Logger.AddErrorEntry(_SourceName, ex)
