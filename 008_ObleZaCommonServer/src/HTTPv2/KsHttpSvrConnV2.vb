@@ -303,7 +303,7 @@ Namespace HTTPv2
 					If _IsDisposing Then
 						_TcpConn.Client.Close()
 					Else
-						_TcpConn.Client.Close(_LingerTime)
+						_TcpConn.Client.Close(CInt(System.Math.Ceiling(_LingerTime / 1000.0)))
 					End If
 				Catch ex As Exception
 					_Logger.AddErrorEntry(_LogPrefix, ex)
