@@ -438,7 +438,7 @@ Public Class KsTcpClient
         If _Disposing Then
           _TcpConn.Client.Close()
         Else
-          _TcpConn.Client.Close(_LingerTime)
+          _TcpConn.Client.Close(CInt(System.Math.Ceiling(_LingerTime / 1000.0)))
         End If
       Catch ex As Exception
         _Logger.AddException(cProcName & ".TcpSocketClose", ex)
