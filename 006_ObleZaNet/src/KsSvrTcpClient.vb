@@ -450,7 +450,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
                 If _Disposing Then
                     _TcpConn.Client.Close()
                 Else
-                    _TcpConn.Client.Close(_LingerTime)
+                    _TcpConn.Client.Close(CInt(System.Math.Ceiling(_LingerTime / 1000.0)))
                 End If
             Catch ex As Exception
                 _Logger.AddEntryErr(ex, 0, MyMethodName & ".TcpSocketClose", True)
