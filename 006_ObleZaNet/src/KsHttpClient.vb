@@ -72,14 +72,15 @@ Public Class KsHttpClient : Implements IDisposable
         Dim PRet As Boolean = True
         Try
             ' Returns False without starting anything while a previous request is still running
-            ' (IsReady is False), after Abort was set, or once Dispose has begun. Nothing sets
-            ' _StopWork back to False once it is True, so after Abort every later call returns
+            ' (IsReady is False), after Abort was set, or once Dispose has begun. The worker clears
+            ' _StopWork when it finishes, so after Abort only calls made while it still runs return
             ' False.
             If _MyThread IsNot Nothing Or _StopWork Or IsDisposing Or IsDisposed Then
                 PRet = False
                 Exit Try
             End If
             _MyRqst = Request
+            _HasResult = False
             _MyThread = New System.Threading.Thread(AddressOf ThreadSend)
             ' A background thread does not keep the process alive on exit.
             _MyThread.IsBackground = True
@@ -291,9 +292,9 @@ Public Class KsHttpClient : Implements IDisposable
 
                 End Try
             End If
-            ' Also True after an abort or a transport error, so callers must check
-            ' Response.StatusCode.
-            _HasResult = True
+            ' True for a complete response or a transport error, so callers must check
+            ' Response.StatusCode. An abort before the response is complete gives False.
+            _HasResult = MyCntxt.RecCompl Or _TcpClient.ReturnCode <> 0
         Catch ex As Exception
             _HasResult = False
             _Logger.AddException("KsHttpClient.ThreadSend", ex)
@@ -313,6 +314,10 @@ Public Class KsHttpClient : Implements IDisposable
             Catch ex As Exception
                 _Logger.AddException("KsHttpClient.ThreadSend", ex)
             End Try
+            _TcpClient = Nothing
+        End If
+        If Not (IsDisposed Or IsDisposing) Then
+            _StopWork = False
         End If
         ' Clearing _MyThread last makes IsReady True again and ends the wait loops in Dispose.
         _MyThread = Nothing
