@@ -111,10 +111,10 @@ Public Class KsSvrHttpClient
             _HasResult = False
             _MyThread = New Thread(New ThreadStart(AddressOf ThreadSend))
             _MyThread.IsBackground = True
-            _MyThread.Start()
             If Not IsDisposing Then
                 _StopWork = False
             End If
+            _MyThread.Start()
             Exit Function
         Catch ex As Exception
             _Logger.AddEntryErr(ex, "KsHttpClient.SendRequest(2)")
