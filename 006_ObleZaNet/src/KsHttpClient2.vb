@@ -689,7 +689,9 @@ Public Class KsHttpClient2 : Implements IDisposable
                                 ' Header complete - handle chunk data events and increment counter
                                 If Not _MyResp.HeaderValue(KsHttpHeaderFields.TransferEncoding).ToLower.Equals("chunked") Then
                                     ' Direct increment only on length transmissions
-                                    EventControlRespInp(Me, 2, 0, _MyResp.ContentLenI64, ValI64, _RecvMsg, _StopWork)
+                                    Dim tgAbort As Boolean = False
+                                    EventControlRespInp(Me, 2, 0, _MyResp.ContentLenI64, ValI64, ChnkPrgrStr, tgAbort)
+                                    _StopWork = _StopWork Or tgAbort
                                 End If
                             End If
                             ' Short pause after each good packet. The setter keeps the value at 0
