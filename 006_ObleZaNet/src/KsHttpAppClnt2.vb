@@ -954,10 +954,12 @@ Public Class KsHttpAppClnt2
             tgDiscon = True
         Finally
             ' Handle failing communication -> it can not be earlier because variables may must be changed to handle events
-            If tgDiscon Then
-                ' Any failure in sending or receiving disposes the connection. Afterwards
-                ' IsConnected is False and the worker reports the change.
+            If tgDiscon AndAlso _XConn IsNot Nothing Then
+                ' Any failure in sending or receiving disposes and drops the connection, so
+                ' ConnectServer builds a new one. Afterwards IsConnected is False and the worker
+                ' reports the change.
                 _XConn.Dispose()
+                _XConn = Nothing
             End If
             ' The busy flag is cleared in Finally, so an exception during send or receive does not
             ' block every later request.
