@@ -61,10 +61,8 @@ Namespace Data
         ''' <param name="NameOfRowset">Declare name of Rowset</param>
         ''' <param name="Line">Data Line to build a new DORow from.</param>
         Public Sub New(ByVal NameOfRowset As String, ByVal Line As String)
-            Me.RowSetName = NameOfRowset
-            ' FromDataLine calls ClearRowSet, so the name set above is replaced by the one in
-            ' Line, or emptied.
             Me.FromDataLine(Line, False)
+            If String.IsNullOrEmpty(_RowSetName) Then Me.RowSetName = NameOfRowset
         End Sub
 
 #End Region
@@ -609,7 +607,7 @@ Namespace Data
                 Return Not HasError
 
             Catch ex As Exception
-                ' HasError is left unchanged here, so callers must check the return value.
+                HasError = True
                 Return False
             End Try
         End Function
