@@ -614,6 +614,7 @@ Namespace Data
 
                 Return Not HasError
             Catch ex As Exception
+                HasError = True
                 Return False
             End Try
         End Function
