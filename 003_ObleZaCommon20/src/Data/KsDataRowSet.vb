@@ -38,8 +38,8 @@ Public Class KsDataRowSet
   End Sub
 
   Public Sub New(ByVal NameOfRowset As String, ByVal Line As String)
-    Me.RowSetName = NameOfRowset
     Me.FromDataLine(Line, False)
+    If String.IsNullOrEmpty(Me._RowSetName) Then Me.RowSetName = NameOfRowset
   End Sub
 
 #End Region
@@ -482,6 +482,7 @@ Public Class KsDataRowSet
       Return (Not HasError)
 
     Catch ex As Exception
+      HasError = True
       Return False
     End Try
 
