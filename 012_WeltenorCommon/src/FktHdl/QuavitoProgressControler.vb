@@ -350,11 +350,13 @@ Namespace FktHdl
                 Do
                     Thread.Sleep(2)
                 Loop Until _MyTask Is Nothing Or Now.Subtract(Start).TotalMilliseconds > 1500
-                If Not _MyTask Is Nothing Then
-                    _MyTask.Abort()
+                Dim Thr As Thread = _MyTask
+                If Not Thr Is Nothing Then
+                    Thr.Abort()
                 End If
                 ' True only if _MyTask was already Nothing when this line runs.
                 StopMonitor = _MyTask Is Nothing
+                _MyTask = Nothing
 
                 '*** dann einsammeln / setzen der Abort flags...
                 Try
