@@ -284,7 +284,7 @@ Namespace DEX
         Public Function KillServer() As Boolean Implements IKsSvrControl.KillServer
             MyBase.Stop()
 
-            Return Nothing
+            Return True
         End Function
 
         Public ReadOnly Property Protocol() As String Implements IKsSvrControl.Protocol
@@ -409,6 +409,7 @@ Namespace DEX
 
             ' The work loop checks this flag once per pass, so shutdown starts at the next pass.
             _StopWork = True
+            StopServer = True
 
             If MaxStopTime >= 0 Then
                 Dim stopTime As Date = Now
@@ -416,6 +417,7 @@ Namespace DEX
                 Do While MyBase.IsCompleted = False And Now.Subtract(stopTime).TotalSeconds < MaxStopSecs
                     System.Threading.Thread.Sleep(200)
                 Loop
+                StopServer = MyBase.IsCompleted
             End If
         End Function
 
