@@ -568,10 +568,10 @@ Public Class KsTcpSvrCommonLogger
             ' and writes nothing.
             If Request.Command = "dex_userlogin" Then
                 s = " --> User: """ & Request.UserID & """, Status: " & Response.ReturnCode.ToString & " - " & Response.ReturnMessage
-                AddUserLog(s, cDEXPREFIX)
+                result = AddUserLog(s, cDEXPREFIX)
             ElseIf Request.Command = "dex_userlogout" Then
                 s = " <-- User: """ & Request.UserID & """, Status: " & Response.ReturnCode.ToString & " - " & Response.ReturnMessage
-                AddUserLog(s, cDEXPREFIX)
+                result = AddUserLog(s, cDEXPREFIX)
             Else
                 result = False
             End If
