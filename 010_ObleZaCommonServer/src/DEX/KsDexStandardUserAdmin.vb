@@ -516,7 +516,9 @@ Public Class KsDexStandardUserAdmin
             Try
                 Dim bf As New BinaryFormatter()
                 Dim ms As New MemoryStream()
-                bf.Serialize(ms, _UserData)
+                SyncLock _UserData
+                    bf.Serialize(ms, _UserData)
+                End SyncLock
                 ms.Position = 0
                 Return DirectCast(bf.Deserialize(ms), Dictionary(Of String, IKsDexUser))
             Catch ex As Exception
@@ -533,7 +535,9 @@ Public Class KsDexStandardUserAdmin
             Try
                 Dim bf As New BinaryFormatter()
                 Dim ms As New MemoryStream()
-                bf.Serialize(ms, _UserAdminData)
+                SyncLock _UserData
+                    bf.Serialize(ms, _UserAdminData)
+                End SyncLock
                 ms.Position = 0
                 Return DirectCast(bf.Deserialize(ms), Dictionary(Of String, IKsDexUserAdmin))
             Catch ex As Exception
