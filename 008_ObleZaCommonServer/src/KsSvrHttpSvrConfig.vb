@@ -311,7 +311,7 @@ Public Class KsSvrHttpSvrConfig
                 .GenMaxConnDuration = _FileHandler.GetInt32Entry("SvrCtrlChnl_MaxConnDruation")
                 .GenExternWorkerTimeOut = _FileHandler.GetInt32Entry("SvrCtrlChnl_ExternWorkerTimeOut")
                 .GenFireTraceEvents = _FileHandler.GetInt32Entry("SvrCtrlChnl_FireTraceEvents")
-                .DexAsyncMode = _FileHandler.GetInt32Entry("SvrCtrkChnl_AsyncMode")
+                .DexAsyncMode = _FileHandler.GetInt32Entry("SvrCtrlChnl_AsyncMode")
                 .DexIsBroadCastChannel = _FileHandler.GetBoolEntry("SvrCtrlChnl_IsBroadCastChannel")
                 .DexOnlyConnWithBroadCast = _FileHandler.GetBoolEntry("SvrCtrlChnl_OnlyConnWithBrdCst")
                 .DexBroadCastOnlyWithUser = _FileHandler.GetBoolEntry("SvrCtrlChnl_BroadCastOnlyWithUser")
