@@ -303,11 +303,12 @@ Namespace DEX
         ''' <remarks>Returns nothing if there is no request avaible, waiting for external process</remarks>
         Public ReadOnly Property ExternRequest() As KsDexRequest
             Get
-                If _ExtReq Is Nothing Then Return Nothing
+                Dim req As KsDexRequest = _ExtReq
+                If req Is Nothing Then Return Nothing
 
-                SyncLock _ExtReq
+                SyncLock req
                     _ExtHdlStates = KsSvrExternWorkerHandlingStates.WorkerHandlesData
-                    Return _ExtReq.MyClone
+                    Return req.MyClone
                 End SyncLock
             End Get
         End Property
