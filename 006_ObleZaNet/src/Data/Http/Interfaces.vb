@@ -245,7 +245,7 @@ Namespace Data.Http
                 Else
                     If String.IsNullOrEmpty(xlocTitl) Then xlocTitl = "Servermessage"
                     If xlocStyle = MsgBoxStyle.OkOnly Then xlocStyle = MsgBoxStyle.Information
-                    If Not String.IsNullOrEmpty(xlocSource) Then MsgText = xlocSource & vbNewLine & vbNewLine
+                    If Not String.IsNullOrEmpty(_Src) Then MsgText = xlocSource & vbNewLine & vbNewLine
                     MsgText &= xlocMsg
                 End If
                 Return MsgBox(MsgText, xlocStyle, xlocTitl)
