@@ -1335,10 +1335,10 @@ Partial Public Class KsHttpMessageBase
 
                 Me._UseSSL = False
                 tmp = Me._complURI.Substring(7)
-                ipos = tmp.IndexOf("/")
+                ipos = tmp.IndexOfAny(New Char() {"/"c, "?"c, "#"c})
                 If ipos > -1 Then
                     Me._Server = tmp.Substring(0, ipos)
-                    Me._URI = tmp.Substring(ipos)
+                    Me._URI = If(tmp(ipos) = "/"c, "", "/") & tmp.Substring(ipos)
                 Else
                     Me._Server = tmp
                     Me._URI = "/"
@@ -1355,10 +1355,10 @@ Partial Public Class KsHttpMessageBase
             ElseIf Me._complURI.ToLower.StartsWith("https://") Then
                 Me._UseSSL = True
                 tmp = Me._complURI.Substring(8)
-                ipos = tmp.IndexOf("/")
+                ipos = tmp.IndexOfAny(New Char() {"/"c, "?"c, "#"c})
                 If ipos > -1 Then
                     Me._Server = tmp.Substring(0, ipos)
-                    Me._URI = tmp.Substring(ipos)
+                    Me._URI = If(tmp(ipos) = "/"c, "", "/") & tmp.Substring(ipos)
                 Else
                     Me._Server = tmp
                     Me._URI = "/"
