@@ -779,7 +779,7 @@ Public Class KsHttpTcpClient
                     Try
                         ' Lets queued data drain for up to LingerTime milliseconds before the
                         ' socket is released.
-                        Me._TcpConn.Client.Close(Me._LingerTime)
+                        Me._TcpConn.Client.Close(CInt(System.Math.Ceiling(Me._LingerTime / 1000.0)))
                     Finally
                         Try
                             Me._TcpConn.Client.Disconnect(Reuse)
