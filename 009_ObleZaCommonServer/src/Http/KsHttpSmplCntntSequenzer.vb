@@ -680,13 +680,7 @@ Public Class KsHttpSmplCntntSequenzer
                                 ' The response body is kept Base64-encoded in _ReturnedData. An
                                 ' earlier entry with the same InstanceID is replaced.
                                 _SendContent.OkSend(_ReturnCode, _ReturnMsg, _ReturnedType, _ReturnedData)
-                                SyncLock _RespColl
-                                    If _RespColl.ContainsKey(_SendContent.InstanceID) Then
-                                        _RespColl(_SendContent.InstanceID) = _SendContent
-                                    Else
-                                        _RespColl.Add(_SendContent.InstanceID, _SendContent)
-                                    End If
-                                End SyncLock
+                                KeepResponse()
                             Else
                                 _SendContent.OkSend(_ReturnCode, _ReturnMsg)
                             End If
@@ -789,13 +783,7 @@ Public Class KsHttpSmplCntntSequenzer
                             If exitSend Or _SendContent.RemainTries = 0 Then
                                 _SendContent.AddTry(_ReturnCode, _ReturnMsg, _ReturnedType, _ReturnedData)
                                 If UseResponses Then
-                                    SyncLock _RespColl
-                                        If _RespColl.ContainsKey(_SendContent.InstanceID) Then
-                                            _RespColl(_SendContent.InstanceID) = _SendContent
-                                        Else
-                                            _RespColl.Add(_SendContent.InstanceID, _SendContent)
-                                        End If
-                                    End SyncLock
+                                    KeepResponse()
                                 End If
 
                                 WriteUnsent(_SendContent.ToDataString)
@@ -1145,6 +1133,20 @@ Public Class KsHttpSmplCntntSequenzer
             Return -1
         End Try
     End Function
+
+    ''' <summary>
+    ''' Puts _SendContent into the response collection under its lock. An earlier entry with the
+    ''' same InstanceID is replaced.
+    ''' </summary>
+    Private Sub KeepResponse()
+        SyncLock _RespColl
+            If _RespColl.ContainsKey(_SendContent.InstanceID) Then
+                _RespColl(_SendContent.InstanceID) = _SendContent
+            Else
+                _RespColl.Add(_SendContent.InstanceID, _SendContent)
+            End If
+        End SyncLock
+    End Sub
 
 #End Region
 
