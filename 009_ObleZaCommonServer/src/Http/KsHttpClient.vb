@@ -11,7 +11,6 @@ Public Class KsHttpClient
     Private _HttpConn As KsHttpTcpAsyncClient = New KsHttpTcpAsyncClient("", "", "", 10)
     Private _IsBussy As Boolean = False
     Private _Abbort As Boolean = False
-    Private _UseSSL As Boolean = False
 
     Public Event SendProgress As KsSvrClientProgressEventHandler
     Public Event ReceiveProgress As KsSvrClientProgressEventHandler
@@ -172,7 +171,6 @@ Public Class KsHttpClient
             Return _HttpConn.UseSSL
         End Get
         Set(ByVal value As Boolean)
-            _UseSSL = value
             _HttpConn.UseSSL = value
         End Set
     End Property
