@@ -204,7 +204,7 @@ Public Class KsDexUser
             ' entries.
             If Right.IndexOf(";") > 0 Then Return False
             ' Not added again if already found. For example, "" plus "read" gives ";read".
-            If (_OpRights & ";").IndexOf(";" & Right & ";") < 0 Then _OpRights &= (";" & Right)
+            If Not HasRight(Right) Then _OpRights &= (";" & Right)
             Return True
         Catch ex As Exception
             Return False
@@ -262,11 +262,11 @@ Public Class KsDexUser
     Public Function RemoveRight(ByVal Right As String) As Boolean Implements IKsDexUserAdmin.RemoveRight
         Try
             If Right.IndexOf(";") > 0 Then Return False
-            If (_OpRights & ";").IndexOf(";" & Right & ";") < 0 Then Return True
+            Dim from As Integer = (_OpRights & ";").IndexOf(";" & Right & ";")
+            If from < 0 Then Return True
 
             ' Cuts from the ';' before the right up to the next ';' or the end. For example,
             ' removing "bc" from ";a;bc;d": from=2, till=5, result ";a;d".
-            Dim from As Integer = (_OpRights & ";").IndexOf(";" & Right & ";")
             Dim till As Integer = _OpRights.IndexOf(";", from + 1)
             If till < 0 Then till = _OpRights.Length
 
