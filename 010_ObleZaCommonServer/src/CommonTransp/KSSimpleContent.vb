@@ -232,13 +232,7 @@ Public Class KSSimpleContent
 
     Default Public ReadOnly Property DataItem(Index As Integer) As KSSimpleContentDataset
         Get
-            Dim ret As KSSimpleContentDataset
-            Try
-                ret = _DataCol.Item(Index)
-            Catch ex As Exception
-                Throw
-            End Try
-            Return ret
+            Return _DataCol.Item(Index)
         End Get
     End Property
 
