@@ -312,35 +312,31 @@ Friend Class KsHttpTcpAsyncClient
                         ' the host name used when the server certificate is checked in
                         ' ValidateSslServerCert.
                         ssl = _SslStream
-                        Try
-                            If ssl Is Nothing Then
-                                ssl = New SslStream(MyStream, False, AddressOf ValidateSslServerCert)
-                                ssl.AuthenticateAsClient(_Adress)
-                                _SslStream = ssl
-                            End If
+                        If ssl Is Nothing Then
+                            ssl = New SslStream(MyStream, False, AddressOf ValidateSslServerCert)
+                            ssl.AuthenticateAsClient(_Adress)
+                            _SslStream = ssl
+                        End If
 
-                            Do
-                                NumBytesRead = MemStream.Read(Buffer, 0, Buffer.Length)
-                                _SndPrg.Total = MemStream.Length
-                                _SndPrg.Current += NumBytesRead
+                        Do
+                            NumBytesRead = MemStream.Read(Buffer, 0, Buffer.Length)
+                            _SndPrg.Total = MemStream.Length
+                            _SndPrg.Current += NumBytesRead
 
-                                ssl.Write(Buffer, 0, NumBytesRead)
-                                _BytesSend += NumBytesRead
-                                NumBytesWritten += NumBytesRead
-                                FireProgEvent(NumBytesWritten, MemStream.Length, True, Nothing)
-                                _LastActionTime = Now()
+                            ssl.Write(Buffer, 0, NumBytesRead)
+                            _BytesSend += NumBytesRead
+                            NumBytesWritten += NumBytesRead
+                            FireProgEvent(NumBytesWritten, MemStream.Length, True, Nothing)
+                            _LastActionTime = Now()
 
 
-                            Loop Until (NumBytesRead < Buffer.Length) Or _StopWork
-                            MemStream.Close()
+                        Loop Until (NumBytesRead < Buffer.Length) Or _StopWork
+                        MemStream.Close()
 
-                            'Flush der temporären Puffer um sicherzustelelen, dass alle Informationen an
-                            'diegrundlegende Datenflusses gesendet werden
-                            'Zusätzlich den Quell- und Zielpuffer leeren. 
-                            ssl.Flush()
-                        Catch ex As Exception
-                            Throw
-                        End Try
+                        'Flush der temporären Puffer um sicherzustelelen, dass alle Informationen an
+                        'diegrundlegende Datenflusses gesendet werden
+                        'Zusätzlich den Quell- und Zielpuffer leeren. 
+                        ssl.Flush()
                     End If                    'Nun auf die Response warten
                     _ClassState = KsHttpClntChannelStates.WaitForResponse
                     _LastActionTime = Now()
