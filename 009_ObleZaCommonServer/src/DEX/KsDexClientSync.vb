@@ -373,6 +373,10 @@ Public Class KsDexClientSync
         End If
         If ConnectToServer(AdressIP, Port, UseSSL, ConnTimeOut) Then
             Try
+                ' The result reflects the control connection only. Whether the broadcast channel
+                ' connected is read from BroadCastConn. A broadcast failure leaves the control
+                ' channel open and reports through LastRetCode; only an abort or an exception
+                ' returns False.
                 ConnectToServer = _Connected
                 WriteLog("DCLT - Start open Broadcast")
                 Dim myArg As KsSvrClientProgressEventArgs = Nothing
@@ -490,11 +494,6 @@ Public Class KsDexClientSync
                                 ' broadcast message gives -8.
                                 If _BCMyResp.RequestID.Equals(myReq.RequestID) Then
                                     _BroadCastConn = (_BCMyResp.ReturnCode = 1)
-                                    ' The result reflects the control connection only. Whether the
-                                    ' broadcast channel connected is read from BroadCastConn.
-                                    ' Every broadcast failure path leaves the control channel open
-                                    ' and reports through LastRetCode.
-                                    ConnectToServer = _Connected
                                     _LastRetCode = _BCMyResp.ReturnCode
                                     _LastRetMsg = _BCMyResp.ReturnMessage
                                     _BcReadyToSend = _BroadCastConn
