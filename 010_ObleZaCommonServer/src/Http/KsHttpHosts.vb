@@ -132,20 +132,16 @@ Namespace Http
                                     If Not sBinLine.ToLower.StartsWith(cSTDPORTTOKKEN.ToLower) Then
                                         HostInfo = New KsHttpHost(sBinLine)
                                     Else
-                                        ' TryParse writes 0 to the field on failure, so the reset
-                                        ' to 80 is needed.
-                                        If Not Integer.TryParse(sBinLine.Substring(cSTDPORTTOKKEN.Length, sBinLine.Length - cSTDPORTTOKKEN.Length).Trim, _StdPort) Then
-                                            _StdPort = 80
-                                        End If
+                                        ' TryParse writes 0 to the field on failure, which the
+                                        ' setter, like any port out of range, turns into 80.
+                                        Integer.TryParse(sBinLine.Substring(cSTDPORTTOKKEN.Length, sBinLine.Length - cSTDPORTTOKKEN.Length).Trim, _StdPort)
                                         StdPort = _StdPort
                                     End If
                                 Else
                                     If Not sTrimLine.ToLower.StartsWith(cSTDPORTTOKKEN.ToLower) Then
                                         HostInfo = New KsHttpHost(sTrimLine)
                                     Else
-                                        If Not Integer.TryParse(sTrimLine.Substring(cSTDPORTTOKKEN.Length, sTrimLine.Length - cSTDPORTTOKKEN.Length).Trim, _StdPort) Then
-                                            _StdPort = 80
-                                        End If
+                                        Integer.TryParse(sTrimLine.Substring(cSTDPORTTOKKEN.Length, sTrimLine.Length - cSTDPORTTOKKEN.Length).Trim, _StdPort)
                                         StdPort = _StdPort
                                     End If
                                 End If
