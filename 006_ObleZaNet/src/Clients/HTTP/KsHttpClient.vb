@@ -1758,8 +1758,6 @@ FinishIt:
                        Not (_Abort Or DoDisposing() Or dataFnsh Or _AbortThread)
 
             If dataFnsh Then
-                PingRqst.Dispose()
-                PingRqst = Nothing
                 Return False
             End If
 
