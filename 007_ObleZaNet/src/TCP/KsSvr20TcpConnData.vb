@@ -416,8 +416,6 @@ Namespace TCP
         Dim Bff As Integer = Value
         If Bff < 1 Then
           Value = 0
-        ElseIf Bff < 1 OrElse Bff > 1024 Then
-          Value = Bff
         End If
         _BffSizeSnd = Value
       End Set
@@ -431,8 +429,6 @@ Namespace TCP
         Dim Bff As Integer = Value
         If Bff < 1 Then
           Value = 0
-        ElseIf Bff < 1 OrElse Bff > 1024 Then
-          Value = Bff
         End If
         _BffSizeRec = Value
       End Set
