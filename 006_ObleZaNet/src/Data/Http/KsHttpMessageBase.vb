@@ -1712,59 +1712,56 @@ Partial Public Class KsHttpMessageBase
                         If semiCol.StartsWith("KsPROGR=") Then
 
                             'incoming process-prgr- und -msg-chunks parsen und auswerten
-                            If semiCol.StartsWith("KsPROGR=") Then
-                                ' A zero-size chunk with a KsPROGR extension carries only progress
-                                ' and has no data block.
-                                prgChnk = New KsHttpPrgrChnk
-                                If (Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing)) AndAlso prgChnk.FromData(semiCol) Then
-                                    Dim DoAbort As Boolean = False
-                                    Dim args As KsHttpChnkPrgsEventArgs
-                                    Dim kilo As KsHttpChnkPrgr
-                                    For mappingkey As Integer = 0 To 2
-                                        kilo = prgChnk(mappingkey)
-                                        If Not kilo.IsEmpty Then
-                                            If Me._FireChnkPrgrEvent Then
-                                                args = New KsHttpChnkPrgsEventArgs(mappingkey, prgChnk(mappingkey))
-                                                RaiseEvent ChunkProgress(Me, args)
-                                                Me._CtrlAbortReqst = Me._CtrlAbortReqst Or args.Abort
-                                            End If
-                                            If Not Me._DelegateProgress Is Nothing Then
-                                                Dim i32 As KsHttpChnkPrgr = prgChnk(mappingkey)
-                                                Me._DelegateProgress(Me, mappingkey, i32.MinI32, i32.MaxI32, i32.ValI32, i32.Message, DoAbort)
-                                                Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
-                                            End If
-                                            If Not Me._DelegateProgress2 Is Nothing Then
-                                                Dim i64 As KsHttpChnkPrgr = prgChnk(mappingkey)
-                                                Me._DelegateProgress2(Me, mappingkey, i64.MinI64, i64.MaxI64, i64.ValI64, i64.Message, DoAbort)
-                                                Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
-                                            End If
+                            ' A zero-size chunk with a KsPROGR extension carries only progress
+                            ' and has no data block.
+                            prgChnk = New KsHttpPrgrChnk
+                            If (Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing)) AndAlso prgChnk.FromData(semiCol) Then
+                                Dim DoAbort As Boolean = False
+                                Dim args As KsHttpChnkPrgsEventArgs
+                                Dim kilo As KsHttpChnkPrgr
+                                For mappingkey As Integer = 0 To 2
+                                    kilo = prgChnk(mappingkey)
+                                    If Not kilo.IsEmpty Then
+                                        If Me._FireChnkPrgrEvent Then
+                                            args = New KsHttpChnkPrgsEventArgs(mappingkey, prgChnk(mappingkey))
+                                            RaiseEvent ChunkProgress(Me, args)
+                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or args.Abort
                                         End If
-                                    Next
+                                        If Not Me._DelegateProgress Is Nothing Then
+                                            Dim i32 As KsHttpChnkPrgr = prgChnk(mappingkey)
+                                            Me._DelegateProgress(Me, mappingkey, i32.MinI32, i32.MaxI32, i32.ValI32, i32.Message, DoAbort)
+                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
+                                        End If
+                                        If Not Me._DelegateProgress2 Is Nothing Then
+                                            Dim i64 As KsHttpChnkPrgr = prgChnk(mappingkey)
+                                            Me._DelegateProgress2(Me, mappingkey, i64.MinI64, i64.MaxI64, i64.ValI64, i64.Message, DoAbort)
+                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
+                                        End If
+                                    End If
+                                Next
 
-                                End If
+                            End If
 
-                                ' Drop the size line and its CRLF (chnkLine + 2 bytes), and the empty
-                                ' line that closes the zero-size chunk when it follows, and keep
-                                ' the rest. When bytes remain, chnkLen is set to their count so
-                                ' the loop parses them in the next pass.
-                                If chnkStrng.Substring(chnkLine + 2).StartsWith(ControlChars.CrLf) Then chnkLine += 2
-                                If (Me._ChunkStream.Length - (chnkLine + 2)) > 0 Then
-                                    Dim rest(0 To Me._ChunkStream.Length - (chnkLine + 2) - 1) As Byte
-                                    Dim red As Integer
-                                    Me._ChunkStream.Position = chnkLine + 2
-                                    red = Me._ChunkStream.Read(rest, 0, rest.Length)
-                                    Me._ChunkStream.Close()
-                                    Me._ChunkStream.Dispose()
-                                    Me._ChunkStream = New MemoryStream
-                                    Me._ChunkStream.Write(rest, 0, red)
-                                    chnkLen = red
-                                Else
-                                    Me._ChunkStream.Close()
-                                    Me._ChunkStream.Dispose()
-                                    Me._ChunkStream = New MemoryStream
-                                    'end of all chunks, auf 0-Chunk prüfen, leerzeile folgt noch... CrLf\r\nCR LF
-                                End If
-
+                            ' Drop the size line and its CRLF (chnkLine + 2 bytes), and the empty
+                            ' line that closes the zero-size chunk when it follows, and keep
+                            ' the rest. When bytes remain, chnkLen is set to their count so
+                            ' the loop parses them in the next pass.
+                            If chnkStrng.Substring(chnkLine + 2).StartsWith(ControlChars.CrLf) Then chnkLine += 2
+                            If (Me._ChunkStream.Length - (chnkLine + 2)) > 0 Then
+                                Dim rest(0 To Me._ChunkStream.Length - (chnkLine + 2) - 1) As Byte
+                                Dim red As Integer
+                                Me._ChunkStream.Position = chnkLine + 2
+                                red = Me._ChunkStream.Read(rest, 0, rest.Length)
+                                Me._ChunkStream.Close()
+                                Me._ChunkStream.Dispose()
+                                Me._ChunkStream = New MemoryStream
+                                Me._ChunkStream.Write(rest, 0, red)
+                                chnkLen = red
+                            Else
+                                Me._ChunkStream.Close()
+                                Me._ChunkStream.Dispose()
+                                Me._ChunkStream = New MemoryStream
+                                'end of all chunks, auf 0-Chunk prüfen, leerzeile folgt noch... CrLf\r\nCR LF
                             End If
 
                         Else
