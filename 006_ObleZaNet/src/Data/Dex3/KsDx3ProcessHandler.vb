@@ -2023,10 +2023,9 @@ Namespace Data.Dex3
                 _LastExcpt = ex
                 If fShrd IsNot Nothing Then
                     Dim tfn As String = fShrd.Name
-                    Try
-                        fShrd.Close()
-                    Catch
-                    End Try
+                    With New FileHelp()
+                        .CloseFile(fShrd)
+                    End With
                     Try
                         File.Delete(tfn)
                     Catch
