@@ -665,15 +665,13 @@ Namespace DEX
                                                             If _Params.GenFireTraceEvents > 2 Then RaiseEvent ConnectionEvent(Me, New KsSvrConnEventArgs(Me._AdressIP & " " & Resp.ReturnMessage & " (ConnID: " & Req.ConnID & ")", 3))
                                                         Else
                                                             _ConnID = Req.ConnID
-                                                            SyncLock _ChannelDict
-                                                                _ChannelDict.Add(_ConnID, Me)
-                                                                If _ChannelDict.ContainsKey(_AdressIP) Then _ChannelDict.Remove(_AdressIP)
-                                                                With Resp
-                                                                    .RemoteEP = _AdressIP
-                                                                    .ReturnCode = 1
-                                                                    .ReturnMessage = KsDexHelpers.GetDexStatusMsg(.ReturnCode)
-                                                                End With
-                                                            End SyncLock
+                                                            _ChannelDict.Add(_ConnID, Me)
+                                                            If _ChannelDict.ContainsKey(_AdressIP) Then _ChannelDict.Remove(_AdressIP)
+                                                            With Resp
+                                                                .RemoteEP = _AdressIP
+                                                                .ReturnCode = 1
+                                                                .ReturnMessage = KsDexHelpers.GetDexStatusMsg(.ReturnCode)
+                                                            End With
                                                         End If
                                                         End SyncLock
 
