@@ -341,7 +341,7 @@ Namespace HTTPv2
                 _LstnIP = _Settings.MainLocalIP
                 _LstnPrt = _Settings.MainLocalPort
                 _LstnSSL = _Settings.MainUseSSL
-                If Not _Listener Is Nothing AndAlso Not _Listener.IsDisposed Then
+                If Not _Listener Is Nothing Then
                     _Listener.Dispose()
                 End If
                 _Listener = New KsSvrTcpListener(_Settings.MainLogger, System.Net.IPAddress.Parse(_LstnIP), _LstnPrt, _LstnSSL)
@@ -717,7 +717,7 @@ Namespace HTTPv2
                 End If
 
                 ' Listener beenden
-                If Not _Listener Is Nothing AndAlso Not _Listener.IsDisposed Then
+                If Not _Listener Is Nothing Then
                     _Listener.Dispose()
                 End If
 
