@@ -417,7 +417,7 @@ Namespace HTTPv2
 						' Receive data
 						If TcpReceive(_TempBuff, 0, _ReceivedBytes) AndAlso _ReceivedBytes > 0 Then
 							' The parser receives the bytes as Base64 text, not raw bytes.
-							If _ReceivedBytes > 0 Then _MsgReceiveState = _NewRequest.AddReceivedData(Convert.ToBase64String(_TempBuff, 0, _ReceivedBytes))
+							_MsgReceiveState = _NewRequest.AddReceivedData(Convert.ToBase64String(_TempBuff, 0, _ReceivedBytes))
 						Else
 							Dim _TimeSpan As TimeSpan = DateTime.UtcNow.Subtract(_StartTime)
 							' GenActionTimeOut is compared with TotalSeconds, so it is in seconds.
