@@ -1010,8 +1010,6 @@ CLOSING_CONN:
 
                     TcpReceive2 = True
 
-                    Dim btime As DateTime
-
                     If Check Then
 
                         If _TcpClient.Available > 0 Then
@@ -1025,18 +1023,15 @@ CLOSING_CONN:
 
                     Else
 
-                        btime = DateTime.UtcNow
-
-                        Do
-                            System.Threading.Thread.Sleep(10)
-                            If Not _StopSend Then
-                                errPhase = 2
-                                Received = WorkStream.Read(Data, offset, Data.Length)
-                                If Received = 0 Then Return False
-                                If Received > 0 Then _LastActionTime = DateTime.UtcNow
-                                _BytesRec += Received
-                            End If
-                        Loop Until Received > 0 Or DateTime.UtcNow.Subtract(btime).TotalMilliseconds > 250 Or _StopSend
+                        ' Read blocks until data arrives; 0 means the peer has closed.
+                        System.Threading.Thread.Sleep(10)
+                        If Not _StopSend Then
+                            errPhase = 2
+                            Received = WorkStream.Read(Data, offset, Data.Length)
+                            If Received = 0 Then Return False
+                            _LastActionTime = DateTime.UtcNow
+                            _BytesRec += Received
+                        End If
 
                         If _StopSend Then Return False
 
