@@ -210,7 +210,7 @@ Namespace Http
         Private Sub FactoryWork()
             Try
                 _Working = True
-                Dim BussyWorkIDs As New Microsoft.VisualBasic.Collection, FreeWorkIDs As New Microsoft.VisualBasic.Collection, Work As IKsHttpWorkerPrgr
+                Dim FreeWorkIDs As New Microsoft.VisualBasic.Collection, Work As IKsHttpWorkerPrgr
                 Do
                     ' Counts are rebuilt from scratch on every pass and read by the count
                     ' properties without a lock. Readers on other threads see the last pass's
@@ -218,12 +218,10 @@ Namespace Http
                     _WorkCntCrnt = _WrkDict.Count
                     _WorkCntBussy = 0
                     _WorkCntFree = 0
-                    BussyWorkIDs.Clear()
                     FreeWorkIDs.Clear()
                     For Each Work In _WrkDict.Values
                         If (Work.IsBussy) Then
                             _WorkCntBussy += 1
-                            BussyWorkIDs.Add(Work.WorkerID)
                         Else
                             _WorkCntFree += 1
                             FreeWorkIDs.Add(Work.WorkerID)
@@ -236,12 +234,10 @@ Namespace Http
                         _WorkCntCrnt = _WrkDict.Count
                         _WorkCntBussy = 0
                         _WorkCntFree = 0
-                        BussyWorkIDs.Clear()
                         FreeWorkIDs.Clear()
                         For Each Work In _WrkDict.Values
                             If (Work.IsBussy) Then
                                 _WorkCntBussy += 1
-                                BussyWorkIDs.Add(Work.WorkerID)
                             Else
                                 _WorkCntFree += 1
                                 FreeWorkIDs.Add(Work.WorkerID)
