@@ -206,43 +206,37 @@ Namespace Http
             End Get
         End Property
 
+        '''<summary>Recounts the pooled workers and lists the free ones.</summary>
+        Private Sub CountWorkers(ByVal FreeWorkIDs As Microsoft.VisualBasic.Collection)
+            _WorkCntCrnt = _WrkDict.Count
+            _WorkCntBussy = 0
+            _WorkCntFree = 0
+            FreeWorkIDs.Clear()
+            For Each Work As IKsHttpWorkerPrgr In _WrkDict.Values
+                If (Work.IsBussy) Then
+                    _WorkCntBussy += 1
+                Else
+                    _WorkCntFree += 1
+                    FreeWorkIDs.Add(Work.WorkerID)
+                End If
+            Next
+        End Sub
+
         '''<summary>Thread work</summary>
         Private Sub FactoryWork()
             Try
                 _Working = True
-                Dim FreeWorkIDs As New Microsoft.VisualBasic.Collection, Work As IKsHttpWorkerPrgr
+                Dim FreeWorkIDs As New Microsoft.VisualBasic.Collection
                 Do
                     ' Counts are rebuilt from scratch on every pass and read by the count
                     ' properties without a lock. Readers on other threads see the last pass's
                     ' values.
-                    _WorkCntCrnt = _WrkDict.Count
-                    _WorkCntBussy = 0
-                    _WorkCntFree = 0
-                    FreeWorkIDs.Clear()
-                    For Each Work In _WrkDict.Values
-                        If (Work.IsBussy) Then
-                            _WorkCntBussy += 1
-                        Else
-                            _WorkCntFree += 1
-                            FreeWorkIDs.Add(Work.WorkerID)
-                        End If
-                    Next
+                    CountWorkers(FreeWorkIDs)
                     If (_WorkCntCrnt > _MaxWorkerAllowed) Then
                         For Each WorkID As String In FreeWorkIDs
                             _WrkDict.Remove(WorkID)
                         Next
-                        _WorkCntCrnt = _WrkDict.Count
-                        _WorkCntBussy = 0
-                        _WorkCntFree = 0
-                        FreeWorkIDs.Clear()
-                        For Each Work In _WrkDict.Values
-                            If (Work.IsBussy) Then
-                                _WorkCntBussy += 1
-                            Else
-                                _WorkCntFree += 1
-                                FreeWorkIDs.Add(Work.WorkerID)
-                            End If
-                        Next
+                        CountWorkers(FreeWorkIDs)
                     End If
                     If (_MainTaskHdlr IsNot Nothing) Then
                         Dim MainTask As KsPrgrTaskHdlr
