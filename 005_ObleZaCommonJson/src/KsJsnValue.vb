@@ -719,11 +719,7 @@ Public Class KsJsnValue
             ' Falle eines Arrays oder Object. Die Zeichencodierung
             ' in einem UTF8-Stream ist binär besser vergleichbar...
 
-            If bgelesen = -1 Then
-                EndPos = Stream.Position
-            Else
-                EndPos = Stream.Position
-            End If
+            EndPos = Stream.Position
 
             ' The byte count includes the comma when one was found. For example, start 10 and
             ' a comma at 14 leave the position at 15, so 5 bytes are read.
