@@ -39,7 +39,7 @@ Public Class DAPPackageDecodeException : Inherits DAPBaseException
         ' text.
         Dim strReturn As String = "Function: """ & [Function] & """ --> " & Me.Message
         If Me.InnerException IsNot Nothing Then strReturn &= " (" & MyBase.ToString() & ")"
-        If [Function] Is Nothing OrElse [Function].Trim.Length = 0 Then
+        If [Function].Trim.Length = 0 Then
             strReturn = "Function: unknown --> Unexpacted exception or a function delivered a returnvalue that indicates a failure(" & MyBase.ToString() & ")"
         End If
         Return strReturn

@@ -39,7 +39,7 @@ Public Class DAPPackageStructureException : Inherits DAPBaseException
         Dim strReturn As String = "Function: """ & [Function] & """ --> " & Me.Message
         If InnerException IsNot Nothing Then strReturn &= " ---> " & InnerException.ToString()
         If StackTrace IsNot Nothing Then strReturn &= Environment.NewLine & StackTrace
-        If [Function] Is Nothing OrElse [Function].Trim.Length = 0 Then
+        If [Function].Trim.Length = 0 Then
             strReturn = "Function: unknown --> The structure of the client-data-package isn't correct(" & MyBase.ToString() & ")"
         End If
         Return strReturn

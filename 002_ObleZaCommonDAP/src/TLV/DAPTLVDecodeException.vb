@@ -50,7 +50,7 @@ Namespace TLV
 		Public Overrides Function ToString() As String
 			Dim Result As String = "Function: """ & Me.[Function] & """ --> " & MyBase.Message
 
-			If String.IsNullOrEmpty(Me.[Function]) OrElse Me.[Function].Trim.Length = 0 Then
+			If Me.[Function].Trim.Length = 0 Then
 				Result = "Function: unknown --> " & BASEMSG & "(" & MyBase.ToString() & ")"
 			End If
 
