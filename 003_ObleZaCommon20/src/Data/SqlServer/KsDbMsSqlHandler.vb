@@ -674,9 +674,6 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
                 Case "xml"
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.Xml, Fld.Size)
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(Data))
-                Case "udt", "structured", "sql_variant"
-                    AddToLog(New ApplicationException("Datentyp (""" & Fld.DbTypeName & """) wird nicht unterstützt!"))
-                    Return False
                 Case Else
                     AddToLog(New ApplicationException("Datentyp (""" & Fld.DbTypeName & """) wird nicht unterstützt!"))
                     Return False
