@@ -550,10 +550,8 @@ Namespace FileHandling
                 End If
                 fInfo = Nothing
                 If Encrypt Then
-                    _FleStrm.Position = 0
                     Return pvtEnCryptFile(_FleStrm, tmpStrm, Pwd, False)
                 Else
-                    _FleStrm.Position = 0
                     Return pvtDeCryptFile(_FleStrm, tmpStrm, Pwd, False)
                 End If
             Catch ex As Exception
@@ -602,7 +600,6 @@ Namespace FileHandling
                     ' KeepSourceOpen True keeps the instance stream open for the optional wipe.
                     ' The crypt stream is closed by the call, so the size and hash read below see
                     ' the flushed file.
-                    _FleStrm.Position = 0
                     If Not pvtEnCryptFile(_FleStrm, tmpCryFStrm, Pwd, True) Then
                         tmpRt = False
                     Else
@@ -1092,12 +1089,13 @@ Namespace FileHandling
         End Function
         ''' <summary>
         ''' Each plaintext chunk is encrypted separately and appended, so the output is a sequence
-        ''' of independently encrypted blocks rather than one stream. Reading starts at the source's
-        ''' current position. The destination is always closed on exit, even when the password is
+        ''' of independently encrypted blocks rather than one stream. Reading starts at the start of
+        ''' the source. The destination is always closed on exit, even when the password is
         ''' empty and nothing was written.
         ''' </summary>
         Private Function pvtEnCryptFile(ByVal SourceStrm As Stream, ByVal DestStrm As Stream, ByVal PassWord As String, ByVal KeepSourceOpen As Boolean) As Boolean
             Try
+                SourceStrm.Position = 0
                 If String.IsNullOrEmpty(PassWord) Then Return False
                 Const cFileBuffer As Integer = 1024 * 1024
                 Dim Data(cFileBuffer - 1) As Byte
@@ -1135,6 +1133,7 @@ Namespace FileHandling
         End Function
         Private Function pvtDeCryptFile(ByVal SourceStrm As Stream, ByVal DestStrm As Stream, ByVal PassWord As String, ByVal KeepSourceOpen As Boolean) As Boolean
             Try
+                SourceStrm.Position = 0
                 If String.IsNullOrEmpty(PassWord) Then Return False
                 ' This buffer must stay exactly 16 bytes larger than the encrypt buffer.
                 ' Ciphertext is read back in slices of 1 MiB + 16 bytes, so decryption splits the
