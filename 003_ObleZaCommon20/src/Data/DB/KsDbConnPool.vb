@@ -854,12 +854,11 @@ Public Class KsDbConnPool : Implements IDisposable
 				Coll.Clear()
 			Loop Until _StopWork
 		Catch ex As Exception
-			' An abort is raised again when this block ends, so the field is cleared here as well.
+		Finally
+			' This is the only signal Stop, Dispose and IsWorking rely on to see that the thread has
+			' ended, also after an abort.
 			_MyThread = Nothing
 		End Try
-		' This is the only signal Stop, Dispose and IsWorking rely on to see that the thread has
-		' ended.
-		_MyThread = Nothing
 	End Sub
 
 #End Region
