@@ -444,11 +444,7 @@ Namespace Security
         'Prüfen, ob ChryptData entschlüsseln oder verschlüsseln soll
         If Encrypt Then
           'Ergebnis des Verschlüsselungsalgorithmus
-          If ResultAsBase64 Then
-            Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
-          Else
-            Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
-          End If
+          Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
         Else
           'Ergebnis des Entschlüsselungsalgorithmus
           If ResultAsBase64 Then
@@ -495,11 +491,7 @@ Namespace Security
         'Prüfen, ob ChryptData entschlüsseln oder verschlüsseln soll
         If Encrypt Then
           'Ergebnis des Verschlüsselungsalgorithmus
-          If ResultAsBase64 Then
-            Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
-          Else
-            Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
-          End If
+          Return Convert.ToBase64String(EncryptData(PlainData, KeySrc))
         Else
           'Ergebnis des Entschlüsselungsalgorithmus
           If ResultAsBase64 Then
