@@ -37,11 +37,7 @@ Namespace TlvBinary
 
         Default Public ReadOnly Property Item(ByVal Index As Int32) As T
             Get
-                Try
-                    Return CType(List(Index), T)
-                Catch ex As Exception
-                    Throw
-                End Try
+                Return CType(List(Index), T)
             End Get
         End Property
 

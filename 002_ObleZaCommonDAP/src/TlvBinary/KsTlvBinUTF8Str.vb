@@ -833,8 +833,6 @@ Namespace TlvBinary
                     FMT.Serialize(MS, Value)
                     MS.Position = 0
                     SetDataBytes(MS.ToArray)
-                Catch ex As Exception
-                    Throw
                 Finally
                     MS.Close()
                 End Try
