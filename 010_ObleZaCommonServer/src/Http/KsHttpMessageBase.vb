@@ -877,7 +877,7 @@ Namespace Http
                 'Index übernehmen.
                 _HdrPos = tmpIdxOfDataBeg
                 'Header übernehmen
-                If Not Me.ParseHeader(_Enc.GetString(bytData, 0, _HdrPos - 1)) Then
+                If Not Me.ParseHeader(_Enc.GetString(bytData, 0, _HdrPos)) Then
                     Return False
                 End If
                 'Daten übernehmen
@@ -950,15 +950,16 @@ Namespace Http
         Public Overridable Function WriteData(ByVal Buffer() As Byte, ByVal Offset As Integer, ByVal Length As Integer) As Boolean
             Try
                 If _BlobIsUsed Then
-                    Return Me.BlobDataWrite(Buffer, _BlobFilePos, Length)
+                    Return Me.BlobDataWrite(Buffer.Skip(Offset).ToArray, _BlobFilePos, Length)
                 Else
-                    _ContentData.Write(Buffer, 0, Buffer.Length)
+                    _ContentData.Write(Buffer, Offset, Length)
                     'Sonderfall wir switchen von Internen Data Speicher in Blob
                     If _ContentData.Length > _ExtSwtchLevel And _BlobAutoUseReceive Then
                         'Blob nun holen.
-                        Return Me.BlobDataWrite(Buffer, _BlobFilePos, Length)
+                        Return Me.BlobDataWrite(_ContentData.ToArray, _BlobFilePos)
                     End If
                 End If
+                Return True
             Catch ex As Exception
                 Return False
             Finally
@@ -1055,6 +1056,7 @@ Namespace Http
             Try
                 If String.IsNullOrEmpty(_FileName) Then
                     _FileName = System.IO.Path.GetTempFileName
+                    _FleStrmData = New FileStream(_FileName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
                 Else
                     'External Stream aus File öffnen oder Anlegen.
                     Dim tmpFI As New FileInfo(_FileName)
@@ -1099,6 +1101,7 @@ Namespace Http
                     Finally
                         Try
                             Me._FleStrmData.Dispose()
+                            Me._FleStrmData = Nothing
                         Catch ex As Exception
 
                         End Try
@@ -1472,9 +1475,9 @@ Namespace Http
                             cRead = -1
                         End If
                     Else
-                        If cLast > 0 Then
-                            LfPos = DtaStrm.Position
-                            CrPos = LfPos - 3
+                        If cLast > 0 And cRead >= 0 Then
+                            LfPos = DtaStrm.Position - 1
+                            CrPos = LfPos - 1
                             cRead = -1
                         End If
                     End If
@@ -1496,8 +1499,9 @@ Namespace Http
                     Expansion = strHexaCount.Substring(TrennPos + 1)
                     strHexaCount = strHexaCount.Substring(0, TrennPos)
                 End If
-                ' A size of 0 without an extension marks the last chunk. A zero size returns an
-                ' empty string either way, which ends the caller's loop.
+                ' A size of 0 without an extension marks the last chunk. A zero size with an
+                ' extension returns the result for the next buffered chunk, if any; otherwise a
+                ' zero size returns an empty string, which ends the caller's loop.
                 Count = 0
                 If Not String.IsNullOrEmpty(strHexaCount) Then
                     ' A size that is not valid hex throws. The outer Catch returns an empty
@@ -1506,10 +1510,10 @@ Namespace Http
                     If Count > 0 Then
                         'Jetzt kennen wir die Expansion.
                         EndOfChnks = False
-                        ' The data must be fully buffered, plus at least one following byte of its
-                        ' line ending. Example: "5" CR LF "hello" CR LF leaves the position at 3;
-                        ' 5 + 3 + 1 = 9 is within the 10 buffered bytes, so the chunk is read.
-                        If Count + DtaStrm.Position + 1 > DtaStrm.Length Then
+                        ' The data must be fully buffered, plus both bytes of its CR LF line
+                        ' ending. Example: "5" CR LF "hello" CR LF leaves the position at 3;
+                        ' 5 + 3 + 2 = 10 is within the 10 buffered bytes, so the chunk is read.
+                        If Count + DtaStrm.Position + 2 > DtaStrm.Length Then
                             Return String.Empty
                         End If
                         Dim byt(Count - 1) As Byte
@@ -1582,7 +1586,7 @@ Namespace Http
                                 tmpChr <> 13 Then
                                     'Stream beschädigt
                                     tmpChr = -1
-                                    If tmpNewLnPos > 1 Then
+                                    If tmpNewLnPos > 0 Then
                                         'Ende
                                         tmpNewLnPos = -1
                                     End If
@@ -1590,7 +1594,7 @@ Namespace Http
                                     tmpNewLnPos += 1
                                 End If
                             Loop While tmpChr >= 0
-                            ' With fewer than two line-ending bytes the chunk counts as not
+                            ' With no line-ending byte the chunk counts as not
                             ' consumed, and the stream keeps its bytes for the next call.
                             If tmpNewLnPos > -1 Then
                                 'Aufruf anzweifeln.
@@ -1637,8 +1641,8 @@ Namespace Http
                             EndOfChnks = True
                         Else
                             ' A zero-size chunk with an extension is not the last chunk. With
-                            ' "KsPROGR=" it carries only progress values, and the whole stream is
-                            ' emptied after notifying.
+                            ' "KsPROGR=" it carries only progress values. The chunk is removed
+                            ' from the stream, and any following chunks are kept.
                             EndOfChnks = False
                             'Normale progress Daten
                             'Prüfen ob Chunks oder die durchreichung Aktiv sind
@@ -1661,10 +1665,26 @@ Namespace Http
                                         Next
                                     End If
                                 End If
+                            End If
+                            Dim tmpZeroChr As Integer
+                            Do
+                                tmpZeroChr = DtaStrm.ReadByte()
+                            Loop While tmpZeroChr = 10 Or tmpZeroChr = 13
+                            If tmpZeroChr < 0 Then
                                 DtaStrm.Close()
                                 DtaStrm.Dispose()
                                 DtaStrm = New MemoryStream
                                 tmpLastPos = 0
+                            Else
+                                DtaStrm.Position -= 1
+                                Dim tmpRest((DtaStrm.Length - DtaStrm.Position) - 1) As Byte
+                                Dim tmpRestLen As Integer = DtaStrm.Read(tmpRest, 0, tmpRest.Length)
+                                DtaStrm.Close()
+                                DtaStrm.Dispose()
+                                DtaStrm = New MemoryStream
+                                DtaStrm.Write(tmpRest, 0, tmpRestLen)
+                                tmpLastPos = -1
+                                Return Me.GetNextChunk(DtaStrm, EndOfChnks, HasNextData)
                             End If
                         End If
                     End If
