@@ -428,7 +428,7 @@ Public Class KsHttpRequest
             Dim ret As Boolean = True
 
             Dim oms As New System.IO.MemoryStream(_Enc.GetBytes(Data))
-            Dim oread As New System.IO.StreamReader(oms)
+            Dim oread As New System.IO.StreamReader(oms, _Enc)
 
             Dim oLine As String = Nothing
             Dim _sLine As Boolean = False
