@@ -108,7 +108,7 @@ Public Class KsHttpResponse
         Dim Line As String = String.Empty
         Try
             Dim Ms As New System.IO.MemoryStream(_Enc.GetBytes(Data))
-            Dim RdStm As New System.IO.StreamReader(Ms)
+            Dim RdStm As New System.IO.StreamReader(Ms, _Enc)
             Dim LineNotRead As Boolean = False
             Dim HeaderLine As String = String.Empty
             Do
@@ -241,10 +241,19 @@ Public Class KsHttpResponse
             _ContentData.Position = 0
             ' The copy stops at the first read shorter than the buffer, so a body that is an exact
             ' multiple of the buffer size ends with one empty read.
-            Do
-                ChunkSizeRead = _ContentData.Read(Chunk, 0, Chunk.Length)
-                ms.Write(Chunk, 0, ChunkSizeRead)
-            Loop Until ChunkSizeRead < Chunk.Length
+            If _BlobIsUsed Then
+                Dim ByteReaded As Int64 = 0
+                Do
+                    ChunkSizeRead = BlobReadData(ByteReaded, Chunk, Chunk.Length)
+                    ms.Write(Chunk, 0, ChunkSizeRead)
+                    ByteReaded += ChunkSizeRead
+                Loop Until ChunkSizeRead < Chunk.Length
+            Else
+                Do
+                    ChunkSizeRead = _ContentData.Read(Chunk, 0, Chunk.Length)
+                    ms.Write(Chunk, 0, ChunkSizeRead)
+                Loop Until ChunkSizeRead < Chunk.Length
+            End If
 
             Return ms.ToArray
         Catch ex As System.Exception
@@ -289,10 +298,21 @@ Public Class KsHttpResponse
                     End If
                 End If
             Else
-                If Not String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
-                    Dim Con As String = Headers(KsHttpHeaderFields.GenConnection)
-                    Con &= ", Keep-Alive"
-                    Headers(KsHttpHeaderFields.GenConnection) = Con.Trim(", ".ToCharArray)
+                If KeepAliveMaxRequests > 0 Or KeepAliveTimeout > 0 Then
+                    Dim Con As String = Headers(KsHttpHeaderFields.GenConnection) & ", Keep-Alive"
+                    Con = Con.Trim(", ".ToCharArray)
+                    Headers(KsHttpHeaderFields.GenConnection) = Con
+                    Dim KAStr As String = String.Empty
+                    If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
+                    If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
+                    KAStr = KAStr.TrimStart(", ".ToCharArray)
+                    Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
+                Else
+                    If Not String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
+                        Dim Con As String = Headers(KsHttpHeaderFields.GenConnection)
+                        Con &= ", Keep-Alive"
+                        Headers(KsHttpHeaderFields.GenConnection) = Con.Trim(", ".ToCharArray)
+                    End If
                 End If
             End If
 
