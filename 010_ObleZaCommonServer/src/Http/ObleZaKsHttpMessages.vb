@@ -37,7 +37,7 @@ Namespace Http
 
         Public Const cHTTP_CT_INNERREQ As String = "xKsInnerReq"
 
-        Public Const cHTTP_CT_INNERRESP As String = "xKsInnerReq"
+        Public Const cHTTP_CT_INNERRESP As String = "xKsInnerResp"
 
     End Class
 
