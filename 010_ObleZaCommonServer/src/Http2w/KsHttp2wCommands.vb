@@ -17,7 +17,7 @@ Namespace Http2w
         Public Const c2wWillReconn As String = "KsHttp2w/WILLRECONN/"
 
         ''' <summary>Http command to give information about reconnecting a disconnected connection.</summary>
-        Public Const c2wReconn As String = "KsHttp2w/WILLRECONN/"
+        Public Const c2wReconn As String = "KsHttp2w/RECONN/"
 
         ''' <summary>Http command to give information about closing a connection.</summary>
         Public Const c2wDisConn As String = "KsHttp2w/DISCONN/"
