@@ -130,8 +130,8 @@ Namespace Http2w
         ''' </summary>
         Public Function AddNextAnswer(ByVal Resp As KsHttpResponse, ByVal IsReady As Boolean) As Boolean
             Try
-                If _RespIsReady Then Return False
                 SyncLock _RespData
+                    If _RespIsReady Then Return False
                     _RespData.Enqueue(New AnswerHndlr(Resp))
                     _RespIsReady = IsReady
                 End SyncLock
@@ -469,7 +469,6 @@ Namespace Http2w
         ''' Add calls this while already holding the _Data lock on the same thread, which
         ''' re-entering SyncLock allows.
         ''' </summary>
-        <MethodImpl(MethodImplOptions.Synchronized)>
         Public Function ReorgData() As Boolean
             Try
                 ' Keys are collected first and removed after the loop, because removing from a
