@@ -231,7 +231,7 @@ Public MustInherit Class KsAppSettingBase
             sr.Close()
             sr.Dispose()
             If success Then success = GetAppData()
-            Return True
+            Return success
         Catch ex As Exception
             Return False
         Finally
@@ -375,9 +375,9 @@ Public MustInherit Class KsAppSettingBase
     End Function
 
     Protected Function GetValue(ByVal ValueName As String, ByRef Value As String) As Boolean
-        Dim tmpValue As Object = Value
+        Dim tmpValue As Object = If(Value, String.Empty)
         Dim retVal As Boolean = GetValue(ValueName, tmpValue)
-        Value = CStr(tmpValue)
+        If retVal Then Value = CStr(tmpValue)
         Return retVal
     End Function
 
@@ -460,8 +460,9 @@ Public MustInherit Class KsAppSettingBase
     Protected Function FirstValue() As KeyValuePair(Of String, Object)
         Try
             Dim ValueName As String = _Dict.Keys.ElementAt(0)
+            If Not _ClearData Then ValueName = New UnicodeEncoding().GetString(Convert.FromBase64String(ValueName))
             Dim tmpValue As New Object
-            If GetValue(ValueName, tmpValue) Then
+            If GetAnyValue(ValueName, tmpValue) Then
                 FirstValue = New KeyValuePair(Of String, Object)(ValueName, tmpValue)
                 _DictPointer = 0
             Else
@@ -477,8 +478,9 @@ Public MustInherit Class KsAppSettingBase
     Protected Function LastValue() As KeyValuePair(Of String, Object)
         Try
             Dim ValueName As String = _Dict.Keys.ElementAt(_Dict.Count - 1)
+            If Not _ClearData Then ValueName = New UnicodeEncoding().GetString(Convert.FromBase64String(ValueName))
             Dim tmpValue As New Object
-            If GetValue(ValueName, tmpValue) Then
+            If GetAnyValue(ValueName, tmpValue) Then
                 LastValue = New KeyValuePair(Of String, Object)(ValueName, tmpValue)
                 _DictPointer = _Dict.Count - 1
             Else
@@ -495,8 +497,9 @@ Public MustInherit Class KsAppSettingBase
             If _DictPointer >= _Dict.Count - 1 Then Return New KeyValuePair(Of String, Object)
             _DictPointer += 1
             Dim ValueName As String = _Dict.Keys.ElementAt(_DictPointer)
+            If Not _ClearData Then ValueName = New UnicodeEncoding().GetString(Convert.FromBase64String(ValueName))
             Dim tmpValue As New Object
-            If GetValue(ValueName, tmpValue) Then
+            If GetAnyValue(ValueName, tmpValue) Then
                 NextValue = New KeyValuePair(Of String, Object)(ValueName, tmpValue)
             Else
                 NextValue = New KeyValuePair(Of String, Object)
@@ -526,6 +529,13 @@ Public MustInherit Class KsAppSettingBase
 #Region " Private "
 
 #Region " Serialisierung "
+
+    Private Function GetAnyValue(ByVal ValueName As String, ByRef Value As Object) As Boolean
+        Value = New Object
+        If GetValue(ValueName, Value) Then Return True
+        Value = String.Empty
+        Return GetValue(ValueName, Value)
+    End Function
 
     Private Function SerializeData(ByVal Value As Object, ByRef IsOk As Boolean) As String
         Dim retVal As String
