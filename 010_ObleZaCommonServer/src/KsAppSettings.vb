@@ -322,7 +322,7 @@ Public Class KsAppSettings
 
 
                         Case KsSettDataTypes.DateTime
-                            sData &= Convert.ToBase64String(_EncA.GetBytes(CDec(Value).ToString(_CI)))
+                            sData &= Convert.ToBase64String(BitConverter.GetBytes(DirectCast(Value, DateTime).ToBinary()))
 
                         Case KsSettDataTypes.Decimal
                             sData &= Convert.ToBase64String(New ASCIIEncoding().GetBytes(DirectCast(Value, Decimal).ToString(_CI)))
@@ -347,6 +347,9 @@ Public Class KsAppSettings
 
                 End If
 
+                If Type = KsSettDataTypes.Binary AndAlso Not IsOk Then
+                    Return String.Empty
+                End If
                 sLine = sData
 
                 IsOk = True
@@ -452,7 +455,7 @@ Public Class KsAppSettings
                             Value = DateTime.FromBinary(BitConverter.ToInt64(Convert.FromBase64String(sData(2).Trim), 0))
 
                         Case KsSettDataTypes.Decimal
-                            Value = [Decimal].Parse(_EncA.GetString(Convert.FromBase64String(sData(2))))
+                            Value = [Decimal].Parse(_EncA.GetString(Convert.FromBase64String(sData(2))), _CI)
 
                         Case KsSettDataTypes.Double
                             ' Double original binär übertragen
@@ -871,12 +874,12 @@ Public Class KsAppSettings
             sr.Close()
             sr.Dispose()
 
+            bReturn = True
             If bReturn Then
                 ' Lokale Werte übernehmen
                 bReturn = GetAppData()
 
             End If
-            bReturn = True
 
         Catch ex As Exception
             bReturn = False
