@@ -517,7 +517,7 @@ Public Class KsHttpUser
     Try
       If Not HdrStr.Trim.ToLower.StartsWith("KsHttpAuth".ToLower) Then Return String.Empty
 
-      sRet = HdrStr.Substring("KsHttpAuth".Length).Trim
+      sRet = HdrStr.Trim.Substring("KsHttpAuth".Length).Trim
       If String.IsNullOrEmpty(sRet) Then Return String.Empty
       sChk = String.Empty
       iIdx = sRet.IndexOf("&&CHK=")
