@@ -206,7 +206,9 @@ END_OF_METHOD:
   Default Public ReadOnly Property User(ByVal UserID As String) As KsHttpUser
     Get
       Try
-        Return _Dict.Item(UserID)
+        SyncLock _Dict
+          Return _Dict.Item(UserID)
+        End SyncLock
 
       Catch ex As System.Exception
         Return Nothing
