@@ -178,7 +178,7 @@ Public Class KsNetUserDict
             End If
             If Not (FS Is Nothing) Then
                 Try
-                    FS.Flush()
+                    If FS.CanWrite Then FS.Flush()
                 Finally
                     Try
                         FS.Close()
