@@ -82,7 +82,7 @@ Public Class KsPrgrTaskHdlr
                     ' Numbers must rise. Example: with 1 to 4 stored, an entry numbered 4 or lower
                     ' is rejected with False, and one with -1 becomes 5.
                     If Entry.EntryNr <= HeighestNr Then
-                        AddEntry = False
+                        Return False
                     Else
                         _Coll.Add(Entry, Entry.EntryNr.ToString)
                     End If
@@ -364,6 +364,15 @@ Public Class KsPrgrTaskHdlr
                             Resp.ReturnCode = 407
                             Resp.ReturnMessage = "Datei nicht gefunden oder Datei nicht mehr vorhanden"
                         End If
+                    ElseIf xResp.ToResponse(Resp) = True Then
+                        _Coll.Remove(EntryNr.ToString)
+                    Else
+                        Resp = New DEX.KsDexResponse
+                        Resp.RequestID = TaskID
+                        Resp.ReturnCode = 105
+                        Resp.ReturnMessage = "Fehler in den unteren Verarbeitungsschichten"
+                        GetResponse = False
+                        Exit Function
                     End If
                     Entry.IsSent = True
                     xResp = Nothing
@@ -417,8 +426,9 @@ Public Class KsPrgrTaskHdlr
                 End If
             Else
                 SyncLock _Coll
-                    ' This reads the entry at the highest number from the last SetBoarders run and
+                    ' This reads the entry at the highest number now stored and
                     ' caches its state for the empty case. A missing key throws and gives Unknown.
+                    SetBoarders()
                     _LatestState = CType(_Coll(Me.HeighestNr.ToString), KsPrgrCtrlEntry).TaskState
                     Return Me._LatestState
                 End SyncLock
