@@ -146,6 +146,7 @@ Public Class KsStreamlogger
     Public Function Open() As Boolean
         Try
             If Me.pvtChkAcc() Then
+                Me.Close()
                 Me._FSinp = Me.CreateFile(Me._FleINP)
                 Me._FSout = Me.CreateFile(Me._FleOUT)
 
