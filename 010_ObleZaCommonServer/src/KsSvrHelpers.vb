@@ -18,33 +18,34 @@ Public Class KsSvrHelpers
     ''' <returns>String for Append/Compare the current FileName</returns>
     Public Shared Function GetNewDateString(ByVal Interval As KshsLoggerFileChangeInterv) As String
         Try
+            Dim Nw As DateTime = Now
             Select Case Interval
                 Case KshsLoggerFileChangeInterv.Halfyearly
                     ' This case uses Minute \ 30, so the suffix changes every 30 minutes: at 14:40
                     ' it ends in "_14_01jHS". The result is used to build or compare file names,
                     ' so changing a format starts a new file.
-                    Return Now.ToString("yyyy\_MM\_dd\_HH") & "_" & (Now.Minute \ 30).ToString("00") & "jHS"
+                    Return Nw.ToString("yyyy\_MM\_dd\_HH") & "_" & (Nw.Minute \ 30).ToString("00") & "jHS"
                 Case KshsLoggerFileChangeInterv.Hourly
                     Return Now.ToString("yyyy\_MM\_dd\_HH") & "j1"
                 Case KshsLoggerFileChangeInterv._02Hours
                     ' The number is the slot index, not the starting hour. At 14:00 with _06Hours,
                     ' 14 \ 6 = 2 gives "_02j06". The backslashes in the format make the
                     ' underscores literal.
-                    Return Now.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour \ 2).ToString("00") & "j02"
+                    Return Nw.ToString("yyyy\_MM\_dd") & "_" & (Nw.Hour \ 2).ToString("00") & "j02"
                 Case KshsLoggerFileChangeInterv._03Hours
-                    Return Now.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour \ 3).ToString("00") & "j03"
+                    Return Nw.ToString("yyyy\_MM\_dd") & "_" & (Nw.Hour \ 3).ToString("00") & "j03"
                 Case KshsLoggerFileChangeInterv._04Hours
-                    Return Now.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour \ 4).ToString("00") & "j04"
+                    Return Nw.ToString("yyyy\_MM\_dd") & "_" & (Nw.Hour \ 4).ToString("00") & "j04"
                 Case KshsLoggerFileChangeInterv._06Hours
-                    Return Now.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour \ 6).ToString("00") & "j06"
+                    Return Nw.ToString("yyyy\_MM\_dd") & "_" & (Nw.Hour \ 6).ToString("00") & "j06"
                 Case KshsLoggerFileChangeInterv._08Hours
-                    Return Now.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour \ 8).ToString("00") & "j08"
+                    Return Nw.ToString("yyyy\_MM\_dd") & "_" & (Nw.Hour \ 8).ToString("00") & "j08"
                 Case KshsLoggerFileChangeInterv._12Hours
-                    Return Now.ToString("yyyy\_MM\_dd") & "_" & (Now.Hour \ 12).ToString("00") & "j12"
+                    Return Nw.ToString("yyyy\_MM\_dd") & "_" & (Nw.Hour \ 12).ToString("00") & "j12"
                 Case KshsLoggerFileChangeInterv.Daily
                     Return Now.ToString("yyyy\_MM\_dd") & "jTg"
                 Case KshsLoggerFileChangeInterv.QuarterHourly
-                    Return Now.ToString("yyyy\_MM\_dd\_HH") & "_" & (Now.Minute \ 15).ToString("00") & "jVS"
+                    Return Nw.ToString("yyyy\_MM\_dd\_HH") & "_" & (Nw.Minute \ 15).ToString("00") & "jVS"
                 Case KshsLoggerFileChangeInterv.None
                     Return String.Empty
                 Case Else : Return String.Empty
