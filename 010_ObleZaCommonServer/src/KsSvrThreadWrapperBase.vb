@@ -166,8 +166,7 @@ Public MustInherit Class KsSvrThreadWrapperBase
             ' IsBackground must be set before Start. Background threads do not keep the
             ' process alive.
             MyThread.IsBackground = AsBackgroundThread
-            ' StartTask writes a START line as well, so this path logs START twice.
-            ThreadLog(True, False)
+            ' StartTask writes the START line.
             MyThread.Start()
         Else
             _BooWorkIsDone = False
@@ -269,6 +268,12 @@ Public MustInherit Class KsSvrThreadWrapperBase
         Dim LogFileI As FileInfo
         Dim LogFileStrWri As StreamWriter
         Dim LogStr As String
+        Dim LogThreadName As String
+        If MyThread Is Nothing Then
+            LogThreadName = Thread.CurrentThread.Name
+        Else
+            LogThreadName = ThreadName()
+        End If
         Try
             LogFileI = New FileInfo(_ThreadLogFileName)
             LogFileStrWri = Nothing
@@ -287,12 +292,12 @@ Public MustInherit Class KsSvrThreadWrapperBase
             ' separator.
             LogStr = Now.ToString("dd/MM/yyyy HH:mm:ss.ffff")
             If Start = True Then
-                LogStr &= "---> START:  " & ThreadName()
+                LogStr &= "---> START:  " & LogThreadName
             Else
                 If Abborded = True Then
-                    LogStr &= "---> Abbord: " & ThreadName()
+                    LogStr &= "---> Abbord: " & LogThreadName
                 Else
-                    LogStr &= "---> ENDE:   " & ThreadName()
+                    LogStr &= "---> ENDE:   " & LogThreadName
                 End If
             End If
             LogFileStrWri.WriteLine(LogStr)
