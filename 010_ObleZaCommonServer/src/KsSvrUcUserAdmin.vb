@@ -335,8 +335,15 @@ Public Class KsSvrUcUserAdmin
 
     Private Sub btnTake_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTake.Click
         If GetItems(_User) Then
-            ' The list is refilled only when a new key appears; replacing an entry keeps the same
-            ' ID in the list.
+            ' An entry still stored under an earlier ID of this same object is dropped.
+            For Each Key As String In New Generic.List(Of String)(_AllUsers.Keys)
+                If _AllUsers.Item(Key) Is _User AndAlso Not Key.Equals(_User.UserID) Then
+                    _AllUsers.Remove(Key)
+                    FillUserList(_AllUsers)
+                End If
+            Next Key
+            ' The list is refilled when a key is dropped or a new key appears; replacing an entry
+            ' keeps the same ID in the list.
             If _AllUsers.ContainsKey(_User.UserID) Then
                 _AllUsers.Item(_User.UserID) = _User
             Else
