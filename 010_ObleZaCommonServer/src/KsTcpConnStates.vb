@@ -6,9 +6,9 @@ Public Enum KsTcpConnStates
 
     Closed = 1
     Listen = 2
-    Syn_Sent = 4
-    Syn_Rcvd = 5
-    Established = 6
+    Syn_Sent = 3
+    Syn_Rcvd = 4
+    Established = 5
     Fin_Wait1 = 6
     Fin_Wait2 = 7
     Close_Wait = 8
