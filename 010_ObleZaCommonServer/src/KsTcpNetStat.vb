@@ -100,14 +100,15 @@ Public Class KsTcpNetStat
             ' The first read runs with FillRes True, so it clears earlier results. FillRes is then
             ' False, so the second read adds to what the first one left.
             If BolRes And (ReadMode And KsTcpConReadModes.TCPonly) = KsTcpConReadModes.TCPonly Then
-                BolRes = CountTCPConns(FillRes)
+                BolRes = ReadTCPConns(FillRes)
                 FillRes = False
             End If
-            If BolRes And (ReadMode And KsTcpConReadModes.TCPonly) = KsTcpConReadModes.TCPonly Then
-                BolRes = CountUDPConns(FillRes)
+            If BolRes And (ReadMode And KsTcpConReadModes.UDPonly) = KsTcpConReadModes.UDPonly Then
+                BolRes = ReadUDPConns(FillRes)
             End If
             ' Slot 0 of _StateCount is set to the number of entries in _ResCol at this point.
             _StateCount(TCP_STATE_TOTCOUNTER) = _ResCol.Count
+            ReadConnections = BolRes
         Catch ex As Exception
             _LastExcept = ex
             Return False
@@ -123,13 +124,14 @@ Public Class KsTcpNetStat
             Dim BolRes As Boolean = True
             Dim FillRes As Boolean = True
             If BolRes And (ReadMode And KsTcpConReadModes.TCPonly) = KsTcpConReadModes.TCPonly Then
-                BolRes = CountTCPv6Conns(FillRes)
+                BolRes = ReadTCPv6Conns(FillRes)
                 FillRes = False
             End If
-            If BolRes And (ReadMode And KsTcpConReadModes.TCPonly) = KsTcpConReadModes.TCPonly Then
-                BolRes = CountUDPv6Conns(FillRes)
+            If BolRes And (ReadMode And KsTcpConReadModes.UDPonly) = KsTcpConReadModes.UDPonly Then
+                BolRes = ReadUDPv6Conns(FillRes)
             End If
             _StateCount(TCP_STATE_TOTCOUNTER) = _ResCol.Count
+            Readv6Connections = BolRes
         Catch ex As Exception
             _LastExcept = ex
             Return False
@@ -142,13 +144,18 @@ Public Class KsTcpNetStat
     ''' so it is clamped to 0..65535. Any failure returns False and keeps the exception.
     ''' </summary>
     Public Function ReadLevelsOfRegistry() As Boolean
-        Dim RegKey As Microsoft.Win32.RegistryKey
+        Dim RegKey As Microsoft.Win32.RegistryKey = Nothing
         Try
             _LastExcept = Nothing
             ReadLevelsOfRegistry = True
             RegKey = Registry.LocalMachine.OpenSubKey(KS_SVR_KEY, False)
             If RegKey Is Nothing Then
                 RegKey = Registry.LocalMachine.CreateSubKey(KS_SVR_KEY)
+            ElseIf RegKey.GetValue(KS_SVR_TOT_LOW) Is Nothing Or RegKey.GetValue(KS_SVR_TOT_UP) Is Nothing _
+                   Or RegKey.GetValue(KS_SVR_TW_LOW) Is Nothing Or RegKey.GetValue(KS_SVR_TW_UP) Is Nothing Then
+                ' Only a missing value is written, so only then is the key opened for writing.
+                RegKey.Close()
+                RegKey = Registry.LocalMachine.OpenSubKey(KS_SVR_KEY, True)
             End If
             With RegKey
                 If .GetValue(KS_SVR_TOT_LOW) Is Nothing Then
@@ -177,6 +184,10 @@ Public Class KsTcpNetStat
         Catch ex As Exception
             _LastExcept = ex
             Return False
+        Finally
+            If Not RegKey Is Nothing Then
+                RegKey.Close()
+            End If
         End Try
     End Function
 
@@ -185,7 +196,7 @@ Public Class KsTcpNetStat
     ''' returns False and keeps the exception.
     ''' </summary>
     Public Function WriteLevelsOfRegistry() As Boolean
-        Dim RegKey As Microsoft.Win32.RegistryKey
+        Dim RegKey As Microsoft.Win32.RegistryKey = Nothing
         Try
             _LastExcept = Nothing
             WriteLevelsOfRegistry = True
@@ -202,6 +213,10 @@ Public Class KsTcpNetStat
         Catch ex As Exception
             _LastExcept = ex
             Return False
+        Finally
+            If Not RegKey Is Nothing Then
+                RegKey.Close()
+            End If
         End Try
     End Function
 
@@ -222,7 +237,7 @@ Public Class KsTcpNetStat
             ' method returns False and both flags keep their previous values.
             If CountTCPConns(True) Then
                 If CountUDPConns(False) Then
-                    If TimeWaitConnLowerTriggerLevel > 0 Or TimeWaitConnUpperTriggerLevel > 0 Then
+                    If TimeWaitConnLowerTriggerLevel > 0 And TimeWaitConnUpperTriggerLevel > 0 Then
                         ' Hysteresis: the flag rises when the count reaches the upper level and
                         ' stays raised until the count falls to the lower level or below. For
                         ' example, with lower 100 and upper 500, the flag sets at 500, stays set
@@ -239,7 +254,7 @@ Public Class KsTcpNetStat
                     Else
                         _WaitTrigger = False
                     End If
-                    If TotalConnLowerTriggerLevel > 0 Or TotalConnUpperTriggerLevel > 0 Then
+                    If TotalConnLowerTriggerLevel > 0 And TotalConnUpperTriggerLevel > 0 Then
                         ' Same hysteresis as the waiting flag, applied to the summed entry count
                         ' in slot 0 of _CntrState.
                         If _TotalTrigger Then
@@ -333,8 +348,7 @@ Public Class KsTcpNetStat
     End Property
 
     ''' <summary>
-    ''' Value from the last Count pass, which CheckNetStatTrigger, ReadConnections and
-    ''' Readv6Connections all run.
+    ''' Value from the last Count pass, which CheckNetStatTrigger runs.
     ''' </summary>
     Public ReadOnly Property TotalConnTrigCounter() As Integer
         Get
@@ -447,7 +461,7 @@ Public Class KsTcpNetStat
                 Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
                 For Entr As Integer = 0 To EntryCount - 1
                     ' Row address = table start + 4-byte count header + index * row size.
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
                     Dim TcpEntry As New TCPTableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPTableEntry)), TCPTableEntry)
                     ' States 1 to 12 are counted at their own index. State 0 and anything above 12
@@ -489,13 +503,13 @@ Public Class KsTcpNetStat
             Dim BufferSize As Integer = 0
             Dim Result As Integer = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             ptrTcpTable = System.Runtime.InteropServices.Marshal.AllocHGlobal(BufferSize + KS_DLL_MEMADD)
-            Result = GetTcpTable(ptrTcpTable, BufferSize, False)
+            Result = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             If Result <> ERROR_SUCCESS Then
                 ReadTCPv6Conns = False
             Else
-                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
+                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry))))
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
                     Dim TcpEntry As New TCPv6TableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPv6TableEntry)), TCPv6TableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -542,7 +556,7 @@ Public Class KsTcpNetStat
             Else
                 Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
                     Dim TcpEntry As New TCPTableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPTableEntry)), TCPTableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -580,13 +594,13 @@ Public Class KsTcpNetStat
             Dim BufferSize As Integer = 0
             Dim Result As Integer = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             ptrTcpTable = System.Runtime.InteropServices.Marshal.AllocHGlobal(BufferSize + KS_DLL_MEMADD)
-            Result = GetTcpTable(ptrTcpTable, BufferSize, False)
+            Result = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             If Result <> ERROR_SUCCESS Then
                 ReadUDPv6Conns = False
             Else
-                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
+                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry))))
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
                     Dim TcpEntry As New TCPv6TableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPv6TableEntry)), TCPv6TableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -594,7 +608,7 @@ Public Class KsTcpNetStat
                     Else
                         _StateCount(13) += 1
                     End If
-                    _ResCol.Add(New KsTcpListEntry("tcp", TcpEntry))
+                    _ResCol.Add(New KsTcpListEntry("udp", TcpEntry))
                 Next
             End If
         Catch ex As Exception
@@ -635,7 +649,7 @@ Public Class KsTcpNetStat
                 ' Only this pass and the one in CountUDPConns add to the total in slot 0.
                 _CntrState(TCP_STATE_TOTCOUNTER) += EntryCount
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
                     Dim TcpEntry As New TCPTableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPTableEntry)), TCPTableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -670,13 +684,13 @@ Public Class KsTcpNetStat
             Dim BufferSize As Integer = 0
             Dim Result As Integer = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             ptrTcpTable = System.Runtime.InteropServices.Marshal.AllocHGlobal(BufferSize + KS_DLL_MEMADD)
-            Result = GetTcpTable(ptrTcpTable, BufferSize, False)
+            Result = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             If Result <> ERROR_SUCCESS Then
                 CountTCPv6Conns = False
             Else
-                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
+                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry))))
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
                     Dim TcpEntry As New TCPv6TableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPv6TableEntry)), TCPv6TableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -722,7 +736,7 @@ Public Class KsTcpNetStat
                 Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
                 _CntrState(TCP_STATE_TOTCOUNTER) += EntryCount
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry)))
                     Dim TcpEntry As New TCPTableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPTableEntry)), TCPTableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -757,13 +771,13 @@ Public Class KsTcpNetStat
             Dim BufferSize As Integer = 0
             Dim Result As Integer = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             ptrTcpTable = System.Runtime.InteropServices.Marshal.AllocHGlobal(BufferSize + KS_DLL_MEMADD)
-            Result = GetTcpTable(ptrTcpTable, BufferSize, False)
+            Result = GetTcpv6Table(ptrTcpTable, BufferSize, False)
             If Result <> ERROR_SUCCESS Then
                 CountUDPv6Conns = False
             Else
-                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPTableEntry))))
+                Dim EntryCount As Integer = CInt(Math.Ceiling((BufferSize - 4) / System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry))))
                 For Entr As Integer = 0 To EntryCount - 1
-                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt32() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
+                    Dim TcpData As System.IntPtr = New System.IntPtr(ptrTcpTable.ToInt64() + 4 + Entr * System.Runtime.InteropServices.Marshal.SizeOf(GetType(TCPv6TableEntry)))
                     Dim TcpEntry As New TCPv6TableEntry
                     TcpEntry = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(TcpData, GetType(TCPv6TableEntry)), TCPv6TableEntry)
                     If TcpEntry.State > 0 And TcpEntry.State < 13 Then
@@ -806,11 +820,11 @@ Public Class KsTcpNetStat
     Private Shared Function GetUdpTable(ByVal pTcpTable As IntPtr, ByRef pdwSize As Integer, ByVal Border As Boolean) As Integer
     End Function
 
-    <System.Runtime.InteropServices.DllImport("Iphlpapi.dll", EntryPoint:="GetTcpv6Table")> _
+    <System.Runtime.InteropServices.DllImport("Iphlpapi.dll", EntryPoint:="GetTcp6Table")> _
     Private Shared Function GetTcpv6Table(ByVal pTcpTable As IntPtr, ByRef pdwSize As Integer, ByVal Border As Boolean) As Integer
     End Function
 
-    <System.Runtime.InteropServices.DllImport("Iphlpapi.dll", EntryPoint:="GetUdpv6Table")> _
+    <System.Runtime.InteropServices.DllImport("Iphlpapi.dll", EntryPoint:="GetUdp6Table")> _
     Private Shared Function GetUdpv6Table(ByVal pTcpTable As IntPtr, ByRef pdwSize As Integer, ByVal Border As Boolean) As Integer
     End Function
 
