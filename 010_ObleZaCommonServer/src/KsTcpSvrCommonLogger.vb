@@ -181,7 +181,7 @@ Public Class KsTcpSvrCommonLogger
                 Exit Property
             End If
             ' Adds the leading dot when it is missing, so "log" becomes ".log".
-            If Not value.StartsWith(".") Then
+            If Not value.Trim.StartsWith(".") Then
                 _FileExtension = "." & value.Trim
             Else
                 _FileExtension = value.Trim
@@ -341,8 +341,7 @@ Public Class KsTcpSvrCommonLogger
             Return _TraficLogFile
         End Get
         Set(ByVal value As String)
-            ' Not trimmed. An empty name leaves the traffic file unopened and reports an open
-            ' error on each pass that has traffic queued.
+            ' Not trimmed. An empty name switches the traffic log off.
             _TraficLogFile = String.Empty & value
         End Set
     End Property
@@ -369,7 +368,7 @@ Public Class KsTcpSvrCommonLogger
             Return _UserLogFile
         End Get
         Set(ByVal value As String)
-            ' Not trimmed. An empty name leaves the user file unopened on each pass.
+            ' Not trimmed. An empty name switches the user log off.
             _UserLogFile = String.Empty & value
         End Set
     End Property
@@ -1268,6 +1267,7 @@ Public Class KsTcpSvrCommonLogger
     Protected Function AddTrafic(ByVal Data As String, ByVal PreFix As String) As Boolean
         Try
             If Data Is Nothing Then Return False
+            If _TraficLogFile.Length = 0 Then Return True
             If _MaxTraficEntryLength > 0 Then
                 ' At the default of 384, a 500-character text becomes 384 characters plus "
                 ' <...>", 390 in all.
@@ -1286,6 +1286,7 @@ Public Class KsTcpSvrCommonLogger
     Protected Function AddDataLog(ByVal Data As String, ByVal PreFix As String) As Boolean
         Try
             If Data Is Nothing Then Return False
+            If _DataLogFile.Length = 0 Then Return True
             If _MaxDataEntryLength > 0 Then
                 ' At the default of 512, longer texts keep 512 characters plus " <...>", 518
                 ' in all. Base64 payloads are cut the same way.
@@ -1302,6 +1303,7 @@ Public Class KsTcpSvrCommonLogger
     Protected Function AddUserLog(ByVal Data As String, ByVal PreFix As String) As Boolean
         Try
             If Data Is Nothing Then Return False
+            If _UserLogFile.Length = 0 Then Return True
             If _MaxUserEntryLength > 0 Then
                 ' At the default of 256, longer texts keep 256 characters plus " <...>".
                 If Data.Length > _MaxUserEntryLength Then Data = Data.Substring(0, _MaxUserEntryLength) & " <...>"
@@ -1341,6 +1343,7 @@ Public Class KsTcpSvrCommonLogger
     ''' </summary>
     Public Function Kill() As Boolean Implements IKsSvrLogger.Kill
         MyBase.Stop()
+        Return True
     End Function
 
 
@@ -1368,6 +1371,7 @@ Public Class KsTcpSvrCommonLogger
         ' Runs after the wait, so entries queued while the worker finished are still written.
         HandleData(True)
         If Not IsCompleted Then MyBase.Stop()
+        Return True
     End Function
 
 #End Region
