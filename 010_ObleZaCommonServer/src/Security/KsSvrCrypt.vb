@@ -452,9 +452,9 @@ Public NotInheritable Class KsSvrCrypt
             Dim Manage As New RijndaelManaged()
 
             ' temporäres Byte-Array definieren
-            ' und Standard-Key aus dem Rijndael-Kryptoprovider in dieses holen,
+            ' in Länge des Standard-Keys aus dem Rijndael-Kryptoprovider,
             ' außerdem IV bereitstellen
-            Dim tmp As Byte() = Manage.Key
+            Dim tmp As Byte() = New Byte(Manage.Key.Length - 1) {}
             Dim Lng As Int32
 
             If tmp.Length < Key.Length Then
@@ -507,9 +507,9 @@ Public NotInheritable Class KsSvrCrypt
             ' Rijndael-Kryptoprovider initialisieren
             Dim Manage As New RijndaelManaged()
             ' temporäres Byte-Array definieren
-            ' und Standard-Key aus dem Rijndael-Kryptoprovider in dieses holen,
+            ' in Länge des Standard-Keys aus dem Rijndael-Kryptoprovider,
             ' außerdem IV bereitstellen
-            Dim tmp As Byte() = Manage.Key
+            Dim tmp As Byte() = New Byte(Manage.Key.Length - 1) {}
             Dim Lng As Int32
 
             If tmp.Length < Key.Length Then
@@ -628,6 +628,7 @@ Public NotInheritable Class KsSvrCrypt
         Dim rng As New System.Security.Cryptography.RNGCryptoServiceProvider() ' kryptografischer Zufallsgenerator
         Dim randomBytes(0) As Byte '' 1 Byte
         rng.GetBytes(randomBytes)
+        rng.Dispose()
         Return randomBytes(0)
     End Function
     ''' <summary>
@@ -637,6 +638,7 @@ Public NotInheritable Class KsSvrCrypt
         Dim rng As New System.Security.Cryptography.RNGCryptoServiceProvider() ' kryptografischer Zufallsgenerator
         Dim randomBytes(3) As Byte '' 4 Byte
         rng.GetBytes(randomBytes)
+        rng.Dispose()
         Return BitConverter.ToUInt32(randomBytes, 0)
     End Function
     ''' <summary>
@@ -646,6 +648,7 @@ Public NotInheritable Class KsSvrCrypt
         Dim rng As New System.Security.Cryptography.RNGCryptoServiceProvider() ' kryptografischer Zufallsgenerator
         Dim randomBytes(7) As Byte '' 8 Byte
         rng.GetBytes(randomBytes)
+        rng.Dispose()
         Return BitConverter.ToUInt64(randomBytes, 0)
     End Function
     ''' <summary>
@@ -659,6 +662,7 @@ Public NotInheritable Class KsSvrCrypt
         Dim rng As New System.Security.Cryptography.RNGCryptoServiceProvider() ' kryptografischer Zufallsgenerator
         Dim randomBytes(NumberOfByte - 1) As Byte '' n Byte
         rng.GetBytes(randomBytes)
+        rng.Dispose()
         Return randomBytes
     End Function
     ''' <summary>
@@ -700,6 +704,7 @@ Public NotInheritable Class KsSvrCrypt
                 '   Schleife verlassen! --'
                 If cnt = Length Then Exit For
             Next
+            BytesAvail = KsSvrCrypt.GetRndByteArray(Length * 10)
         Loop
         Return New System.Text.ASCIIEncoding().GetString(rb)
     End Function
@@ -747,7 +752,7 @@ Public NotInheritable Class KsSvrCrypt
         ' mehr als 3 gleiche Zeichen hintereinander überprüfen
         lne = AllesErlaubteZeichen.Length - 1
         For j = 0 To lne
-            If Pwd.IndexOf(AllesErlaubteZeichen.Substring(j, 1).PadRight(3, CChar(AllesErlaubteZeichen.Substring(j, 1)))) > -1 Then
+            If Pwd.IndexOf(AllesErlaubteZeichen.Substring(j, 1).PadRight(4, CChar(AllesErlaubteZeichen.Substring(j, 1)))) > -1 Then
                 If WithMsg Then MsgBox("Es sind nicht mehr als drei gleiche Zeichen hintereinander gestattet", MsgBoxStyle.Exclamation, "Paßwortprüfung")
                 RetBool = False
                 GoTo EndFunCheckPwd
