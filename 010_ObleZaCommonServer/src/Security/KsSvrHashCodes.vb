@@ -31,6 +31,7 @@ Public Class KsSvrHashCodes
   Public WriteOnly Property DataToHashAscStr() As String
     Set(ByVal value As String)
       Try
+        mExcept = Nothing
         ' Despite the name, this gives the same UTF-16 bytes as DataToHashUCString, two per
         ' character: "abc" becomes 6 bytes.
         Dim enc As New UnicodeEncoding
