@@ -23,7 +23,7 @@ Namespace Interfaces
         ''' <summary>Flag zeigt an, dass die Daten des UserControls als Message zur Ausgabe in die MsgBox gedacht sind.</summary>
         DataIsMsgForMsgBox = 8192
         ''' <summary>Flag zeigt an, dass die Daten des UserControls als Message zur Ausgabe in die StatusBar gedacht sind.</summary>
-        DataIsMsgForStatusbar = 8192
+        DataIsMsgForStatusbar = 16384
         DataAdd = 32768
         DataRemove = 65536
         DataEdit = 131072
