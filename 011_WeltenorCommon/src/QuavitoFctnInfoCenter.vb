@@ -315,7 +315,9 @@ Partial Public Class QuavitoFctnInfoCenter
                 ' The lookup key is the full type name, so the type must have been found by
                 ' the last RefillDataTransfObj. The assembly key comes from the stored
                 ' AssemblyName.
-                DtaObjInfo = _DataTransferInfos(DtaTransObjFullName)
+                SyncLock _DataTransferInfos
+                    DtaObjInfo = _DataTransferInfos(DtaTransObjFullName)
+                End SyncLock
                 If DtaObjInfo Is Nothing Then
                     Return Nothing
                 Else
@@ -353,6 +355,8 @@ Partial Public Class QuavitoFctnInfoCenter
         ' This must be set before MyBase.Start, because the worker reads it from its first
         ' pass on.
         _ThrowExceptions = WithExceptions
+        ' Only a thread not yet started drops an earlier Stop; a running worker keeps it.
+        If (ThreadState And System.Threading.ThreadState.Unstarted) = System.Threading.ThreadState.Unstarted Then _StopThread = False
 
         MyBase.Start()
     End Sub
@@ -477,6 +481,8 @@ Partial Public Class QuavitoFctnInfoCenter
                         End If
                     End Try
 
+                Catch ex As QuavitoFctnMgmtCheckAttributException
+                    Throw
                 Catch ex As Exception
                     ' With _ThrowExceptions set, the first failing assembly aborts the
                     ' rebuild. _Assemblies is then left partly filled and _LastAsmRefresh
@@ -515,6 +521,8 @@ Partial Public Class QuavitoFctnInfoCenter
                         End If
                     End Try
 
+                Catch ex As QuavitoFctnMgmtCheckAttributException
+                    Throw
                 Catch ex As Exception
                     If _ThrowExceptions Then
                         Throw New QuavitoFctnMgmtAssemblyLoadException("Fehler beim Laden der Assembly """ & ItmFile & """ von der Assembly-List. List-Datei: """ & _AssemblyListFile & """", _
@@ -650,7 +658,8 @@ Partial Public Class QuavitoFctnInfoCenter
                 Return {}
             End If
 
-            LstReader.BaseStream.Position = 0
+            LstReader.Close()
+            LstReader = New IO.StreamReader(FileName)
 
             Dim LstRet(LstCount - 1) As String
 
