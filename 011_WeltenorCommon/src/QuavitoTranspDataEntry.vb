@@ -491,7 +491,7 @@ Public Class QuavitoTranspDataEntry
     Public Function GetDataHash() As String
         Try
             Dim LIEN As Boolean = False
-            Dim dta As String = ToFileString(LIEN)
+            Dim dta As String = ToFileString(False, LIEN)
             Dim bdta() As Byte = _Enc.GetBytes(dta.Substring(1, dta.Length - 1))
             If LIEN Then
                 Dim Hash As Byte() = New Security.Cryptography.SHA1Managed().ComputeHash(bdta)
