@@ -123,7 +123,7 @@ Public Class QuavitoTranspDataHandler
   Public ReadOnly Property FileVersion() As Integer
     Get
       Dim iVal As Integer = -1
-      If Int32.TryParse(CStr(_HdrLines(2).Trim), iVal) Then
+      If Int32.TryParse(CStr((String.Empty & _HdrLines(2)).Trim), iVal) Then
         Return iVal
       Else
         Return -1
@@ -143,7 +143,7 @@ Public Class QuavitoTranspDataHandler
   Public ReadOnly Property EOF() As Boolean
     Get
       If FileIsOpen Then
-        Return (_FS.Position < _FS.Length)
+        Return (_FS.Position >= _FS.Length)
       Else
         Return True
       End If
@@ -294,6 +294,7 @@ Public Class QuavitoTranspDataHandler
         End If
       Catch ex As Exception
         HasError = True
+        OpenFile = False
         _LastExcp = ex
       Finally
         ' After an exception the half-opened stream is closed, so FileIsOpen is False again.
@@ -469,8 +470,11 @@ Public Class QuavitoTranspDataHandler
     Try
       _LastExcp = Nothing
       ReadNextLine = String.Empty
+      Dim CPos As Long = _FS.Position
       Dim SR As StreamReader = New StreamReader(_FS, _Enc)
-      ReadNextLine = String.Empty & SR.ReadLine
+      Dim CLine As String = SR.ReadLine
+      ReadNextLine = String.Empty & CLine
+      If CLine IsNot Nothing Then _FS.Position = CPos + CLine.Length + 2
     Catch ex As Exception
       Return String.Empty
     End Try
@@ -552,7 +556,7 @@ Public Class QuavitoTranspDataHandler
       ' Daten auf die Platte schreiben...
       _FS.Flush()
       ' Header (Version und "LastEdit") aktualisieren....
-      Dim VersInt As Integer
+      Dim VersInt As Integer = Math.Max(FileVersion, 0)
       VersInt += 1
       _HdrLines(2) = VersInt.ToString
       _HdrLines(3) = Now.ToString(Globalization.CultureInfo.CreateSpecificCulture("de-DE"))
@@ -594,7 +598,7 @@ Public Class QuavitoTranspDataHandler
       ' Daten auf die Platte schreiben...
       _FS.Flush()
       ' Header (Version und "LastEdit") aktualisieren....
-      Dim VersInt As Integer
+      Dim VersInt As Integer = Math.Max(FileVersion, 0)
       VersInt += 1
       _HdrLines(2) = VersInt.ToString
       _HdrLines(3) = Now.ToString(Globalization.CultureInfo.CreateSpecificCulture("de-DE"))
