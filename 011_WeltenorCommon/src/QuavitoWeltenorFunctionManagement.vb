@@ -403,8 +403,10 @@ Public Class QuavitoFctnInfoDict
                         _ThreadNotifier.ObjectOfThread = ItmChk.AssemblyName.ToString
                         If _ThreadNotifier.FireEvent Then
                             Dim Asm As System.Reflection.Assembly = CType(_ThreadNotifier.ObjectOfThread, System.Reflection.Assembly)
-                            ItmChk.MemberClass = Asm.CreateInstance(ItmChk.MbrTypeFullName)
-                            If Not _ThreadNotifier.ObjectOfThread Is Nothing Then
+                            Dim ObjMbr As Object = Nothing
+                            If Not Asm Is Nothing Then ObjMbr = Asm.CreateInstance(ItmChk.MbrTypeFullName)
+                            If Not ObjMbr Is Nothing Then
+                                ItmChk.MemberClass = ObjMbr
                                 For Each ItmSeek As QuavitoFctnInfoItem In Me.Values
                                     If ItmSeek.MbrTypeFullName & "@" & ItmSeek.AssemblyName.ToString = ItmPostLoadKey And ItmSeek.MemberClass Is Nothing Then
                                         ItmSeek.MemberClass = ItmChk.MemberClass
@@ -560,6 +562,7 @@ Public Class QuavitoDtaTransfObjInfoDict
                         Case -1
                             Remove(strItKy)
                             MyBase.Add(strItKy, Item)
+                            Return True
                         Case 1
                         Case 0
 
