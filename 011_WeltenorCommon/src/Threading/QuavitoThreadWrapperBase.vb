@@ -227,7 +227,9 @@ Namespace Threading
             ' Without a notify object, or when the event fails, the function keeps its default
             ' result False and _xChgeObj stays unchanged.
             If _NotifyClass IsNot Nothing Then
-                _NotifyClass.ThreadName = _MyThread.Name
+                If _MyThread IsNot Nothing Then
+                    _NotifyClass.ThreadName = _MyThread.Name
+                End If
                 _NotifyClass.ObjectOfThread = _xChgeObj
                 If _NotifyClass.FireEvent = True Then
                     FireNotifyEvent = True
