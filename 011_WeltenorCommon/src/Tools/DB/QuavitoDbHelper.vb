@@ -183,16 +183,16 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            ' Only an unset Value is Nothing here. A SQL NULL arrives as DBNull.Value, which is an
-            ' object, so it goes on to CType, fails to convert, and the call ends in the Catch
-            ' with False. IsNull is never set to False, so it keeps whatever the caller passed in.
-            If p.Value Is Nothing Then
+            ' An unset Value is Nothing and a SQL NULL arrives as DBNull.Value; both set IsNull to
+            ' True. Any other value sets IsNull to False once it has converted.
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 ' CType follows Visual Basic conversion rules. For example, a boxed Int32 of 40000
                 ' lies outside the Int16 range of -32768 to 32767 and throws OverflowException, so
                 ' the result is False and Value keeps its old content.
                 Value = CType(p.Value, Int16)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -483,10 +483,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Int16)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
