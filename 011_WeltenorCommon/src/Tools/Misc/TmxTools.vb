@@ -65,7 +65,7 @@ Namespace Tools.Misc
             Dim StrAbsolutePath As String = FileName
             Dim Executable As String = String.Empty
             Dim CurrentType As Type
-            Dim Exception As Exception
+            Dim Exception As Exception = Nothing
             Dim PathKey As String
             Dim I As Int32
 
@@ -94,6 +94,9 @@ Namespace Tools.Misc
                 If StaticKeys(I).ToLower = PathKey.ToLower Then
                     Select Case I
                         Case 0
+                            If Exception IsNot Nothing Then
+                                Throw New TmxBaseFctnException("Fehler bei einer Funktionsausführung", "Weltenor.Common.Tools.Misc.TmxTools.GetAbsolutePath", Exception)
+                            End If
                             StrAbsolutePath = FileName.Replace(PathKey, Executable)
 
                         Case 1
