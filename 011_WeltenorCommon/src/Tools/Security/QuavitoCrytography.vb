@@ -59,7 +59,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return EncryptData(Encoding.Unicode.GetBytes(Data), _Key)
+                Return _EncryptData(Encoding.Unicode.GetBytes(Data), _Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -71,7 +71,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return EncryptData(Data, _Key)
+                Return _EncryptData(Data, _Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -83,7 +83,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return EncryptData(Data.ToArray, _Key)
+                Return _EncryptData(Data.ToArray, _Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -95,7 +95,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return EncryptData(Encoding.Unicode.GetBytes(Data), Key)
+                Return _EncryptData(Encoding.Unicode.GetBytes(Data), Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -107,7 +107,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return EncryptData(Data, Key)
+                Return _EncryptData(Data, Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -119,7 +119,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return EncryptData(Data.ToArray, Key)
+                Return _EncryptData(Data.ToArray, Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -141,7 +141,7 @@ Namespace Tools.Security
             Try
                 _LastExcept = Nothing
                 Dim Rijndael As New RijndaelManaged
-                NewKey = Rijndael.Key
+                NewKey = New Byte(KeyLen - 1) {}
                 IV = _IV
                 If NewKey.Length < Key.Length Then KeyLengthToUse = NewKey.Length Else KeyLengthToUse = Key.Length
                 Copy(Key, NewKey, KeyLengthToUse)
@@ -167,7 +167,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return DecryptData(Encoding.Unicode.GetBytes(Data), _Key)
+                Return _DecryptData(Encoding.Unicode.GetBytes(Data), _Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -179,7 +179,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return DecryptData(Data, _Key)
+                Return _DecryptData(Data, _Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -191,7 +191,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return DecryptData(Data.ToArray, _Key)
+                Return _DecryptData(Data.ToArray, _Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -203,7 +203,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return DecryptData(Encoding.Unicode.GetBytes(Data), Key)
+                Return _DecryptData(Encoding.Unicode.GetBytes(Data), Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -215,7 +215,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return DecryptData(Data, Key)
+                Return _DecryptData(Data, Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -227,7 +227,7 @@ Namespace Tools.Security
 
             Try
                 _LastExcept = Nothing
-                Return DecryptData(Data.ToArray, Key)
+                Return _DecryptData(Data.ToArray, Key)
             Catch ex As Exception
                 _LastExcept = ex
                 Return New Byte() {}
@@ -252,11 +252,10 @@ Namespace Tools.Security
             Try
                 _LastExcept = Nothing
                 Rijndael = New RijndaelManaged
-                NewKey = Rijndael.Key
+                NewKey = New Byte(KeyLen - 1) {}
                 IV = _IV
                 If NewKey.Length < Key.Length Then KeyLengthToUse = NewKey.Length Else KeyLengthToUse = Key.Length
                 Copy(Key, NewKey, KeyLengthToUse)
-                Copy(Key, 0, IV, 0, IV.Length)
                 Rijndael.Key = NewKey
                 Rijndael.IV = IV
                 Transform = Rijndael.CreateDecryptor(Rijndael.Key, Rijndael.IV)
@@ -441,7 +440,7 @@ Namespace Tools.Security
 
             Try
                 Rijndael = New RijndaelManaged
-                NewKey = Rijndael.Key
+                NewKey = New Byte(KeyLen - 1) {}
                 If NewKey.Length < Key.Length Then KeyLengthToUse = NewKey.Length Else KeyLengthToUse = Key.Length
                 Copy(Key, NewKey, KeyLengthToUse)
                 Rijndael.Key = NewKey
@@ -481,7 +480,7 @@ Namespace Tools.Security
 
             Try
                 Dim Rijndael As New RijndaelManaged
-                NewKey = Rijndael.Key
+                NewKey = New Byte(KeyLen - 1) {}
                 If NewKey.Length < Key.Length Then KeyLengthToUse = NewKey.Length Else KeyLengthToUse = Key.Length
                 Copy(Key, NewKey, KeyLengthToUse)
                 Rijndael.Key = NewKey
@@ -570,7 +569,7 @@ Namespace Tools.Security
                     .DataToHashByteA = Data
                     .ComputeSHA1()
                     If Not .HasException Then
-                        Return MakeKeyOfData(.HashAsByteA, 0)
+                        Return MakeKeyOfData(.HashAsByteA, KeyLen)
                     Else : Return New Byte() {}
                     End If
                 End With
