@@ -60,9 +60,10 @@ Namespace Tools.Security
         ''' <remarks></remarks>
         Public WriteOnly Property DataToHashAscStr() As String
             Set(ByVal Value As String)
-                ' Unlike the other setters, this one does not clear mExcept, so an earlier error
-                ' stays visible.
+                ' Like the other setters, this one clears mExcept before it starts.
                 Try
+                    mExcept = Nothing
+                    '
                     ' UnicodeEncoding writes two bytes per character, for example "AB" gives the 4
                     ' bytes 41 00 42 00.
                     Dim ascEncoder As New System.Text.UnicodeEncoding
@@ -208,7 +209,7 @@ Namespace Tools.Security
         ''' <remarks></remarks>
         Public Function ComputeMD5() As Boolean
             Dim bolResult As Boolean = True
-            ' Failures only return False. mExcept is not set and mBytHash keeps the previous hash.
+            ' Failures return False, record the error in mExcept and clear mBytHash.
             Try
                 Dim md5Hash As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
                 ' With no data set, mBytData is Nothing and ComputeHash throws, which makes the
@@ -218,6 +219,8 @@ Namespace Tools.Security
                 ReDim mBytHash(bytTemp.Length - 1)
                 bytTemp.CopyTo(mBytHash, 0)
             Catch excp As System.Exception
+                mExcept = excp
+                mBytHash = Nothing
                 bolResult = False
             End Try
             Return bolResult
@@ -238,6 +241,8 @@ Namespace Tools.Security
                 ReDim mBytHash(bytTemp.Length - 1)
                 bytTemp.CopyTo(mBytHash, 0)
             Catch excp As System.Exception
+                mExcept = excp
+                mBytHash = Nothing
                 bolResult = False
             End Try
             Return bolResult
@@ -258,6 +263,8 @@ Namespace Tools.Security
                 ReDim mBytHash(bytTemp.Length - 1)
                 bytTemp.CopyTo(mBytHash, 0)
             Catch excp As System.Exception
+                mExcept = excp
+                mBytHash = Nothing
                 bolResult = False
             End Try
             Return bolResult
@@ -278,6 +285,8 @@ Namespace Tools.Security
                 ReDim mBytHash(bytTemp.Length - 1)
                 bytTemp.CopyTo(mBytHash, 0)
             Catch excp As System.Exception
+                mExcept = excp
+                mBytHash = Nothing
                 bolResult = False
             End Try
             Return bolResult
@@ -298,6 +307,8 @@ Namespace Tools.Security
                 ReDim mBytHash(bytTemp.Length - 1)
                 bytTemp.CopyTo(mBytHash, 0)
             Catch excp As System.Exception
+                mExcept = excp
+                mBytHash = Nothing
                 bolResult = False
             End Try
             Return bolResult
