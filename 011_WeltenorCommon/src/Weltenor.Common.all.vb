@@ -348,7 +348,7 @@ Public Class TmxSaveFileOperations
             End If
 
             Try
-                _FsSource = New FileStream(Source, FileMode.Open)
+                _FsSource = New FileStream(Source, FileMode.Open, FileAccess.Read)
                 ' Integer division plus one always leaves room for a final short read. With 1 MB
                 ' blocks a 2.5 MB file gives 2 + 1 = 3 blocks, and an exact 2 MB file also gives
                 ' 3, the last read returning 0 bytes. That empty read is what ends the loop, and
@@ -381,8 +381,8 @@ Public Class TmxSaveFileOperations
                             Me._SbLog.AppendLine("ERROR CALLBACK [" & ex.GetType.ToString() & "] fire ""CopyProgress"" -> " & ex.Message.Replace(vbCrLf, "<CrLf>"))
                         End Try
                         ' A handler cancels by setting Abbort on the event args. Its value is
-                        ' copied here after every block.
-                        Me._AbbortFlag = _CustomEventArg.Abbort
+                        ' combined with the flag here after every block.
+                        Me._AbbortFlag = Me._AbbortFlag Or _CustomEventArg.Abbort
                     End If
                     Me._ProgressCopy += 1 ''' Count up current block
                 Loop Until (_IterationIn < _DataBlock.Length) Or Me._AbbortFlag
@@ -766,9 +766,9 @@ Public Class TmxSaveFileOperations
             End If
 
             Dim _FsTarget As FileStream = Nothing
-            ' Counts one event per full 1 MB block plus one for the final partial or empty write,
-            ' per pass. A 2.5 MB file with 3 runs gives 2 * 3 + 3 = 9.
-            Me._BlocksToHandle = CInt(_FileInfo.Length \ _DataBlock.Length) * DeleteRuns + DeleteRuns
+            ' Counts one event per full or partial 1 MB block, and one for an empty file, per
+            ' pass. A 2.5 MB file with 3 runs gives 3 * 3 = 9.
+            Me._BlocksToHandle = CInt((_FileInfo.Length - 1) \ _DataBlock.Length + 1) * DeleteRuns
 
             Try
                 Dim _LengthCounter As Long = 0
@@ -807,6 +807,7 @@ Public Class TmxSaveFileOperations
                         DeleteFile = False
                         Me._SbLog.AppendLine("FAILURE: Processing abborted! (on verify)")
                         Me._TimeNeeded = Now.Subtract(_Started)
+                        Return False
                     Else
                         _FsTarget.Flush()
                         _FsTarget.Close()
