@@ -248,6 +248,7 @@ Namespace FktHdl
                             .TaskInfo.Prg1Crt = Crnt
                             .LastAction = Now
                         End With
+                        Return True
                     Else
                         Return False
                     End If
@@ -269,6 +270,7 @@ Namespace FktHdl
                             .TaskInfo.Prg2Crt = Crnt2
                             .LastAction = Now
                         End With
+                        Return True
                     Else
                         Return False
                     End If
@@ -289,6 +291,7 @@ Namespace FktHdl
                             .TaskInfo.Prg2Crt = Crnt2
                             .LastAction = Now
                         End With
+                        Return True
                     Else
                         Return False
                     End If
@@ -515,9 +518,10 @@ Namespace FktHdl
                 Loop Until _stop
 
             Catch ex As Exception
+            Finally
+                ' StopMonitor waits for this assignment to decide whether the thread ended by itself.
+                If _MyTask Is Thread.CurrentThread Then _MyTask = Nothing
             End Try
-            ' StopMonitor waits for this assignment to decide whether the thread ended by itself.
-            _MyTask = Nothing
         End Sub
 
     End Class
