@@ -42,7 +42,7 @@ Namespace FktHdl
     End Sub
 
     Public Sub New(ByVal Min As Integer, ByVal Crnt As Integer, ByVal Max As Integer, ByVal Min2 As Integer, ByVal Crnt2 As Integer, ByVal Max2 As Integer)
-      Me._Info = New QuavitoProgressInfo(Min, Crnt, Max, Min, Crnt2, Max2)
+      Me._Info = New QuavitoProgressInfo(Min, Crnt, Max, Min2, Crnt2, Max2)
     End Sub
 
     '++ Properties
@@ -484,7 +484,7 @@ Namespace FktHdl
           Me._Info.Prg2Crt += Cnt \ DatSiz
           '---
           Writer.Write(Buf, 0, Cnt)
-        Loop While Cnt >= 1048576
+        Loop While Cnt > 0
         Writer.Flush()
 
         '-
