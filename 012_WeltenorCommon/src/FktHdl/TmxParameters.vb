@@ -32,6 +32,16 @@ Public Class TmxParameters
     ''' </summary>
     Public Sub New(ByVal Info As System.Runtime.Serialization.SerializationInfo, ByVal Context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(Info, Context)
+        For Each E As System.Runtime.Serialization.SerializationEntry In Info
+            If E.Name = "TmxDataType" Then
+                Me.DataType = CStr(E.Value)
+            End If
+        Next
+    End Sub
+
+    Public Overrides Sub GetObjectData(ByVal Info As System.Runtime.Serialization.SerializationInfo, ByVal Context As System.Runtime.Serialization.StreamingContext)
+        MyBase.GetObjectData(Info, Context)
+        Info.AddValue("TmxDataType", Me.DataType)
     End Sub
 
     Public Sub New(ByVal Utf8DataString As String)
