@@ -409,7 +409,7 @@ Namespace JSON
     End Function
 
     <MethodImpl(MethodImplOptions.Synchronized)> _
-    Public Shared Function MakeObjOfType(ByVal Source As IKsJsnConvert, ByVal Result As KsJsnObject) As Boolean
+    Public Shared Function MakeObjOfType(ByVal Source As IKsJsnConvert, ByRef Result As KsJsnObject) As Boolean
       Try
         Dim Text As String = String.Empty
         MakeObjOfType = True
@@ -428,7 +428,7 @@ Namespace JSON
     End Function
 
     <MethodImpl(MethodImplOptions.Synchronized)> _
-    Public Shared Function MakeObjOfType(ByVal Source As IKsJsnItem, ByVal Result As KsJsnObject) As Boolean
+    Public Shared Function MakeObjOfType(ByVal Source As IKsJsnItem, ByRef Result As KsJsnObject) As Boolean
       Try
         Dim Text As String = String.Empty
         MakeObjOfType = True
