@@ -217,8 +217,9 @@ Public Class TmxJsonCnvValues
                 ' unreadable date.
                 Return New DateTime(599266080000000000)
             ElseIf wkVal.ValueType = KsJsnValueTypes.String Then
-                wkVal.ToDateTime(Format, dtVal)
-                Return dtVal
+                If wkVal.ToDateTime(Format, dtVal) Then
+                    Return dtVal
+                End If
             End If
             ' A value that is not a string, for example a number, is not converted and gets the
             ' 1900 default.
