@@ -137,6 +137,7 @@ Public Class QuavitoGenCmnQuavitoRetCodes
             End If
 
             If (String.Empty & CountryID).Trim.Length > 0 Then
+                If (String.Empty & DataFile).Trim.Length = 0 Then DataFile = System.AppDomain.CurrentDomain.BaseDirectory & cFILENAME & ".txt"
                 _FileName = System.IO.Path.GetDirectoryName(DataFile) & "\" & _
                             System.IO.Path.GetFileNameWithoutExtension(DataFile) & "_" & _
                             CountryID & ".txt"
