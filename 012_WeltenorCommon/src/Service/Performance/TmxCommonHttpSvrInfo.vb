@@ -462,12 +462,12 @@ Public Class TmxCommonHttpSvrInfo
     Private Function GetTimeSpnStr(ByVal TS As TimeSpan) As String
         Try
             Dim Ts1 As String = TS.ToString
-            Dim Pos1 As Integer = Ts1.LastIndexOf("."c)
+            Dim Pos1 As Integer = Ts1.IndexOf("."c, Ts1.LastIndexOf(":"c) + 1)
             Dim Pos2 As Integer = Ts1.IndexOf("."c)
-            ' The last dot starts the fraction of seconds. A different, earlier dot separates the
-            ' days.
+            ' A dot after the last colon starts the fraction of seconds. A different, earlier dot
+            ' separates the days.
             If Pos1 > -1 Then Ts1 = Ts1.Substring(0, Pos1)
-            If Pos2 < Pos1 Then Ts1 = Ts1.Replace(".", "T ")
+            If Pos2 <> Pos1 Then Ts1 = Ts1.Replace(".", "T ")
             Return Ts1
 
         Catch Ex As Exception
