@@ -143,7 +143,7 @@ Public Function SetParams(ByVal Params() As String) As Boolean
     SetParams = True
 
     For n As Integer = Params.GetLowerBound(0) To Params.GetUpperBound(0)
-      prm = Params(n).Split("=".ToCharArray)
+      prm = Params(n).Split("=".ToCharArray, 2)
       ' Each entry is name=value and replaces every <%name> token in the long message. An
       ' entry without '=' throws at prm(1) and returns False, keeping the replacements already
       ' made.
@@ -213,9 +213,9 @@ End Property
 Private Function DecodeDataString(ByVal Data As String) As Boolean
   ' Fields are reset first, so text without a <MSG> line leaves code 0 and empty strings
   ' instead of the "Empty message" defaults. Lines before <MSG> are ignored. A line starting
-  ' with ' is skipped anywhere, even inside the long message. A blank line at the short
-  ' message, box, style or title step jumps straight to the long message. The title step stays
-  ' open until a blank line, so a later non-empty line replaces the title.
+  ' with ' is skipped anywhere, even inside the long message. A blank line at the box or
+  ' style step jumps straight to the long message. The title line is read even when empty; the
+  ' title step then stays open until a blank line, so a later non-empty line replaces the title.
   DecodeDataString = True
   Dim r As StringReader = Nothing
   Dim l As Integer = 0
@@ -262,12 +262,8 @@ Private Function DecodeDataString(ByVal Data As String) As Boolean
               ' The state goes from 1 to 3 because there is no step 2.
               l = 3
             Case 3
-              If s.Trim.Length > 0 Then
-                _ShtMsg = s.Trim
-                l = 4
-              Else
-                l = 7
-              End If
+              _ShtMsg = s.Trim
+              l = 4
             Case 4
               If s.Trim.Length > 0 Then
                 _HasBox = s.Trim.Equals("1")
@@ -289,19 +285,25 @@ Private Function DecodeDataString(ByVal Data As String) As Boolean
                 l = 7
               End If
             Case 6
+              _Titel = s.Trim
+              l = 8
+            Case 8
               If s.Trim.Length > 0 Then
                 _Titel = s.Trim
               Else
                 l = 7
               End If
             Case 7
-              ' Every long-message line, the last one too, is stored with a trailing CRLF, so
-              ' "A" encodes and decodes back to "A" & vbCrLf.
+              ' Every long-message line is stored with a trailing CRLF; the last one is removed
+              ' after the loop, so "A" encodes and decodes back to "A".
               _LngMsg = _LngMsg & s & vbCrLf
           End Select
         End If
       End If
     Loop While Not (s Is Nothing OrElse s.Trim.ToLower.Equals("</msg>"))
+    If _LngMsg.EndsWith(vbCrLf) Then
+      _LngMsg = _LngMsg.Substring(0, _LngMsg.Length - 2)
+    End If
 
   Catch ex As Exception
     DecodeDataString = False
