@@ -114,10 +114,10 @@ Namespace WorkHandler
         If String.IsNullOrEmpty(Data.RequestID) Then
           AddSendItm = False
         Else
-          ' The first item's RequestID becomes the worker ID when none is set yet. From then on
-          ' GetNextFreeTask no longer hands this task out.
-          If String.IsNullOrEmpty(_WorkerID) Then
-            _WorkerID = Data.RequestID
+          ' The first item's RequestID becomes the task's request ID when none is set yet. The
+          ' worker ID stays empty until GetNextFreeTask hands this task out.
+          If String.IsNullOrEmpty(_RequstID) Then
+            _RequstID = Data.RequestID
           Else
           End If
 
@@ -136,7 +136,7 @@ Namespace WorkHandler
       SyncLock _ReceiveItmColl
 
         ' Same rules as AddSendItm: stamp first, reject an empty RequestID, and fill an empty
-        ' worker ID.
+        ' request ID.
         _LastActivity = Now
         _LastRecActivity = Now
 
@@ -145,8 +145,8 @@ Namespace WorkHandler
         If String.IsNullOrEmpty(Data.RequestID) Then
           AddReceiveItm = False
         Else
-          If String.IsNullOrEmpty(_WorkerID) Then
-            _WorkerID = Data.RequestID
+          If String.IsNullOrEmpty(_RequstID) Then
+            _RequstID = Data.RequestID
           Else
           End If
 
