@@ -343,7 +343,9 @@ Namespace WorkHandler
 
 
       Public Sub New(ByVal xStrData As String)
-         FromDataString(xStrData)
+         If Not FromDataString(xStrData) Then
+            Throw New ArgumentException("The data string could not be parsed.", "xStrData")
+         End If
       End Sub
 
 #End Region
@@ -458,6 +460,7 @@ Namespace WorkHandler
                End If
             End If
 
+            IsOk = True
             Return Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(sb.ToString)) & "|" & SerDta
          Catch ex As Exception
             IsOk = False
@@ -497,7 +500,8 @@ Namespace WorkHandler
                   Return True
                End If
             End If
-            Return False
+            _Data = Nothing
+            Return True
 
          Catch ex As Exception
             Return False
