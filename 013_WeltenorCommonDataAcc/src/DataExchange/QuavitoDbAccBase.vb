@@ -326,9 +326,10 @@ Namespace DataExchange
       Protected Function GetRowSetHashCode(ByVal Data() As Byte, ByRef IsOK As Boolean) As String
          IsOK = True
          Try
-            Dim cryptProvider As New System.Security.Cryptography.SHA1CryptoServiceProvider()
-            Dim hash() As Byte = cryptProvider.ComputeHash(Data)
-            Return Convert.ToBase64String(hash)
+            Using cryptProvider As New System.Security.Cryptography.SHA1CryptoServiceProvider()
+               Dim hash() As Byte = cryptProvider.ComputeHash(Data)
+               Return Convert.ToBase64String(hash)
+            End Using
          Catch ex As Exception
             IsOK = False
             Return ""
