@@ -361,12 +361,39 @@ Public Class TmxHistoDataRowBinary
         Dim mbin As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Try
             mbin = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            mbin.Binder = New HistoDataRowBinder()
             MS.Position = 0
             Return CType(mbin.Deserialize(MS), TmxHistoDataRowBinary)
         Catch ex As Exception
             Return Nothing
         End Try
     End Function
+
+    ''' <summary>Lässt beim Deserialisieren nur Typen dieser Bibliotheken sowie einfache Basistypen zu</summary>
+    Private NotInheritable Class HistoDataRowBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim asmName As String = New System.Reflection.AssemblyName(assemblyName).Name
+            Dim t As Type = Nothing
+            If asmName = GetType(TmxHistoDataRowBinary).Assembly.GetName().Name _
+            OrElse asmName = GetType(TlvBinary.KsTlvBinBase).Assembly.GetName().Name _
+            OrElse asmName = GetType(Object).Assembly.GetName().Name Then
+                t = Type.GetType(typeName & ", " & assemblyName, False)
+            End If
+            If t Is Nothing OrElse (t.Assembly Is GetType(Object).Assembly AndAlso Not IsAllowedCoreType(t)) Then
+                Throw New System.Runtime.Serialization.SerializationException("Typ nicht zulässig: " & typeName)
+            End If
+            Return t
+        End Function
+
+        Private Shared Function IsAllowedCoreType(ByVal t As Type) As Boolean
+            If t.IsArray Then Return IsAllowedCoreType(t.GetElementType())
+            Return t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(Object) OrElse t Is GetType(String) _
+                OrElse t Is GetType(ArrayList) OrElse t Is GetType(DateTime) OrElse t Is GetType(Decimal) _
+                OrElse t Is GetType(TimeSpan) OrElse t Is GetType(Guid)
+        End Function
+    End Class
 #End Region
 
 End Class
