@@ -172,7 +172,7 @@ Namespace DataExchange
         'Methods
         Public Function FromKsData(ByVal Row As ObleZa.Common.Server.Data.KsDataRow) As Boolean Implements ObleZa.Common.Server.Data.IKsDataAccess.FromKsData
             Try
-                ' When SetKsRowData fails, no field is read but True is still returned.
+                ' When SetKsRowData fails, no field is read and False is returned.
                 If (MyBase.SetKsRowData(Row)) Then
                     Dim fldName As String
                     If (Row.ContainsField(cTypFldNme) = False) Then
@@ -215,6 +215,8 @@ Namespace DataExchange
                             End If
                         Next
                     End With
+                Else
+                    Return False
                 End If
 
                 Return True
