@@ -145,16 +145,16 @@ Public Class QuavitoDataAccProgressEventArgs
 
         Try
 
-            ' The current value is divided by the width of the range and is not offset by Min.
+            ' The offset of the current value from Min is divided by the width of the range.
             ' With Min 0, Max 200 and Current 50 the result is 25. With Min 100, Max 200 and
-            ' Current 150 the result is 150.
+            ' Current 150 the result is 50.
             DecRange = Math.Abs(mDecMax - mDecMin)
             ' A zero range, such as no Max or Min given, uses 100 as the divisor, so Current 42
             ' gives 42.
             If DecRange = 0 Then
                 DecRange = 100
             End If
-            DecPrct = (Math.Abs(mDecCurr) * 100) / DecRange
+            DecPrct = (Math.Abs(mDecCurr - mDecMin) * 100) / DecRange
 
             Return DecPrct
 
@@ -167,7 +167,7 @@ Public Class QuavitoDataAccProgressEventArgs
     End Function
 
     ''' <summary>
-    ''' The text follows the stored mask mEnmUsed.
+    ''' The values shown follow the stored mask mEnmUsed; the percent and formatted flags may also come from UseProps.
     ''' </summary>
     Public Overloads Function ToString(ByVal UseProps As UsedProps _
                                        , ByVal Seperator As String) As String
@@ -190,7 +190,7 @@ Public Class QuavitoDataAccProgressEventArgs
         End If
 
         ' Without Formated, StrFrmt stays empty and Decimal uses its general format.
-        If (mEnmUsed And UsedProps.Formated) = UsedProps.Formated Then
+        If ((mEnmUsed Or UseProps) And UsedProps.Formated) = UsedProps.Formated Then
             StrFrmt = "#,##0.00"
         End If
 
@@ -202,7 +202,7 @@ Public Class QuavitoDataAccProgressEventArgs
             BooUnt = ((mEnmUsed And UsedProps.Unit) = UsedProps.Unit)
             BooMax = ((mEnmUsed And UsedProps.Maximum) = UsedProps.Maximum)
             BooMin = ((mEnmUsed And UsedProps.Minimum) = UsedProps.Minimum)
-            BooPrct = ((mEnmUsed And UsedProps.IsPercent) = UsedProps.IsPercent)
+            BooPrct = (((mEnmUsed Or UseProps) And UsedProps.IsPercent) = UsedProps.IsPercent)
 
             ' A percent takes precedence over the range form, and no unit is appended to it.
             If BooPrct Then
