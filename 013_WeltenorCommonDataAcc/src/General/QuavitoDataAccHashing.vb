@@ -86,7 +86,7 @@ Namespace General
                                     ' marked members with the same number make Add throw. Public
                                     ' members come from GetMembers and non-public instance fields
                                     ' from GetFields, and the two sets do not overlap.
-                                    Dim AttrDic As New Dictionary(Of Integer, Object)
+                                    Dim AttrDic As New SortedDictionary(Of Integer, Object)
                                     For Each mbr0 As System.Reflection.MemberInfo In objType.GetMembers
                                         FoundAttr = mbr0.GetCustomAttributes(GetType(QuavitoGenHashHandleAttribute), True)
                                         If FoundAttr.Length > 0 Then AttrDic.Add(CType(FoundAttr(0), QuavitoGenHashHandleAttribute).lfdNr, mbr0)
@@ -104,8 +104,8 @@ Namespace General
                                         HashObjectFound = True
                                         Dim LastNr As Integer = -1
                                         Dim mbrData As Object = Nothing
-                                        ' Values come in dictionary order, which is not sorted by
-                                        ' sequence number. Member bytes are concatenated without
+                                        ' Values come in ascending sequence-number order. Member
+                                        ' bytes are concatenated without
                                         ' separators, so members {1,2} and {3} give the same input
                                         ' as {1} and {2,3}.
                                         For Each mbrObj As Object In AttrDic.Values
@@ -166,7 +166,7 @@ Namespace General
                                 End If
 
                             Catch ex As Exception
-                                Exit Try
+                                Throw
                             Finally
                                 If ms IsNot Nothing Then
                                     ms.Close()
