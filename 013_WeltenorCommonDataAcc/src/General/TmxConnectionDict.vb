@@ -321,6 +321,10 @@ Namespace General
             For Each TmxConnectionItem As TmxConnectionItem In Me.Values
                Dim ItemOK As Boolean = False
                ConnItemData = TmxTlvHandler.ToTlv(TmxConnectionItem, ItemOK)
+               If Not ItemOK Then
+                  Throw New TmxTlvGeneralException("Fehler bei der Serialisierung eines Verbindungseintrags", _
+                                                   "TmxConnectionDict.ToTlv")
+               End If
                'Anzahl an bisher geschriebenen Bytes merken und zählen
                DataLen += CType(ConnItemData.Length, UInteger)
                DestStrm.Write(ConnItemData, 0, ConnItemData.Length)
