@@ -172,6 +172,7 @@ Namespace General
       Get
         ' Concatenating with String.Empty turns a Nothing name into an empty string, so callers
         ' never get Nothing.
+        If _TmxConns Is Nothing Then Return String.Empty
         Return String.Empty & _TmxConns.Name
       End Get
     End Property
@@ -181,6 +182,7 @@ Namespace General
     ''' </summary>
     Public ReadOnly Property MainConnDesc() As String
       Get
+        If _TmxConns Is Nothing Then Return String.Empty
         Return String.Empty & _TmxConns.Description
       End Get
     End Property
@@ -199,6 +201,9 @@ Namespace General
           ' Nothing becomes an empty string. The connection dictionary gets the same value so both
           ' always hold the same main user.
           _StrUsername = String.Empty & value
+          If _TmxConns Is Nothing Then
+            _TmxConns = New TmxConnectionDict
+          End If
           _TmxConns.MainUserName = _StrUsername
         End SyncLock
       End Set
