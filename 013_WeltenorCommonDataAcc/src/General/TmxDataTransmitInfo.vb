@@ -139,9 +139,9 @@ Public Class TmxDataTransmitInfo
             Set(ByVal Value As Date)
                 SyncLock _lckObj
                     ' The lower bound is inclusive and the upper bound exclusive. A date from 1
-                    ' January 2000 up to, but not including, 31 December 2100 is accepted, and
+                    ' January 2000 up to and including the whole of 31 December 2100 is accepted, and
                     ' anything else throws ArgumentOutOfRangeException.
-                    If Value < #1/1/2000# Or Value >= #12/31/2100# Then
+                    If Value < #1/1/2000# Or Value >= #1/1/2101# Then
                         Throw New ArgumentOutOfRangeException("TmxDataTransmitInfo.Value[s]", Value, "Es sind nur Werte zwischen dem 1.1.2000 und dem 31.12.2100 zulässig")
                     End If
                     _DteDate = Value
