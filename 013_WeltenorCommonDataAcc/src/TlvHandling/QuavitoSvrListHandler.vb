@@ -66,6 +66,7 @@ Namespace TlvHandling
                 Next
                 _TlvHandler.ComputeDataHash(True)
                 _TlvHandler.StopMultiAccess()
+                _HashCode = _TlvHandler.GetFileHashB64
             Else
                 Return False
             End If
@@ -82,6 +83,7 @@ Namespace TlvHandling
             Dim bOk As Boolean
             Dim clsInfoList As KsGenericCollection(Of KsTlvBinInfoEx) = _TlvHandler.AnalyseFile(bOk)
             If bOk Then
+                _HashCode = _TlvHandler.GetFileHashB64
                 Dim oBase As Object = Nothing
                 Dim oData As Byte() = Nothing
                 For Each itm As KsTlvBinInfoEx In clsInfoList
