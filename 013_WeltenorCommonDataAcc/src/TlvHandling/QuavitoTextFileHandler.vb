@@ -59,6 +59,7 @@ Namespace TlvHandling
         Protected Overridable Sub Dispose(ByVal disposing As Boolean)
             If Not Me.disposedValue Then
                 If disposing Then
+                    Me.StopMultiAccess()
                 End If
             End If
             Me.disposedValue = True
@@ -171,11 +172,18 @@ Namespace TlvHandling
                     '
                 End If
                 '
-                If _WithHash Then
-                    ' WithFileHash, not the mark in the file, decides where hashing starts; with a
-                    ' header, the header bytes themselves are never part of the hash.
+                Dim bytMark(4) As Byte
+                iFS.Position = 0
+                iFS.Read(bytMark, 0, bytMark.Length)
+                Dim bHasHead As Boolean = _WithHash OrElse (New ASCIIEncoding).GetString(bytMark) = "KSHF_"
+                If bHasHead Then
+                    ' A header is assumed when WithFileHash is set or the file starts with the
+                    ' mark; with a header, the header bytes themselves are never part of the hash.
                     iFS.Position = HEADERSIZE
                 Else
+                    If WriteToFile Then
+                        Return String.Empty
+                    End If
                     iFS.Position = 0
                 End If
                 '
@@ -284,7 +292,7 @@ Namespace TlvHandling
                     If intIdx > -1 Then
                         Dim strHsh As String = String.Empty
                         If intZTIdx < 0 Then
-                            strHsh = strSig.Substring(intIdx + 1, strSig.Length - intIdx)
+                            strHsh = strSig.Substring(intIdx + 1, strSig.Length - intIdx - 1)
                         Else
                             strHsh = strSig.Substring(intIdx + 1, intZTIdx - intIdx - 1)
                         End If
@@ -344,6 +352,7 @@ Namespace TlvHandling
                     ' The read moves the position, which is reset below.
                     If iFS.Length > 5 Then
                         Dim bData(4) As Byte
+                        iFS.Position = 0
                         iFS.Read(bData, 0, bData.Length)
                         Dim strData As String = (New System.Text.ASCIIEncoding).GetString(bData)
                         If strData = "KSHF_" Then
@@ -361,6 +370,8 @@ Namespace TlvHandling
                     '
                 ElseIf iHsh Or _WithHash Then
                     Dim bHead(HEADERSIZE - 1) As Byte
+                    Dim bMark() As Byte = (New System.Text.ASCIIEncoding).GetBytes("KSHF_")
+                    Array.Copy(bMark, bHead, bMark.Length)
                     iFS.Write(bHead, 0, bHead.Length)
                     iFS.Flush()
                 Else
@@ -443,6 +454,7 @@ Namespace TlvHandling
                     '
                     Dim bytHead(4) As Byte
                     Dim bIsHash As Boolean = False
+                    iFS.Position = 0
                     iFS.Read(bytHead, 0, bytHead.Length)
                     ' The header is detected from the file's own "KSHF_" mark rather than
                     ' WithFileHash.
@@ -558,12 +570,13 @@ Namespace TlvHandling
                 '
                 If Not iFS Is Nothing Then
                     iFS.Position = Start
+                    rdr = New StreamReader(iFS, _TxtEnc)
                     Dim strData As String = String.Empty
                     Dim bEnd As Boolean = False
                     Dim bBeg As Boolean = False
                     Dim strRow As String = String.Empty
                     '
-                    While Not bEnd Or iFS.Position >= iFS.Length
+                    While Not bEnd AndAlso rdr.Peek() >= 0
                         strRow = rdr.ReadLine
                         '
                         Select Case strRow
@@ -627,6 +640,7 @@ Namespace TlvHandling
                     While intTries > 0
                         Try
                             '
+                            iFI.Refresh()
                             If iFI.Exists Then
                                 ' Truncate keeps the file but sets its length to zero. CreateNew
                                 ' fails if the file appeared meanwhile, which counts as a failed
