@@ -23,8 +23,8 @@ Namespace TlvHandling
 
 			Try
 
-				' Only Parts(2) is read as the value, so any text after a second "|" is dropped.
-				Dim Parts() As String = DataLine.Split("|".ToCharArray)
+				' Only Parts(2) is read as the value. The split stops at three parts, so a "|" inside the value is kept.
+				Dim Parts() As String = DataLine.Split("|".ToCharArray, 3)
 
 				Dim DataTypeByte As TlvBinary.KsTlvBinDataTypes = CType(Byte.Parse(Parts(1), Globalization.NumberStyles.AllowHexSpecifier), TlvBinary.KsTlvBinDataTypes)
 
@@ -40,8 +40,8 @@ Namespace TlvHandling
 					' German culture matches the dd.MM.yyyy format that MakeParamLine writes.
 					Case TlvBinary.KsTlvBinDataTypes.DateTime : rVal.SetTypeSaveValue(Of Date)(DateTime.Parse(Parts(2), Globalization.CultureInfo.CreateSpecificCulture("de-DE")))
 					Case TlvBinary.KsTlvBinDataTypes.TimeStampLong : rVal.SetTypeSaveValue(Of Date)(DateTime.Parse(Parts(2), Globalization.CultureInfo.CreateSpecificCulture("de-DE")))
-					Case TlvBinary.KsTlvBinDataTypes.Decimal : rVal.SetTypeSaveValue(Of Decimal)(Decimal.Parse(Parts(2)))
-					Case TlvBinary.KsTlvBinDataTypes.Double : rVal.SetTypeSaveValue(Of Double)(Double.Parse(Parts(2)))
+					Case TlvBinary.KsTlvBinDataTypes.Decimal : rVal.SetTypeSaveValue(Of Decimal)(Decimal.Parse(Parts(2), Globalization.CultureInfo.InvariantCulture))
+					Case TlvBinary.KsTlvBinDataTypes.Double : rVal.SetTypeSaveValue(Of Double)(Double.Parse(Parts(2), Globalization.CultureInfo.InvariantCulture))
 					Case TlvBinary.KsTlvBinDataTypes.DWord : rVal.SetTypeSaveValue(Of UInteger)(UInteger.Parse(Parts(2)))
 					Case TlvBinary.KsTlvBinDataTypes.Int : rVal.SetTypeSaveValue(Of Integer)(Integer.Parse(Parts(2)))
 					Case TlvBinary.KsTlvBinDataTypes.GenericString : rVal.SetTypeSaveValue(Of String)(Parts(2))
@@ -55,7 +55,7 @@ Namespace TlvHandling
 					Case TlvBinary.KsTlvBinDataTypes.UniString : rVal.SetTypeSaveValue(Of String)(Text.UnicodeEncoding.Unicode.GetString(Convert.FromBase64String(Parts(2))))
 					Case TlvBinary.KsTlvBinDataTypes.UTF7 : rVal.SetTypeSaveValue(Of String)(Text.UTF7Encoding.UTF7.GetString(Convert.FromBase64String(Parts(2))))
 					Case TlvBinary.KsTlvBinDataTypes.UTF8 : rVal.SetTypeSaveValue(Of String)(Text.UTF8Encoding.UTF8.GetString(Convert.FromBase64String(Parts(2))))
-					Case TlvBinary.KsTlvBinDataTypes.DBDecimal : rVal.SetTypeSaveValue(Of Decimal)(Decimal.Parse(Parts(2)))
+					Case TlvBinary.KsTlvBinDataTypes.DBDecimal : rVal.SetValueAsBinary(Convert.FromBase64String(Parts(2)))
 				End Select
 
 				Return rVal
@@ -148,6 +148,11 @@ Namespace TlvHandling
 
 					' There is only plain paramData without fData
 					SParamData = BodyData
+					' Without parameters MakeCFunctionStr writes only the CRLF before the fData.
+					If SParamData.StartsWith(Chr(13) & Chr(10)) Then
+						SfData = SParamData.Substring(2)
+						SParamData = String.Empty
+					End If
 
 				End If
 
@@ -156,9 +161,10 @@ Namespace TlvHandling
 				Dim Params As TlvBinary.KsGenericCollection(Of DapBinary.Client.fParameter) = Nothing
 				If SParamData.Length > 0 Then
 
-					' If the parameters fail to parse, Params is Nothing and the function is built
-					' without parameters instead of failing.
+					' If the parameters fail to parse, Params is Nothing and no function is
+					' returned.
 					Params = GetParamList(SParamData)
+					If Params Is Nothing Then Return Nothing
 
 				End If
 
