@@ -660,9 +660,9 @@ Public Class TmxDbSvrConn
             End With
 
             If EncryptRequest(DexCmd, _UsrPwd) Then
-                If _DexClient.Connected = False Then Connect(_ConnTimeOut)
+                If _DexClient Is Nothing OrElse _DexClient.Connected = False Then Connect(_ConnTimeOut)
 
-                If _DexClient.Connected And _DexClient.ReadyToSend Then
+                If _DexClient IsNot Nothing AndAlso (_DexClient.Connected And _DexClient.ReadyToSend) Then
                     If _DexClient.SendData(DexCmd) Then
                         _DataResponse = _DexClient.LastResponse.MyClone
 
@@ -831,6 +831,9 @@ Public Class TmxDbSvrConn
 
                     End If
 
+                Else
+                    WriteLog(cSource & "Connection not ready")
+                    Return False
                 End If
 
             End If
@@ -921,7 +924,7 @@ Public Class TmxDbSvrConn
     Public Function EncryptData(ByVal MemStrm As IO.MemoryStream) As Byte()
         Dim SsSt As IO.MemoryStream = Nothing
         Try
-            SsSt = New IO.MemoryStream(KsSvrCrypt.EncryptData(MemStrm.ToArray, KsSvrCrypt.KsSvrMakeKeyS(_UsrHsh)))
+            SsSt = New IO.MemoryStream(KsSvrCrypt.EncryptData(MemStrm.ToArray, KsSvrCrypt.KsSvrMakeKeyS(_UsrPwd)))
 
             Return SsSt.ToArray
 
@@ -1238,6 +1241,10 @@ Public Class TmxDbSvrConn
 
                 Else
                     _ConnEstablished = False
+                    Try
+                        _DexClient.Dispose()
+                    Catch ex As Exception
+                    End Try
                     _DexClient = Nothing
                 End If
             End If
@@ -1362,6 +1369,10 @@ Public Class TmxDbSvrConn
                                 _ConnEstablished = False
 
                                 Try
+                                    _DexClient.Dispose()
+                                Catch ex As Exception
+                                End Try
+                                Try
                                     _DexClient = Nothing
                                 Catch ex As Exception
                                 End Try
@@ -1460,8 +1471,10 @@ Public Class TmxDbSvrConn
 
                 End If
             Else
-                _ConnEstablished = True
-                ConnOk = True
+                If ConnOk Then
+                    _ConnEstablished = True
+                    ConnOk = True
+                End If
             End If
 
 
@@ -1609,9 +1622,12 @@ Public Class TmxDbSvrConn
 
                                     _UsrLogIn = False
                                     _ConnEstablished = False
+                                    ReConnect = False
 
                                 End If
 
+                            Else
+                                ReConnect = False
                             End If
 
                         Else
