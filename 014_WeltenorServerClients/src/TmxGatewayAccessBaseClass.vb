@@ -185,7 +185,8 @@ Public MustInherit Class TmxGatewayAccessBaseClass
     End Property
 
     Public Function getNews(ByVal NewsCommand As String, ByVal WithAutoMsg As Boolean) As Boolean
-        If Not getNews(NewsCommand) Then
+        getNews = getNews(NewsCommand)
+        If Not getNews Then
             If WithAutoMsg Then ShowMsgBox()
         End If
     End Function
@@ -275,7 +276,7 @@ Public MustInherit Class TmxGatewayAccessBaseClass
                 ' A gateway error with a status code from 1000 to 1099 ends the test here,
                 ' before the reconnect step, so it is never retried even when NewLogIn is
                 ' True.
-                If Not prtGtwErrMsg Is Nothing AndAlso prtGtwErrMsg.StatusCode >= 1000 And prtGtwErrMsg.StatusCode < 1100 Then
+                If Not prtGtwErrMsg Is Nothing AndAlso (prtGtwErrMsg.StatusCode >= 1000 And prtGtwErrMsg.StatusCode < 1100) Then
                     theRetOK = False
                     Return False
                 End If
