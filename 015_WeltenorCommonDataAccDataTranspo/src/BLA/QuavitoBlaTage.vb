@@ -710,6 +710,7 @@ Namespace BLA
                         ElseIf myName = "DauerNacht".ToLower Then
                             _SecsDurNight = .GetInt32(ndx1)
                         ElseIf myName = "BetrMV".ToLower Then
+                            _AmountMVA = .GetDecimal(ndx1)
                         ElseIf myName = cNmeIsToEdit.ToLower Then
                             _IsToEdit = .GetBoolean(ndx1)
                         ElseIf myName = cNmeIsDel.ToLower Then
