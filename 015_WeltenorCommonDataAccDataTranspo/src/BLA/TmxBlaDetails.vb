@@ -148,6 +148,7 @@ Namespace BLA
                 RetItem = New TmxBlaDetails
                 With RetItem
                     .ID = _ID
+                    .DetType = _DetType
 
                     .fkBlIdx = _fkBlIdx
                     .fkDetIdx = _fkDetIdx
@@ -187,6 +188,7 @@ Namespace BLA
 
                 With Source
                     _ID = .ID
+                    _DetType = .DetType
 
                     _fkBlIdx = .fkBlIdx
                     _fkDetIdx = .fkDetIdx
