@@ -102,6 +102,7 @@ Namespace BLA
                 If Not _ListOfShifts.Contains(ID) Then
                     If (Start >= Von) And (Start <= Bis) Then
                         _ListOfShifts.Add(ID)
+                        AddID = True
                     Else : Return False
                     End If
                 End If
@@ -505,6 +506,7 @@ ByRef TmpObj As ObleZa.Common.Json.KsJsnObject, ByRef FlgTrg As ObleZa.Common.Js
                 If Not _ListOfShifts.Contains(ID) Then
                     If (Start >= Von) And (Start <= Bis) Then
                         _ListOfShifts.Add(ID)
+                        AddID = True
                     Else : Return False
                     End If
                 End If
@@ -518,6 +520,7 @@ ByRef TmpObj As ObleZa.Common.Json.KsJsnObject, ByRef FlgTrg As ObleZa.Common.Js
                 ' A known ID is overwritten even if its SortDate falls outside Von..Bis.
                 If _ListOfAllShifts.ContainsKey(Item.ID) Then
                     _ListOfAllShifts(Item.ID) = Item
+                    AddShift = True
                 Else
                     ' The end bound is the last second of Bis's calendar day, whatever time Bis
                     ' holds, so a shift starting late on that day still counts. For example, Bis
@@ -525,6 +528,7 @@ ByRef TmpObj As ObleZa.Common.Json.KsJsnObject, ByRef FlgTrg As ObleZa.Common.Js
                     ' replaced without this range check.
                     If (Item.SortDate >= Von) And (Item.SortDate <= Bis.Date.AddDays(1).AddSeconds(-1)) Then
                         _ListOfAllShifts.Add(Item.ID, Item)
+                        AddShift = True
                     Else : Return False
                     End If
                 End If
