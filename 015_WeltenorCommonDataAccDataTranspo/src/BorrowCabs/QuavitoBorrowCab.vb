@@ -17,7 +17,7 @@ Public Class QuavitoBorrowCab
   <QuavitoGenHashHandle(3)>
   Dim _Start As Date = New DateTime(1900, 1, 1)
   <QuavitoGenHashHandle(4)>
-  Dim _End As Date = New DateTime(2100, 12, 13)
+  Dim _End As Date = New DateTime(2100, 12, 31)
   <QuavitoGenHashHandle(5)>
   Dim _Deleted As Boolean = False
 
