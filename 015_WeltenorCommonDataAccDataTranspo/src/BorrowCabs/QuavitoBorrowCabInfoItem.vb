@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Namespace BorrowCabs
@@ -104,6 +105,7 @@ Public Class QuavitoBorrowCabInfoItem
   Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoBorrowCabInfoItem
     Try
       Dim bf As New BinaryFormatter
+      bf.Binder = New InfoItemBinder
 
       MS.Position = 0
       Return CType(bf.Deserialize(MS), QuavitoBorrowCabInfoItem)
@@ -112,6 +114,28 @@ Public Class QuavitoBorrowCabInfoItem
     End Try
   End Function
 
+
+  Private NotInheritable Class InfoItemBinder
+    Inherits SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+      Select Case typeName
+        Case GetType(QuavitoBorrowCabInfoItem).FullName
+          Return GetType(QuavitoBorrowCabInfoItem)
+        Case GetType(Object).FullName
+          Return GetType(Object)
+        Case GetType(String).FullName
+          Return GetType(String)
+        Case GetType(Integer).FullName
+          Return GetType(Integer)
+        Case GetType(Boolean).FullName
+          Return GetType(Boolean)
+        Case GetType(Date).FullName
+          Return GetType(Date)
+      End Select
+      Throw New SerializationException("Type not allowed: " & typeName)
+    End Function
+  End Class
 
 End Class
 End Namespace
