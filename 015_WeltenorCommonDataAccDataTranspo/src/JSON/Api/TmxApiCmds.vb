@@ -53,6 +53,7 @@ Public Class TmxApiCmds
                                     cCmdGetPersAbrDta, _
                                     cCmdGetPersBLVdata, _
                                     cCmdGetPersRfidDta, _
+                                    cCmdGetPersWebAcc, _
                                     cCmdSetPersonData, _
                                     cCmdSetPersAbrDta, _
                                     cCmdSetPersBLVdata, _
