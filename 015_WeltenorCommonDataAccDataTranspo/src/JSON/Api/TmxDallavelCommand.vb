@@ -169,8 +169,17 @@ Public Class TmxDallavelCommand
     Public Function RemoveParameter(Item As TmxDallavelParameter) As Boolean
 
         Try
-            RemoveParameter = True
-            RemoveParameter = _Params.Remove(Item)
+            RemoveParameter = False
+            Dim xTxt As String = String.Empty
+            If Item.ToJsonText(xTxt, False) Then
+                For iz As Int32 = 0 To _Params.ItemCount - 1
+                    Dim xPTxt As String = String.Empty
+                    If _Params.Item(iz).ToJson(xPTxt, False) AndAlso xPTxt = xTxt Then
+                        RemoveParameter = _Params.Remove(iz)
+                        Exit For
+                    End If
+                Next
+            End If
         Catch ex As Exception
             RemoveParameter = False
         End Try
