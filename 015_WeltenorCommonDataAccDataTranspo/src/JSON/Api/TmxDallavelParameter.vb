@@ -91,6 +91,10 @@ Public Class TmxDallavelParameter
                         _Type = "DEC"
                     Case TypeOf _Value Is Byte()
                         _Type = "BIN"
+                    Case TypeOf _Value Is Short, TypeOf _Value Is Byte
+                        _Type = "I32"
+                    Case TypeOf _Value Is Double, TypeOf _Value Is Single
+                        _Type = "DEC"
                 End Select
             End If
         End Set
@@ -262,8 +266,13 @@ Public Class TmxDallavelParameter
 
     Public Sub SetBinary(ByVal Data As Byte())
         Try
-            _Value = Data
-            _Type = "BIN"
+            If Data Is Nothing Then
+                _Value = DBNull.Value
+                _Type = "N"
+            Else
+                _Value = Data
+                _Type = "BIN"
+            End If
         Catch ex As Exception
             _Value = DBNull.Value
             _Type = "N"
