@@ -887,7 +887,7 @@ Namespace JSON.Api
                 ' Type is set to MyType so a receiver can recognise an error response. Command
                 ' stays empty.
                 arcErrResp.Type = TmxDallavelErrorObj.MyType
-                arcErrResp.RespValue = aErrVal
+                arcErrResp.SetValue(aErrVal)
 
                 Return arcErrResp
             Catch ex As Exception
