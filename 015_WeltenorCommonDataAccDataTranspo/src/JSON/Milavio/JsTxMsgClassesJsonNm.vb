@@ -179,7 +179,7 @@ Public Class TmxJsStLogin
                 xChk.BoolVal = .GetValOfObjString(xJsoOwn, cNmeCurr, Currency)
 
                 xChk.BoolVal = .GetValOfObjInt32(xJsoOwn, cNmeDec, Decimals)
-                xChk.BoolVal = .GetValOfObjInt32(xJsoOwn, cNmeUtc, UTC)
+                xChk.BoolVal = .GetValOfObjInt32(xJsoOwn, cNmeUtc, _utc)
 
                 xChk.BoolVal = .GetValOfObjString(xJsoOwn, cNmeFrst, FirstName)
                 xChk.BoolVal = .GetValOfObjString(xJsoOwn, cNmeLast, LastName)
