@@ -125,6 +125,8 @@ Namespace JSON.Milavio
                     Else
                         Return False ' JsonObj hold not the right content
                     End If
+                Else
+                    Return False
                 End If
             Catch ex As Exception
                 Return False
