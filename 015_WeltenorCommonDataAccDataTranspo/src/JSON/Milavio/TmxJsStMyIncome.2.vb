@@ -585,6 +585,8 @@ Namespace JSON.Milavio
                     xGrp32 = cVal.GetIntOfElement(.Item(cNmeGroupBy, False))
                     If xGrp32 <> xGrpInt Then
                       xFlg.BoolVal = SetAddData(cNmeGroupBy, xGrpInt)
+                    Else
+                      xFlg.BoolVal = SetAddData(cNmeGroupBy, xGrp32)
                     End If
                   Else
                     ' Non-numeric groupBy text falls back to the element's own integer conversion.
