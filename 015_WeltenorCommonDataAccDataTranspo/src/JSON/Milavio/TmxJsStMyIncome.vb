@@ -123,6 +123,7 @@ Namespace JSON.Milavio
 							Return tmpDte.Year * 1000 + tmpDte.Month
 
 						Case Else
+							Return -1
 					End Select
 
 
