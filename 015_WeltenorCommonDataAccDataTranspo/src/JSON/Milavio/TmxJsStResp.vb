@@ -58,6 +58,7 @@ Namespace JSON.Milavio
         Public Sub New(ByVal xValue As ITmxSemtrJSobj, ByVal xAddAsVal As Boolean)
             MyBase.New()
             Me._MyValue = xValue
+            AddAsObj = xAddAsVal
         End Sub
 
         ''' <summary> BefehlsTyp
@@ -65,6 +66,7 @@ Namespace JSON.Milavio
         ''' <remarks></remarks>
         Public Sub New(ByVal xValue As ObleZa.Common.Json.IKsJsnConvert, ByVal xAddAsVal As Boolean)
             Me.New()
+            AddAsObj = xAddAsVal
             ' Die Zuweisung klappt nur, wenn der Datentyp passt...
             If TypeOf xValue Is ITmxSemtrJSobj Then
                 Me._MyValue = DirectCast(xValue, ITmxSemtrJSobj)
