@@ -53,7 +53,18 @@ Namespace JSON.Milavio
 		End Function
 		Public Function RemoveItem(ByVal Item As TmxJsStTaxiShiftItem) As Boolean
 			Try
-				Return _Value.Remove(Item)
+				Dim CmItemJsnTxt As String = String.Empty
+				If Not Item.ToJsonText(CmItemJsnTxt, False) Then Return False
+				Dim CmItemJsnObj As New KsJsnObject
+				If Not CmItemJsnObj.FromJson(CmItemJsnTxt) Then Return False
+				If Not CmItemJsnObj.ToJson(CmItemJsnTxt, False) Then Return False
+				For i As Integer = 0 To _Value.ItemCount - 1
+					Dim tmpItmJsnTxt As String = String.Empty
+					If _Value.Item(i).ToJson(tmpItmJsnTxt, False) AndAlso tmpItmJsnTxt = CmItemJsnTxt Then
+						Return _Value.Remove(i)
+					End If
+				Next
+				Return False
 			Catch ex As Exception
 				Return False
 			End Try
@@ -233,7 +244,18 @@ Namespace JSON.Milavio
 		End Function
 		Public Function RemoveItem(ByVal Item As TmxJsStTaxiShiftItem) As Boolean
 			Try
-				Return _Value.Remove(Item)
+				Dim CmItemJsnTxt As String = String.Empty
+				If Not Item.ToJsonText(CmItemJsnTxt, False) Then Return False
+				Dim CmItemJsnObj As New KsJsnObject
+				If Not CmItemJsnObj.FromJson(CmItemJsnTxt) Then Return False
+				If Not CmItemJsnObj.ToJson(CmItemJsnTxt, False) Then Return False
+				For i As Integer = 0 To _Value.ItemCount - 1
+					Dim tmpItmJsnTxt As String = String.Empty
+					If _Value.Item(i).ToJson(tmpItmJsnTxt, False) AndAlso tmpItmJsnTxt = CmItemJsnTxt Then
+						Return _Value.Remove(i)
+					End If
+				Next
+				Return False
 			Catch ex As Exception
 				Return False
 			End Try
