@@ -344,8 +344,19 @@ Public Class TmxJsStTaxiTrips
 
   Public Function RemoveItem(ByVal Item As TmxJsStTaxiTripItem) As Boolean
     Try
-      RemoveItem = True
-      RemoveItem = _Value.Remove(Item)
+      RemoveItem = False
+      ' The list holds JSON copies, so the entry is found by comparing its serialized text.
+      Dim strSet As String = String.Empty
+      If Item.ToJsonText(strSet, False) Then
+        For nmbr As Integer = 0 To _Value.ItemCount - 1
+          Dim itm As TmxJsStTaxiTripItem = Me.Item(nmbr)
+          Dim strCmp As String = String.Empty
+          If itm IsNot Nothing AndAlso itm.ToJsonText(strCmp, False) AndAlso strCmp = strSet Then
+            RemoveItem = _Value.Remove(nmbr)
+            Exit Function
+          End If
+        Next
+      End If
     Catch ex As Exception
       RemoveItem = False
     End Try
