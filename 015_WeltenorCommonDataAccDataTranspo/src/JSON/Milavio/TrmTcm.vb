@@ -88,7 +88,17 @@ Namespace JSON.Milavio
 
                 RemoveItem = True
 
-                RemoveItem = _Value.Remove(Item)
+                Dim ItmJsonStr As String = String.Empty, EntJsonStr As String = String.Empty
+
+                If Not Item.ToJsonText(ItmJsonStr, False) Then Return False
+
+                For Idx As Integer = 0 To _Value.ItemCount - 1
+                    If _Value(Idx).ToJson(EntJsonStr, False) AndAlso EntJsonStr = ItmJsonStr Then
+                        Return _Value.Remove(Idx)
+                    End If
+                Next
+
+                RemoveItem = False
 
             Catch ex As Exception
 
@@ -353,7 +363,17 @@ Namespace JSON.Milavio
 
                 RemoveItem = True
 
-                RemoveItem = _Value.Remove(Item)
+                Dim ItmJsonStr As String = String.Empty, EntJsonStr As String = String.Empty
+
+                If Not Item.ToJsonText(ItmJsonStr, False) Then Return False
+
+                For Idx As Integer = 0 To _Value.ItemCount - 1
+                    If _Value(Idx).ToJson(EntJsonStr, False) AndAlso EntJsonStr = ItmJsonStr Then
+                        Return _Value.Remove(Idx)
+                    End If
+                Next
+
+                RemoveItem = False
 
             Catch ex As Exception
 
@@ -601,7 +621,17 @@ Namespace JSON.Milavio
 
                 RemoveItem = True
 
-                RemoveItem = _Value.Remove(Item)
+                Dim ItmJsonStr As String = String.Empty, EntJsonStr As String = String.Empty
+
+                If Not Item.ToJsonText(ItmJsonStr, False) Then Return False
+
+                For Idx As Integer = 0 To _Value.ItemCount - 1
+                    If _Value(Idx).ToJson(EntJsonStr, False) AndAlso EntJsonStr = ItmJsonStr Then
+                        Return _Value.Remove(Idx)
+                    End If
+                Next
+
+                RemoveItem = False
 
             Catch ex As Exception
 
