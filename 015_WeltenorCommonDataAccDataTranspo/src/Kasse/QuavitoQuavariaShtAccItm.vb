@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Namespace Kasse
@@ -83,6 +84,7 @@ Public Class QuavitoQuavariaShtAccItm
   Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoQuavariaShtAccItm
     Try
       Dim bf As New BinaryFormatter
+      bf.Binder = New ShtAccItmBinder
 
       MS.Position = 0
       Return CType(bf.Deserialize(MS), QuavitoQuavariaShtAccItm)
@@ -90,6 +92,16 @@ Public Class QuavitoQuavariaShtAccItm
       Return Nothing
     End Try
   End Function
+
+  Private NotInheritable Class ShtAccItmBinder
+    Inherits SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+      If typeName = GetType(QuavitoQuavariaShtAccItm).FullName Then Return GetType(QuavitoQuavariaShtAccItm)
+      If typeName = GetType(Object).FullName Then Return GetType(Object)
+      Throw New SerializationException("Type not allowed: " & typeName)
+    End Function
+  End Class
 
 End Class
 End Namespace
