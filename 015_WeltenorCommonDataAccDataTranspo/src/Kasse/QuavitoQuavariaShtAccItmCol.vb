@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Namespace Kasse
@@ -100,6 +101,7 @@ Public Class QuavitoQuavariaShtAccItmCol
   Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoQuavariaShtAccItmCol
     Try
       Dim bf As New BinaryFormatter
+      bf.Binder = New AllowedTypesBinder
 
       MS.Position = 0
       Return CType(bf.Deserialize(MS), QuavitoQuavariaShtAccItmCol)
@@ -108,6 +110,28 @@ Public Class QuavitoQuavariaShtAccItmCol
     End Try
   End Function
 
+
+  Private Class AllowedTypesBinder
+    Inherits SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+      Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
+      If t Is Nothing OrElse Not IsAllowed(t) Then
+        Throw New SerializationException("Type not allowed: " & typeName)
+      End If
+      Return t
+    End Function
+
+    Private Shared Function IsAllowed(ByVal t As Type) As Boolean
+      If t.IsArray Then Return IsAllowed(t.GetElementType())
+      If t.Assembly Is GetType(QuavitoQuavariaShtAccItmCol).Assembly Then Return True
+      If t.Assembly IsNot GetType(Object).Assembly Then Return False
+      If t.IsPrimitive OrElse t.IsEnum Then Return True
+      If t Is GetType(Object) OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(DateTime) OrElse t Is GetType(TimeSpan) OrElse t Is GetType(Guid) OrElse t Is GetType(ArrayList) Then Return True
+      If t.IsGenericType AndAlso t.GetGenericTypeDefinition() Is GetType(List(Of )) Then Return IsAllowed(t.GetGenericArguments()(0))
+      Return False
+    End Function
+  End Class
 
 End Class
 End Namespace
