@@ -164,6 +164,7 @@ Namespace Kasse
         Try
             ' deserialize to copy...
             Dim BinForm As New BinaryFormatter
+            BinForm.Binder = New ItemBinder()
             MS.Position = 0
             Return DirectCast(BinForm.Deserialize(MS), TmxQuavariaBtxtItem)
         Catch ex As Exception
@@ -172,6 +173,17 @@ Namespace Kasse
         ' out...
         Return Nothing
     End Function
+    ' binds only the types this item is made of
+    Private NotInheritable Class ItemBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim allowed() As Type = {GetType(TmxQuavariaBtxtItem), GetType(Object), GetType(String), GetType(Integer), GetType(Decimal), GetType(Boolean)}
+            For Each t As Type In allowed
+                If String.Equals(t.FullName, typeName, StringComparison.Ordinal) Then Return t
+            Next
+            Throw New System.Runtime.Serialization.SerializationException("Type not permitted: " & typeName)
+        End Function
+    End Class
 #End Region
 
 #End Region
