@@ -143,6 +143,7 @@ Namespace Kasse
         Try
             ' deserialize to copy...
             Dim BinForm As New BinaryFormatter
+            BinForm.Binder = New DeserialBinder
             MS.Position = 0
             Return DirectCast(BinForm.Deserialize(MS), TmxQuavariaBtxtItemCol)
         Catch ex As Exception
@@ -151,6 +152,22 @@ Namespace Kasse
         ' out...
         Return Nothing
     End Function
+    ' resolves only the types this collection is made of
+    Private NotInheritable Class DeserialBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Private Shared ReadOnly _sysTypes As String() = {"System.Object", "System.Collections.ArrayList", "System.String", "System.Boolean", "System.Byte", "System.Char", "System.Int16", "System.Int32", "System.Int64", "System.Single", "System.Double", "System.Decimal", "System.DateTime", "System.TimeSpan", "System.Guid"}
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim ownAsm As System.Reflection.Assembly = GetType(TmxQuavariaBtxtItemCol).Assembly
+            Dim asmName As String = New System.Reflection.AssemblyName(assemblyName).Name
+            If String.Equals(asmName, ownAsm.GetName().Name, StringComparison.OrdinalIgnoreCase) Then
+                Dim t As Type = ownAsm.GetType(typeName, False)
+                If t IsNot Nothing Then Return t
+            ElseIf (String.Equals(asmName, "mscorlib", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(asmName, "System.Private.CoreLib", StringComparison.OrdinalIgnoreCase)) AndAlso Array.IndexOf(_sysTypes, typeName) >= 0 Then
+                Return Type.GetType(typeName, True)
+            End If
+            Throw New System.Runtime.Serialization.SerializationException("Type not permitted: " & typeName)
+        End Function
+    End Class
 #End Region
 
 #End Region
