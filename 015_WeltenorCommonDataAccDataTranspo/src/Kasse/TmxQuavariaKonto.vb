@@ -254,6 +254,7 @@ Namespace Kasse
         Try
             ' deserialize to copy...
             Dim BinForm As New BinaryFormatter
+            BinForm.Binder = New KontoBinder
             MS.Position = 0
             Return DirectCast(BinForm.Deserialize(MS), TmxQuavariaKonto)
         Catch ex As Exception
@@ -262,6 +263,15 @@ Namespace Kasse
         ' out...
         Return Nothing
     End Function
+    ' only the types of this class graph are bound
+    Private NotInheritable Class KontoBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            If typeName = GetType(TmxQuavariaKonto).FullName Then Return GetType(TmxQuavariaKonto)
+            If typeName = GetType(Object).FullName Then Return GetType(Object)
+            Throw New System.Runtime.Serialization.SerializationException("Type not allowed: " & typeName)
+        End Function
+    End Class
 #End Region
 
 #End Region
