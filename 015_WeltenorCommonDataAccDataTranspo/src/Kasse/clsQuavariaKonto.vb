@@ -1,3 +1,4 @@
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Namespace Kasse
@@ -273,6 +274,7 @@ Namespace Kasse
         Public Shared Function Deserial(MS As IO.MemoryStream) As TmxQuavariaKontenCol
             Try
                 Dim formatter As New BinaryFormatter
+                formatter.Binder = New TmxQuavariaBinder
                 MS.Position = 0
                 Return DirectCast(formatter.Deserialize(MS), TmxQuavariaKontenCol)
             Catch ex As Exception
@@ -725,6 +727,7 @@ Namespace Kasse
         Public Shared Function Deserial(MS As IO.MemoryStream) As TmxQuavariaBookItem
             Try
                 Dim formatter As New BinaryFormatter
+                formatter.Binder = New TmxQuavariaBinder
                 MS.Position = 0
                 Return DirectCast(formatter.Deserialize(MS), TmxQuavariaBookItem)
             Catch ex As Exception
@@ -843,6 +846,7 @@ Namespace Kasse
         Public Shared Function Deserial(MS As IO.MemoryStream) As TmxQuavariaBookItemCol
             Try
                 Dim formatter As New BinaryFormatter
+                formatter.Binder = New TmxQuavariaBinder
                 MS.Position = 0
                 Return DirectCast(formatter.Deserialize(MS), TmxQuavariaBookItemCol)
             Catch ex As Exception
@@ -850,6 +854,22 @@ Namespace Kasse
             End Try
         End Function
 
+    End Class
+
+    Friend NotInheritable Class TmxQuavariaBinder
+        Inherits SerializationBinder
+        Private Shared ReadOnly _CoreTypes As String() = {"System.Collections.ArrayList", "System.Object", "System.Object[]", "System.String", "System.String[]", "System.Int32[]", "System.Byte[]", "System.Decimal", "System.DateTime", "System.Boolean", "System.Int32", "System.Int64", "System.Double", "System.Guid", "System.TimeSpan", "System.DBNull"}
+        Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
+            Dim AsmName As String = New Reflection.AssemblyName(assemblyName).Name
+            Dim OwnAsm As Reflection.Assembly = GetType(TmxQuavariaBinder).Assembly
+            If AsmName = OwnAsm.GetName().Name Then
+                Dim T As Type = OwnAsm.GetType(typeName, False)
+                If T IsNot Nothing AndAlso Not T.IsGenericType Then Return T
+            ElseIf (AsmName = "mscorlib" OrElse AsmName = GetType(Object).Assembly.GetName().Name) AndAlso Array.IndexOf(_CoreTypes, typeName) >= 0 Then
+                Return Type.GetType(typeName)
+            End If
+            Throw New SerializationException(typeName)
+        End Function
     End Class
 
 End Namespace
