@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Text
 
@@ -306,6 +308,7 @@ Namespace Licences
 
             Try
                 Dim binfor As New BinaryFormatter
+                binfor.Binder = New TmxVehicleBinder
 
                 MS.Position = 0
 
@@ -316,6 +319,23 @@ Namespace Licences
 
             Return MyRes
         End Function
+
+        Private NotInheritable Class TmxVehicleBinder
+            Inherits SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                If typeName = GetType(Object).FullName Then Return GetType(Object)
+                If typeName = GetType(ArrayList).FullName Then Return GetType(ArrayList)
+                Dim asmName As String = New AssemblyName(assemblyName).Name
+                For Each asm As Assembly In New Assembly() {GetType(TmxVehicleItem).Assembly, GetType(TmxDbAccBase).Assembly}
+                    If asm.GetName().Name = asmName Then
+                        Dim t As Type = asm.GetType(typeName, False)
+                        If t IsNot Nothing Then Return t
+                    End If
+                Next
+                Throw New SerializationException("Type not permitted: " & typeName)
+            End Function
+        End Class
 
 
     End Class
@@ -582,6 +602,7 @@ Namespace Licences
 
             Try
                 Dim binfor As New BinaryFormatter
+                binfor.Binder = New TmxVehicleColBinder
 
                 MS.Position = 0
 
@@ -592,6 +613,23 @@ Namespace Licences
 
             Return MyRes
         End Function
+
+        Private NotInheritable Class TmxVehicleColBinder
+            Inherits SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                If typeName = GetType(Object).FullName Then Return GetType(Object)
+                If typeName = GetType(ArrayList).FullName Then Return GetType(ArrayList)
+                Dim asmName As String = New AssemblyName(assemblyName).Name
+                For Each asm As Assembly In New Assembly() {GetType(TmxVehicleCol).Assembly, GetType(TmxDbAccBase).Assembly}
+                    If asm.GetName().Name = asmName Then
+                        Dim t As Type = asm.GetType(typeName, False)
+                        If t IsNot Nothing Then Return t
+                    End If
+                Next
+                Throw New SerializationException("Type not permitted: " & typeName)
+            End Function
+        End Class
 
     End Class
 
