@@ -197,6 +197,7 @@ Namespace Misc
         Public Shared Function Deserial(ByVal MS As System.IO.MemoryStream) As TmxDbAccResult
             Try
                 Dim bFormatter As New BinaryFormatter()
+                bFormatter.Binder = New TmxDbAccResultBinder()
                 MS.Position = 0
                 Return DirectCast(bFormatter.Deserialize(MS), TmxDbAccResult)
             Catch ex As Exception
@@ -204,6 +205,16 @@ Namespace Misc
             End Try
 
         End Function
+
+        Private NotInheritable Class TmxDbAccResultBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                If typeName = GetType(TmxDbAccResult).FullName Then Return GetType(TmxDbAccResult)
+                If typeName = GetType(Object).FullName Then Return GetType(Object)
+                Throw New System.Runtime.Serialization.SerializationException("Typ nicht zulässig: " & typeName)
+            End Function
+        End Class
 
 #End Region
 
