@@ -266,6 +266,7 @@ Namespace Misc
         Public Shared Function Deserial(ByVal MS As System.IO.MemoryStream) As TmxVatDataItemCol
             Try
                 Dim bFormatter As New BinaryFormatter()
+                bFormatter.Binder = New VatColBinder()
                 MS.Position = 0
                 Return DirectCast(bFormatter.Deserialize(MS), TmxVatDataItemCol)
             Catch ex As Exception
@@ -337,7 +338,9 @@ Namespace Misc
 
         Public Sub New(ByVal TmxTlvDataString As String)
             MyBase.new()
-            LoadFromTranspData(TmxTlvDataString)
+            If Not LoadFromTranspData(TmxTlvDataString) Then
+                Throw New ArgumentException("Transportdaten konnten nicht geladen werden", "TmxTlvDataString")
+            End If
         End Sub
 
 #End Region
@@ -345,6 +348,22 @@ Namespace Misc
 #Region " Locals/Constants "
 
         Private _thrdObj As New Object
+
+        Private NotInheritable Class VatColBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
+                If t IsNot Nothing AndAlso IsAllowed(t) Then Return t
+                Throw New System.Runtime.Serialization.SerializationException("Type not permitted: " & typeName)
+            End Function
+
+            Private Shared Function IsAllowed(ByVal t As Type) As Boolean
+                If t.IsArray Then Return IsAllowed(t.GetElementType())
+                If t.Assembly Is GetType(TmxVatDataItemCol).Assembly OrElse t.Assembly Is GetType(TmxVatDataItem).Assembly Then Return True
+                Return t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(DateTime) OrElse t Is GetType(Object) OrElse t Is GetType(System.Collections.ArrayList)
+            End Function
+        End Class
 
 #End Region
 
