@@ -383,9 +383,9 @@ Namespace Personal
 								IsDeleted = .Field(Idx).GetBoolean
 							End If
 						Next
+						Return True
 					End If
 				End With
-				Return True
 			Catch ex As Exception
 			End Try
 			Return False
