@@ -115,6 +115,7 @@ Namespace Personal
             End Get
             Set(value As Date)
                 _DteFrom = value.Date
+                If _DteFrom > _DteUpTo Then _DteUpTo = _DteFrom
                 SetDates()
             End Set
         End Property
