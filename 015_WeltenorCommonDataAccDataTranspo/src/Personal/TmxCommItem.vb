@@ -272,10 +272,11 @@ Public Class TmxCommItem
                                 IsDeleted = .Field(N1).GetBoolean
                         End Select
                     Next
+                    Return True
                 End If
             End With
 
-            Return True
+            Return False
         Catch ex As Exception
             Return False
         End Try
