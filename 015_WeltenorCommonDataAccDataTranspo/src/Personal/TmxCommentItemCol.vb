@@ -16,6 +16,11 @@ Namespace Personal
 		<NonSerialized()> _
 		Private _thrdObj As New Object
 
+		<System.Runtime.Serialization.OnDeserialized()> _
+		Private Sub OnDeserializedRestoreLock(ByVal context As System.Runtime.Serialization.StreamingContext)
+			_thrdObj = New Object
+		End Sub
+
 		Private _ParentID As Integer = 0
 		Private _IsDataSet As Boolean
 
