@@ -17,6 +17,11 @@ Namespace Personal
 		<NonSerialized()> _
 		Private _thrdObj As New Object
 
+		<System.Runtime.Serialization.OnDeserialized()> _
+		Private Sub RestoreThrdObj(ByVal context As System.Runtime.Serialization.StreamingContext)
+			_thrdObj = New Object
+		End Sub
+
 		Private Const DATEMIN As Date = #1/1/1900#
 
 		Private Const DATEMAX As Date = #1/1/2100#
@@ -269,11 +274,13 @@ Namespace Personal
 							End Select
 						Next
 
+						Return True
+
 					End If
 
 				End With
 
-				Return True
+				Return False
 
 			Catch ex As Exception
 
