@@ -152,6 +152,7 @@ Namespace Personal
             For i As Integer = 0 To Me.Count - 1
                 If Not Me.Item(i).IsDeleted Then IsValid = True : Return Me.Item(i).DteVon
             Next
+            IsValid = False : Return New Date(1900, 1, 1)
         Catch ex As Exception
             IsValid = False : Return New Date(1900, 1, 1)
         End Try
@@ -166,6 +167,7 @@ Namespace Personal
             For i As Integer = Me.Count - 1 To 0 Step -1
                 If Not Me.Item(i).IsDeleted Then IsValid = True : Return Me.Item(i).DteBis
             Next
+            IsValid = False : Return New Date(2100, 12, 31)
         Catch ex As Exception
             IsValid = False : Return New Date(2100, 12, 31)
         End Try
@@ -181,7 +183,7 @@ Namespace Personal
             GetItemOfData = Nothing
             [Date] = [Date].Date ' wg. der Ausführung ohne Rücksicht auf Zeit
             For Each item As TmxPersonAddData01 In ColThis
-                If [Date] >= item.DteVon And [Date] <= item.DteBis Then
+                If Not item.IsDeleted And [Date] >= item.DteVon And [Date] <= item.DteBis Then
                     GetItemOfData = item
                     Exit For
                 End If
