@@ -69,7 +69,7 @@ Namespace Personal
     <TmxGenHashHandle(6)> Private _Nachname As String = String.Empty
     <TmxGenHashHandle(7)> Private _Vornamen As String = String.Empty
     <TmxGenHashHandle(8)> Private _Titel As String = String.Empty
-    <TmxGenHashHandle(9)> Private _GebDat As DateTime
+    <TmxGenHashHandle(9)> Private _GebDat As DateTime = DATEMIN
     <TmxGenHashHandle(10)> Private _GebOrt As String = String.Empty
     <TmxGenHashHandle(11)> Private _GebLand As String = String.Empty
     <TmxGenHashHandle(12)> Private _GebName As String = String.Empty
