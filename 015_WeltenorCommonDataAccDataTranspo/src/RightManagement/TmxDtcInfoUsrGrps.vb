@@ -195,11 +195,11 @@ Public Class TmxDtcInfoUserGroups
 
             For Each bi As KsTlvBinInfoEx In DirectCast(baseInfo, ICollection)
                 Select Case bi.TagID
-                    Case &H30100
+                    Case &H30400
                         Item = New TmxDtcInfoUsrGrpItem
                         _Dummy = Item
-                        TmxTlvHandler.FromTlv(MS, bi, _Dummy)
-                        MyBase.Add(Item.LongGroupName, Item)
+                        TmxTlvHandler.FromTlv(BU, bi, _Dummy)
+                        MyBase.Add(Item.ClientIDx.ToString + Item.LongGroupName, Item)
                 End Select
             Next
             Return True
