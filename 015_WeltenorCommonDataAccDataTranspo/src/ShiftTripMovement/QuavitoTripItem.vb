@@ -649,12 +649,24 @@ Namespace ShiftTripMovement
     Public Shared Function Deserial(ByVal MS As System.IO.MemoryStream) As QuavitoTripItem
       Try
         Dim MyBFR As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        MyBFR.Binder = New TripItemBinder()
         MS.Position = 0
         Return CType(MyBFR.Deserialize(MS), QuavitoTripItem)
       Catch ex As Exception
         Return Nothing
       End Try
     End Function
+
+    Private NotInheritable Class TripItemBinder
+      Inherits System.Runtime.Serialization.SerializationBinder
+      Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
+        If t IsNot Nothing AndAlso (t.Assembly Is GetType(QuavitoTripItem).Assembly OrElse t.Assembly Is GetType(QuavitoDbAccBase).Assembly OrElse t Is GetType(Object) OrElse t.IsPrimitive OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(Date)) Then
+          Return t
+        End If
+        Throw New System.Runtime.Serialization.SerializationException("Type not permitted: " & typeName)
+      End Function
+    End Class
 
 #End Region
 
