@@ -1014,7 +1014,7 @@ Namespace ShiftTripMovement
             Try
                 Dim lRet As QuavitoVehicleActivityData = Nothing
                 For Each tmp As QuavitoVehicleActivityData In Me
-                    If tmp.IDInt32 = ID Then
+                    If tmp IsNot Nothing AndAlso tmp.IDInt32 = ID Then
                         lRet = tmp
                         Exit For
                     End If
