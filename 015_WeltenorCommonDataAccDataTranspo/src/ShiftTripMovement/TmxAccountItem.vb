@@ -355,14 +355,10 @@ Namespace ShiftTripMovement
         '
         Public Overloads Property Shifts As TmxShiftAccountListExt01
             Get
-                Return Me._Shifts
+                Return MyBase.ShiftsExt01
             End Get
             Set(value As TmxShiftAccountListExt01)
-                If value Is Nothing Then
-                    Me._Shifts = New TmxShiftAccountListExt01
-                Else
-                    Me._Shifts = value
-                End If
+                MyBase.ShiftsExt01 = value
             End Set
         End Property
 
