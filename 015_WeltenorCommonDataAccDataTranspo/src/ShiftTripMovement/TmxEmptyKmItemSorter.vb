@@ -75,8 +75,10 @@ Namespace ShiftTripMovement
             CResult = GetSortString(x.FzgID, x.ShiftDateEnd).CompareTo(GetSortString(y.FzgID, y.ShiftDateEnd))
 
           Case TmxEmptyKmSortModes.KonzIDAndDate
-            ' The choice between number and ID is taken from x alone.
-            If x.KonzNr < 1 Then
+            ' Records without a number are ordered by ID and sort before those with one.
+            If (x.KonzNr < 1) <> (y.KonzNr < 1) Then
+              If x.KonzNr < 1 Then CResult = -1 Else CResult = 1
+            ElseIf x.KonzNr < 1 Then
               CResult = GetSortString(x.KonzID, x.ShiftDateEnd).CompareTo(GetSortString(y.KonzID, y.ShiftDateEnd))
             Else
               CResult = GetSortString(x.KonzNr, x.ShiftDateEnd).CompareTo(GetSortString(y.KonzNr, y.ShiftDateEnd))
@@ -121,7 +123,9 @@ Namespace ShiftTripMovement
             CResult = GetSortString(x.FzgID, x.Start).CompareTo(GetSortString(y.FzgID, y.Start))
 
           Case TmxEmptyKmSortModes.KonzIDAndDate
-            If x.KonzNr < 1 Then
+            If (x.KonzNr < 1) <> (y.KonzNr < 1) Then
+              If x.KonzNr < 1 Then CResult = -1 Else CResult = 1
+            ElseIf x.KonzNr < 1 Then
               CResult = GetSortString(x.KonzID, x.Start).CompareTo(GetSortString(y.KonzID, y.Start))
             Else
               CResult = GetSortString(x.KonzNr, x.Start).CompareTo(GetSortString(y.KonzNr, y.Start))
