@@ -726,8 +726,8 @@ Namespace ShiftTripMovement
                     Exit Property
                 End If
 
-                If (_BookItemColl.CollectionMode <> TmxShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift) _
-                Or ((_BookItemColl.ParentID > 0) And (_BookItemColl.ParentID <> _ID)) Then
+                If (Value.CollectionMode <> TmxShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift) _
+                Or ((Value.ParentID > 0) And (Value.ParentID <> _ID)) Then
                     _BookItemColl = New TmxShiftAddBookItemCol(TmxShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift, _ID)
                     Exit Property
 
