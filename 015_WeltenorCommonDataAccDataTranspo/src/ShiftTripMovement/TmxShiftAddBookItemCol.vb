@@ -210,10 +210,16 @@ Namespace ShiftTripMovement
             Dim retval As New Collection
             Try
                 Select Case _IsShiftColl
-                    Case TmxBookItemColMode.AllItems, TmxBookItemColMode.OnlyClearings, TmxBookItemColMode.OnlyShifts
+                    Case TmxBookItemColMode.AllItems, TmxBookItemColMode.OnlyShifts
                         For Each mItem As TmxShiftAddBookItem In Me
                             If Not retval.Contains(mItem.fkShiftID.ToString) Then
                                 retval.Add(mItem.fkShiftID, mItem.fkShiftID.ToString)
+                            End If
+                        Next
+                    Case TmxBookItemColMode.OnlyClearings
+                        For Each mItem As TmxShiftAddBookItem In Me
+                            If Not retval.Contains(mItem.fkAbrID.ToString) Then
+                                retval.Add(mItem.fkAbrID, mItem.fkAbrID.ToString)
                             End If
                         Next
                     Case TmxBookItemColMode.OnlyOneShift, TmxBookItemColMode.OnlyOneClearing
@@ -344,7 +350,7 @@ Namespace ShiftTripMovement
                 Else
                     Dim mStorno As TmxShiftAddBookItem = Nothing
                     For Each dItem As TmxShiftAddBookItem In delCol
-                        If dItem.RelationID = mItem.RelationID Then
+                        If dItem.RelationID = mItem.RelationID And Not dItem.IsStorno And dItem.fkStornoID = 0 Then
                             ' Stornodatensatz anlegen
                             Try
                                 mStorno = dItem.MyClone()
