@@ -79,6 +79,7 @@ Namespace ShiftTripMovement
             For Each ssm As TmxShiftItem In Me
                Dim itemOk As Boolean = False
                bar = TmxTlvHandler.ToTlv(ssm, itemOk)
+               If Not itemOk Then IsOk = False
                If Not bar Is Nothing AndAlso bar.Length > 0 Then MS.Write(bar, 0, bar.Length) : LenTot += CType(bar.Length, UInt32)
             Next
             MS.Position = 4
