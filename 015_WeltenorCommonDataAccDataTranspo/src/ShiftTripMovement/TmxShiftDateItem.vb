@@ -102,7 +102,7 @@ Namespace ShiftTripMovement
                     Case 1 To 7
                         _DayNr = value
 
-                    Case Is > 7
+                    Case Else
                         _DayNr = 0
 
                 End Select
