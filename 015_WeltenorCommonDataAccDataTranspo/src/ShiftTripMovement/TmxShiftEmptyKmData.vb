@@ -159,9 +159,12 @@ Namespace ShiftTripMovement
 
     Public Property KmDiff() As Decimal
       Get
-        ' When both readings are known, the getter recomputes start minus end and overwrites the
-        ' stored value, so reading the property can change it.
-        If (_KmStart > -1) And (_KmEnd > -1) Then _KmDiff = _KmStart - _KmEnd
+        ' When both readings are known, the getter recomputes start minus end, corrected for a
+        ' rollover, and overwrites the stored value, so reading the property can change it.
+        If (_KmStart > -1) And (_KmEnd > -1) Then
+          _KmDiff = _KmStart - _KmEnd
+          If (_KmDiff < 0) Then _KmDiff = (_KmSprung + _KmStart) - _KmEnd
+        End If
         Return _KmDiff
       End Get
       Set(ByVal value As Decimal)
@@ -221,6 +224,7 @@ Namespace ShiftTripMovement
 
     Public Property ShiftColl() As Collection
       Get
+        If _ShiftCol Is Nothing Then _ShiftCol = New Collection
         Return _ShiftCol
       End Get
       Set(ByVal Value As Collection)
