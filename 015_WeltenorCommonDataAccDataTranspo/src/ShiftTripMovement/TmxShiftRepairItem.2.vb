@@ -108,8 +108,8 @@ Namespace ShiftTripMovement
                 Case .StartsWith(cTrnsSqFrom) : _TrnsSqFrom = Long.Parse(tREADLn.Substring(cTrnsSqFrom.Length))
                 Case .StartsWith(cTrnsSqUpTo) : _TrnsSqUpTo = Long.Parse(tREADLn.Substring(cTrnsSqUpTo.Length))
                 ' Values go into slots 1 upward in order. A bad number or more than six values
-                ' ends this line silently inside the inner Try. Slots already set are kept, and
-                ' the whole call does not return False. An empty list fails on its first value the
+                ' is passed on from the inner Try, so the call stops and returns False. Slots
+                ' already set are kept. An empty list fails on its first value the
                 ' same way.
                 Case .StartsWith(cUmsatzU)
                   Try
@@ -118,7 +118,7 @@ Namespace ShiftTripMovement
                       _UmsatzU(tIdx + 1) = Decimal.Parse(tStkAry(tIdx), tFrom)
                     Next
                   Catch ex As Exception
-
+                    Throw
                   End Try
                 Case .StartsWith(cZuschlg) : _Zuschlg = Decimal.Parse(tREADLn.Substring(cZuschlg.Length), tFrom)
                 Case .StartsWith(cZuschlgOF) : _ZuschlgOF = Decimal.Parse(tREADLn.Substring(cZuschlgOF.Length), tFrom)
