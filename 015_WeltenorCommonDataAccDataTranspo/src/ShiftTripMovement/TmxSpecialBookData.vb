@@ -362,7 +362,7 @@ Public Class TmxSpecialBookData
             Loop While Not dat Is Nothing
 
             If Not String.IsNullOrEmpty(dat) Then
-                Data = dat
+                Data = dat.Trim
 
                 If Data.ToLower.StartsWith(cPREFIX.ToLower) Then Data = Data.Substring(cPREFIX.Length, Data.Length - cPREFIX.Length)
             End If
@@ -382,6 +382,7 @@ Public Class TmxSpecialBookData
                     ' texts may contain further colons. Lines without any colon are skipped.
                     a = dat.Split(":".ToCharArray, 2)
                     If a.Length > 1 Then
+                        a(1) = a(1).Replace(cNLTGGN, vbCrLf)
                         ' Keys are matched case-insensitively, so "ArtIDx" as written matches
                         ' "ArtIdx" below.
                         Name = a(0).ToLower
@@ -522,7 +523,7 @@ Public Class TmxSpecialBookData
             sb.AppendLine("FhtLen:" & _FhtLen.ToString)
             sb.AppendLine("TipAmnt:" & _TipAmnt.ToString)
             sb.AppendLine("TipGktoID:" & _TipGktoID.ToString)
-            sb.AppendLine("TipGkto:" & _TipGkto)
+            sb.AppendLine("TipGkto:" & _TipGkto.Replace(vbCrLf, cNLTGGN))
             sb.AppendLine("TipVatRate:" & _TipVatRate.ToString)
             sb.AppendLine("TipIsDriver:" & _TipDrvr)
             sb.AppendLine("BuchText:" & BuchText.Replace(vbCrLf, cNLTGGN))
