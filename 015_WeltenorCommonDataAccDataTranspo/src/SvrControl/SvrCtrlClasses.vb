@@ -217,7 +217,7 @@ Namespace SvrControl
                 If AsBase64 Then
                     RetVal = Convert.ToBase64String(ms.ToArray())
                 Else
-                    RetVal = New ASCIIEncoding().GetString(ms.ToArray())
+                    RetVal = Encoding.GetEncoding("iso-8859-1").GetString(ms.ToArray())
                 End If
                 ms.Dispose()
             Catch ex As Exception
@@ -249,7 +249,7 @@ Namespace SvrControl
                 If IsBase64 Then
                     ms = New MemoryStream(Convert.FromBase64String(Data))
                 Else
-                    ms = New MemoryStream(New ASCIIEncoding().GetBytes(Data))
+                    ms = New MemoryStream(Encoding.GetEncoding("iso-8859-1").GetBytes(Data))
                 End If
                 ms.Position = 0
                 RetVal = CType(bf.Deserialize(ms), TmxTimCtrlEventData)
@@ -422,7 +422,7 @@ Namespace SvrControl
                 If AsBase64 Then
                     RetVal = Convert.ToBase64String(ms.ToArray())
                 Else
-                    RetVal = New ASCIIEncoding().GetString(ms.ToArray())
+                    RetVal = Encoding.GetEncoding("iso-8859-1").GetString(ms.ToArray())
                 End If
                 ms.Dispose()
             Catch ex As Exception
@@ -454,7 +454,7 @@ Namespace SvrControl
                 If IsBase64 Then
                     ms = New MemoryStream(Convert.FromBase64String(Data))
                 Else
-                    ms = New MemoryStream(New ASCIIEncoding().GetBytes(Data))
+                    ms = New MemoryStream(Encoding.GetEncoding("iso-8859-1").GetBytes(Data))
                 End If
                 ms.Position = 0
                 RetVal = CType(bf.Deserialize(ms), TmxTimCtrlEventList)
