@@ -113,8 +113,8 @@ Namespace Http2w
         ''' </summary>
         Public Function AddNextAnswer(ByVal Resp As KsHttpResponse) As Boolean
             Try
-                If _RespIsReady Then Return False
                 SyncLock _RespData
+                    If _RespIsReady Then Return False
                     _RespData.Enqueue(New AnswerHndlr(Resp))
                 End SyncLock
 
@@ -145,8 +145,8 @@ Namespace Http2w
 
         Public Function AddNextAnswer(ByVal Reqst As KsHttpRequest) As Boolean
             Try
-                If _RespIsReady Then Return False
                 SyncLock _RespData
+                    If _RespIsReady Then Return False
                     _RespData.Enqueue(New AnswerHndlr(Reqst))
                 End SyncLock
 
@@ -159,8 +159,8 @@ Namespace Http2w
 
         Public Function AddNextAnswer(ByVal Reqst As KsHttpRequest, ByVal IsReady As Boolean) As Boolean
             Try
-                If _RespIsReady Then Return False
                 SyncLock _RespData
+                    If _RespIsReady Then Return False
                     _RespData.Enqueue(New AnswerHndlr(Reqst))
                     _RespIsReady = IsReady
                 End SyncLock
