@@ -176,7 +176,7 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
 
             If (String.Empty & Value).Trim().Length = 0 Then
                 _FileExtension = cFILEEXTENSION
-            ElseIf Not Value.StartsWith(".") Then
+            ElseIf Not Value.Trim.StartsWith(".") Then
                 _FileExtension = "." & Value.Trim
             Else
                 _FileExtension = Value.Trim
@@ -945,6 +945,10 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
                 AddTrafic = False
                 Exit Function
             End If
+            If _TraficLogFile.Length = 0 Then
+                AddTrafic = True
+                Exit Function
+            End If
 
             If _MaxTraficEntryLength > 0 Then
                 If Data.Length > _MaxTraficEntryLength Then
@@ -969,6 +973,10 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
         Try
             If Data Is Nothing Then
                 AddDataLog = False
+                Exit Function
+            End If
+            If _DataLogFile.Length = 0 Then
+                AddDataLog = True
                 Exit Function
             End If
 
@@ -997,6 +1005,10 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
                 AddUserLog = False
                 Exit Function
             End If
+            If _UserLogFile.Length = 0 Then
+                AddUserLog = True
+                Exit Function
+            End If
 
             If _MaxUserEntryLength > 0 Then
                 If Data.Length > _MaxUserEntryLength Then
@@ -1022,6 +1034,7 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
     Public Function Kill() As Boolean Implements IKsSvrLogger.Kill
 
         MyBase.Stop()
+        Return True
 
     End Function
 
@@ -1051,6 +1064,7 @@ Public MustInherit Class KsSvrLoggerBase : Inherits KsSvrThreadWrapperBase : Imp
         If Not IsCompleted Then
             MyBase.Stop()
         End If
+        Return True
 
     End Function
 
