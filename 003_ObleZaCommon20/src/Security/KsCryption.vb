@@ -104,12 +104,12 @@ Namespace Security
         'da das Array aber verkürzt werden kann (nicht gesalzener Key oder default IV)
         'wird stattdessen  der Umfang des kürzesten Arrays verwendet
         'weitere Details entsprechen der Funktion DecryptData!!
-        'Aktuellen normalen Key holen (kann 256-bit potentiell  aber nicht fassen)
-        DesaltKey = oRM.Key
+        'Leeres Array in Länge des normalen Keys (kann 256-bit potentiell  aber nicht fassen)
+        DesaltKey = New Byte(oRM.Key.Length - 1) {}
         'Aktuellen normalen IV holen (kann 128-bit potentiell  aber nicht fassen)
         SaltedInitVector = Me._IV
 
-        'nun über die Länge  des kürzesten Key/IV Satzes Schleifen um ggf. Salz-Bytes dazu zu nehmen
+        'nun über die Länge  des kürzesten Key/IV Satzes Schleifen
         If (DesaltKey.Length < Key.Length) Then
           DesaltKeyLen = DesaltKey.Length
         Else
@@ -222,12 +222,12 @@ Namespace Security
         'Erzeugen einer aktuellen Entschlüsselungsklasse
         Dim oRM As New RijndaelManaged
 
-        'Aktuellen normalen Key holen (kann 256-bit potentiell aber nicht fassen)
-        DesaltKey = oRM.Key
+        'Leeres Array in Länge des normalen Keys (kann 256-bit potentiell aber nicht fassen)
+        DesaltKey = New Byte(oRM.Key.Length - 1) {}
         'Aktuellen normalen IV holen (kann 128-bit potentiell aber nicht fassen)
         SaltedInitVector = Me._IV
 
-        'nun über die Länge  des kürzesten Key/IV Satzes Schleifen um ggf. Salz-Bytes dazu zu nehmen
+        'nun über die Länge  des kürzesten Key/IV Satzes Schleifen
         If (DesaltKey.Length < Key.Length) Then
           DesaltKeyLen = DesaltKey.Length
         Else
@@ -531,8 +531,8 @@ Namespace Security
         'Erzeugen einer aktuellen Entschlüsselungsklasse
         Dim oRM As New RijndaelManaged
 
-        'Aktuellen normalen Key holen (kann 256-bit potentiell aber nicht fassen)
-        DesaltKey = oRM.Key
+        'Leeres Array in Länge des normalen Keys (kann 256-bit potentiell aber nicht fassen)
+        DesaltKey = New Byte(oRM.Key.Length - 1) {}
 
         'nun über die Länge  des kürzesten Key/IV Satzes Schleifen
         If (DesaltKey.Length < Key.Length) Then
@@ -588,13 +588,13 @@ Namespace Security
         Dim DesaltKeyLen As Integer
         'Erzeugen einer aktuellen Verschlüsselungsklasse
         Dim oRM As New RijndaelManaged
-        Dim DesaltKey As Byte() = oRM.Key
+        Dim DesaltKey As Byte() = New Byte(oRM.Key.Length - 1) {}
 
         'Suche den längsten der beinden Schlüssel
         'da das Array aber verkürzt werden kann (nicht gesalzener Key oder default IV)
         'wird stattdessen  der Umfang des kürzesten Arrays verwendet
         'weitere Details entsprechen der Funktion DecryptData!!
-        'Aktuellen normalen Key holen (kann 256-bit potentiell  aber nicht fassen)
+        'Leeres Array in Länge des normalen Keys (kann 256-bit potentiell  aber nicht fassen)
 
         If (DesaltKey.Length < Key.Length) Then
           DesaltKeyLen = DesaltKey.Length
@@ -773,6 +773,7 @@ Namespace Security
           End Select
           If PwLen = Length Then Exit For ' Wenn wir schon das gewünschte Passwort haben,finde keine weiteren akzeptablen Zeichen
         Next
+        Data = GetRndByteArray(Length * 10)
       End While
 
       ' Konvertierung des ByteArrays in eine ASCII-komforme Zeichenkette
