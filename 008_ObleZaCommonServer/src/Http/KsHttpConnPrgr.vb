@@ -1316,7 +1316,7 @@ Namespace Http
                   .StatusMsg = "Bad request - wrong authentication-mode"
                End With
             Else
-               Dim LCreds As String = LDatBuf.Substring("KsHttpAuth".Length).Trim
+               Dim LCreds As String = LDatBuf.Trim.Substring("KsHttpAuth".Length).Trim
                If String.IsNullOrEmpty(LCreds) Then
                   CheckUser = False
                   With Resp
