@@ -215,10 +215,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Int32)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -241,10 +242,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Int64)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -267,10 +269,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Single)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -293,10 +296,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Double)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -319,10 +323,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Decimal)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -345,12 +350,13 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 ' Numbers convert by Visual Basic rules: 0 gives False and any other number gives
                 ' True.
                 Value = CType(p.Value, Boolean)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -373,12 +379,13 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 ' CType to String also accepts numbers and returns their text, so a boxed 12
                 ' becomes "12".
                 Value = CType(p.Value, String)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -401,10 +408,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Date)
+                IsNull = False
             End If
             Return GetParamValueS
         Catch ex As Exception
@@ -509,10 +517,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Int32)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -534,10 +543,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Int64)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -559,10 +569,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Single)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -584,10 +595,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Double)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -609,10 +621,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Decimal)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -634,10 +647,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Boolean)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -659,10 +673,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, String)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
@@ -684,10 +699,11 @@ Public Class QuavitoDbHelper
                 Return False
             End If
 
-            If p.Value Is Nothing Then
+            If p.Value Is Nothing OrElse p.Value Is DBNull.Value Then
                 IsNull = True
             Else
                 Value = CType(p.Value, Date)
+                IsNull = False
             End If
             Return GetParamValue
         Catch ex As Exception
