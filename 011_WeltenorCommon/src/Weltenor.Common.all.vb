@@ -433,7 +433,7 @@ Public Class TmxSaveFileOperations
                         Catch ex As Exception
                             Me._SbLog.AppendLine("ERROR CALLBACK [" & ex.GetType.ToString() & "] fire ""CheckProgress"" -> " & ex.Message.Replace(vbCrLf, "<CrLf>"))
                         End Try
-                        Me._AbbortFlag = _CustomEventArg.Abbort
+                        Me._AbbortFlag = Me._AbbortFlag Or _CustomEventArg.Abbort
                     End If
                     Me._ProgressCheck += 1
                 Loop Until (_IterationIn < _DataBlock.Length) Or Me._AbbortFlag
@@ -575,7 +575,7 @@ Public Class TmxSaveFileOperations
                         Catch ex As Exception
                             Me._SbLog.AppendLine("ERROR CALLBACK [" & ex.GetType.ToString() & "] fire ""WorkProgress"" -> " & ex.Message.Replace(vbCrLf, "<CrLf>"))
                         End Try
-                        Me._AbbortFlag = _CustomEventArg.Abbort
+                        Me._AbbortFlag = Me._AbbortFlag Or _CustomEventArg.Abbort
                     End If
                     Me._ProgressCheck += 1
                 Loop Until (_BytesReadFirst < _DataBlock.Length) Or (_BytesReadSecond < _DataBlock.Length) Or Me._AbbortFlag
@@ -683,7 +683,7 @@ Public Class TmxSaveFileOperations
                         Catch ex As Exception
                             Me._SbLog.AppendLine("ERROR CALLBACK [" & ex.GetType.ToString() & "] fire ""WorkProgress"" -> " & ex.Message.Replace(vbCrLf, "<CrLf>"))
                         End Try
-                        Me._AbbortFlag = _CustomEventArg.Abbort
+                        Me._AbbortFlag = Me._AbbortFlag Or _CustomEventArg.Abbort
                     End If
                     Me._ProgressCheck += 1
                 Loop Until (_BytesRead < _DataBlock.Length) Or Me._AbbortFlag
@@ -799,7 +799,7 @@ Public Class TmxSaveFileOperations
                             Catch ex As Exception
                                 Me._SbLog.AppendLine("ERROR CALLBACK [" & ex.GetType.ToString() & "] fire ""WorkProgress"" -> " & ex.Message.Replace(vbCrLf, "<CrLf>"))
                             End Try
-                            Me._AbbortFlag = _CustomEventArg.Abbort
+                            Me._AbbortFlag = Me._AbbortFlag Or _CustomEventArg.Abbort
                         End If
                         Me._ProgressCheck += 1
                     Loop Until _FsTarget.Length - _LengthCounter = 0 Or Me._AbbortFlag
