@@ -318,7 +318,7 @@ Namespace Tools.Misc
                     Return CType(Convert.ChangeType(BitConverter.ToInt64(Data, 0), GetType(T)), T)
 
                 Case System.TypeCode.SByte
-                    Return CType(Convert.ChangeType(Data(0), GetType(T)), T)
+                    Return CType(Convert.ChangeType(CSByte((CInt(Data(0)) Xor &H80) - &H80), GetType(T)), T)
 
                 Case System.TypeCode.Single
                     Return CType(Convert.ChangeType(BitConverter.ToSingle(Data, 0), GetType(T)), T)
@@ -379,7 +379,7 @@ Namespace Tools.Misc
                         Target = BitConverter.ToInt64(Data, 0)
 
                     Case System.TypeCode.SByte
-                        Target = CType(Data(0), SByte)
+                        Target = CSByte((CInt(Data(0)) Xor &H80) - &H80)
 
                     Case System.TypeCode.Single
                         Target = BitConverter.ToSingle(Data, 0)
