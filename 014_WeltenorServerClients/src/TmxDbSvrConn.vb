@@ -1538,6 +1538,10 @@ Public Class TmxDbSvrConn
                         _DexClient = Nothing
                     Else
 
+                        Try
+                            _DexClient.Dispose()
+                        Catch ex As Exception
+                        End Try
                         _DexClient = Nothing
 
                     End If
