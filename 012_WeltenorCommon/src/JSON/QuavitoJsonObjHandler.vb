@@ -321,7 +321,7 @@ LExit:
                     IsNull = V.IsNull
                     V = Nothing
                 Else
-                    GetValOfObjNULL = False
+                    IsNull = False
                 End If
                 Elem = Nothing
             Catch ex As Exception
