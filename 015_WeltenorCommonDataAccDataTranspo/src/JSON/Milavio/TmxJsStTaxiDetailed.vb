@@ -72,9 +72,21 @@ Namespace JSON.Milavio
             End Try
         End Function
         Public Function RemoveItem(Item As TmxJsStTaxiDetItem) As Boolean
+            Dim ItemJsnStr As String = String.Empty
+            Dim ItemJsnObj As New KsJsnObject()
+            Dim StoredJsnStr As String
             Try
                 RemoveItem = True
-                RemoveItem = _Value.Remove(Item)
+                If Not Item.ToJsonText(ItemJsnStr, False) OrElse Not ItemJsnObj.FromJson(ItemJsnStr) Then Return False
+                ItemJsnStr = String.Empty
+                If Not ItemJsnObj.ToJson(ItemJsnStr, False) Then Return False
+                For StoredIndex As Integer = 0 To _Value.ItemCount - 1
+                    StoredJsnStr = String.Empty
+                    If _Value.Item(StoredIndex).ToJson(StoredJsnStr, False) AndAlso StoredJsnStr = ItemJsnStr Then
+                        Return _Value.Remove(StoredIndex)
+                    End If
+                Next
+                Return False
             Catch ex As Exception
                 Return False
             End Try
@@ -189,6 +201,8 @@ Namespace JSON.Milavio
                     Else
                         Return False ' JsonObj hold not the right content
                     End If
+                Else
+                    Return False
                 End If
             Catch ex As Exception
                 Return False
