@@ -148,6 +148,8 @@ Namespace JSON.Milavio
 						Case 2
 							Return xDte.Year * 1000 + xDte.Month
 
+						Case Else
+							Return -1
 					End Select
 
 
