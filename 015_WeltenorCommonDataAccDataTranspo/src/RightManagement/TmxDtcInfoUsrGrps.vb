@@ -53,7 +53,7 @@ Public Class TmxDtcInfoUserRights
                     Case &H30100
                         Item = New TmxDtcInfoUsrRightItem
                         _Dummy = Item
-                        TmxTlvHandler.FromTlv(MS, bi, _Dummy)
+                        TmxTlvHandler.FromTlv(BU, bi, _Dummy)
                         MyBase.Add(Item.RightName, Item)
                 End Select
             Next
