@@ -306,7 +306,7 @@ Namespace ShiftTripMovement
                 If Value Is Nothing Then
                     _BookItemColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift, IDint32)
                 Else
-                    If _BookItemColl.CollectionMode <> QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift Or (_BookItemColl.ParentID > 0 And _BookItemColl.ParentID <> IDint32) Then
+                    If Value.CollectionMode <> QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift Or (Value.ParentID > 0 And Value.ParentID <> IDint32) Then
                         _BookItemColl = New QuavitoShiftAddBookItemCol(QuavitoShiftAddBookItemCol.TmxBookItemColMode.OnlyOneShift, IDint32)
                     Else
                         _BookItemColl = Value
