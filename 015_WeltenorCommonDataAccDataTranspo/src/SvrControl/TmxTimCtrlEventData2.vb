@@ -903,9 +903,9 @@ Namespace SvrControl
 
                 Else
 
-                    ' Each byte is mapped through ASCII. Data written this way can only be read by
+                    ' Each byte is mapped to one Latin-1 character. Data written this way can only be read by
                     ' Deserial with IsBase64 = False.
-                    Serial = New ASCIIEncoding().GetString(ms.ToArray)
+                    Serial = Encoding.GetEncoding("iso-8859-1").GetString(ms.ToArray)
 
                 End If
 
@@ -968,12 +968,12 @@ Namespace SvrControl
                 If IsBase64 Then
 
                     ' The flag must match the one given to Serial(AsBase64). Base64 text fed to
-                    ' the ASCII path, or the other way round, does not deserialize.
+                    ' the Latin-1 path, or the other way round, does not deserialize.
                     ms = New MemoryStream(Convert.FromBase64String(Data))
 
                 Else
 
-                    ms = New MemoryStream(New ASCIIEncoding().GetBytes(Data))
+                    ms = New MemoryStream(Encoding.GetEncoding("iso-8859-1").GetBytes(Data))
 
                 End If
 

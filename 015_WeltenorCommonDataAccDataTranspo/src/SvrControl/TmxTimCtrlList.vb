@@ -376,7 +376,7 @@ Namespace SvrControl
           'As ByteArray
 
           ' Return the byte array as string
-          Retval = (New System.Text.ASCIIEncoding).GetString(MemStream.ToArray())
+          Retval = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(MemStream.ToArray())
 
         End If
         MemStream.Dispose()
@@ -419,7 +419,7 @@ Namespace SvrControl
         If IsBase64 Then
           MemStream = New System.IO.MemoryStream(System.Convert.FromBase64String(Data))
         Else
-          MemStream = New System.IO.MemoryStream((New System.Text.ASCIIEncoding).GetBytes(Data))
+          MemStream = New System.IO.MemoryStream(System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(Data))
         End If
         ' Sets the stream reader to the beginning of the stream
         MemStream.Position = 0
