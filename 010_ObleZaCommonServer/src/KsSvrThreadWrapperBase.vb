@@ -247,8 +247,10 @@ Public MustInherit Class KsSvrThreadWrapperBase
     ''' </summary>
     Protected Overridable Function FireNotifyEvent() As Boolean
         If (Not _NotifyClass Is Nothing) Then
-            ' Uses MyThread, so this needs extra-thread mode.
-            _NotifyClass.ThreadName = (MyThread.Name)
+            ' In synchronous mode there is no MyThread, and the thread name stays unset.
+            If (Not MyThread Is Nothing) Then
+                _NotifyClass.ThreadName = (MyThread.Name)
+            End If
             _NotifyClass.ObjectOfThread = (_xChgeObj)
             If (_NotifyClass.FireEvent = True) Then
                 FireNotifyEvent = True
