@@ -632,6 +632,7 @@ Namespace Tools.Security
                     End Select
                     If DataIndex = Length Then Exit For
                 Next
+                MaxNum = GetRndByteArray(Length * 10)
             Loop
             Return New ASCIIEncoding().GetString(PwdChar)
         End Function
