@@ -49,7 +49,7 @@ Namespace TlvHandling
 					Case TlvBinary.KsTlvBinDataTypes.LongInt : rVal.SetTypeSaveValue(Of Long)(Long.Parse(Parts(2)))
 					Case TlvBinary.KsTlvBinDataTypes.Word : rVal.SetTypeSaveValue(Of UShort)(UShort.Parse(Parts(2)))
 					Case TlvBinary.KsTlvBinDataTypes.Short : rVal.SetTypeSaveValue(Of Short)(Short.Parse(Parts(2)))
-					Case TlvBinary.KsTlvBinDataTypes.TimeStampEra : rVal.SetTypeSaveValue(Of Single)(Single.Parse(Parts(2)))
+					Case TlvBinary.KsTlvBinDataTypes.TimeStampEra : rVal.SetTypeSaveValue(Of Single)(Single.Parse(Parts(2), Globalization.CultureInfo.InvariantCulture))
 					Case TlvBinary.KsTlvBinDataTypes.BinString : rVal.SetTypeSaveValue(Of String)(Parts(2))
 					Case TlvBinary.KsTlvBinDataTypes.String : rVal.SetTypeSaveValue(Of String)(Parts(2))
 					Case TlvBinary.KsTlvBinDataTypes.UniString : rVal.SetTypeSaveValue(Of String)(Text.UnicodeEncoding.Unicode.GetString(Convert.FromBase64String(Parts(2))))
