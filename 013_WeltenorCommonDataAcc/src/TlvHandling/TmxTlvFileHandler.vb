@@ -336,7 +336,7 @@ Namespace TlvHandling
                         'Hash and NULL Byte behind Hash itself 
                         Dim Hash As String = String.Empty
                         If NulPos < 0 Then
-                            Hash = strHdr.Substring(iHash + 1, strHdr.Length - iHash)
+                            Hash = strHdr.Substring(iHash + 1, strHdr.Length - iHash - 1)
                         Else
                             ' The hash is the text between '@' and the first NUL. Example: '@' at
                             ' index 9 and NUL at 38 give 28 characters.
