@@ -463,6 +463,7 @@ Namespace TlvHandling
                 If Not bHasHdr And RecalcHash Then
                     If fs.Length > 5 Then
                         aryHdr = New Byte(4) {}
+                        fs.Position = 0
                         fs.Read(aryHdr, 0, aryHdr.Length)
                         If (New ASCIIEncoding).GetString(aryHdr) = "KSHF_" Then 'Hash available
                             bHasHdr = True
@@ -607,6 +608,7 @@ Namespace TlvHandling
                 End If
                 iStarting = 0
                 aryHash = New Byte(4) {}
+                fs.Position = 0
                 fs.Read(aryHash, 0, aryHash.Length)
                 ' With the marker present, records start after the header, otherwise at byte 0.
                 If (New ASCIIEncoding).GetString(aryHash) = "KSHF_" Then 'Hash available
@@ -685,6 +687,7 @@ Namespace TlvHandling
                     Dim bHash As Boolean = False
                     Dim aryHash() As Byte
                     aryHash = New Byte(4) {}
+                    fs.Position = 0
                     fs.Read(aryHash, 0, aryHash.Length)
                     If (New ASCIIEncoding).GetString(aryHash) = "KSHF_" Then 'Hash available
                         bHash = True
