@@ -548,6 +548,7 @@ Namespace TlvHandling
                         Try
                             ' Truncate needs an existing file, so CreateNew is used for a missing
                             ' one. Either way the file ends up empty, with no header.
+                            fiFile.Refresh()
                             If fiFile.Exists Then
                                 fs = New FileStream(Me._FilePathName, FileMode.Truncate, FileAccess.ReadWrite, FileShare.None)
                             Else
