@@ -181,43 +181,7 @@ Public Class KsHttpResponse
                 End If
             End If
 
-            If HaederContainsHasKeepAlive() Then
-                If String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
-                    ' Connection names keep-alive but no limits are set, so keep-alive is taken
-                    ' out of Connection rather than sent without a Keep-Alive header.
-                    If KeepAliveMaxRequests = 0 And KeepAliveTimeout = 0 Then
-                        RemoveKeepAliveFromConnection()
-                    Else
-                        Dim KAStr As String = String.Empty
-                        ' For example, max 5 and timeout 30 give "max=5, timeout=30". A timeout
-                        ' alone first gives ", timeout=30", and the TrimStart below cuts that to
-                        ' "timeout=30".
-                        If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
-                        If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
-                        KAStr = KAStr.TrimStart(", ".ToCharArray)
-                        Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
-                    End If
-                End If
-            Else
-                If KeepAliveMaxRequests > 0 Or KeepAliveTimeout > 0 Then
-                    Dim Con As String = Headers(KsHttpHeaderFields.GenConnection) & ", Keep-Alive"
-                    ' When Connection was empty, the leading ", " is trimmed off, so the header
-                    ' becomes just "Keep-Alive".
-                    Con = Con.Trim(", ".ToCharArray)
-                    Headers(KsHttpHeaderFields.GenConnection) = Con
-                    Dim KAStr As String = String.Empty
-                    If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
-                    If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
-                    KAStr = KAStr.TrimStart(", ".ToCharArray)
-                    Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
-                Else
-                    If Not String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
-                        Dim Con As String = Headers(KsHttpHeaderFields.GenConnection)
-                        Con &= ", Keep-Alive"
-                        Headers(KsHttpHeaderFields.GenConnection) = Con.Trim(", ".ToCharArray)
-                    End If
-                End If
-            End If
+            SetKeepAliveHeaders()
 
             ' Only header slots 0 to 50 are written, and empty lines are skipped.
             For HL As Int32 = 0 To 50
@@ -285,36 +249,7 @@ Public Class KsHttpResponse
                 End If
             End If
 
-            If HaederContainsHasKeepAlive() Then
-                If String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
-                    If KeepAliveMaxRequests = 0 And KeepAliveTimeout = 0 Then
-                        RemoveKeepAliveFromConnection()
-                    Else
-                        Dim KAStr As String = String.Empty
-                        If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
-                        If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
-                        KAStr = KAStr.TrimStart(", ".ToCharArray)
-                        Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
-                    End If
-                End If
-            Else
-                If KeepAliveMaxRequests > 0 Or KeepAliveTimeout > 0 Then
-                    Dim Con As String = Headers(KsHttpHeaderFields.GenConnection) & ", Keep-Alive"
-                    Con = Con.Trim(", ".ToCharArray)
-                    Headers(KsHttpHeaderFields.GenConnection) = Con
-                    Dim KAStr As String = String.Empty
-                    If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
-                    If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
-                    KAStr = KAStr.TrimStart(", ".ToCharArray)
-                    Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
-                Else
-                    If Not String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
-                        Dim Con As String = Headers(KsHttpHeaderFields.GenConnection)
-                        Con &= ", Keep-Alive"
-                        Headers(KsHttpHeaderFields.GenConnection) = Con.Trim(", ".ToCharArray)
-                    End If
-                End If
-            End If
+            SetKeepAliveHeaders()
 
             For HL As Int32 = 0 To 50
                 Line = GetHeaderLine(HL, False)
@@ -356,6 +291,50 @@ Public Class KsHttpResponse
             Return New Byte() {}
         End Try
     End Function
+
+    ''' <summary>
+    ''' Brings the Connection and Keep-Alive headers in line with KeepAliveMaxRequests and
+    ''' KeepAliveTimeout before the header lines are written. Both ToTransportData overloads use it.
+    ''' </summary>
+    Private Sub SetKeepAliveHeaders()
+        If HaederContainsHasKeepAlive() Then
+            If String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
+                ' Connection names keep-alive but no limits are set, so keep-alive is taken
+                ' out of Connection rather than sent without a Keep-Alive header.
+                If KeepAliveMaxRequests = 0 And KeepAliveTimeout = 0 Then
+                    RemoveKeepAliveFromConnection()
+                Else
+                    Dim KAStr As String = String.Empty
+                    ' For example, max 5 and timeout 30 give "max=5, timeout=30". A timeout
+                    ' alone first gives ", timeout=30", and the TrimStart below cuts that to
+                    ' "timeout=30".
+                    If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
+                    If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
+                    KAStr = KAStr.TrimStart(", ".ToCharArray)
+                    Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
+                End If
+            End If
+        Else
+            If KeepAliveMaxRequests > 0 Or KeepAliveTimeout > 0 Then
+                Dim Con As String = Headers(KsHttpHeaderFields.GenConnection) & ", Keep-Alive"
+                ' When Connection was empty, the leading ", " is trimmed off, so the header
+                ' becomes just "Keep-Alive".
+                Con = Con.Trim(", ".ToCharArray)
+                Headers(KsHttpHeaderFields.GenConnection) = Con
+                Dim KAStr As String = String.Empty
+                If KeepAliveMaxRequests > 0 Then KAStr = "max=" & KeepAliveMaxRequests.ToString
+                If KeepAliveTimeout > 0 Then KAStr &= ", timeout=" & KeepAliveTimeout.ToString
+                KAStr = KAStr.TrimStart(", ".ToCharArray)
+                Headers(KsHttpHeaderFields.GenKeepAlive) = KAStr
+            Else
+                If Not String.IsNullOrEmpty(Headers(KsHttpHeaderFields.GenKeepAlive)) Then
+                    Dim Con As String = Headers(KsHttpHeaderFields.GenConnection)
+                    Con &= ", Keep-Alive"
+                    Headers(KsHttpHeaderFields.GenConnection) = Con.Trim(", ".ToCharArray)
+                End If
+            End If
+        End If
+    End Sub
 
     ''' <summary>
     ''' Makes a deep copy through binary serialization, so every field must be serializable. Any
