@@ -208,6 +208,8 @@ Public Class KsHttpResponse
             If _BlobIsUsed Then
                 Dim ByteReaded As Int64 = 0
                 Do
+                    ' ByteReaded is the blob offset for each read, and it advances by the bytes
+                    ' just copied.
                     ChunkSizeRead = BlobReadData(ByteReaded, Chunk, Chunk.Length)
                     ms.Write(Chunk, 0, ChunkSizeRead)
                     ByteReaded += ChunkSizeRead
@@ -228,8 +230,8 @@ Public Class KsHttpResponse
     Public Overloads Function ToTransportData(ByVal OnlyHeader As Boolean) As Byte()
         Try
             If Protocol.Length = 0 Then Return New Byte() {}
-            Dim DtList() As Byte
-            If Not OnlyHeader Then DtList = ToTransportData()
+            ' The full message, body included, is what ToTransportData() builds.
+            If Not OnlyHeader Then Return ToTransportData()
 
             Dim strBuilder As New System.Text.StringBuilder
             Dim StReq As String = StatusMsg
@@ -260,32 +262,7 @@ Public Class KsHttpResponse
             Dim Dta() As Byte
             Dta = _Enc.GetBytes(strBuilder.ToString)
             ms.Write(Dta, 0, Dta.Length)
-            ' With OnlyHeader, the result holds just the status line and headers, with no body.
-            If OnlyHeader Then Return ms.ToArray
-            Dim DwlChunkSize As Int32 = 1048572
-            Dim Chunk() As Byte
-            Dim ChunkSizeRead As Int32
-            Dim ByteReaded As Int64 = 0
-
-            Chunk = New Byte() {} : ReDim Chunk(DwlChunkSize - 1)
-            ChunkSizeRead = 0
-            _ContentData.Position = 0
-            If _BlobIsUsed Then
-                ByteReaded = 0
-                Do
-                    ' ByteReaded is the blob offset for each read, and it advances by the bytes
-                    ' just copied.
-                    ChunkSizeRead = BlobReadData(ByteReaded, Chunk, Chunk.Length)
-                    ms.Write(Chunk, 0, ChunkSizeRead)
-                    ByteReaded += ChunkSizeRead
-                Loop Until ChunkSizeRead < Chunk.Length
-            Else
-                Do
-                    ChunkSizeRead = _ContentData.Read(Chunk, 0, Chunk.Length)
-                    ms.Write(Chunk, 0, ChunkSizeRead)
-                Loop Until ChunkSizeRead < Chunk.Length
-            End If
-
+            ' The result holds just the status line and headers, with no body.
             Return ms.ToArray
         Catch ex As System.Exception
             Return New Byte() {}
