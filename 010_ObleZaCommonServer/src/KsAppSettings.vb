@@ -874,12 +874,8 @@ Public Class KsAppSettings
             sr.Close()
             sr.Dispose()
 
-            bReturn = True
-            If bReturn Then
-                ' Lokale Werte übernehmen
-                bReturn = GetAppData()
-
-            End If
+            ' Lokale Werte übernehmen
+            bReturn = GetAppData()
 
         Catch ex As Exception
             bReturn = False
