@@ -136,11 +136,15 @@ Public MustInherit Class KsSvrThreadWrapperBase
     End Sub
 
     ''' <summary>
-    ''' Only valid in extra-thread mode, because MyThread is Nothing otherwise.
+    ''' In synchronous mode there is no MyThread, and the name of the calling thread is given.
     ''' </summary>
     Protected ReadOnly Property ThreadName() As String
         Get
-            ThreadName = (MyThread.Name)
+            If MyThread Is Nothing Then
+                ThreadName = Thread.CurrentThread.Name
+            Else
+                ThreadName = (MyThread.Name)
+            End If
         End Get
     End Property
 
@@ -270,12 +274,6 @@ Public MustInherit Class KsSvrThreadWrapperBase
         Dim LogFileI As FileInfo
         Dim LogFileStrWri As StreamWriter
         Dim LogStr As String
-        Dim LogThreadName As String
-        If MyThread Is Nothing Then
-            LogThreadName = Thread.CurrentThread.Name
-        Else
-            LogThreadName = ThreadName()
-        End If
         Try
             LogFileI = New FileInfo(_ThreadLogFileName)
             LogFileStrWri = Nothing
@@ -294,12 +292,12 @@ Public MustInherit Class KsSvrThreadWrapperBase
             ' separator.
             LogStr = Now.ToString("dd/MM/yyyy HH:mm:ss.ffff")
             If Start = True Then
-                LogStr &= "---> START:  " & LogThreadName
+                LogStr &= "---> START:  " & ThreadName()
             Else
                 If Abborded = True Then
-                    LogStr &= "---> Abbord: " & LogThreadName
+                    LogStr &= "---> Abbord: " & ThreadName()
                 Else
-                    LogStr &= "---> ENDE:   " & LogThreadName
+                    LogStr &= "---> ENDE:   " & ThreadName()
                 End If
             End If
             LogFileStrWri.WriteLine(LogStr)
