@@ -471,9 +471,13 @@ Public Class QuavitoTranspDataHandler
       _LastExcp = Nothing
       ReadNextLine = String.Empty
       Dim CPos As Long = _FS.Position
+      ' The reader is never disposed, because disposing a StreamReader also closes _FS.
       Dim SR As StreamReader = New StreamReader(_FS, _Enc)
       Dim CLine As String = SR.ReadLine
       ReadNextLine = String.Empty & CLine
+      ' StreamReader reads ahead in blocks and leaves _FS far past the line. The position is
+      ' reset to the line start plus its chars plus CRLF, which holds only because 1252 is
+      ' single-byte and lines end in CRLF.
       If CLine IsNot Nothing Then _FS.Position = CPos + CLine.Length + 2
     Catch ex As Exception
       Return String.Empty
@@ -484,16 +488,8 @@ Public Class QuavitoTranspDataHandler
     Try
       _LastExcp = Nothing
       ReadNextEntry = Nothing
-      Dim CPos As Long = _FS.Position
-      If CPos >= _FS.Length Then Return Nothing
-      ' The reader is never disposed, because disposing a StreamReader also closes _FS.
-      Dim SR As StreamReader = New StreamReader(_FS, _Enc)
-      Dim CLine As String = String.Empty & SR.ReadLine()
-      ' StreamReader reads ahead in blocks and leaves _FS far past the line. The position is
-      ' reset to the line start plus its chars plus CRLF, which holds only because 1252 is
-      ' single-byte and lines end in CRLF.
-      _FS.Position = CPos + CLine.Length + 2
-      Return New QuavitoTranspDataEntry(CLine)
+      If _FS.Position >= _FS.Length Then Return Nothing
+      Return New QuavitoTranspDataEntry(ReadNextLine())
     Catch ex As Exception
       Return Nothing
     End Try
