@@ -1241,11 +1241,7 @@ Public Class TmxDbSvrConn
 
                 Else
                     _ConnEstablished = False
-                    Try
-                        _DexClient.Dispose()
-                    Catch ex As Exception
-                    End Try
-                    _DexClient = Nothing
+                    DropClient()
                 End If
             End If
 
@@ -1305,6 +1301,17 @@ Public Class TmxDbSvrConn
             _LastConnRetry = Now()
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Disposes the client that is dropped and clears it; a failing Dispose is ignored
+    ''' </summary>
+    Private Sub DropClient()
+        Try
+            _DexClient.Dispose()
+        Catch ex As Exception
+        End Try
+        _DexClient = Nothing
     End Sub
 
     ''' <summary>
@@ -1368,14 +1375,7 @@ Public Class TmxDbSvrConn
                                 DoReconnect = True              'Reconnectversuch
                                 _ConnEstablished = False
 
-                                Try
-                                    _DexClient.Dispose()
-                                Catch ex As Exception
-                                End Try
-                                Try
-                                    _DexClient = Nothing
-                                Catch ex As Exception
-                                End Try
+                                DropClient()
 
 
                             Case Is > 0
@@ -1538,11 +1538,7 @@ Public Class TmxDbSvrConn
                         _DexClient = Nothing
                     Else
 
-                        Try
-                            _DexClient.Dispose()
-                        Catch ex As Exception
-                        End Try
-                        _DexClient = Nothing
+                        DropClient()
 
                     End If
                 End If
