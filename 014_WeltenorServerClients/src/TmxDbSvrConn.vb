@@ -1473,7 +1473,6 @@ Public Class TmxDbSvrConn
             Else
                 If ConnOk Then
                     _ConnEstablished = True
-                    ConnOk = True
                 End If
             End If
 
