@@ -48,7 +48,6 @@ Public Class TmxDbSvrConn
 
     Private _UsrNme As String = String.Empty
     Private _UsrPwd As String = String.Empty
-    Private _UsrHsh As String = String.Empty
     Private _UsrCmp As String = String.Empty
     Private _UsrWrkYr As Integer = 0
     Private _UsrLogIn As Boolean = False
@@ -250,13 +249,6 @@ Public Class TmxDbSvrConn
         Set(ByVal value As String)
 
             _UsrPwd = String.Empty & value
-
-            Dim hshCls As New KsSvrHashCodes
-            With hshCls
-                .DataToHashUCString = _UsrPwd
-                .ComputeSHA1()
-                _UsrHsh = .HashAsBase64
-            End With
 
         End Set
     End Property
