@@ -320,7 +320,8 @@ Namespace Licences
             Return MyRes
         End Function
 
-        Private NotInheritable Class TmxVehicleBinder
+        ' Also used by TmxVehicleCol.Deserial: the collection's types come from the same two assemblies.
+        Friend NotInheritable Class TmxVehicleBinder
             Inherits SerializationBinder
 
             Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
@@ -602,7 +603,7 @@ Namespace Licences
 
             Try
                 Dim binfor As New BinaryFormatter
-                binfor.Binder = New TmxVehicleColBinder
+                binfor.Binder = New TmxVehicleItem.TmxVehicleBinder
 
                 MS.Position = 0
 
@@ -613,23 +614,6 @@ Namespace Licences
 
             Return MyRes
         End Function
-
-        Private NotInheritable Class TmxVehicleColBinder
-            Inherits SerializationBinder
-
-            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
-                If typeName = GetType(Object).FullName Then Return GetType(Object)
-                If typeName = GetType(ArrayList).FullName Then Return GetType(ArrayList)
-                Dim asmName As String = New AssemblyName(assemblyName).Name
-                For Each asm As Assembly In New Assembly() {GetType(TmxVehicleCol).Assembly, GetType(TmxDbAccBase).Assembly}
-                    If asm.GetName().Name = asmName Then
-                        Dim t As Type = asm.GetType(typeName, False)
-                        If t IsNot Nothing Then Return t
-                    End If
-                Next
-                Throw New SerializationException("Type not permitted: " & typeName)
-            End Function
-        End Class
 
     End Class
 
