@@ -573,7 +573,6 @@ Namespace JSON.Milavio
                 Else
                   Dim xGrpStr As String
                   Dim xGrpInt As Integer
-                  Dim xGrp32 As Integer
                   xGrpStr = cVal.GetStringOfElement(.Item(cNmeGroupBy, False))
                   xGrpInt = -1
                   ' -1 marks groupBy text that isn't a whole number; a literal "-1" takes the same
@@ -582,12 +581,7 @@ Namespace JSON.Milavio
                     xGrpInt = -1
                   End If
                   If xGrpInt <> -1 Then
-                    xGrp32 = cVal.GetIntOfElement(.Item(cNmeGroupBy, False))
-                    If xGrp32 <> xGrpInt Then
-                      xFlg.BoolVal = SetAddData(cNmeGroupBy, xGrpInt)
-                    Else
-                      xFlg.BoolVal = SetAddData(cNmeGroupBy, xGrp32)
-                    End If
+                    xFlg.BoolVal = SetAddData(cNmeGroupBy, xGrpInt)
                   Else
                     ' Non-numeric groupBy text falls back to the element's own integer conversion.
                     xFlg.BoolVal = SetAddData(cNmeGroupBy, cVal.GetIntOfElement(.Item(cNmeGroupBy, False)))
