@@ -137,25 +137,7 @@ Namespace JSON.Milavio
 			''' its Mode.
 			''' </summary>
 			Public Function GetTimeCodeOfDate(ByVal xDte As DateTime) As Integer
-				Try
-					Select Case _Modus
-						Case 0
-							Return xDte.Year * 100000 + DatePart(DateInterval.DayOfYear, xDte) * 100 + xDte.Hour
-
-						Case 1
-							Return xDte.Year * 1000 + DatePart(DateInterval.DayOfYear, xDte)
-
-						Case 2
-							Return xDte.Year * 1000 + xDte.Month
-
-						Case Else
-							Return -1
-					End Select
-
-
-				Catch ex As Exception
-					Return -1
-				End Try
+				Return GetTimeCodeOfDate(xDte, _Modus)
 			End Function
 			''' <summary>
 			''' An unknown mode returns -1.
