@@ -79,7 +79,7 @@ Public Class TmxDallavelParameter
                         _Type = "N"
                     Case TypeOf _Value Is DateTime
                         _Type = "DTE"
-                    Case TypeOf _Value Is Integer
+                    Case TypeOf _Value Is Integer, TypeOf _Value Is Short, TypeOf _Value Is Byte
                         _Type = "I32"
                     Case TypeOf _Value Is UInteger
                         _Type = "U32"
@@ -87,14 +87,10 @@ Public Class TmxDallavelParameter
                         _Type = "I64"
                     Case TypeOf _Value Is ULong
                         _Type = "U64"
-                    Case TypeOf _Value Is Decimal
+                    Case TypeOf _Value Is Decimal, TypeOf _Value Is Double, TypeOf _Value Is Single
                         _Type = "DEC"
                     Case TypeOf _Value Is Byte()
                         _Type = "BIN"
-                    Case TypeOf _Value Is Short, TypeOf _Value Is Byte
-                        _Type = "I32"
-                    Case TypeOf _Value Is Double, TypeOf _Value Is Single
-                        _Type = "DEC"
                 End Select
             End If
         End Set
