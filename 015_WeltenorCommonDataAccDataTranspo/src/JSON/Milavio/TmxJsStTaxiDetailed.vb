@@ -183,8 +183,6 @@ Namespace JSON.Milavio
             Dim TheObj As KsJsnObject
             Dim CmdStr As String
             Try
-                SetItemDataFromJsnObj = True
-
                 ' Implicit conversion to the concrete class. Any other IKsJsnConvert throws here,
                 ' and the method returns False.
                 TheObj = JsnObj
