@@ -75,14 +75,7 @@ Namespace ShiftTripMovement
             CResult = GetSortString(x.FzgID, x.ShiftDateEnd).CompareTo(GetSortString(y.FzgID, y.ShiftDateEnd))
 
           Case TmxEmptyKmSortModes.KonzIDAndDate
-            ' Records without a number are ordered by ID and sort before those with one.
-            If (x.KonzNr < 1) <> (y.KonzNr < 1) Then
-              If x.KonzNr < 1 Then CResult = -1 Else CResult = 1
-            ElseIf x.KonzNr < 1 Then
-              CResult = GetSortString(x.KonzID, x.ShiftDateEnd).CompareTo(GetSortString(y.KonzID, y.ShiftDateEnd))
-            Else
-              CResult = GetSortString(x.KonzNr, x.ShiftDateEnd).CompareTo(GetSortString(y.KonzNr, y.ShiftDateEnd))
-            End If
+            CResult = CompareKonz(x.KonzNr, x.KonzID, x.ShiftDateEnd, y.KonzNr, y.KonzID, y.ShiftDateEnd)
 
           Case TmxEmptyKmSortModes.KennzAndDate
             CResult = GetSortString(x.Kennz, x.ShiftDateEnd).CompareTo(GetSortString(y.Kennz, y.ShiftDateEnd))
@@ -123,13 +116,7 @@ Namespace ShiftTripMovement
             CResult = GetSortString(x.FzgID, x.Start).CompareTo(GetSortString(y.FzgID, y.Start))
 
           Case TmxEmptyKmSortModes.KonzIDAndDate
-            If (x.KonzNr < 1) <> (y.KonzNr < 1) Then
-              If x.KonzNr < 1 Then CResult = -1 Else CResult = 1
-            ElseIf x.KonzNr < 1 Then
-              CResult = GetSortString(x.KonzID, x.Start).CompareTo(GetSortString(y.KonzID, y.Start))
-            Else
-              CResult = GetSortString(x.KonzNr, x.Start).CompareTo(GetSortString(y.KonzNr, y.Start))
-            End If
+            CResult = CompareKonz(x.KonzNr, x.KonzID, x.Start, y.KonzNr, y.KonzID, y.Start)
 
           Case TmxEmptyKmSortModes.KennzAndDate
             CResult = GetSortString(x.Kennz, x.Start).CompareTo(GetSortString(y.Kennz, y.Start))
@@ -152,6 +139,19 @@ Namespace ShiftTripMovement
       Catch oEx As Exception
         Return 0
       End Try
+    End Function
+
+    ''' <summary>
+    ''' Records without a number are ordered by ID and sort before those with one.
+    ''' </summary>
+    Private Function CompareKonz(ByVal xNr As Integer, ByVal xID As String, ByVal xDate As DateTime, ByVal yNr As Integer, ByVal yID As String, ByVal yDate As DateTime) As Integer
+      If (xNr < 1) <> (yNr < 1) Then
+        If xNr < 1 Then Return -1 Else Return 1
+      ElseIf xNr < 1 Then
+        Return GetSortString(xID, xDate).CompareTo(GetSortString(yID, yDate))
+      Else
+        Return GetSortString(xNr, xDate).CompareTo(GetSortString(yNr, yDate))
+      End If
     End Function
 
     ''' <summary>
