@@ -96,9 +96,6 @@ Namespace ShiftTripMovement
         Public Property DayNr() As Integer
             Set(ByVal value As Integer)
                 Select Case value
-                    Case Is < 0
-                        _DayNr = 0
-
                     Case 1 To 7
                         _DayNr = value
 
