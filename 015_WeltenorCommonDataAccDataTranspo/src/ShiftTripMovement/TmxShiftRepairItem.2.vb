@@ -108,18 +108,13 @@ Namespace ShiftTripMovement
                 Case .StartsWith(cTrnsSqFrom) : _TrnsSqFrom = Long.Parse(tREADLn.Substring(cTrnsSqFrom.Length))
                 Case .StartsWith(cTrnsSqUpTo) : _TrnsSqUpTo = Long.Parse(tREADLn.Substring(cTrnsSqUpTo.Length))
                 ' Values go into slots 1 upward in order. A bad number or more than six values
-                ' is passed on from the inner Try, so the call stops and returns False. Slots
-                ' already set are kept. An empty list fails on its first value the
-                ' same way.
+                ' stops the call, which returns False. Slots already set are kept. An empty
+                ' list fails on its first value the same way.
                 Case .StartsWith(cUmsatzU)
-                  Try
-                    tStkAry = tREADLn.Substring(cUmsatzU.Length).Split(",")
-                    For tIdx = 0 To tStkAry.GetUpperBound(0)
-                      _UmsatzU(tIdx + 1) = Decimal.Parse(tStkAry(tIdx), tFrom)
-                    Next
-                  Catch ex As Exception
-                    Throw
-                  End Try
+                  tStkAry = tREADLn.Substring(cUmsatzU.Length).Split(",")
+                  For tIdx = 0 To tStkAry.GetUpperBound(0)
+                    _UmsatzU(tIdx + 1) = Decimal.Parse(tStkAry(tIdx), tFrom)
+                  Next
                 Case .StartsWith(cZuschlg) : _Zuschlg = Decimal.Parse(tREADLn.Substring(cZuschlg.Length), tFrom)
                 Case .StartsWith(cZuschlgOF) : _ZuschlgOF = Decimal.Parse(tREADLn.Substring(cZuschlgOF.Length), tFrom)
               End Select
