@@ -163,6 +163,9 @@ Namespace ShiftTripMovement
         ' rollover, and overwrites the stored value, so reading the property can change it.
         If (_KmStart > -1) And (_KmEnd > -1) Then
           _KmDiff = _KmStart - _KmEnd
+          ' A negative difference means the odometer wrapped. Example: end 99950, start 30 and
+          ' KmSprung 100000 give 30 - 99950 = -99920, which is corrected to 100000 + 30 - 99950
+          ' = 80.
           If (_KmDiff < 0) Then _KmDiff = (_KmSprung + _KmStart) - _KmEnd
         End If
         Return _KmDiff
@@ -345,18 +348,8 @@ Namespace ShiftTripMovement
             PersNameStart = PersName
           End If
 
-
-          ' Computed only once both calls have supplied a reading, so the two calls may come in
-          ' either order.
-          If (_KmStart > -1) And (_KmEnd > -1) Then
-            _KmDiff = _KmStart - _KmEnd
-            ' A negative difference means the odometer wrapped. Example: end 99950, start 30 and
-            ' KmSprung 100000 give 30 - 99950 = -99920, which is corrected to 100000 + 30 - 99950
-            ' = 80.
-            If (_KmDiff < 0) Then
-              _KmDiff = (_KmSprung + _KmStart) - _KmEnd
-            End If
-          End If
+          ' KmDiff is derived by its getter once both calls have supplied a reading, so the two
+          ' calls may come in either order.
 
         End With
 
