@@ -232,8 +232,6 @@ Namespace ShiftTripMovement
       End Get
       Set(ByVal Value As Collection)
         _ShiftCol = Value
-        ' Keeps the property from returning Nothing after a set.
-        If _ShiftCol Is Nothing Then _ShiftCol = New Collection
       End Set
     End Property
 
