@@ -364,7 +364,7 @@ Public Class TmxSpecialBookData
             If Not String.IsNullOrEmpty(dat) Then
                 Data = dat.Trim
 
-                If Data.ToLower.StartsWith(cPREFIX.ToLower) Then Data = Data.Substring(cPREFIX.Length, Data.Length - cPREFIX.Length)
+                Data = Data.Substring(cPREFIX.Length, Data.Length - cPREFIX.Length)
             End If
 
             ' This reverses ToDataLine. The Base64 is decoded to UTF-16 little-endian bytes, and
