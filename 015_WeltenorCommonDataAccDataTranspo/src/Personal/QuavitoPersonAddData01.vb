@@ -116,7 +116,6 @@ Namespace Personal
             Set(value As Date)
                 _DteFrom = value.Date
                 If _DteFrom > _DteUpTo Then _DteUpTo = _DteFrom
-                SetDates()
             End Set
         End Property
         Public Property DteBis() As Date
