@@ -270,31 +270,13 @@ Namespace DataExchange
         Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoHistoDataRowText
             Try
                 Dim bform As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-                bform.Binder = New RowTextBinder()
+                bform.Binder = New TmxHistoDataRowBinary.HistoDataRowBinder()
                 MS.Position = 0
                 Return CType((bform.Deserialize(MS)), QuavitoHistoDataRowText)
             Catch ex As Exception
                 Return Nothing
             End Try
         End Function
-
-        Private NotInheritable Class RowTextBinder
-            Inherits System.Runtime.Serialization.SerializationBinder
-
-            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
-                Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
-                Dim e As Type = t
-                While e IsNot Nothing AndAlso e.IsArray
-                    e = e.GetElementType()
-                End While
-                If e Is Nothing OrElse Not (e.IsPrimitive OrElse e.IsEnum OrElse e Is GetType(String) OrElse e Is GetType(Object) _
-                    OrElse e Is GetType(Decimal) OrElse e Is GetType(DateTime) OrElse e Is GetType(ArrayList) _
-                    OrElse e.Assembly Is GetType(QuavitoHistoDataRowText).Assembly OrElse e.Assembly Is GetType(KsTlvBinUCStr).Assembly) Then
-                    Throw New System.Runtime.Serialization.SerializationException("Typ nicht zulässig: " & typeName)
-                End If
-                Return t
-            End Function
-        End Class
 #End Region
 
     End Class

@@ -370,7 +370,7 @@ Public Class TmxHistoDataRowBinary
     End Function
 
     ''' <summary>Lässt beim Deserialisieren nur Typen dieser Bibliotheken sowie einfache Basistypen zu</summary>
-    Private NotInheritable Class HistoDataRowBinder
+    Friend NotInheritable Class HistoDataRowBinder
         Inherits System.Runtime.Serialization.SerializationBinder
 
         Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type

@@ -297,30 +297,13 @@ Namespace DataExchange
 		Public Shared Function Deserial(MS As System.IO.MemoryStream) As Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection
 			Try
 				Dim BinForm As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
-				BinForm.Binder = New DeserialBinder()
+				BinForm.Binder = New TmxHistoDataRowBinary.HistoDataRowBinder()
 				MS.Position = 0
 				Return CType(BinForm.Deserialize(MS), Weltenor.Common.DataAcc.DataExchange.TmxSelectionItemCollection)
 			Catch ex As Exception
 				Return Nothing
 			End Try
 		End Function
-
-		Private NotInheritable Class DeserialBinder
-			Inherits System.Runtime.Serialization.SerializationBinder
-
-			Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
-				Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
-				If t Is Nothing OrElse Not IsAllowed(t) Then Throw New System.Runtime.Serialization.SerializationException("Typ nicht zulässig: " & typeName)
-				Return t
-			End Function
-
-			Private Shared Function IsAllowed(t As Type) As Boolean
-				If t.IsArray Then Return IsAllowed(t.GetElementType)
-				If t.Assembly Is GetType(TmxSelectionItemCollection).Assembly OrElse t.Assembly Is GetType(KsTlvBinUCStr).Assembly Then Return True
-				Return t.IsPrimitive OrElse t Is GetType(String) OrElse t Is GetType(Object) OrElse t Is GetType(System.Collections.ArrayList) _
-					OrElse t Is GetType(Decimal) OrElse t Is GetType(DateTime) OrElse t Is GetType(Guid) OrElse t Is GetType(TimeSpan)
-			End Function
-		End Class
 
 #End Region
 
