@@ -165,8 +165,6 @@ Namespace General
                                     HashCodes.DataToHashByteA = New Byte() {}
                                 End If
 
-                            Catch ex As Exception
-                                Throw
                             Finally
                                 If ms IsNot Nothing Then
                                     ms.Close()
