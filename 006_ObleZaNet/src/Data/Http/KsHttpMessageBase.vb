@@ -1527,6 +1527,44 @@ Partial Public Class KsHttpMessageBase
         End Try
     End Function
 
+    ''' <summary>
+    ''' Reports up to three progress slots (keys 0 to 2) of a KsPROGR chunk extension to the
+    ''' ChunkProgress event and the progress delegates. The 64-bit delegate is only reached inside
+    ''' this block, so it runs only when the ChunkProgress event or the 32-bit delegate is also
+    ''' enabled.
+    ''' </summary>
+    Private Sub RaiseChunkProgress(ByVal prgChnk As KsHttpPrgrChnk)
+        If Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing) Then
+            Dim DoAbort As Boolean = False
+            Dim args As KsHttpChnkPrgsEventArgs
+            Dim kilo As KsHttpChnkPrgr
+            Dim i32 As KsHttpChnkPrgr
+            Dim i64 As KsHttpChnkPrgr
+            For mappingkey As Integer = 0 To 2
+                kilo = prgChnk(mappingkey)
+                If Not kilo.IsEmpty Then
+                    If Me._FireChnkPrgrEvent Then
+                        args = New KsHttpChnkPrgsEventArgs(mappingkey, prgChnk(mappingkey))
+                        RaiseEvent ChunkProgress(Me, args)
+                        ' Abort requests are ORed into _CtrlAbortReqst. Any
+                        ' listener can set the flag; none can clear it here.
+                        Me._CtrlAbortReqst = Me._CtrlAbortReqst Or args.Abort
+                    End If
+                    If Not Me._DelegateProgress Is Nothing Then
+                        i32 = prgChnk(mappingkey)
+                        Me._DelegateProgress(Me, mappingkey, i32.MinI32, i32.MaxI32, i32.ValI32, i32.Message, DoAbort)
+                        Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
+                    End If
+                    If Not Me._DelegateProgress2 Is Nothing Then
+                        i64 = prgChnk(mappingkey)
+                        Me._DelegateProgress2(Me, mappingkey, i64.MinI64, i64.MaxI64, i64.ValI64, i64.Message, DoAbort)
+                        Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
+                    End If
+                End If
+            Next
+        End If
+    End Sub
+
     <MethodImpl(MethodImplOptions.Synchronized)>
     Protected Overridable Function prctParseChunked(ByRef SurPlus As Integer) As Boolean
         Try
@@ -1619,39 +1657,7 @@ Partial Public Class KsHttpMessageBase
                                                 Me._ChnkMsg = Nothing
                                             End If
                                         Else
-                                            ' The 64-bit delegate is only reached inside this
-                                            ' block, so it runs only when the ChunkProgress event
-                                            ' or the 32-bit delegate is also enabled.
-                                            If Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing) Then
-                                                Dim DoAbort As Boolean = False
-                                                Dim args As KsHttpChnkPrgsEventArgs
-                                                Dim kilo As KsHttpChnkPrgr
-                                                Dim i32 As KsHttpChnkPrgr
-                                                Dim i64 As KsHttpChnkPrgr
-                                                For mappingkey As Integer = 0 To 2
-                                                    kilo = prgChnk(mappingkey)
-                                                    If Not kilo.IsEmpty Then
-                                                        If Me._FireChnkPrgrEvent Then
-                                                            args = New KsHttpChnkPrgsEventArgs(mappingkey, prgChnk(mappingkey))
-                                                            RaiseEvent ChunkProgress(Me, args)
-                                                            ' Abort requests are ORed into _CtrlAbortReqst. Any
-                                                            ' listener can set the flag; none can clear it here.
-                                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or args.Abort
-                                                        End If
-                                                        If Not Me._DelegateProgress Is Nothing Then
-                                                            i32 = prgChnk(mappingkey)
-                                                            Me._DelegateProgress(Me, mappingkey, i32.MinI32, i32.MaxI32, i32.ValI32, i32.Message, DoAbort)
-                                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
-                                                        End If
-                                                        If Not Me._DelegateProgress2 Is Nothing Then
-                                                            i64 = prgChnk(mappingkey)
-                                                            Me._DelegateProgress2(Me, mappingkey, i64.MinI64, i64.MaxI64, i64.ValI64, i64.Message, DoAbort)
-                                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
-                                                        End If
-                                                    End If
-                                                Next
-
-                                            End If
+                                            Me.RaiseChunkProgress(prgChnk)
                                         End If
 
                                     End If
@@ -1715,32 +1721,7 @@ Partial Public Class KsHttpMessageBase
                             ' A zero-size chunk with a KsPROGR extension carries only progress
                             ' and has no data block.
                             prgChnk = New KsHttpPrgrChnk
-                            If (Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing)) AndAlso prgChnk.FromData(semiCol) Then
-                                Dim DoAbort As Boolean = False
-                                Dim args As KsHttpChnkPrgsEventArgs
-                                Dim kilo As KsHttpChnkPrgr
-                                For mappingkey As Integer = 0 To 2
-                                    kilo = prgChnk(mappingkey)
-                                    If Not kilo.IsEmpty Then
-                                        If Me._FireChnkPrgrEvent Then
-                                            args = New KsHttpChnkPrgsEventArgs(mappingkey, prgChnk(mappingkey))
-                                            RaiseEvent ChunkProgress(Me, args)
-                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or args.Abort
-                                        End If
-                                        If Not Me._DelegateProgress Is Nothing Then
-                                            Dim i32 As KsHttpChnkPrgr = prgChnk(mappingkey)
-                                            Me._DelegateProgress(Me, mappingkey, i32.MinI32, i32.MaxI32, i32.ValI32, i32.Message, DoAbort)
-                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
-                                        End If
-                                        If Not Me._DelegateProgress2 Is Nothing Then
-                                            Dim i64 As KsHttpChnkPrgr = prgChnk(mappingkey)
-                                            Me._DelegateProgress2(Me, mappingkey, i64.MinI64, i64.MaxI64, i64.ValI64, i64.Message, DoAbort)
-                                            Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
-                                        End If
-                                    End If
-                                Next
-
-                            End If
+                            If prgChnk.FromData(semiCol) Then Me.RaiseChunkProgress(prgChnk)
 
                             ' Drop the size line and its CRLF (chnkLine + 2 bytes), and the empty
                             ' line that closes the zero-size chunk when it follows, and keep
