@@ -48,6 +48,18 @@ Public Class KsJsnArray
         End Try
     End Function
 
+    ''' <summary>
+    ''' Removes the first item whose unformatted JSON text equals JsnTxt, for lists that hold JSON
+    ''' copies of the objects added. False when no item matches.
+    ''' </summary>
+    Public Function RemoveJsonText(ByVal JsnTxt As String) As Boolean
+        Dim ItemTxt As String = String.Empty
+        For Idx As Integer = 0 To _Content.Count - 1
+            If _Content(Idx).ToJson(ItemTxt, False) AndAlso ItemTxt = JsnTxt Then Return Remove(Idx)
+        Next
+        Return False
+    End Function
+
     Default Public ReadOnly Property Item(ByVal Index As Integer) As IKsJsnConvert
         Get
             If Index < 0 OrElse Index >= _Content.Count Then Return Nothing

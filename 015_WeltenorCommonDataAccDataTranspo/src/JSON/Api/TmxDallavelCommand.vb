@@ -171,15 +171,7 @@ Public Class TmxDallavelCommand
         Try
             RemoveParameter = False
             Dim xTxt As String = String.Empty
-            If Item.ToJsonText(xTxt, False) Then
-                For iz As Int32 = 0 To _Params.ItemCount - 1
-                    Dim xPTxt As String = String.Empty
-                    If _Params.Item(iz).ToJson(xPTxt, False) AndAlso xPTxt = xTxt Then
-                        RemoveParameter = _Params.Remove(iz)
-                        Exit For
-                    End If
-                Next
-            End If
+            If Item.ToJsonText(xTxt, False) Then RemoveParameter = _Params.RemoveJsonText(xTxt)
         Catch ex As Exception
             RemoveParameter = False
         End Try

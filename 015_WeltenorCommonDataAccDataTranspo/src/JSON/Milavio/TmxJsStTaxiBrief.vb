@@ -74,19 +74,12 @@ Namespace JSON.Milavio
         Public Function RemoveItem(Item As TmxJsStTaxiBriefItem) As Boolean
             Dim ItemJsnStr As String = String.Empty
             Dim ItemJsnObj As New KsJsnObject()
-            Dim StoredJsnStr As String
             Try
                 RemoveItem = True
                 If Not Item.ToJsonText(ItemJsnStr, False) OrElse Not ItemJsnObj.FromJson(ItemJsnStr) Then Return False
                 ItemJsnStr = String.Empty
                 If Not ItemJsnObj.ToJson(ItemJsnStr, False) Then Return False
-                For StoredIndex As Integer = 0 To _Value.ItemCount - 1
-                    StoredJsnStr = String.Empty
-                    If _Value.Item(StoredIndex).ToJson(StoredJsnStr, False) AndAlso StoredJsnStr = ItemJsnStr Then
-                        Return _Value.Remove(StoredIndex)
-                    End If
-                Next
-                Return False
+                Return _Value.RemoveJsonText(ItemJsnStr)
             Catch ex As Exception
                 Return False
             End Try

@@ -58,13 +58,7 @@ Namespace JSON.Milavio
 				Dim CmItemJsnObj As New KsJsnObject
 				If Not CmItemJsnObj.FromJson(CmItemJsnTxt) Then Return False
 				If Not CmItemJsnObj.ToJson(CmItemJsnTxt, False) Then Return False
-				For i As Integer = 0 To _Value.ItemCount - 1
-					Dim tmpItmJsnTxt As String = String.Empty
-					If _Value.Item(i).ToJson(tmpItmJsnTxt, False) AndAlso tmpItmJsnTxt = CmItemJsnTxt Then
-						Return _Value.Remove(i)
-					End If
-				Next
-				Return False
+				Return _Value.RemoveJsonText(CmItemJsnTxt)
 			Catch ex As Exception
 				Return False
 			End Try
@@ -249,13 +243,7 @@ Namespace JSON.Milavio
 				Dim CmItemJsnObj As New KsJsnObject
 				If Not CmItemJsnObj.FromJson(CmItemJsnTxt) Then Return False
 				If Not CmItemJsnObj.ToJson(CmItemJsnTxt, False) Then Return False
-				For i As Integer = 0 To _Value.ItemCount - 1
-					Dim tmpItmJsnTxt As String = String.Empty
-					If _Value.Item(i).ToJson(tmpItmJsnTxt, False) AndAlso tmpItmJsnTxt = CmItemJsnTxt Then
-						Return _Value.Remove(i)
-					End If
-				Next
-				Return False
+				Return _Value.RemoveJsonText(CmItemJsnTxt)
 			Catch ex As Exception
 				Return False
 			End Try

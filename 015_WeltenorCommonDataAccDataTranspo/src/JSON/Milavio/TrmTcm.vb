@@ -88,17 +88,11 @@ Namespace JSON.Milavio
 
                 RemoveItem = True
 
-                Dim ItmJsonStr As String = String.Empty, EntJsonStr As String = String.Empty
+                Dim ItmJsonStr As String = String.Empty
 
                 If Not Item.ToJsonText(ItmJsonStr, False) Then Return False
 
-                For Idx As Integer = 0 To _Value.ItemCount - 1
-                    If _Value(Idx).ToJson(EntJsonStr, False) AndAlso EntJsonStr = ItmJsonStr Then
-                        Return _Value.Remove(Idx)
-                    End If
-                Next
-
-                RemoveItem = False
+                Return _Value.RemoveJsonText(ItmJsonStr)
 
             Catch ex As Exception
 
@@ -363,17 +357,11 @@ Namespace JSON.Milavio
 
                 RemoveItem = True
 
-                Dim ItmJsonStr As String = String.Empty, EntJsonStr As String = String.Empty
+                Dim ItmJsonStr As String = String.Empty
 
                 If Not Item.ToJsonText(ItmJsonStr, False) Then Return False
 
-                For Idx As Integer = 0 To _Value.ItemCount - 1
-                    If _Value(Idx).ToJson(EntJsonStr, False) AndAlso EntJsonStr = ItmJsonStr Then
-                        Return _Value.Remove(Idx)
-                    End If
-                Next
-
-                RemoveItem = False
+                Return _Value.RemoveJsonText(ItmJsonStr)
 
             Catch ex As Exception
 
@@ -621,17 +609,11 @@ Namespace JSON.Milavio
 
                 RemoveItem = True
 
-                Dim ItmJsonStr As String = String.Empty, EntJsonStr As String = String.Empty
+                Dim ItmJsonStr As String = String.Empty
 
                 If Not Item.ToJsonText(ItmJsonStr, False) Then Return False
 
-                For Idx As Integer = 0 To _Value.ItemCount - 1
-                    If _Value(Idx).ToJson(EntJsonStr, False) AndAlso EntJsonStr = ItmJsonStr Then
-                        Return _Value.Remove(Idx)
-                    End If
-                Next
-
-                RemoveItem = False
+                Return _Value.RemoveJsonText(ItmJsonStr)
 
             Catch ex As Exception
 
