@@ -13,6 +13,7 @@ Namespace TimMonitoring
 ''' Can also handle sub structures serialization into TLV
 ''' </summary>
 ''' <remarks></remarks>
+<Serializable()> _
 Public Class TmxTimControlItemCol
     Inherits CollectionBase
 
