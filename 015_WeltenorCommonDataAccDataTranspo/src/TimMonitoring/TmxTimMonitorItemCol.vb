@@ -2,6 +2,7 @@ Option Explicit On
 Option Strict On
 
 Imports System.IO
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports ObleZa.Common.DAP.TlvBinary
 Imports Weltenor.Common
@@ -716,6 +717,7 @@ Namespace TimMonitoring
 
             Try
                 Dim bf As New BinaryFormatter
+                bf.Binder = New TmxTimControlItemBinder
                 MS.Position = 0
                 Return CType(bf.Deserialize(serializationStream:=MS), TmxTimControlItem)
 
@@ -724,6 +726,16 @@ Namespace TimMonitoring
             End Try
 
         End Function
+
+        Private NotInheritable Class TmxTimControlItemBinder
+            Inherits SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                If typeName = GetType(TmxTimControlItem).FullName AndAlso New System.Reflection.AssemblyName(assemblyName).Name = GetType(TmxTimControlItem).Assembly.GetName().Name Then Return GetType(TmxTimControlItem)
+                If typeName = GetType(Object).FullName Then Return GetType(Object)
+                Throw New SerializationException(typeName)
+            End Function
+        End Class
 
     End Class
 
