@@ -207,6 +207,7 @@ Public Class QuavitoRoundRectAngleOld
     ''' <param name="Pen">The pen to be used</param>
     Public Sub DrawRect(ByVal Grf As Graphics, ByVal Pen As Pen)
 
+        Dim SavedMode As QuavitoDrawMode = _DrawMode
         Try
             Dim GrPath As Drawing2D.GraphicsPath
             Dim DrawMode As QuavitoDrawMode = _DrawMode
@@ -217,16 +218,18 @@ Public Class QuavitoRoundRectAngleOld
             ' property or DrawRect overload.
             If _IsFloat Then
                 RadF = _RadiusF
-                If (RadF * 2 > _RectP.Width) Or (RadF * 2 > _RectP.Height) Or (RadF <= 0) Then
+                If (RadF * 2 > _RectF.Width) Or (RadF * 2 > _RectF.Height) Or (RadF <= 0) Then
                     DrawMode = QuavitoDrawMode.Normal
                 End If
+                _DrawMode = DrawMode
                 GrPath = Me.GetPathF()
 
             Else
                 Rad = _Radius
-                If (Rad * 2 > _RectF.Width) Or (Rad * 2 > _RectF.Height) Or (Rad <= 0) Then
+                If (Rad * 2 > _RectP.Width) Or (Rad * 2 > _RectP.Height) Or (Rad <= 0) Then
                     DrawMode = QuavitoDrawMode.Normal
                 End If
+                _DrawMode = DrawMode
                 GrPath = Me.GetPath()
             End If
             ' If the path builder returned Nothing, DrawPath throws and the empty Catch
@@ -236,6 +239,7 @@ Public Class QuavitoRoundRectAngleOld
         Catch ex As Exception
 
         Finally
+            _DrawMode = SavedMode
         End Try
     End Sub
 
@@ -247,13 +251,14 @@ Public Class QuavitoRoundRectAngleOld
 
         ' Moves the stored integer rectangle, keeping its width and height, and forces the
         ' integer path even if a float rectangle was set last.
-        _RectP.X = Top
-        _RectP.Y = Left
+        _RectP.X = Left
+        _RectP.Y = Top
         _IsFloat = False
         ' The pen takes its colour and width from BorderColor and BorderWidth.
         Dim p As New Pen(_BorderColor)
         p.Width = CSng(_BorderWidth)
         Me.DrawRect(Grf, p)
+        p.Dispose()
     End Sub
 
     ''' <summary>
@@ -264,12 +269,13 @@ Public Class QuavitoRoundRectAngleOld
 
         ' Moves the stored float rectangle, keeping its size, and forces the float path even
         ' if an integer rectangle was set last.
-        _RectF.X = Top
-        _RectF.Y = Left
+        _RectF.X = Left
+        _RectF.Y = Top
         _IsFloat = True
         Dim p As New Pen(_BorderColor)
         p.Width = CSng(_BorderWidth)
         Me.DrawRect(Grf, p)
+        p.Dispose()
     End Sub
 
     ''' <summary>
