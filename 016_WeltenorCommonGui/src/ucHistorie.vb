@@ -277,6 +277,7 @@ Public Class ucHistorie
 
                             If Not FldDef Is Nothing Then
                                 Dim ItemObj As ObleZa.Common.DAP.TlvBinary.KsTlvBinBase = RowObj.GetItemByNr(FldDef.FldNr)
+                                Dim myCntSub As Integer = myLvi.SubItems.Count
                                 Select Case True
 
                                     Case TypeOf ItemObj Is ObleZa.Common.DAP.TlvBinary.KsTlvBinBoolean
@@ -421,6 +422,7 @@ Public Class ucHistorie
                                         End Select
 
                                 End Select
+                                If myLvi.SubItems.Count = myCntSub Then mylisviItemSub = myLvi.SubItems.Add("")
                             End If
 
 
@@ -443,6 +445,7 @@ Public Class ucHistorie
                             End Try
 
                             If Not FldDef Is Nothing Then
+                                Dim myCntSub As Integer = myLvi.SubItems.Count
                                 ' Text rows may hold either string type. Whichever one matches the
                                 ' field supplies the cell text.
                                 If TypeOf RowObj(FldDef.FldNr) Is ObleZa.Common.DAP.TlvBinary.KsTlvBinString Then
@@ -453,6 +456,7 @@ Public Class ucHistorie
                                     myStrVal2 = RowObj(FldDef.FldNr)
                                     mylisviItemSub = myLvi.SubItems.Add(myStrVal2.value)
                                 End If
+                                If myLvi.SubItems.Count = myCntSub Then mylisviItemSub = myLvi.SubItems.Add("")
                             End If
                         Next
                 End Select
@@ -462,6 +466,7 @@ Public Class ucHistorie
 
         Catch ex As Exception
             ' On failure, rows already added remain in the list, and the caller sees False.
+            AddExcept(New AppLogExceptEntry(KsLogLevel.Errors, "Exception while set history-data (rows)", ex, "Weltenor.Common.Gui.UcHistorie [pvtSetListData]"))
             Return False
         End Try
     End Function
@@ -614,10 +619,10 @@ Public Class ucHistorie
 
     ''' <summary>
     ''' This rebuilds whenever focus leaves a check list, whether or not a check changed, unless the
-    ''' lists are being refilled.
+    ''' lists are being refilled or no data has been set.
     ''' </summary>
     Private Sub chkCtrl_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles chkData.Validating, chkCtrl.Validating
-        If Not _ChangeBySet Then
+        If Not _ChangeBySet AndAlso Not _HistoResult Is Nothing Then
             lvwHist.Items.Clear()
             pvtSetColums(_HistoResult.FieldDefs)
             pvtSetListData(_HistoResult)
