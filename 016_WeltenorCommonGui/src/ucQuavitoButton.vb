@@ -394,6 +394,8 @@ Public Class ucQuavitoButton
       l_TextAlign.Alignment = StringAlignment.Center
       l_TextAlign.LineAlignment = StringAlignment.Center
       l_Graphic.DrawString(_Text, Me.Font, l_Brush, l_RectText, l_TextAlign)
+      l_TextAlign.Dispose()
+      l_Brush.Dispose()
     End Sub
 #End Region 'Paint Event handler
 
