@@ -134,6 +134,7 @@ Public Class QuavitoCcListRows
 
             For Each Row As QuavitoCcListRow In List
                 Try
+                    LoadStr = String.Empty
                     If TypeOf (Row(Column.ColumnIDX).Value) Is String Then
                         LoadStr = String.Concat(String.Empty, CType(Row(Column.ColumnIDX).Value, String))
                         If Not CaseSensetiv Then
@@ -312,6 +313,9 @@ Public Class QuavitoCcListRows
         Next
 
         'Redo SelectedIndex
+        If index < _SelectedIndex Then
+            _SelectedIndex -= 1
+        End If
         If _SelectedIndex > List.Count - 1 Then
             SetSelection(List.Count - 1)
         Else
@@ -385,7 +389,10 @@ Public Class QuavitoCcListRows
         Dim OldIndex As Integer = _HooveredIndex
         'Reset old HooveredIndex
         If _HooveredIndex > -1 Then
-            Me.Item(_HooveredIndex).IsHooveredFnd = False
+            Dim OldRow As QuavitoCcListRow = Me.Item(_HooveredIndex)
+            If Not OldRow Is Nothing Then
+                OldRow.IsHooveredFnd = False
+            End If
             _HooveredIndex = -1
         End If
         'Begin Set New Index
