@@ -265,6 +265,7 @@ Public Class QuavitoCcNavSelectItems
         Dim mOffset As Integer = _Offset
         Dim hIDX As Integer = _HoveredIDX
         Dim sIDX As Integer = _SelectedIDX
+        _TotalDrawWidth = 0 : _TotalDrawHeight = 0
         For idx As Integer = 0 To (List.Count - 1)
             Dim selItem As QuavitoCcNavSelectItem = CType(List.Item(idx), QuavitoCcNavSelectItem)
             selItem.IsLast = False : selItem.IsFirst = False
@@ -338,6 +339,13 @@ Public Class QuavitoCcNavSelectItems
     ''' step with the list order.
     ''' </summary>
     Protected Overrides Sub OnRemoveComplete(ByVal index As Integer, ByVal value As Object)
+        Dim sIDX As Integer = _SelectedIDX
+        If index < _SelectedIDX Then _SelectedIDX -= 1
+        RecalcData()
+        If index = sIDX AndAlso _SelectedIDX = sIDX Then RaiseEvent SelectionChanged(Me, New QuavitoCcNavMarkEventArgs(sIDX, _SelectedIDX))
+    End Sub
+
+    Protected Overrides Sub OnClearComplete()
         RecalcData()
     End Sub
 
