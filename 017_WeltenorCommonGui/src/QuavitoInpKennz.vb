@@ -3,7 +3,7 @@ Public Class QuavitoInpKennz
 
     'Echtzeitprüfung
     ''' <summary>Erlaubte Zeichen.</summary>
-    Private Const cALLOWED = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ?"
+    Private Const cALLOWED = "abcdefghijklmnopqrstuvwxyzäöüABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜ?"
 
     ''' <summary>Wahr, wenn sich ein Text gerade intern ändert.</summary>
     Private _IsInternal As Boolean = False
@@ -51,13 +51,17 @@ Public Class QuavitoInpKennz
             rctClnt.Y += 5
             rctClnt.Height -= 10
             rctClnt.Width -= 10
-            e.Graphics.DrawRectangle(New Pen(Color.Black, 2), rctClnt)
+            Using penRahmen As New Pen(Color.Black, 2)
+                e.Graphics.DrawRectangle(penRahmen, rctClnt)
+            End Using
 
             'Strich
             y = Me.ClientRectangle.Height \ 2 - 1
             xL = Me.txtKrs.ClientRectangle.Right + 12
             xR = txtB.Left - 12
-            e.Graphics.DrawLine(New Pen(Color.Black, 3), xL, y, xR, y)
+            Using penStrich As New Pen(Color.Black, 3)
+                e.Graphics.DrawLine(penStrich, xL, y, xR, y)
+            End Using
 
             'D-Label
             Label2.Top = rctClnt.Y + 1
@@ -108,13 +112,16 @@ Public Class QuavitoInpKennz
 
                 'Teilen
                 ary = Value.Split(" "c)
+                Me.txtKrs.Text = String.Empty
+                Me.txtB.Text = String.Empty
+                Me.txtZ.Value = 1
 
                 'Weitergabe
                 nTeile = 0
                 ' Counts non-empty parts. A "-" always forces the count to 2, so the next part
                 ' goes to the letters field. Example: "B - AB 123" gives B / AB / 123. Without the
-                ' dash, "B AB 123" drops "AB" and puts "123" into txtB. Parts after the fourth are
-                ' ignored.
+                ' dash, "B AB 123" drops "AB" and puts "123" into txtZ. A numeric third part goes
+                ' to the number field. Parts after the fourth are ignored.
                 For i = ary.GetLowerBound(0) To ary.GetUpperBound(0)
                     If Not String.IsNullOrEmpty(ary(i).Trim) Then
                         nTeile += 1
@@ -124,7 +131,12 @@ Public Class QuavitoInpKennz
                                 Me.txtKrs.Text = ary(i).ToUpper
                             Case 2 'erwartet "-" daher übergehen
                             Case 3
-                                Me.txtB.Text = ary(i).ToUpper
+                                If IsNumeric(ary(i)) Then
+                                    Me.txtZ.Text = ary(i)
+                                    nTeile = 4
+                                Else
+                                    Me.txtB.Text = ary(i).ToUpper
+                                End If
                             Case 4
                                 Me.txtZ.Text = ary(i)
                         End Select
