@@ -11,7 +11,7 @@ Public Class QuavitoMsgBox
     Public Shared Sub Show(ByVal Text As String)
         ' All three buttons stay hidden as set in the designer, so this dialog offers no button to
         ' close it.
-        Dim myMsg As frmMsg = New frmMsg
+        Using myMsg As frmMsg = New frmMsg
         With myMsg
             .ShowInTaskbar = False
             ' Text goes to the message body through frmMsg's TextChanged handler.
@@ -20,6 +20,7 @@ Public Class QuavitoMsgBox
             .UcQuavitoMsg1.QuavitoSymbol = ucQuavitoMsg.SymbolMode.None
             .ShowDialog()
         End With
+        End Using
     End Sub
 
     '''<summary>Shows info dialog without buttons, width of text up to 500x500 pixel.</summary>
@@ -72,7 +73,7 @@ Public Class QuavitoMsgBox
     ''' <param name="Title">The message's title.<example>If Null the specified title "System Message" is taken as title.</example></param>
     ''' <param name="Symbol">The symbol which should be shown with the message.</param>
     Public Shared Sub ShowHint(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal Text As String, ByVal Title As String, ByVal BtnText As String, ByVal BtnType As QuavitoCciButtonTypes, ByVal Symbol As ucQuavitoMsg.SymbolMode)
-        Dim myMsg As frmMsg = New frmMsg
+        Using myMsg As frmMsg = New frmMsg
         With myMsg
 
             ' Only button 2 is used, so pressing OK closes the dialog with No. This Sub discards
@@ -108,6 +109,7 @@ Public Class QuavitoMsgBox
                 .ShowDialog(Owner)
             End If
         End With
+        End Using
     End Sub
 
 
@@ -133,8 +135,8 @@ Public Class QuavitoMsgBox
 
     ''' <summary>Shows a notification dialog with choice yes no.</summary>
     Public Shared Function ShowYesNo(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal Text As String, ByVal Title As String, ByVal Symbol As ucQuavitoMsg.SymbolMode) As MsgBoxResult
-        Dim myMsg As frmMsg = New frmMsg
         Dim myRes As MsgBoxResult
+        Using myMsg As frmMsg = New frmMsg
 
         With myMsg
             .UcQuavitoMsg1.Button1visible = True
@@ -183,6 +185,7 @@ Public Class QuavitoMsgBox
                 End Select
             End If
         End With
+        End Using
 
         Return myRes
     End Function
@@ -207,8 +210,8 @@ Public Class QuavitoMsgBox
                                     ByVal Btn2Mode As QuavitoCciButtonTypes,
                                     ByVal Btn3Text As String,
                                     ByVal Btn3Mode As QuavitoCciButtonTypes) As MsgBoxResult
-        Dim myMsg As frmMsg = New frmMsg
         Dim myRes As MsgBoxResult
+        Using myMsg As frmMsg = New frmMsg
         With myMsg
             ' When no text is given, one OK on button 1 is shown and the result is Yes. Buttons 2
             ' and 3 stay hidden as set in the designer, and all BtnMode values are ignored.
@@ -287,6 +290,7 @@ Public Class QuavitoMsgBox
                 End Select
             End If
         End With
+        End Using
 
         Return myRes
     End Function
@@ -318,7 +322,7 @@ Public Class QuavitoMsgBox
     ''' <remarks>Can be called with all parameters nothing, but should be defined at least Title</remarks>
     Public Overloads Shared Sub ShowError(ByVal Owner As System.Windows.Forms.IWin32Window, Optional ByVal Title As String = Nothing, Optional ByVal Msg As String = Nothing, Optional ByVal Source As String = Nothing, Optional ByVal Excpt As Exception = Nothing, Optional ByVal Symbol As ucQuavitoMsg.SymbolMode = ucQuavitoMsg.SymbolMode.None)
         Try
-            Dim myMsg As frmMsg = New frmMsg
+            Using myMsg As frmMsg = New frmMsg
             With myMsg
 
                 .ShowInTaskbar = False
@@ -385,6 +389,7 @@ Public Class QuavitoMsgBox
                 End If
 
             End With
+            End Using
         Catch ex As Exception
             ' This fallback uses the standard message box, with the exception type in its caption.
             ' Here Title is the named argument of MsgBox, not this method's Title.
