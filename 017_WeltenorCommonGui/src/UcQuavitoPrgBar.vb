@@ -48,7 +48,9 @@ Public Class UcQuavitoPrgBar
             If _CrntVal <> nVal Then
                 _CrntVal = nVal
                 'Neu zeichnen
-                PaintValue(Me.CreateGraphics)
+                Using g As Graphics = Me.CreateGraphics
+                    PaintValue(g)
+                End Using
             End If
         End Set
     End Property
@@ -131,8 +133,10 @@ Public Class UcQuavitoPrgBar
                 rectCvr = GetCoverRect(grf)
             End If
 
-            brsG = New Drawing2D.LinearGradientBrush(rectCvr, quavitoGuiColors.QuavitoGray, quavitoGuiColors.CtrlBckgdEnd, Drawing2D.LinearGradientMode.Vertical)
-            grf.FillRectangle(brsG, rectCvr)
+            If rectCvr.Width > 0 Then
+                brsG = New Drawing2D.LinearGradientBrush(rectCvr, quavitoGuiColors.QuavitoGray, quavitoGuiColors.CtrlBckgdEnd, Drawing2D.LinearGradientMode.Vertical)
+                grf.FillRectangle(brsG, rectCvr)
+            End If
 
             'Rahmen
             pnB = New Pen(quavitoGuiColors.CtrlBorder, 2)
