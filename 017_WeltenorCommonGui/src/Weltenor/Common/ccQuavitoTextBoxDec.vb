@@ -26,6 +26,7 @@ Public Class ccQuavitoTextBoxDec
     ''' Formatting uses the current culture. Under a German culture 1234.5 shows as "1.234,50".
     ''' </summary>
     Private _Format As String = "#,##0.00"
+    Private _InpBackColor As Color = quavitoGuiColors.CtrlBckgdInp
     Private _MinVal As Decimal = Decimal.MinValue
     ''' <summary>
     ''' The defaults span all of Decimal, so until limits are set only unparsable text fails the
@@ -207,11 +208,13 @@ Public Class ccQuavitoTextBoxDec
                     Case "-"c, "+"c
                         ' A sign key never inserts itself. It replaces any leading signs wherever
                         ' the caret is, e.g. "-1,5" plus '+' gives "+1,5".
+                        Dim L_Tail As Integer = Me.Text.Length - Me.SelectionStart
                         If Me.Text.StartsWith("-") Or Me.Text.StartsWith("+") Then
                             Me.Text = e.KeyChar.ToString & Me.Text.TrimStart("-+".ToCharArray)
                         Else
                             Me.Text = e.KeyChar.ToString & Me.Text
                         End If
+                        Me.SelectionStart = Math.Max(1, Me.Text.Length - L_Tail)
                         e.Handled = True
                     Case "."c
                         ' Only one comma is allowed, so a further separator key is dropped.
@@ -285,18 +288,22 @@ Public Class ccQuavitoTextBoxDec
 
 
     Private Sub Internal_MouseEnter(sender As Object, e As EventArgs) Handles Me.MouseEnter
+        _IsInternal = True
         Me.BackColor = quavitoGuiColors.CtrlItemListLineDark
+        _IsInternal = False
     End Sub
 
     Private Sub Internal_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
-        Me.BackColor = quavitoGuiColors.CtrlBckgdInp
+        _IsInternal = True
+        Me.BackColor = _InpBackColor
+        _IsInternal = False
     End Sub
 
     Private Sub Internal_BackColorChanged(sender As Object, e As EventArgs) Handles Me.BackColorChanged
         If Not _IsInternal Then
             Try
                 _IsInternal = True
-                Me.BackColor = quavitoGuiColors.CtrlBckgdInp
+                _InpBackColor = Me.BackColor
             Catch ex As Exception
             Finally
                 _IsInternal = False
