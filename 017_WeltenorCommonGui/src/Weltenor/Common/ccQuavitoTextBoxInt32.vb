@@ -23,6 +23,7 @@ Public Class ccQuavitoTextBoxInt32
     Private _HandleTabInternal As Boolean = False
     Private _InternalAbbord As Boolean = False
     Private _Format As String = "#0"
+    Private _InpBackColor As Color = quavitoGuiColors.CtrlBckgdInp
     ''' <summary>
     ''' The defaults span all of Int32, so until limits are set only unparsable text fails the
     ''' check.
@@ -320,18 +321,20 @@ Public Class ccQuavitoTextBoxInt32
 
 
     Private Sub Internal_MouseEnter(sender As Object, e As EventArgs) Handles Me.MouseEnter
+        _IsInternal = True
         Me.BackColor = quavitoGuiColors.CtrlItemListLineDark
+        _IsInternal = False
     End Sub
 
     Private Sub Internal_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
-        Me.BackColor = quavitoGuiColors.CtrlBckgdInp
+        Me.BackColor = _InpBackColor
     End Sub
 
     Private Sub Internal_BackColorChanged(sender As Object, e As EventArgs) Handles Me.BackColorChanged
         If Not _IsInternal Then
             Try
                 _IsInternal = True
-                Me.BackColor = quavitoGuiColors.CtrlBckgdInp
+                _InpBackColor = Me.BackColor
             Catch ex As Exception
             Finally
                 _IsInternal = False
