@@ -118,7 +118,12 @@ Public Class ccQuavitoTextBoxML
 
 
     Private Sub Internal_MouseEnter(sender As Object, e As EventArgs) Handles Me.MouseEnter
-        Me.BackColor = quavitoGuiColors.CtrlItemListLineDark
+        Try
+            _IsInternal = True
+            Me.BackColor = quavitoGuiColors.CtrlItemListLineDark
+        Finally
+            _IsInternal = False
+        End Try
     End Sub
 
     Private Sub Internal_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
