@@ -281,6 +281,8 @@ Public Class ccQuavitoButton
     End Sub
 
     Private Sub ccQuavitoButton_FontChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FontChanged
+        CalcSizes()
+        Me.Invalidate()
     End Sub
 
     'Lost / Got Focus
@@ -454,7 +456,7 @@ Public Class ccQuavitoButton
                     'calc text rect
                     _RectTxt.X = cITEM_RADIUS + _RectArr.Right + 5
                     _RectTxt.Y = cITEM_RADIUS
-                    _RectTxt.Width = _RectBtn.Width - 2 * cITEM_RADIUS
+                    _RectTxt.Width = _RectBtn.Width - cITEM_RADIUS - _RectTxt.X
                     _RectTxt.Height = _RectBtn.Height - 2 * cITEM_RADIUS
 
 
@@ -566,6 +568,9 @@ Public Class ccQuavitoButton
             txtBrush = New SolidBrush(FColorN)
 
             grf.DrawString(Me.Text, currFont, txtBrush, _RectTxt, s)
+            If Not currFont Is Me.Font Then
+                currFont.Dispose()
+            End If
 
             txtBrush.Dispose()
 
