@@ -85,9 +85,13 @@ Public Class ccQuavitoCheck
             CalcSizes()
 
             If _Checked Then
-                e.Graphics.DrawImage(My.Resources.check_sel_en, _RectChk)
+                Using img As Image = My.Resources.check_sel_en
+                    e.Graphics.DrawImage(img, _RectChk)
+                End Using
             Else
-                e.Graphics.DrawImage(My.Resources.check_unsel_en, _RectChk)
+                Using img As Image = My.Resources.check_unsel_en
+                    e.Graphics.DrawImage(img, _RectChk)
+                End Using
             End If
 
             Dim s As StringFormat
@@ -144,6 +148,7 @@ Public Class ccQuavitoCheck
         End Get
         Set(ByVal Value As ContentAlignment)
             _TextAlign = Value
+            Invalidate()
         End Set
     End Property
 
