@@ -118,11 +118,6 @@ Public Class ccQuavitoCombo
     ''' </summary>
     Private WithEvents _frmList As frmList2
 
-    ''' <summary>
-    ''' number of items used to calculate the height of the popup list
-    ''' </summary>
-    Private _ShownItemCount As Integer = 5
-
 #End Region
 
     Public Event QuavitoMarkingChanged As QuavitoCcListRowEventHandler
@@ -424,7 +419,7 @@ Public Class ccQuavitoCombo
     ''' </summary>
     Protected Overrides Function IsInputKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
         Select Case keyData
-            Case Keys.Tab, Keys.Enter, Keys.Escape
+            Case Keys.Tab, Keys.Shift Or Keys.Tab, Keys.Enter, Keys.Escape
                 Return False
             Case Else
                 Return True
@@ -556,9 +551,9 @@ Public Class ccQuavitoCombo
     ''' drawing main part
     ''' </summary>
     Private Sub DrawMain(ByVal Grf As Graphics)
+        Dim SelfCreat As Boolean = False
         Try
             RecalcSizes()
-            Dim SelfCreat As Boolean = False
             If Grf Is Nothing Then
                 SelfCreat = True
                 Grf = CreateGraphics()
@@ -581,9 +576,9 @@ Public Class ccQuavitoCombo
 
                 Dim ShownHeight As Integer
                 ' Screen space reserved for the popup, one control height per item; with the
-                ' defaults that is 5 * 15 = 75 pixels. Positioning uses _ShownItemCount, while the
-                ' popup itself gets _ItemsShown.
-                ShownHeight = _ShownItemCount * Height
+                ' defaults that is 6 * 15 = 90 pixels. Positioning and the popup both use
+                ' _ItemsShown.
+                ShownHeight = _ItemsShown * Height
 
                 _frmList.ShownListItems = _ItemsShown
 
@@ -599,10 +594,11 @@ Public Class ccQuavitoCombo
                 ' outer Catch ends the draw and no popup is shown.
                 Al = Me.Parent.RectangleToScreen(Al)
 
-                ' The popup opens above the box if its bottom would pass the primary screen's
-                ' working-area height. For example, with Bottom 1000, ShownHeight 75 and a working
-                ' height of 1040, 1075 is greater than 1040, so the top becomes Top - 75 - Height.
-                If Al.Bottom + ShownHeight > Screen.PrimaryScreen.WorkingArea.Height Then
+                ' The popup opens above the box if its bottom would pass the working-area bottom
+                ' of the screen holding the box. For example, with Bottom 1000, ShownHeight 90 and
+                ' a working-area bottom of 1040, 1090 is greater than 1040, so the top becomes
+                ' Top - 90 - Height.
+                If Al.Bottom + ShownHeight > Screen.FromRectangle(Al).WorkingArea.Bottom Then
                     _frmList.Location = New Point(Al.Left, Al.Top - ShownHeight - Height)
                 Else
                     _frmList.Location = New Point(Al.Left, Al.Bottom)
@@ -611,18 +607,21 @@ Public Class ccQuavitoCombo
 
                 ' Showing with Me as owner ties the popup window to the form that holds this
                 ' control.
-                _frmList.Show(Me)
-                Try
-                    Parent.Refresh()
-                Catch ex As Exception
+                If Not _frmList.Visible Then
+                    _frmList.Show(Me)
+                    Try
+                        Parent.Refresh()
+                    Catch ex As Exception
 
-                End Try
+                    End Try
+                End If
             End If
-            ' Only a Graphics created here is disposed. The one passed in from OnPaint belongs to
-            ' the paint event.
-            If SelfCreat Then Grf.Dispose()
         Catch ex As Exception
 
+        Finally
+            ' Only a Graphics created here is disposed. The one passed in from OnPaint belongs to
+            ' the paint event.
+            If SelfCreat AndAlso Grf IsNot Nothing Then Grf.Dispose()
         End Try
     End Sub
 
