@@ -34,9 +34,6 @@ Partial Public Class ccQuavitoCombo2
     Private _Headers As New QuavitoCcListColumns
     Private _NoEmptyOpen As Boolean = True
     Private WithEvents _frmList As frmList2
-
-
-    Private _ShownItemCount As Integer = 5
 #End Region
 
     'events
@@ -471,9 +468,9 @@ Partial Public Class ccQuavitoCombo2
                     _frmList = New frmList2
                 End If
                 _frmList.ComboList.InternRows = _data
-                ' The pop-up's expected height is _ShownItemCount rows of the control's height.
-                ' For example, 5 rows at 15 px gives 75 px.
-                height = _ShownItemCount * Me.Height
+                ' The pop-up's expected height is _ItemsShown rows of the control's height.
+                ' For example, 6 rows at 15 px gives 90 px.
+                height = _ItemsShown * Me.Height
                 _frmList.ShownListItems = _ItemsShown
                 _frmList.ComboList.ItemHeight = Me.Height
                 _frmList.Width = Me.Width
@@ -483,10 +480,10 @@ Partial Public Class ccQuavitoCombo2
                 ' Left and Top are parent coordinates, so the parent converts them to screen
                 ' coordinates. The pop-up is positioned as its own form.
                 rect = Me.Parent.RectangleToScreen(rect)
-                ' If the pop-up would run past the primary screen's working-area height, it is
-                ' placed above instead. For example, with Top 900, height 75 and Me.Height 15, the
-                ' new top is 900 - 75 - 15 = 810.
-                If rect.Bottom + height > Screen.PrimaryScreen.WorkingArea.Height Then
+                ' If the pop-up would run past the bottom of the working area of the screen that
+                ' holds the control, it is placed above instead. For example, with Top 900, height
+                ' 90 and Me.Height 15, the new top is 900 - 90 - 15 = 795.
+                If rect.Bottom + height > Screen.FromControl(Me).WorkingArea.Bottom Then
                     _frmList.Location = New Point(rect.Left, rect.Top - height - Me.Height)
                 Else
                     _frmList.Location = New Point(rect.Left, rect.Bottom)
