@@ -111,21 +111,25 @@ Public Class ccQuavitoDrawRndRect
             Dim fRadius As Integer
 
             fDrawMode = _DrawMode
+            Dim lSavedMode As QuavitoDrawMode = _DrawMode
             lPath = Nothing
 
             If _IsFloat Then
                 fRadiusF = _RadiusF
-                If fRadiusF * 2 > _RectP.Width Or fRadiusF * 2 > _RectP.Height Or fRadiusF <= 0 Then
+                If fRadiusF * 2 > _RectF.Width Or fRadiusF * 2 > _RectF.Height Or fRadiusF <= 0 Then
                     fDrawMode = QuavitoDrawMode.Normal
                 End If
+                _DrawMode = fDrawMode
                 lPath = GetPathF()
             Else
                 fRadius = _Radius
-                If fRadius * 2 > _RectF.Width Or fRadius * 2 > _RectF.Height Or fRadius <= 0 Then
+                If fRadius * 2 > _RectP.Width Or fRadius * 2 > _RectP.Height Or fRadius <= 0 Then
                     fDrawMode = QuavitoDrawMode.Normal
                 End If
+                _DrawMode = fDrawMode
                 lPath = GetPath()
             End If
+            _DrawMode = lSavedMode
 
             Grf.DrawPath(Pen, lPath)
             lPath.Dispose()
@@ -146,6 +150,7 @@ Public Class ccQuavitoDrawRndRect
         Dim lPen As Pen = New Pen(_BorderColor)
         lPen.Width = _BorderWidth
         DrawRect(Grf, lPen)
+        lPen.Dispose()
     End Sub
 
     ''' <summary>
@@ -159,6 +164,7 @@ Public Class ccQuavitoDrawRndRect
         Dim lPen As Pen = New Pen(_BorderColor)
         lPen.Width = _BorderWidth
         DrawRect(Grf, lPen)
+        lPen.Dispose()
     End Sub
 
     ''' <summary>
