@@ -97,6 +97,7 @@ Public Class ccQuavitoHTab
             Else
                 ' Throws when the control is removed from its parent (Parent is Nothing). The
                 ' catch then sets the level to 0.
+                _TabLevel = 1
                 _RectParent = Parent.ClientRectangle
             End If
             RecalcSizes()
