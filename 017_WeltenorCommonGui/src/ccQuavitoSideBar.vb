@@ -110,7 +110,7 @@ Partial Public Class ccQuavitoSideBar
                     BtnItem = TmpHomeBtn
                 End If
             Next
-            If BtnItem Is Nothing Then BtnItem = Me._BtnCol(1)
+            If BtnItem Is Nothing Then BtnItem = Me._BtnCol(0)
             BtnItem.IsSelected = True
             quavitoDrawItems(Me.CreateGraphics)
             RaiseEvent QuavitoNewSelection(Me, New QuavitoMainSelectEventArgs(BtnItem.FctID, BtnItem.Text))
@@ -287,6 +287,7 @@ Partial Public Class ccQuavitoSideBar
         Try
             Dim lGbr As New LinearGradientBrush(Me.ClientRectangle, _BackColor_Start, _BackColor_End, LinearGradientMode.Vertical)
             Grf.FillRectangle(lGbr, Me.ClientRectangle)
+            lGbr.Dispose()
 
 
             ' Draw logo
@@ -306,6 +307,7 @@ Partial Public Class ccQuavitoSideBar
             End If
 
             Grf.DrawImage(imgTmp, New Rectangle(cITIM_LEFTBORDER, 10, l_LogoWdtH, l_LogoHgth))
+            imgTmp.Dispose()
             ' Items start below the logo: 10 px top margin, the logo height, then a 22 px gap.
             ' With the logo capped at 45 px the offset is 10 + 45 + 22 = 77.
             Me._BtnCol.OffSet = 10 + l_LogoHgth + 22
@@ -359,7 +361,9 @@ Partial Public Class ccQuavitoSideBar
             End If
             RctDraw.FillRect(Grf, GrBr)
             GrBr.Dispose()
-            RctDraw.DrawRect(Grf, New Drawing.Pen(Me._ItmClr_Border, CSng(Me._ItmBorderWidth)))
+            Using lPen As New Drawing.Pen(Me._ItmClr_Border, CSng(Me._ItmBorderWidth))
+                RctDraw.DrawRect(Grf, lPen)
+            End Using
             RctDraw = Nothing
 
             Dim RectFrontSelect As New Rectangle
@@ -381,6 +385,7 @@ Partial Public Class ccQuavitoSideBar
 
             Dim strgFrmt As StringFormat = Me._DrwHelp.GetFormatClass(Me._TextAlign)
             Grf.DrawString(Item.Text, LFnt, BrFrontSelect, RectFrontSelect, strgFrmt)
+            LFnt.Dispose()
             BrFrontSelect.Dispose()
             BrFrontShaddwSelect.Dispose()
 
@@ -419,6 +424,7 @@ Partial Public Class ccQuavitoSideBar
             Selected.IsHoovered = True
             quavitoDrawItem(grf, Selected)
         End If
+        grf.Dispose()
 
     End Sub
 
@@ -447,6 +453,7 @@ Partial Public Class ccQuavitoSideBar
             quavitoDrawItem(grf, Selected)
             RaiseEvent QuavitoNewSelection(Me, New QuavitoMainSelectEventArgs(Selected.FctID, Selected.Text))
         End If
+        grf.Dispose()
 
     End Sub
 #End Region
