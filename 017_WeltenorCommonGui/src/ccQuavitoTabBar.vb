@@ -208,6 +208,7 @@ Partial Public Class ccQuavitoTabBar
             If SelectedIndex <> ToSelectIndex Then
                 _BtnCol.SelectedIndex = ToSelectIndex
             End If
+            RetValue = ToSelectIndex <> -1
         Catch ex As Exception
             RetValue = False
         End Try
@@ -391,6 +392,7 @@ Partial Public Class ccQuavitoTabBar
             ' Without a Parent this throws, and the error is swallowed, so no background is drawn.
             Dim BrshBg As New SolidBrush(Parent.BackColor)
             Grf.FillRectangle(BrshBg, Me.ClientRectangle)
+            BrshBg.Dispose()
         Catch ex As Exception
 
         End Try
@@ -440,7 +442,9 @@ Partial Public Class ccQuavitoTabBar
                 End If
                 .FillRect(Grf, BrshFillBtn)
                 BrshFillBtn.Dispose()
-                .DrawRect(Grf, New Pen(quavitoGuiColors.CtrlBorder, 2))
+                Using PenBorder As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                    .DrawRect(Grf, PenBorder)
+                End Using
 
                 ' StopStripe keeps its default width of 0 unless the item is selected, so only
                 ' selected items get the stripe.
@@ -448,7 +452,9 @@ Partial Public Class ccQuavitoTabBar
                     .RctAngl = StopStripe
                     .DrawMode = ccQuavitoDrawRndRect.QuavitoDrawMode.Normal
                     .BorderWidth = 0
-                    .FillRect(Grf, New SolidBrush(quavitoGuiColors.CtrlActiveEnd))
+                    Using BrshStripe As New SolidBrush(quavitoGuiColors.CtrlActiveEnd)
+                        .FillRect(Grf, BrshStripe)
+                    End Using
                 End If
             End With
             Dim FillRct As New Rectangle
@@ -460,6 +466,7 @@ Partial Public Class ccQuavitoTabBar
 
             Dim myStringFormat As StringFormat = _DrawBase.GetFormatClass(ContentAlignment.MiddleCenter)
             Grf.DrawString(Item.Text, TxtFont, brshFont, FillRct, myStringFormat)
+            TxtFont.Dispose()
             brshFont.Dispose()
 
             If brshBtn IsNot Nothing Then
@@ -494,14 +501,16 @@ Partial Public Class ccQuavitoTabBar
             brshFont = New SolidBrush(quavitoGuiColors.CtrlFontActive)
             brshBtn = New SolidBrush(quavitoGuiColors.CtrlActiveEnd)
             Grf.FillRectangle(brshBtn, _RectLbl)
-            Grf.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), _RectLbl)
+            Using PenBorder As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                Grf.DrawRectangle(PenBorder, _RectLbl)
+            End Using
             Dim FillRct As Rectangle
             ' The text is indented by 15 pixels, the cITEM_UPPERBORDER value, and inset 2 pixels
             ' top and bottom.
             FillRct = New Rectangle(_RectLbl.X + cITEM_UPPERBORDER, _RectLbl.Y + 2, _RectLbl.Width - cITEM_UPPERBORDER, _RectLbl.Height - 4)
 
             Dim myStringFormat As StringFormat = _DrawBase.GetFormatClass(ContentAlignment.MiddleLeft)
-            Grf.DrawString(MyBase.Text, Font, brshFont, FillRct)
+            Grf.DrawString(MyBase.Text, Font, brshFont, FillRct, myStringFormat)
 
         Catch ex As Exception
 
