@@ -65,7 +65,12 @@ Public Class ccQuavitoTextBox
         End If
     End Sub
     Private Sub Internal_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
-        MyBase.BackColor = tmxGuiColors.CtrlItemListLineDark
+        Try
+            _IsInternal = True
+            MyBase.BackColor = tmxGuiColors.CtrlItemListLineDark
+        Finally
+            _IsInternal = False
+        End Try
     End Sub
     Private Sub Internal_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         MyBase.BackColor = tmxGuiColors.CtrlBckgdInp
