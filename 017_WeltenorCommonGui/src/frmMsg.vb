@@ -45,7 +45,9 @@ Friend Class frmMsg
             myRect.Y += 1
             myRect.Height -= 2
             myRect.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), myRect)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, myRect)
+            End Using
         Catch ex As Exception
             'Nothing so far...
         End Try
