@@ -96,12 +96,7 @@ Public Class ccQuavitoTextBoxDate
         Get
             Dim ret As Boolean
             Try
-                Dim testDate As DateTime = Nothing
-                If (Not DateTime.TryParse(Me.Text, testDate)) Then
-                    ret = False
-                Else
-                    ret = String.IsNullOrEmpty(Me.Text.Trim())
-                End If
+                ret = String.IsNullOrEmpty(Me.Text.Trim())
             Catch ex As Exception
                 ret = True
             End Try
@@ -435,7 +430,9 @@ Public Class ccQuavitoTextBoxDate
 #Region "Local Events"
 
     Private Sub Internal_MouseEnter(sender As Object, e As EventArgs) Handles Me.MouseEnter
+        _IsInternal = True
         Me.BackColor = quavitoGuiColors.CtrlItemListLineDark
+        _IsInternal = False
     End Sub
 
     Private Sub Internal_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
@@ -543,12 +540,7 @@ Public Class ccQuavitoTextBoxTime
         Get
             Dim ret As Boolean
             Try
-                Dim testDate As DateTime = Nothing
-                If (Not DateTime.TryParse(Me.Text, testDate)) Then
-                    ret = False
-                Else
-                    ret = String.IsNullOrEmpty(Me.Text.Trim())
-                End If
+                ret = String.IsNullOrEmpty(Me.Text.Trim())
             Catch ex As Exception
                 ret = True
             End Try
@@ -801,7 +793,7 @@ Public Class ccQuavitoTextBoxTime
                                                   & "und" & vbNewLine & vbNewLine & vbTab _
                                                   & _MaxValue.ToString() & vbNewLine & vbNewLine _
                                                   & "ein!", MsgBoxStyle.Exclamation, "Eingabe außerhalb des zulässigen Bereiches")
-                    Me.Text = OK.ToString()
+                    Me.Text = dummy
                     OK = False
                 Else
                     Me.Text = dummy
@@ -820,7 +812,9 @@ Public Class ccQuavitoTextBoxTime
 #Region "Local Events"
 
     Private Sub Internal_MouseEnter(sender As Object, e As EventArgs) Handles Me.MouseEnter
+        _IsInternal = True
         Me.BackColor = quavitoGuiColors.CtrlItemListLineDark
+        _IsInternal = False
     End Sub
 
     Private Sub Internal_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
