@@ -168,7 +168,8 @@ Friend Class tmxCciItemDraw
 
             ' With a one-pixel pen, GDI+ draws the outline Width + 1 by Height + 1 pixels, so the
             ' right and bottom edges fall just outside rect.
-            grf.DrawRectangle(New Pen(tmxGuiColors.CtrlItemScrollBSliderBrdr, 1), rect)
+            Using PenBrdr As New Pen(tmxGuiColors.CtrlItemScrollBSliderBrdr, 1), PenStart As New Pen(tmxGuiColors.CtrlItemScrollBSliderStart, 1)
+            grf.DrawRectangle(PenBrdr, rect)
 
             Dim Points(2) As Point
             ' GradMode mirrors IsVertical here.
@@ -177,15 +178,16 @@ Friend Class tmxCciItemDraw
                     ' Each grip is a ridge two pixels high, built from two L-shaped polylines: the
                     ' border colour on one side and the start colour on the other. Three grips are
                     ' drawn at offsets of -4, 0 and +4 from the centre.
-                    grf.DrawLines(New Pen(tmxGuiColors.CtrlItemScrollBSliderBrdr, 1), New Point() {New Point(Space, (Fix + x) + 1), New Point(Space, (Fix + x) - 1), New Point(Len, (Fix + x) - 1)})
-                    grf.DrawLines(New Pen(tmxGuiColors.CtrlItemScrollBSliderStart, 1), New Point() {New Point(Space, (Fix + x) + 1), New Point(Len, (Fix + x) + 1), New Point(Len, (Fix + x) - 1)})
+                    grf.DrawLines(PenBrdr, New Point() {New Point(Space, (Fix + x) + 1), New Point(Space, (Fix + x) - 1), New Point(Len, (Fix + x) - 1)})
+                    grf.DrawLines(PenStart, New Point() {New Point(Space, (Fix + x) + 1), New Point(Len, (Fix + x) + 1), New Point(Len, (Fix + x) - 1)})
                 Next
             Else
                 For x As Integer = -4 To 4 Step 4
-                    grf.DrawLines(New Pen(tmxGuiColors.CtrlItemScrollBSliderBrdr, 1), New Point() {New Point((Fix + x) - 1, Len), New Point((Fix + x) - 1, Space), New Point((Fix + x) + 1, Space)})
-                    grf.DrawLines(New Pen(tmxGuiColors.CtrlItemScrollBSliderStart, 1), New Point() {New Point((Fix + x) - 1, Len), New Point((Fix + x) + 1, Len), New Point((Fix + x) + 1, Space)})
+                    grf.DrawLines(PenBrdr, New Point() {New Point((Fix + x) - 1, Len), New Point((Fix + x) - 1, Space), New Point((Fix + x) + 1, Space)})
+                    grf.DrawLines(PenStart, New Point() {New Point((Fix + x) - 1, Len), New Point((Fix + x) + 1, Len), New Point((Fix + x) + 1, Space)})
                 Next
             End If
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -230,10 +232,12 @@ Friend Class tmxCciItemDraw
             ' An unknown LineMode on a data line leaves Brush as Nothing, so nothing is painted.
             If Brush IsNot Nothing Then
                 grf.FillRectangle(Brush, rect)
-                grf.DrawLine(New Pen(tmxGuiColors.CtrlItemListSepLine, 1), rect.X, rect.Y, rect.X + rect.Width, rect.Y)
+                Using SepPen As New Pen(tmxGuiColors.CtrlItemListSepLine, 1)
+                grf.DrawLine(SepPen, rect.X, rect.Y, rect.X + rect.Width, rect.Y)
                 ' The bottom line sits at Y + Height, one pixel below rect, which is the same
                 ' pixel row where the next row draws its top line.
-                grf.DrawLine(New Pen(tmxGuiColors.CtrlItemListSepLine, 1), rect.X, rect.Y + rect.Height, rect.X + rect.Width, rect.Y + rect.Height)
+                grf.DrawLine(SepPen, rect.X, rect.Y + rect.Height, rect.X + rect.Width, rect.Y + rect.Height)
+                End Using
                 Brush.Dispose()
             End If
         Catch ex As Exception
@@ -259,7 +263,9 @@ Friend Class tmxCciItemDraw
             ' Concatenating with String.Empty turns a Nothing text into an empty string before
             ' DrawString.
             Text = String.Empty + Text
-            grf.DrawString(Text, FntData, New SolidBrush(tmxGuiColors.CtrlItemListFontTitle), RectText, Locfrmtdraw)
+            Using BrushTitle As New SolidBrush(tmxGuiColors.CtrlItemListFontTitle)
+                grf.DrawString(Text, FntData, BrushTitle, RectText, Locfrmtdraw)
+            End Using
             Locfrmtdraw.Dispose()
             Exit Sub
         Catch ex As Exception
@@ -292,7 +298,9 @@ Friend Class tmxCciItemDraw
                         ' 4.
                         RectArrow = New Rectangle(Column.Start + ColumnSpace, RectData.Y + ((RectData.Height - 16) \ 2), 16, 16)
                     End If
-                    grf.DrawString(Column.Text, FntData, New SolidBrush(tmxGuiColors.CtrlItemListFontHeader), RectText, Locfrmtdraw)
+                    Using BrushHdr As New SolidBrush(tmxGuiColors.CtrlItemListFontHeader)
+                        grf.DrawString(Column.Text, FntData, BrushHdr, RectText, Locfrmtdraw)
+                    End Using
                     If Not Column.SortMode = TmxCcListSortMode.SortDisabled Then
                         Select Case Column.SortMode
                             Case TmxCcListSortMode.Descending
@@ -400,6 +408,7 @@ Friend Class tmxCciItemDraw
                     If Line.IsStrikeOut Then FntSt = (FntSt Or FontStyle.Strikeout)
                     If Line.IsBold Then FntSt = (FntSt Or FontStyle.Bold)
                     If Line.IsUnderline Then FntSt = (FntSt Or FontStyle.Underline)
+                    If NewFnt IsNot FntData Then NewFnt.Dispose()
                     NewFnt = New Font(FntData, FntSt)
                 End If
                 Column = Item.Column
@@ -442,7 +451,7 @@ Friend Class tmxCciItemDraw
                         End If
 
                         If Column.ColumnChecked Then
-                            RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - RectDrawImg.Right), CSng(LineRect.Height - 4))
+                            RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - (RectDrawImg.Right - Column.Start)), CSng(LineRect.Height - 4))
                             ' The check state is read from the row's item at ColumnIDX, not from
                             ' Item.
                             If Line.ListItem(Column.ColumnIDX).Checked Then
@@ -506,10 +515,12 @@ Friend Class tmxCciItemDraw
                             ' A new StringFormat is made per item, so it is disposed per item
                             ' here.
                             Locfrmtdraw.Dispose()
+                            If Line.IsHooveredFnd Then FntUsed.Dispose()
                         End Try
                     End If
                 End If
             Next
+            If NewFnt IsNot FntData Then NewFnt.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -518,12 +529,18 @@ Friend Class tmxCciItemDraw
         Try
             If grf Is Nothing Then Exit Sub
             If Focused Then
-                grf.FillRectangle(New SolidBrush(tmxGuiColors.CtrlItemListLineSelected), RectData)
+                Using BrushBk As New SolidBrush(tmxGuiColors.CtrlItemListLineSelected)
+                    grf.FillRectangle(BrushBk, RectData)
+                End Using
             Else
-                grf.FillRectangle(New SolidBrush(BackColor), RectData)
+                Using BrushBk As New SolidBrush(BackColor)
+                    grf.FillRectangle(BrushBk, RectData)
+                End Using
             End If
             ' A 2-pixel pen is centred on the edge, so half the border falls inside RectData.
-            grf.DrawRectangle(New Pen(tmxGuiColors.CtrlBorder, 2), RectData)
+            Using PenBrdr As New Pen(tmxGuiColors.CtrlBorder, 2)
+                grf.DrawRectangle(PenBrdr, RectData)
+            End Using
             Dim RectBtn As Rectangle
             Dim RctTxt As Rectangle
             Dim lenBtn As Integer = RectData.Height - 4
