@@ -47,6 +47,7 @@ Public Class ucQuavitoDsplText
     Private Sub ucQuavitoDsplText_FontChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.FontChanged
         ' Re-measures, so the PicTxt size and _IsBigger follow the new font.
         RecalcData()
+        DrawText()
         Refresh()
     End Sub
 
@@ -121,7 +122,9 @@ Public Class ucQuavitoDsplText
         Dim grf As Graphics = Nothing
         Dim br As Brush = Nothing
         Try
+            PicTxt.BackgroundImage = Nothing
             If (_BMP IsNot Nothing) Then _BMP.Dispose()
+            _BMP = Nothing
             ' The bitmap is 10 px smaller than PicTxt each way, which removes the margin
             ' RecalcData adds. Text measuring 200x20 gives PicTxt 210x30 and a 200x20 bitmap.
             _BMP = New Bitmap(PicTxt.Width - 10, PicTxt.Height - 10)
@@ -148,7 +151,10 @@ Public Class ucQuavitoDsplText
     End Sub
 
     Private Sub RecalcData()
-        Dim sz As SizeF = Me.CreateGraphics.MeasureString(Me.Text, Me.Font)
+        Dim sz As SizeF
+        Using g As Graphics = Me.CreateGraphics()
+            sz = g.MeasureString(Me.Text, Me.Font)
+        End Using
         Dim newSZ As Size = New Size
         ' CInt rounds to the nearest pixel, so 199.6 becomes 200, and then 10 px is added.
         newSZ.Width = CInt(sz.Width) + 10
