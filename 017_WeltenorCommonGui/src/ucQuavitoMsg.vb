@@ -119,8 +119,8 @@ Public Class ucQuavitoMsg
             Return _Symbol
         End Get
         Set(ByVal value As SymbolMode)
-            ' Takes effect on the next paint of the control.
             _Symbol = value
+            Me.Invalidate()
         End Set
     End Property
 
@@ -141,7 +141,9 @@ Public Class ucQuavitoMsg
                 SymbolRect.Y += 1
                 SymbolRect.Height -= 2
                 SymbolRect.Width -= 2
-                e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), SymbolRect)
+                Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                    e.Graphics.DrawRectangle(BorderPen, SymbolRect)
+                End Using
             End If
             '
             If _Symbol <> SymbolMode.None Then
