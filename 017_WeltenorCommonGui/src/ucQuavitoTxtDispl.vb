@@ -134,7 +134,10 @@ Public Class ucQuavitoTxtDispl
     End Sub
 
     Private Sub RecalcData()
-        Dim sz As SizeF = Me.CreateGraphics.MeasureString(Me.Text, Me.Font)
+        Dim sz As SizeF
+        Using g As Graphics = Me.CreateGraphics
+            sz = g.MeasureString(Me.Text, Me.Font)
+        End Using
         Dim newSZ As Size = New Size
         newSZ.Width = CInt(sz.Width)
         newSZ.Height = CInt(sz.Height)
@@ -148,6 +151,7 @@ Public Class ucQuavitoTxtDispl
         Else
             scrlBarV.Visible = (newSZ.Height > Me.ClientRectangle.Height)
         End If
+        If scrlBarV.Visible Then scrlBarH.Visible = (newSZ.Width > Me.ClientRectangle.Width - scrlBarV.Width)
 
         If scrlBarH.Visible Or scrlBarV.Visible Then
             ' The PictureBox is created once and reused while scrolling is needed. It is removed
@@ -161,6 +165,7 @@ Public Class ucQuavitoTxtDispl
                 PnlPic.Controls.Add(_PicTxt)
                 _PicTxt.Visible = True
             End If
+            _PicTxt.Size = newSZ
             PnlPic.Visible = True
             With scrlBarV
                 If .Visible Then
@@ -198,6 +203,8 @@ Public Class ucQuavitoTxtDispl
                 PnlPic.Controls.Remove(_PicTxt)
                 _PicTxt.Dispose()
                 _PicTxt = Nothing
+                If _BMP IsNot Nothing Then _BMP.Dispose()
+                _BMP = Nothing
             End If
         End If
 
