@@ -262,6 +262,7 @@
     ''' Does nothing while an internal adjust holds _IsInternal.
     ''' </summary>
     Private Sub ucTmxTabContainer_Layout(ByVal sender As Object, ByVal e As System.Windows.Forms.LayoutEventArgs) Handles Me.Layout
+        Dim WasInternal As Boolean = _IsInternal
         Try
             If Not _IsInternal Then 'We are called from an internal state adjust - no further effort needed here
                 ' Set before changing Me.Height, so the layout raised by that change returns
@@ -288,7 +289,7 @@
             End If
         Catch ex As Exception
         Finally
-            _IsInternal = False
+            If Not WasInternal Then _IsInternal = False
         End Try
     End Sub
 End Class
