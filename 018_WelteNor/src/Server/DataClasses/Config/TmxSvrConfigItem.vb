@@ -103,7 +103,7 @@ Namespace Server.DataClasses.Config
                 If Data.Length > 2 Then
                     'Remark
                     If Data.Substring(0, 1) = "'" Then Return False
-                    If Data.Substring(0, 3) = "rem" Then Return False
+                    If Data.Substring(0, 3) = "rem" AndAlso (Data.Length = 3 OrElse Char.IsWhiteSpace(Data.Chars(3))) Then Return False
                 End If
                 ' The line is split at the first colon, so a value may contain colons. For
                 ' example, "srv.time: 12:30" gives path "srv", name "time" and value "12:30".
@@ -360,8 +360,10 @@ Namespace Server.DataClasses.Config
         '----------------------------------
         Public Property ValueDate() As Date
             Get
-                ' Parsing uses the current culture while the setter writes dd.MM.yyyy, so a stored
-                ' value reads back correctly only where that culture accepts day-month-year order.
+                ' Parsing first tries the dd.MM.yyyy form the setter writes, independent of the
+                ' current culture, and otherwise falls back to the current culture.
+                Dim D As Date
+                If Date.TryParseExact(ItemRawValue, New String() {"dd.MM.yyyy", "dd.MM.yyyy HH:mm:ss"}, CultureInfo.InvariantCulture, DateTimeStyles.None, D) Then Return D.Date
                 Return Date.Parse(ItemRawValue).Date
             End Get
             Set(ByVal Value As Date)
@@ -374,6 +376,8 @@ Namespace Server.DataClasses.Config
         '----------------------------------
         Public Property ValueDateTime() As Date
             Get
+                Dim D As Date
+                If Date.TryParseExact(ItemRawValue, New String() {"dd.MM.yyyy HH:mm:ss", "dd.MM.yyyy"}, CultureInfo.InvariantCulture, DateTimeStyles.None, D) Then Return D
                 Return Date.Parse(ItemRawValue)
             End Get
             Set(ByVal Value As Date)
