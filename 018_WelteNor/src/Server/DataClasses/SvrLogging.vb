@@ -271,6 +271,7 @@ Namespace Server.DataClasses
             ' -----
             Dim wMemStream As New MemoryStream(Convert.FromBase64String(_FullExcptData))
             Dim wBinFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            wBinFormatter.Binder = New ExcptBinder()
             Dim wObjData As Object = wBinFormatter.Deserialize(wMemStream)
             If (Not (wMemStream Is Nothing)) Then
                wMemStream.Close()
@@ -311,12 +312,25 @@ Namespace Server.DataClasses
 
             Return True
          Catch ex As Exception
-            ExcptMsg = String.Empty
-            ExcptType = String.Empty
             FullExcptDataB64 = String.Empty
             Return False
          End Try
       End Function
+
+      Private NotInheritable Class ExcptBinder
+         Inherits System.Runtime.Serialization.SerializationBinder
+
+         Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim wType As Type = Type.GetType(typeName & ", " & assemblyName, False)
+            If (Not (wType Is Nothing)) Then
+               If (GetType(Exception).IsAssignableFrom(wType) OrElse wType.IsPrimitive OrElse wType Is GetType(String) _
+                   OrElse ("" & wType.FullName).StartsWith("System.Collections.ListDictionaryInternal", StringComparison.Ordinal)) Then
+                  Return wType
+               End If
+            End If
+            Throw New System.Runtime.Serialization.SerializationException("type not allowed: " & typeName)
+         End Function
+      End Class
 
    End Class
 
