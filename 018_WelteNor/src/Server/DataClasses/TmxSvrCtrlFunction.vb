@@ -43,6 +43,7 @@ Public Class TmxSvrCtrlFunction
             Dim LineStr As String = String.Empty
             Dim FunctionFound As Boolean = False
             _ParamCol.Clear()
+            _Data = String.Empty
             Do Until SR.EndOfStream
                 '-- read next line --------------------------------------------------------
                 LineStr = SR.ReadLine()
@@ -75,7 +76,7 @@ Public Class TmxSvrCtrlFunction
                     End If
                 Else
                     '-- Read Data (after empty line, even if it IS NOT base64 encoded!!! --
-                    _Data = _Data & LineStr
+                    _Data = SR.ReadToEnd()
                 End If
             Loop
             Return True
@@ -95,12 +96,12 @@ Public Class TmxSvrCtrlFunction
             '-- Command-String itself (if necessary) Params before CryptTest parameter --
             If WithCryptTestParam Then
                 ' The CryptTest line always comes before all other parameters. An existing
-                ' CryptTest entry is written as its value and then removed, so a second call
+                ' CryptTest entry is written as its parameter line and then removed, so a second call
                 ' writes the fixed line instead.
                 If Not Me._ParamCol.Contains("CryptTest") Then
                     Data = Data & "CryptTest|21|Weltenor Cryptotest" & vbCrLf
                 Else
-                    Data = Data & CStr(DirectCast(Me._ParamCol("CryptTest"), TmxSvrCtrlParam).ParamValue) & vbCrLf
+                    Data = Data & DirectCast(Me._ParamCol("CryptTest"), TmxSvrCtrlParam).GetParamLine & vbCrLf
                     Me._ParamCol.Remove("CryptTest")
                 End If
             End If
