@@ -73,7 +73,7 @@ Namespace TControling.QuavitoKdCtrl.DataTransfObj
 
         <QuavitoGenHashHandle(4)> _
         Private _Kennz As String = String.Empty
-        <QuavitoHandleTlvAttribute(&H10004, KsTlvBinDataTypes.Int32)> _
+        <QuavitoHandleTlvAttribute(&H10004, KsTlvBinDataTypes.String)> _
         <QuavitoDbData("Kennz", SqlDbType.NVarChar)> _
         Public Property Kennz() As String
             Get
@@ -303,6 +303,7 @@ Namespace TControling.QuavitoKdCtrl.DataTransfObj
                         End Select
                     Next
                 End With
+                Return True
             Catch ex As Exception
                 Return False
             End Try
