@@ -339,11 +339,11 @@ Public Class TmxKdCtrlClient
 						End Select
 					Next
 
-
+					Return True
 				End If
 			End With
 
-			Return True
+			Return False
 		Catch ex As Exception
 			Return False
 		End Try
