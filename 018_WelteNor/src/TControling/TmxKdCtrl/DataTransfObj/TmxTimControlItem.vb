@@ -328,7 +328,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
                 IDint32 = .Field(idx).GetInt32
               Case "fkClientID".ToLower
                 fkClientID = .Field(idx).GetInt32
-              Case "".ToLower
+              Case "TransfKey".ToLower
                 TransfKey = .Field(idx).GetString
               Case "TimSerNr".ToLower
                 TimSerNr = .Field(idx).GetString
