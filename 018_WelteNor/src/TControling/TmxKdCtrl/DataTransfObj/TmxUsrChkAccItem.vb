@@ -305,11 +305,11 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
         Private _fkRgtID As Int32
         Private _RightName As String = String.Empty
         ''' <summary>
-        ''' The defaults are crossed: ValidFrom starts at DATEMAX and ValidUpTo at DATEMIN. Until
-        ''' both dates are set, the stored window holds no date, and HasRight gives False for it.
+        ''' The window starts open, from DATEMIN to DATEMAX, until ValidFrom and ValidUpTo are set;
+        ''' a date that is not set leaves its end of the window open.
         ''' </summary>
-        Private _From As Date = DATEMAX
-        Private _UpTo As Date = DATEMIN
+        Private _From As Date = DATEMIN
+        Private _UpTo As Date = DATEMAX
         Private _Granted As Boolean = False
         ''' <summary>
         ''' A right built without explicit flags counts as denied, not merely not granted.
@@ -333,8 +333,8 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
         End Sub
 
         ''' <summary>
-        ''' ValidFrom keeps its DATEMAX default, so the stored window covers at most the instant
-        ''' 1/1/2100.
+        ''' ValidFrom keeps its DATEMIN default, so the stored window runs from 1/1/1900 up to
+        ''' xValidUpTo.
         ''' </summary>
         Public Sub New(ByVal xRightName As String, _
                        ByVal xValidUpTo As Date, _
@@ -587,10 +587,10 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
                 For Each RNm As String In RightNames
                     If ContainsKey(RNm) Then
                         Dim RightInfo As TmxUsrRightInfoItem = Item(RNm)
-                        ' Only the validity window is consulted, not Granted or Denied. Both
+                        ' A denied right gives False; otherwise the validity window decides. Both
                         ' bounds are inclusive and include the time of day. With ValidUpTo =
                         ' 31.12.2020 00:00, a check at 31.12.2020 10:00 gives False.
-                        B = ((RightInfo.ValidFrom <= [Date]) And (RightInfo.ValidUpTo >= [Date]))
+                        B = ((Not RightInfo.Denied) And (RightInfo.ValidFrom <= [Date]) And (RightInfo.ValidUpTo >= [Date]))
                         Exit For
                     Else
                         B = False
