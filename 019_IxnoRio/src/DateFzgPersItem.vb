@@ -1,6 +1,7 @@
 ''' <summary>
 ''' A due-date reminder for a vehicle or a person. A birthday is a person entry with TermIDX -1.
 ''' </summary>
+<Serializable()>
 Friend Class DateFzgPersItem
     Private _ID As Integer = 0
     Private _PersID As Integer = 0

@@ -13,7 +13,7 @@ Friend Class DatesList
             End Try
         End Get
     End Property
-    Friend Overloads Function MyClone() As FzgList
+    Friend Overloads Function MyClone() As DatesList
         Try
             Dim BinFO As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
             Dim MemStm As New System.IO.MemoryStream
