@@ -40,7 +40,8 @@ Public Class FrmKtoSel
         Call InitList()
 
         Me.StartPosition = FormStartPosition.CenterParent
-        Select Case Me.ShowDialog(Owner)
+        QuavitoShowDialog = Me.ShowDialog(Owner)
+        Select Case QuavitoShowDialog
             Case Windows.Forms.DialogResult.OK
             Case Windows.Forms.DialogResult.Cancel
         End Select
@@ -80,7 +81,9 @@ Public Class FrmKtoSel
             rctFrm.Y += 1
             rctFrm.Height -= 2
             rctFrm.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2.0!), rctFrm)
+            Using pn As New Pen(quavitoGuiColors.CtrlBorder, 2.0!)
+                e.Graphics.DrawRectangle(pn, rctFrm)
+            End Using
         Catch ex As Exception
 
         End Try
