@@ -50,6 +50,7 @@ Friend Class NwSettings
       If lFInfo.Exists Then
         _SvrColl.Clear()
         Dim lDtaRdr As StreamReader = lFInfo.OpenText
+        Try
         Dim lStr As String = Nothing
         Dim lSvr As RemoteServer = Nothing
         Dim lIdx As Integer = 0
@@ -85,7 +86,9 @@ Friend Class NwSettings
           End If
 
         Loop While lStr IsNot Nothing
+        Finally
         lDtaRdr.Close()
+        End Try
 
       End If
 
