@@ -18,7 +18,7 @@ Partial Friend Class QuavitoGateWayAccess
 
     Try
 
-      ' The result starts as True and is cleared only by a failed connection check or an
+      ' The result starts as True and is cleared by a failed connection check, a failed send or an
       ' exception. The data itself is handed over in prtResult.
       GetShiftTreeList3 = True
       RaiseEvent_Action(Me, New QuavitoGatewayAccessActionEventArg("Lade Schichtenliste..."))
@@ -61,6 +61,7 @@ Partial Friend Class QuavitoGateWayAccess
         End Select
 
       Else
+        GetShiftTreeList3 = False
         If _ShowMsgBox Then Me.ShowMsgBox()
       End If
 
@@ -121,6 +122,7 @@ Partial Friend Class QuavitoGateWayAccess
         End Select
 
       Else
+        GetShiftListData = False
         If _ShowMsgBox Then Me.ShowMsgBox()
       End If
 
@@ -477,15 +479,14 @@ Partial Friend Class QuavitoGateWayAccess
           Select Case prtDataConn.ResultDataType.ToLower
 
             ' Answers are appended in request order with no separator added, so line breaks
-            ' between chunks come only from the data itself. ASCII decoding turns every byte above
-            ' 127 into '?'.
+            ' between chunks come only from the data itself. The bytes are decoded as UTF-8 text.
             Case "Dex2RowSet".ToLower
               ' ergebnis aufnehmen bei csv teilen,
-              datResStr.Append(New System.Text.ASCIIEncoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
+              datResStr.Append(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
 
             Case "CSVdataTC".ToLower
               ' ergebnis aufnehmen bei csv teilen,
-              datResStr.Append(New System.Text.ASCIIEncoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
+              datResStr.Append(New System.Text.UTF8Encoding().GetString(System.Convert.FromBase64String(prtDataConn.ResultData)))
 
             ' A parameter-set answer switches the final result from text to datResObj. Each
             ' further answer of this kind replaces it, so only the last one is kept.
