@@ -461,7 +461,8 @@ Partial Friend Class QuavitoGateWayAccess
                 End Select
                 '
             Else
-                ' The return value is not changed here, so it stays True after a failed send.
+                GetShiftsForAccounting = False
+                ' The return value is set to False after a failed send.
                 ' Callers must not treat True alone as proof that a list arrived.
                 If _ShowMsgBox Then ShowMsgBox()
             End If
@@ -529,8 +530,9 @@ Partial Friend Class QuavitoGateWayAccess
                 End Select
                 '
             Else
-                ' The return value stays True after a failed send. Only the optional message
-                ' box shows the failure.
+                GetShiftsForAccntgExt01 = False
+                ' The return value is set to False after a failed send. The optional message
+                ' box also shows the failure.
                 If _ShowMsgBox Then ShowMsgBox()
             End If
             '
@@ -600,8 +602,9 @@ Partial Friend Class QuavitoGateWayAccess
                 End Select
                 '
             Else
-                ' The return value stays True after a failed request. Only the optional
-                ' message box shows the failure.
+                GetShiftsForAccntgExt01v2 = False
+                ' The return value is set to False after a failed request. The optional
+                ' message box also shows the failure.
                 If _ShowMsgBox Then ShowMsgBox()
             End If
             '
