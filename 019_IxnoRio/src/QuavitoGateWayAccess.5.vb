@@ -75,6 +75,7 @@ Partial Class QuavitoGateWayAccess
 
       Else
 
+        BLhnSaveTmpl = False
         If _ShowMsgBox = True Then
           ShowMsgBox()
 
@@ -385,7 +386,7 @@ Partial Class QuavitoGateWayAccess
                       fs.Flush()
 
                     Catch ex As Exception
-                      'nothing
+                      If obErrorIfo Is Nothing Then obErrorIfo = ex
 
                     End Try
 
@@ -393,7 +394,7 @@ Partial Class QuavitoGateWayAccess
                       fs.Close()
 
                     Catch ex As Exception
-                      'nothing
+                      If obErrorIfo Is Nothing Then obErrorIfo = ex
 
                     End Try
 
@@ -536,6 +537,7 @@ Partial Class QuavitoGateWayAccess
     Try
       GetBLhnPersSelDALLAVEL = True
       RaiseEvent_Action(Me, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg("Lade Bruttolohn-Liste ..."))
+      prtResult = Nothing
       If _DallavelConn Is Nothing Then
         Return False
 
@@ -671,7 +673,7 @@ Partial Class QuavitoGateWayAccess
                   fs.Flush()
 
                 Catch ex As Exception
-                  'nothing
+                  If obErrorIfo Is Nothing Then obErrorIfo = ex
 
                 End Try
 
@@ -679,7 +681,7 @@ Partial Class QuavitoGateWayAccess
                   fs.Close()
 
                 Catch ex As Exception
-                  'nothing
+                  If obErrorIfo Is Nothing Then obErrorIfo = ex
 
                 End Try
 
@@ -938,6 +940,7 @@ Partial Class QuavitoGateWayAccess
 
       Else
 
+        GetWebAccData = False
         If _ShowMsgBox = True Then
           ShowMsgBox()
 
