@@ -40,7 +40,7 @@ Partial Friend Class QuavitoGateWayAccess
 				.Add("BenPwd", New QuavitoParamItem("BenPwd", UserPwd, QuavitoParamDataTypes.isString))
 				.Add("PwdChge", New QuavitoParamItem("PwdChge", PwdChange, QuavitoParamDataTypes.isBoolean))
 				.Add("PwdUpTo", New QuavitoParamItem("PwdUpTo", PwdUpTo, QuavitoParamDataTypes.isDateTime))
-				.Add("PwdIsHash", New QuavitoParamItem("PwdIsHash", False, QuavitoParamDataTypes.isBoolean))
+				.Add("PwdIsHash", New QuavitoParamItem("PwdIsHash", PwdIsHash, QuavitoParamDataTypes.isBoolean))
 				.Add("PwdIsNew", New QuavitoParamItem("PwdIsNew", PwdIsNew, QuavitoParamDataTypes.isBoolean))
 				.Add("BenLock", New QuavitoParamItem("BenLock", BenLock, QuavitoParamDataTypes.isBoolean))
 			End With
