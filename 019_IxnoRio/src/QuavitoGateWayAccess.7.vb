@@ -421,6 +421,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaEditItem
                 End Select
             Else
+                QuavariaEditItem = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If
@@ -472,6 +473,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaEditBkTxtItem
                 End Select
             Else
+                QuavariaEditBkTxtItem = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If
@@ -523,6 +525,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaEditKontoItem
                 End Select
             Else
+                QuavariaEditKontoItem = False
                 If _ShowMsgBox Then
                     Me.ShowMsgBox()
                 End If
