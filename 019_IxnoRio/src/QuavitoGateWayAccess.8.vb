@@ -55,9 +55,9 @@ Partial Friend Class QuavitoGateWayAccess
 
                End If
 
-               ' Only an answer typed as TLV is read here. With any other type, AccountID stays
-               ' -1 and the method returns False.
-               If Me.prtDataConn.ResultDataType.ToLower = "QuavitoDbAccResultQuavitoTLV".ToLower Then
+               ' The answer is read only when the command was sent successfully. Otherwise
+               ' AccountID stays -1 and the method returns False.
+               If GetPdfOfLastAccountOfPers Then
 
                    Select Case Me.prtDataConn.ResultDataType.ToLower
 
@@ -166,7 +166,7 @@ Partial Friend Class QuavitoGateWayAccess
 
                End If
 
-               If Me.prtDataConn.ResultDataType.ToLower = "QuavitoDbAccResultQuavitoTLV".ToLower Then
+               If GetPdfOfLastAccountOfPers2 Then
 
                    Select Case Me.prtDataConn.ResultDataType.ToLower
 
