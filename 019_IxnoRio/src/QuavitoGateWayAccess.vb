@@ -408,7 +408,7 @@ Partial Friend Class QuavitoGateWayAccess
                         sMsg = DallavelResObj.DbMessage
                     End If
 
-                    Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(Owner, sMsg, sTitle, Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.ErrorStop)
+                    Weltenor.Common.Gui.QuavitoMsgBox.ShowHint(Owner, sMsg, sTitle, Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.Information)
 
                 End If
 
