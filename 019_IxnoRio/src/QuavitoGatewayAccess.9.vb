@@ -76,8 +76,8 @@ Partial Friend Class QuavitoGateWayAccess
             FrmPrg.GtwAcc = Me
             FrmPrg.ShowInTaskbar = False
 
-            ' An empty or null title only leaves the title and label unset; the form is still
-            ' created and shown below.
+            ' An empty or null title leaves the title and label unset; the form is still
+            ' created below, but it is not shown.
             ShowPrgFrmm = Not String.IsNullOrEmpty(MsgTitle)
             If ShowPrgFrmm Then
                 FrmPrg.quavitoFormTitle.Text = MsgTitle
@@ -93,9 +93,11 @@ Partial Friend Class QuavitoGateWayAccess
             MainForm = pvtGetMainForm(Me._OwnerControl)
             FrmPrg.QuavitoParentControl = MainForm
 
-            FrmPrg.Show()
-            FrmPrg.BringToFront()
-            FrmPrg.Refresh()
+            If ShowPrgFrmm Then
+                FrmPrg.Show()
+                FrmPrg.BringToFront()
+                FrmPrg.Refresh()
+            End If
 
             If (prtDataConn.SendCommand(Command, Params)) Then
                 ' Result types are compared case-insensitively here and in all methods below.
@@ -366,6 +368,8 @@ Partial Friend Class QuavitoGateWayAccess
                             Return -1
                         End If
 
+                    Case Else
+                        Return -1
                 End Select
 
             Else
@@ -574,8 +578,10 @@ Partial Friend Class QuavitoGateWayAccess
                         ' After reconnecting, the last progress info is raised again to
                         ' restore the display. CmdStr is unchanged, so the part that failed is
                         ' requested again.
-                        HdlMsgRes = New QuavitoDataProgressEventArgs(CP1)
-                        RaiseEvent QuavitoDataProgress(Me, HdlMsgRes)
+                        If Not (CP1 Is Nothing) Then
+                            HdlMsgRes = New QuavitoDataProgressEventArgs(CP1)
+                            RaiseEvent QuavitoDataProgress(Me, HdlMsgRes)
+                        End If
 
                     Else
                         ErrMsg = "Verbindung konnte nicht wieder hergestellt werden, der Vorgang wird abgebrochen." & vbNewLine & vbNewLine &
@@ -605,7 +611,7 @@ Partial Friend Class QuavitoGateWayAccess
                 ' Server-side cleanup runs only when the abort did not come from
                 ' CP1.IsToAbort. The result of deleting the task is ignored, and False is
                 ' returned either way.
-                If Not (CP1.IsToAbort) Then
+                If (CP1 Is Nothing) OrElse Not (CP1.IsToAbort) Then
                     '* connection broken -> needs to be reestablished
                     prtDataConn.DeleteActualBlob()
                     If PrgrssDeleteTask(TaskID) Then
@@ -701,9 +707,9 @@ Partial Friend Class QuavitoGateWayAccess
                         Return False
 
                     Case Else
-                        ' Any other result type returns True and leaves ResInfo as it was
+                        ' Any other result type returns False and leaves ResInfo as it was
                         ' passed in.
-                        Return True
+                        Return False
                 End Select
 
             Else
@@ -759,7 +765,7 @@ Partial Friend Class QuavitoGateWayAccess
 
             FlInf = Nothing
 
-            Strm = New FileStream(FileName, FileMode.Open)
+            Strm = New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             SR = New StreamReader(Strm, New System.Text.UTF8Encoding)
 
             sb = New System.Text.StringBuilder()
