@@ -19,7 +19,7 @@ Partial Class QuavitoMainForm
 
       lastActiveNetWGpt = CurrentNodeItem.PGptData
 
-    ' Any exception from here on is caught and dropped without a message, so labels already set
+    ' Any exception from here on is caught and reported in a message box, so labels already set
     ' keep their new values while the grids may still show the previous data.
     Try
       netWListHdl.AddNetWorkGptElems(lastActiveNetWGpt)
@@ -55,6 +55,19 @@ Partial Class QuavitoMainForm
         CurrencyManagerReport.DataSource = netWListHdl.PersListViewList
 
 
+        'set shift texts
+        'resourceDB holen
+        regc2 = CurrWeltenorCompany.DBResourceManager.GetQuavitoResourceDB("SqlResC2")
+
+        regmApp.CurrentApp = Weltenor.Server.Data.QuavitoServerApplication.Weltenor_AP004_ALT_SWW_C2
+        regmApp.CurrentAppModule = 0
+        regmApp.CurrentAppFunction = Weltenor.Server.Data.QuavitoServerApplicationFunction.Person_C2_Standort
+
+
+        Me.CurrencyManagerC2.DataSource = netWListHdl.GetC2WorkControllForMonat(_CurrentWrkCntrDat, _CurrActOrgUnitID, CurrentNodeItem.PGptData.ID)
+        Me.ThinGridC2Solltime.DataSource = Me.CurrencyManagerC2.DataSource
+
+
         'set the scroll bar
         Try
           clm01_01.MinValue = 0
@@ -68,21 +81,8 @@ Partial Class QuavitoMainForm
 
         End Try
 
-
-        'set shift texts
-        'resourceDB holen
-        regc2 = CurrWeltenorCompany.DBResourceManager.GetQuavitoResourceDB("SqlResC2")
-
-        regmApp.CurrentApp = Weltenor.Server.Data.QuavitoServerApplication.Weltenor_AP004_ALT_SWW_C2
-        regmApp.CurrentAppModule = 0
-        regmApp.CurrentAppFunction = Weltenor.Server.Data.QuavitoServerApplicationFunction.Person_C2_Standort
-
-
-        Me.CurrencyManagerC2.DataSource = netWListHdl.GetC2WorkControllForMonat(_CurrentWrkCntrDat, _CurrActOrgUnitID, CurrentNodeItem.PGptData.ID)
-        Me.ThinGridC2Solltime.DataSource = Me.CurrencyManagerC2.DataSource
-
         ' If GetItemByID finds no person, the next line throws and the outer Catch ends the method
-        ' silently.
+        ' with a message.
         CurrentC2WorkControllPlugins.CurrPerson = netWListHdl.CurrPersCollection.GetItemByID(CurrentNodeItem.PGptData.ID)
         CurrentC2WorkControllPlugins.CurrPerson.WrkTmeMdlData = netWListHdl.CurrWrkTmeMdlVrsnHdc.GetWrkTmeMdl(0, CurrentNodeItem.PGptData.WrkTmeMdlID)
         CurrentC2WorkControllPlugins.CurrPerson.UebStdProzHdc = netWListHdl.GetOwUebStdProzHdc(_CurrentWrkCntrDat)
@@ -93,6 +93,8 @@ Partial Class QuavitoMainForm
 
 
     Catch ex As Exception
+
+      ShowMessageBox("ShowDallavelNachtListData:", ex.Message)
 
     End Try
 
@@ -179,6 +181,7 @@ Partial Class QuavitoMainForm
 
     'nachtdienst immer erfassen
 
+    templst.Remove(3)
     templst.Add(3)
 
 
@@ -187,8 +190,7 @@ Partial Class QuavitoMainForm
 
       ' Every new tmpPlugin gets the same outlst, so the returned plugin lists the codes of all
       ' matched IDs in templst order. Its strKzShift is that of the last ID found in lstShifts,
-      ' which is shift 3 whenever lstShifts holds it. If shift 3 also matched the plan, its code
-      ' appears twice.
+      ' which is shift 3 whenever lstShifts holds it.
       For Each C2BelegungAnzeige As QuavitoListViewShift In lstShifts
 
 
