@@ -267,6 +267,7 @@ Friend Class QuavitoSaveData
                 GetNewFileNameInDir = CheckValue & intNext.ToString("0000")
             End If
         Catch excpt As Exception
+            _LastExcpt = excpt
             GetNewFileNameInDir = String.Empty
         End Try
     End Function
