@@ -166,7 +166,7 @@ Friend Class QuavitoUpdCheck
                     Me._UpdateBase = "Quavito/Updt/" + My.Application.Info.Version.ToString(2) + "/"
             End Select
 
-            Me._UserAgent = Me._UserAgent + " <-> " + My.Application.Info.Version.ToString(4)
+            If Not Me._UserAgent.Contains(" <-> ") Then Me._UserAgent = Me._UserAgent + " <-> " + My.Application.Info.Version.ToString(4)
 
 
             Vers = My.Application.Info.Version.ToString(4)
@@ -273,7 +273,7 @@ Friend Class QuavitoUpdCheck
                     Me._UpdateBase = "Quavito/Updt/0.9/"
             End Select
 
-            Me._UserAgent = Me._UserAgent + " <-> " + My.Application.Info.Version.ToString(4)
+            If Not Me._UserAgent.Contains(" <-> ") Then Me._UserAgent = Me._UserAgent + " <-> " + My.Application.Info.Version.ToString(4)
 
 
             Vers = My.Application.Info.Version.ToString(4)
@@ -972,7 +972,14 @@ Friend Class QuavitoUpdCheck
 
             Result = True
 
-            Server = "http://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
+            Select Case Svr.SvrProtocoll.ToLower()
+                Case "http"
+                    Server = "http://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
+                Case "https"
+                    Server = "https://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
+                Case Else
+                    Server = "http://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
+            End Select
             If Not Server.EndsWith("/") Then Server += "/"
             Server += Me._UpdateBase + "UpdateFile/" + FileName
 
@@ -1014,7 +1021,9 @@ Friend Class QuavitoUpdCheck
 
                 RaiseEvent QuavitoUpdateProgress(Me, New QuavitoGatewayAccessProgressEventArgs(CurrSize, MaxSize))
 
-            Loop While Not (ByReadFinal >= FileSize Or Me._Abbort)
+            Loop While Not (BRead <= 0 Or (FileSize > 0 And ByReadFinal >= FileSize) Or Me._Abbort)
+
+            If FileSize > 0 And ByReadFinal < FileSize And Not Me._Abbort Then Result = False
 
 
             Writer.Flush()
