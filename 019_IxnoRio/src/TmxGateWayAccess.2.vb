@@ -349,7 +349,7 @@ Partial Class QuavitoGateWayAccess
                         Case "TmxVatDataItemColTmxTlv".ToLower
                             prtInnerResult = New DataTransportClasses.Misc.TmxVatDataItemCol(ERG.DataStr)
                         Case "TmxMsg".ToLower
-                            ShowTmxMsg(prtDataConn.ResultData)
+                            ShowTmxMsg(ERG.DataStr)
                         Case Else
                             prtInnerResult = Nothing
                     End Select
