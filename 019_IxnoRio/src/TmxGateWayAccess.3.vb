@@ -273,6 +273,7 @@ Partial Class QuavitoGateWayAccess
                         prtResult = Nothing
                 End Select
             Else
+                AccntGetList = False
                 If _ShowMsgBox Then ShowMsgBox()
             End If
 
@@ -312,7 +313,7 @@ Partial Class QuavitoGateWayAccess
             End If
 
             Select Case prtDataConn.ResultDataType.ToLower
-                Case "TmxDbAccResultTmxTLV".ToLower
+                Case Else
 
                     Select Case prtDataConn.ResultDataType.ToLower
                         Case "TmxAccountingItmBin".ToLower
@@ -455,6 +456,7 @@ Partial Class QuavitoGateWayAccess
                 End Select
 
             Else
+                SetNewPassWord = False
                 If _ShowMsgBox Then ShowMsgBox()
             End If
 
@@ -505,6 +507,7 @@ Partial Class QuavitoGateWayAccess
                 End Select
 
             Else
+                GetPersList = False
                 If _ShowMsgBox Then ShowMsgBox()
             End If
 
