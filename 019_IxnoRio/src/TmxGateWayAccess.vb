@@ -309,13 +309,13 @@ Partial Friend Class QuavitoGateWayAccess
                     Case Is > 0
                         SMS.WriteByte(CByte(inpChar))
                     Case Is < 0
-                        ' End of stream yields Nothing, even when text was collected before it or
-                        ' it follows a line break. The copy loop takes Nothing as end of input.
+                        ' End of stream yields Nothing once no text is left. Text collected before
+                        ' it is returned as the last line. The copy loop takes Nothing as end of input.
                         AbortOp = True
                 End Select
             Loop While inpChar >= 0
             '
-            If AbortOp Then Return Nothing
+            If AbortOp AndAlso SMS.Length = 0 Then Return Nothing
             '
             Return Enc.GetString(SMS.ToArray)
         Catch ex As Exception
@@ -731,7 +731,8 @@ Partial Friend Class QuavitoGateWayAccess
                             Me.prtResult = Nothing
                     End Select
                 Else
-                    ' A failed send still returns True and leaves the previous list in place.
+                    ' A failed send returns False and leaves the previous list in place.
+                    RefreshCommTypeList = False
                     If Me._ShowMsgBox Then MyBase.ShowMsgBox()
                 End If
             Catch ex As Exception
