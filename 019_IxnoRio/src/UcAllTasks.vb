@@ -143,6 +143,10 @@ Public Class UcAllTasks
                         Else
                             LvwItm.ImageKey = "PrgUpd"
                         End If
+                        If LvwItm.Equals(_HooveredItem) Then
+                            _HooveredOrgImage = LvwItm.ImageKey
+                            LvwItm.ImageKey = LvwItm.ImageKey + "_A"
+                        End If
                         lvwSel.Refresh()
                         Exit For
                     End If
@@ -150,6 +154,7 @@ Public Class UcAllTasks
                 End Try
 
             Next
+            Return True
         Catch ex As Exception
             Return False
         End Try
