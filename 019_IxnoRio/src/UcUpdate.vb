@@ -62,7 +62,9 @@ Public Class UcUpdate
             Rect.Y += 1
             Rect.Height -= 2
             Rect.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), Rect)
+            Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, Rect)
+            End Using
 
         Catch ex As Exception
             'Ganz leise Fehler machen
