@@ -42,9 +42,10 @@ Public Class ccQuavitoEinsatz
             For i As Integer = 0 To 24
                 TxtTmeTxt = i.ToString("00") & ":00"
                 StrFrmt = _DrwHlp.GetFormatClass(ContentAlignment.MiddleLeft)
-                Grf.DrawString(TxtTmeTxt, Font, Brushes.Black, _RctRow(i))
+                Grf.DrawString(TxtTmeTxt, Font, Brushes.Black, _RctRow(i), StrFrmt)
             Next
         Catch ex As Exception
+            System.Diagnostics.Trace.WriteLine(ex.ToString())
         Finally
             If (Disposeabe) Then Grf.Dispose()
         End Try
@@ -58,9 +59,10 @@ Public Class ccQuavitoEinsatz
             ' _HdrTxt and _RctHdr both need indices 0 to 7.
             For i As Integer = 0 To 7
                 StrFrmt = _DrwHlp.GetFormatClass(ContentAlignment.MiddleCenter)
-                Grf.DrawString(_HdrTxt(i), Font, Brushes.Black, _RctHdr(i))
+                Grf.DrawString(_HdrTxt(i), Font, Brushes.Black, _RctHdr(i), StrFrmt)
             Next
         Catch ex As Exception
+            System.Diagnostics.Trace.WriteLine(ex.ToString())
         Finally
             If (Disposeabe) Then Grf.Dispose()
         End Try
@@ -72,17 +74,19 @@ Public Class ccQuavitoEinsatz
         Try
             If (Disposeabe) Then Grf = Me.CreateGraphics
             Grf.FillRectangle(Brushes.White, _RctDispl)
-            Dim LnePen As New Pen(Color.LightGray, 1)
-            ' Separators sit only at the right edges of columns 1 to 6, between the seven day
-            ' columns.
-            For i As Integer = 1 To 6
-                Grf.DrawLine(LnePen, _RctHdr(i).Right, _RctHdr(i).Bottom, _RctHdr(i).Right, _RctRow(24).Bottom)
-            Next
-            ' Lines span columns 1 to 7 only, under rows 0 to 23.
-            For i As Integer = 0 To 23
-                Grf.DrawLine(LnePen, _RctHdr(1).Left, _RctRow(i).Bottom, _RctHdr(7).Right, _RctRow(i).Bottom)
-            Next
+            Using LnePen As New Pen(Color.LightGray, 1)
+                ' Separators sit only at the right edges of columns 1 to 6, between the seven day
+                ' columns.
+                For i As Integer = 1 To 6
+                    Grf.DrawLine(LnePen, _RctHdr(i).Right, _RctHdr(i).Bottom, _RctHdr(i).Right, _RctRow(24).Bottom)
+                Next
+                ' Lines span columns 1 to 7 only, under rows 0 to 23.
+                For i As Integer = 0 To 23
+                    Grf.DrawLine(LnePen, _RctHdr(1).Left, _RctRow(i).Bottom, _RctHdr(7).Right, _RctRow(i).Bottom)
+                Next
+            End Using
         Catch ex As Exception
+            System.Diagnostics.Trace.WriteLine(ex.ToString())
         Finally
             If (Disposeabe) Then Grf.Dispose()
         End Try
