@@ -68,6 +68,7 @@ Public Class frmBFht
                     txtTip.Enabled = False
                     txtPrice.Enabled = False
                 Else
+                    txtTip.Value = 0
                     txtTip.Enabled = True
                     txtPrice.Enabled = True
                 End If
@@ -82,6 +83,8 @@ Public Class frmBFht
                 txtPrice.Value = 0
                 txtTourPrice.Value = 0
                 txtTip.Value = 0
+                txtTip.Enabled = True
+                txtPrice.Enabled = True
                 txtLen.Enabled = True
                 txtLen.Value = 0
                 _IsIntern = False
@@ -315,7 +318,9 @@ Public Class frmBFht
             Rec.Y += 1
             Rec.Height -= 2
             Rec.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(tmxGuiColors.CtrlBorder, 2), Rec)
+            Using BorderPen As New Pen(tmxGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, Rec)
+            End Using
         Catch ex As Exception
         End Try
 
@@ -453,7 +458,7 @@ Public Class frmBFht
         If txtTourPrice.Value < 0 Then
             TmxMsgBox.ShowHint(Me, "Fahrpreise dürfen nicht kleiner 0,00 € sein!", _
                               "Ungültige Eingabe", ucTmxMsg.SymbolMode.Hint)
-            txtTip.Focus()
+            txtTourPrice.Focus()
         End If
 
     End Sub
