@@ -31,7 +31,9 @@ Public Class frmBLAprev
             r.Y += 1
             r.Height -= 2
             r.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), r)
+            Using p As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(p, r)
+            End Using
         Catch ex As Exception
 
         End Try
