@@ -49,7 +49,9 @@ Partial Friend Class frmBkAddInfo
                 .Height -= 2
                 .Width -= 2
             End With
-            e.Graphics.DrawRectangle(New System.Drawing.Pen(tmxGuiColors.CtrlBorder, 2), Rect)
+            Using BorderPen As New System.Drawing.Pen(tmxGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, Rect)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
