@@ -80,7 +80,9 @@ Public Class frmChngDrv
             cr.Y += 1
             cr.Height -= 2
             cr.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), cr)
+            Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, cr)
+            End Using
         Catch ex As Exception
 
         Finally
