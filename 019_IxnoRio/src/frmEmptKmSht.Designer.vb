@@ -93,6 +93,7 @@ Partial Class frmEmptKmSht
         Me.Controls.Add(Me.lvwSel)
         Me.Controls.Add(Me.lblTitle)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.KeyPreview = True
         Me.Name = "frmEmptKmSht"
         Me.ShowInTaskbar = False
         Me.Text = "frmEmptKmSht"

@@ -51,7 +51,9 @@ Public Class frmEmptKmSht
             rct.Y += 1
             rct.Height -= 2
             rct.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2.0F), rct)
+            Using pn As New Pen(quavitoGuiColors.CtrlBorder, 2.0F)
+                e.Graphics.DrawRectangle(pn, rct)
+            End Using
         Catch ex As Exception
         Finally
             _DrawIntern = False
@@ -59,12 +61,11 @@ Public Class frmEmptKmSht
     End Sub
 
     Private Sub Me_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
-        If Not sender.Equals(btnClose) Then Return
         Select Case e.KeyCode
             Case Keys.Escape
-                ' Escape goes through the close button's click path, so it cancels the same way a
-                ' click does.
-                btnClose.QuavitoClickExtern()
+                ' KeyPreview is on, so Escape cancels the same way a click on the close button does,
+                ' even while the list has focus.
+                HandleCancle()
                 e.Handled = True
         End Select
     End Sub
