@@ -19,7 +19,9 @@ Public Class frmFzgMsg
                 .Y += 1
                 .Height -= 2
                 .Width -= 2
-                e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), rect)
+                Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                    e.Graphics.DrawRectangle(borderPen, rect)
+                End Using
             End With
         Catch ex As Exception
 
