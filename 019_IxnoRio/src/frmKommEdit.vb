@@ -30,7 +30,9 @@ Public Class frmKommEdit
                 R.Tag = T
             Next
             cmbType.SelectedIndex = 0
+            Return True
         Catch ex As Exception
+            Return False
         End Try
 
     End Function
@@ -139,7 +141,9 @@ Public Class frmKommEdit
             R.Height -= 2
             R.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), R)
+            Using P As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(P, R)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
