@@ -157,7 +157,7 @@ Partial Public Class frmLogIn
     End Try
   End Sub
   Private Sub frmLogIn_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
-    If Not (sender.Equals(btnCancel) Or sender.Equals(BtnLogIn)) Then Return
+    If Not (ActiveControl Is btnCancel OrElse ActiveControl Is BtnLogIn) Then Return
     Select Case e.KeyCode
       Case Keys.Enter
         BtnLogIn.QuavitoClickExtern()
@@ -272,6 +272,8 @@ Partial Public Class frmLogIn
             .AvailableBaseURI = "HTTP://" & _NwSetts.InitialSvr.Address & ":25565/Api/IsAvailable"
             .BaseURI = "HTTP://" & _NwSetts.InitialSvr.Address & ":25565/Api/Extern"
             If Not .LogIn Then
+              .Dispose()
+              _DallavelConn = Nothing
             End If
           Else
             .AvailableBaseURI = "HTTPS://" & _NwSetts.InitialSvr.Address & "/Api/IsAvailable"
@@ -345,7 +347,9 @@ Partial Public Class frmLogIn
       mRect.Y += 1
       mRect.Height -= 2
       mRect.Width -= 2
-      e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2.0F), mRect)
+      Using mPen As New Pen(quavitoGuiColors.CtrlBorder, 2.0F)
+        e.Graphics.DrawRectangle(mPen, mRect)
+      End Using
     Catch ex As Exception
     End Try
   End Sub
