@@ -1,6 +1,7 @@
 Public Class frmMoin2
 
     Dim _FirstCall As Boolean = True
+    Private _Splash As System.Drawing.Image = My.Resources.splashscreen_A_04
 
     Public Sub New()
 
@@ -35,7 +36,11 @@ Public Class frmMoin2
     Private Sub frmMoin2_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' The image is stretched over the whole client area; pixels exactly white turn see-through
         ' via TransparencyKey.
-        e.Graphics.DrawImage(My.Resources.splashscreen_A_04, Me.ClientRectangle)
+        e.Graphics.DrawImage(_Splash, Me.ClientRectangle)
+    End Sub
+
+    Private Sub frmMoin2_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+        If _Splash IsNot Nothing Then _Splash.Dispose()
     End Sub
 #End Region
 
