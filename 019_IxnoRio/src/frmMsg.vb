@@ -44,7 +44,9 @@ Friend Class frmMsg
             tmpR.Y += 1
             tmpR.Height -= 2
             tmpR.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), tmpR)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, tmpR)
+            End Using
 
             tmpR.Height = 64
             tmpR.Width = 64
@@ -71,7 +73,9 @@ Friend Class frmMsg
 
             End Select
 
-            e.Graphics.DrawImage(tmpImage, tmpR)
+            Using tmpImage
+                e.Graphics.DrawImage(tmpImage, tmpR)
+            End Using
         Catch ex As Exception
 
         End Try
