@@ -29,8 +29,8 @@ Public Class frmPFht
         Me.InitLists()
     End Sub
     ''' <summary>
-    ''' The getter reads the live selection, but the setter only stores a start index. InitLists
-    ''' applies that index only while the list is still empty, and the constructor already fills it.
+    ''' The getter reads the live selection. The setter stores a start index for InitLists and,
+    ''' once the list is filled, also selects that index, clamped into the list.
     ''' </summary>
     Friend Property QuavitoZhlgArt() As Integer
         Get
@@ -38,6 +38,9 @@ Public Class frmPFht
         End Get
         Set(ByVal value As Integer)
             Me._ZhlgArt = value
+            If Me.cmbZhlg.Rows.Count > 0 Then
+                Me.cmbZhlg.SelectedIndex = Math.Max(0, Math.Min(value, Me.cmbZhlg.Rows.Count - 1))
+            End If
         End Set
     End Property
     ''' <summary>
@@ -322,6 +325,7 @@ Public Class frmPFht
                                     Me.quavitoChkMwSt19.Checked = True
                                     Me.txtBuch.Text = "Schülerfahrt 19% lt. Taxameter"
                             End Select
+                            QuavitoSetData = True
                         Else
                             QuavitoSetData = False
                             Exit Do
@@ -419,7 +423,9 @@ Public Class frmPFht
             _border.Y += 1
             _border.Height -= 2
             _border.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), _border)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, _border)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
