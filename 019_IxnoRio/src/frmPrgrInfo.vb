@@ -69,9 +69,9 @@ Partial Public Class frmPrgrInfo
                 ParntLoc = pCtrl.Location
                 pSize = pCtrl.Size
                 ' With _PrntCtrl Nothing, GetMainForm returns Nothing from its catch, so a parent
-                ' form alone also takes this branch.
-                If Not pCtrl.Equals(GetMainForm(_PrntCtrl)) Then
-                    ParntLoc = pCtrl.PointToScreen(pCtrl.Location)
+                ' form alone passes the first test; a control without a parent keeps its location.
+                If Not pCtrl.Equals(GetMainForm(_PrntCtrl)) AndAlso pCtrl.Parent IsNot Nothing Then
+                    ParntLoc = pCtrl.Parent.PointToScreen(pCtrl.Location)
                 End If
             Else
                 pSize.Width = Screen.PrimaryScreen.WorkingArea.Width
@@ -118,7 +118,9 @@ Partial Public Class frmPrgrInfo
             Rct.Y += 1
             Rct.Height -= 2
             Rct.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), Rct)
+            Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, Rct)
+            End Using
         Catch ex As Exception
         Finally
             _DrawIntern = False
