@@ -8,13 +8,10 @@ Public Class frmPwdChange
     Private Const DataStr As String = "0123456789abcdefghijklmnopqrstuvwxyz!§$%&=?+#*-ABCDFEGHIJKLMNOPQRSTUVWXYZ"
     Private Sub frmPwdChange_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _
     Handles Me.KeyUp
-        If Not (sender.Equals(btnCancel) Or sender.Equals(btnSave)) Then Return
+        ' Return stays with the focused field (next field) or button (its own Enter); Escape cancels.
         Select Case e.KeyCode
-            Case System.Windows.Forms.Keys.Return
-                btnSave.QuavitoClickExtern()
-                e.Handled = True
             Case System.Windows.Forms.Keys.Escape
-                btnCancel.QuavitoClickExtern()
+                HandleCancle()
                 e.Handled = True
         End Select
 
@@ -35,7 +32,9 @@ Public Class frmPwdChange
             r1.Y += 1
             r1.Height -= 2
             r1.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), r1)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, r1)
+            End Using
 
         Catch ex As Exception
 
