@@ -31,7 +31,9 @@ Public Class frmPwdWait
             RectDraw.Y += 1
             RectDraw.Height -= 2
             RectDraw.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(Gui.quavitoGuiColors.CtrlBorder, 2), RectDraw)
+            Using borderPen As New Pen(Gui.quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, RectDraw)
+            End Using
 
         Catch ex As Exception
 
