@@ -140,6 +140,7 @@ Public Class frmShiftBookDets
                 lvwSel.Footers(1).Text = SumAmount.ToString("#,##0.00")
                 lvwSel.Footers(2).Text = SumVal.ToString("#,##0.00")
             Catch ex As Exception
+                QuavitoMsgBox.ShowHint("Die Buchungen konnten nicht vollständig gelesen werden." & vbCrLf & ex.Message, "Verarbeitungsfehler", ucQuavitoMsg.SymbolMode.Warning)
             Finally
                 ' Runs even if an item throws partway through, so the rows already added still
                 ' appear.
