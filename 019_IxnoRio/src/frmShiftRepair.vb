@@ -80,7 +80,9 @@ Public Class frmShiftRepair
             Rect.Y += 1
             Rect.Height -= 2
             Rect.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), Rect)
+            Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, Rect)
+            End Using
         Catch ex As Exception
             'REMARK:Exception schlucken
         Finally
@@ -147,6 +149,7 @@ Public Class frmShiftRepair
     Private Sub LoadRepData()
         Dim iTxt As String
         Try
+            Me.quavitoBtnOk.Enabled = False
             ' _Shift is cast to QuavitoDbAccBase for its ID. If _Shift or the gateway is Nothing,
             ' the exception is swallowed and no data is loaded.
             If _GtwAcc.GetShiftToRepair(CType(_Shift, QuavitoDbAccBase).IDint32) Then
@@ -212,7 +215,10 @@ Public Class frmShiftRepair
                 End If
             End If
         Catch ex As Exception
-
+            QuavitoMsgBox.ShowHint(Me, _
+                               "Die Schichtreparatur konnte nicht gespeichert werden." & vbCrLf & ex.Message, _
+                               "Schichtreparatur - Fehler", _
+                               Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.Warning)
         End Try
     End Sub
 #End Region
