@@ -190,7 +190,9 @@ Public Class frmTank
             _dlgBorder.Height -= 2
             _dlgBorder.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), _dlgBorder)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, _dlgBorder)
+            End Using
 
         Catch ex As Exception
 
