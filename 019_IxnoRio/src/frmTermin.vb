@@ -71,7 +71,9 @@ Public Class frmTermin
             TheRect.Y += 1
             TheRect.Height -= 2
             TheRect.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), TheRect)
+            Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, TheRect)
+            End Using
         Catch ex As Exception
         Finally
             _DrawIntern = False
@@ -185,7 +187,7 @@ Public Class frmTermin
                 Next
             End With
         Catch ex As Exception
-
+            Throw
         Finally
             ' Refresh runs even after a failure, so a partial list is still drawn.
             Me.lvwSel.Refresh()
