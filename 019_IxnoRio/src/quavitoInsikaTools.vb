@@ -243,6 +243,7 @@ Friend Class quavitoXmlAnalyst
             AnalizeData = True
             ' Clears earlier results so one instance can analyse several records in turn.
             Me.ClearData()
+            _names = String.Empty & XmlData
 
             Dim XmlReader As XmlNodeReader
             Dim XmlDoc As XmlDocument
@@ -382,7 +383,7 @@ Friend Class quavitoXmlAnalyst
         AnalizeData = AnalizeData(Data)
 
         Try
-            Return True
+            Return AnalizeData
         Catch ex As Exception
             _LastException = ex
             Return False
@@ -576,6 +577,7 @@ Friend Class QuavitoInsikaItem
                 ' Only item list, request and response are taken over. KonzID and EventDate are
                 ' not set by parsing.
                 Dim myParser As New quavitoXmlAnalyst(Data)
+                If Not (myParser.LastException Is Nothing) Then Return False
                 Me.ItemList = myParser.ItemList()
                 ' Anything not recognised as a report is stored as a transaction.
                 If myParser.IsReport Then
@@ -653,7 +655,7 @@ Friend Class QuavitoInsikaParser
                 ' The end tag is searched from its own last position, not from the current start.
                 ie = Data.IndexOf(cENDE, ie)
 
-                If (ie > ia) Then
+                If (ie > ia) And (ia >= 0) Then
                     ' Example: a start at 0 and "</insika>" at 50 gives a substring of length 50 +
                     ' 9 - 0 = 59, which includes the end tag.
                     itm = Data.Substring(ia, ie + (cENDE.Length) - ia)
@@ -664,6 +666,8 @@ Friend Class QuavitoInsikaParser
                     ' Both positions continue right after the end tag just consumed.
                     ie = ie + (cENDE.Length)
                     ia = ie
+                ElseIf (ie >= 0) Then
+                    ie = ie + (cENDE.Length)
                 End If
             Loop Until (ie < 0) Or (ia < 0)
 
