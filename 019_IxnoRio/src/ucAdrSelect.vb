@@ -18,8 +18,8 @@ Friend Class ucAdrSelect
     Private _PersID As Int32
 
     ''' <summary>
-    ''' FillListView catches its own exceptions, so a failed address load still returns True. False
-    ''' comes only from failures outside that call.
+    ''' FillListView passes its exceptions on, so a failed address load returns False and leaves the
+    ''' control marked as not initialised.
     ''' </summary>
     Friend Function QuavitoInitControl(ByVal xGtwAcc As QuavitoGateWayAccess, ByVal PersID As Int32, ByVal LoadData As Boolean) As Boolean
         Try
@@ -89,9 +89,10 @@ Friend Class ucAdrSelect
     Private Sub FillListView(ByVal PersID As Int32)
         Try
             Dim tmpList As QuavitoSelectionItemCollection = Nothing
+            Me.lvwSel.Items.Clear()
 
-            ' The list is replaced only when the query returns a non-empty collection. A failed
-            ' call or an empty result leaves the previous items shown.
+            ' The list is cleared first and refilled only when the query returns a non-empty
+            ' collection. A failed call or an empty result leaves it empty.
             If _GtwAcc.GetAddressList(PersID, False) = True Then
                 If _GtwAcc.HasResult = True Then
                     tmpList = CType(_GtwAcc.Result, QuavitoSelectionItemCollection)
@@ -116,6 +117,7 @@ Friend Class ucAdrSelect
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
