@@ -93,7 +93,9 @@ Public Class ucBrtLhn
             pCliR.Height -= 2
             pCliR.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), pCliR)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, pCliR)
+            End Using
 
         Catch ex As Exception
 
