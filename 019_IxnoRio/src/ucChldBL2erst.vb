@@ -376,7 +376,9 @@ Public Class ucChldBL2erst
             ' A 2-pixel pen is drawn centred on the rectangle edge, so the rectangle is shrunk by
             ' one pixel on each side to keep the whole frame inside the client area.
             R.X += 1 : R.Y += 1 : R.Width -= 2 : R.Height -= 2
-            e.Graphics.DrawRectangle(New Drawing.Pen(Drawing.Color.DarkGray, 2.0!), R)
+            Using Pn As New Drawing.Pen(Drawing.Color.DarkGray, 2.0!)
+                e.Graphics.DrawRectangle(Pn, R)
+            End Using
         Catch ex As Exception
 
         End Try
@@ -666,7 +668,7 @@ Public Class ucChldBL2erst
                             QuavitoMsgBox.ShowHint(Me, Msg, "Serverfehler: " & .ErrTitle, ucQuavitoMsg.SymbolMode.eSymbErr)
                         End With
                     Case Else
-                        QuavitoMsgBox.ShowHint(Me, "Es wurde ein unerwartetes Objekt empfangen!" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "Objekt: " & Rslt.GetType.Name, "Verarbeitungsproblem", ucQuavitoMsg.SymbolMode.eSymbWarn)
+                        QuavitoMsgBox.ShowHint(Me, "Es wurde ein unerwartetes Objekt empfangen!" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "Objekt: " & If(Rslt Is Nothing, "Nothing", Rslt.GetType.Name), "Verarbeitungsproblem", ucQuavitoMsg.SymbolMode.eSymbWarn)
                 End Select
             End If
         End If
