@@ -153,6 +153,7 @@ Public Class ucChldBrtAusgEdit
             Case 0, -1
                 '' Leere Zeile oder Neueingabe - Oder beides!
                 QuavitoMsgBox.ShowHint(Me, "Diese Personalnummer kann nicht bearbeitet werden!", "Hinweis zur Verarbeitung", (Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.Information))
+                Me.FillList(New Microsoft.VisualBasic.Collection)
             Case Is > 0
                 '' Vorhanden:
                 EncPersID = PersItm.ID
@@ -183,6 +184,7 @@ Public Class ucChldBrtAusgEdit
 
                     Else
                         QuavitoMsgBox.ShowHint(Me, "Die Daten konnten nicht abgerufen werden", "Verarbeitungsfehler", (Weltenor.Common.Gui.ucQuavitoMsg.SymbolMode.Critical))
+                        Me.FillList(New Microsoft.VisualBasic.Collection)
                     End If
                 End With
         End Select
@@ -576,6 +578,9 @@ Public Class ucChldBrtAusgEdit
 
                 Else
                     EditBLA(BlaSelItm)
+                    If _GtwAcc.GetBLhnPersSelDALLAVEL(BlaSelItm.fkPersID) AndAlso _GtwAcc.HasResult AndAlso TypeOf _GtwAcc.Result Is Microsoft.VisualBasic.Collection Then
+                        Me.FillList(CType(_GtwAcc.Result, Microsoft.VisualBasic.Collection))
+                    End If
                 End If
 
             Else
