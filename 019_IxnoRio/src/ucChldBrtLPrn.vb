@@ -52,8 +52,7 @@ Public Class ucChldBrtLPrn
 
   ''' <summary>
   ''' The month wraps between 12 and 1 without changing WorkYear, so stepping back from month 1
-  ''' shows month 12 of the same year. _GtwAcc must be set first, since the label line uses it
-  ''' unchecked.
+  ''' shows month 12 of the same year. Without a gateway the label shows the current year.
   ''' </summary>
   Private Sub btnMonHdl_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnMonAuf.Click, btnMonAb.Click
     Dim Sndr As Weltenor.Common.Gui.ccQuavitoButton = CType(sender, Weltenor.Common.Gui.ccQuavitoButton)
@@ -70,7 +69,11 @@ Public Class ucChldBrtLPrn
         End If
 
     End Select
-    Me.lblMonth.Text = MonthName(_CrntMonth) & " " & _GtwAcc.WorkYear.ToString
+    If _GtwAcc IsNot Nothing Then
+      Me.lblMonth.Text = MonthName(_CrntMonth) & " " & _GtwAcc.WorkYear.ToString
+    Else
+      Me.lblMonth.Text = MonthName(_CrntMonth) & " " & Now.Year.ToString
+    End If
   End Sub
 
   Private Sub InitList()
@@ -282,7 +285,7 @@ Public Class ucChldBrtLPrn
 
   ''' <summary>
   ''' Builds "PersNr - NachName" plus an initial. A first name of two or more letters adds ", X."
-  ''' with X its first letter, a one-letter name X adds "X, X", and an empty one adds nothing.
+  ''' with X its first letter, a one-letter name X adds ", X.", and an empty one adds nothing.
   ''' Nothing or any exception gives an empty string.
   ''' </summary>
   Private Function GetDrvrNme(ByVal Pers As PersListItem) As String
@@ -297,7 +300,7 @@ Public Class ucChldBrtLPrn
           Vorname = ", " & Vorname.Substring(0, 1) & "."
         Else
           If Vorname.Length > 0 Then
-            Vorname = Vorname & ", " & Vorname.Substring(0, 1)
+            Vorname = ", " & Vorname.Substring(0, 1) & "."
           End If
         End If
         Erg = Pers.PersNr.ToString & " - " & Pers.NachName & Vorname
