@@ -662,8 +662,12 @@ Partial Public Class ucChldBrtLhn
         .Width = .Width - 2
         .Height = .Height - 2
       End With
-      e.Graphics.DrawRectangle(New Pen(Color.DarkGray, 2), dRct)
-      e.Graphics.DrawLine(New Pen(Color.DarkGray, 1), dRct.X, lblHdrGrnd.Bottom + 5, dRct.Right, lblHdrGrnd.Bottom + 5)
+      Using BrdPen As New Pen(Color.DarkGray, 2)
+        e.Graphics.DrawRectangle(BrdPen, dRct)
+      End Using
+      Using LnPen As New Pen(Color.DarkGray, 1)
+        e.Graphics.DrawLine(LnPen, dRct.X, lblHdrGrnd.Bottom + 5, dRct.Right, lblHdrGrnd.Bottom + 5)
+      End Using
 
     Catch ex As Exception
     End Try
