@@ -86,7 +86,7 @@ Partial Class ucChldNwSetts
         Me.txtPort.HandleTabInternal = False
         Me.txtPort.IgnoreInpErrors = False
         Me.txtPort.Location = New System.Drawing.Point(226, 51)
-        Me.txtPort.MaximumValue = 65536
+        Me.txtPort.MaximumValue = 65535
         Me.txtPort.MinimumValue = 0
         Me.txtPort.Name = "txtPort"
         Me.txtPort.ShowWarning = True
