@@ -463,9 +463,10 @@ Public Class ucChldPersLohn2
 
                 'chkAbschlgTyp Auswerten
 
+                chkAbTyp1.Checked = .AbschlagTyp <> 0
                 Select Case True
-                    ' Only type 0 touches chkAbTyp1. The other types set one of the exclusive
-                    ' boxes, and the check-changed handler clears the other two.
+                    ' Every type other than 0 checks chkAbTyp1 above. Those types set one of the
+                    ' exclusive boxes, and the check-changed handler clears the other two.
                     Case .AbschlagTyp = 0
                         chkAbTyp1.Checked = False
                     Case .AbschlagTyp = 1
@@ -571,6 +572,12 @@ Public Class ucChldPersLohn2
                     txtDteVon.Focus()
                     Exit Sub
                 Case Else 'Verwerfen
+                    ' The stored list is reloaded so the unsaved entry leaves the collection.
+                    If _GtwAcc.GetPersAddDataList(_ParentPers.IDint32, True) Then
+                        _AddDataCol = DirectCast(_GtwAcc.Result, QuavitoPersonAddData01Col)
+                        If _AddDataCol Is Nothing Then _AddDataCol = New QuavitoPersonAddData01Col
+                    End If
+                    FillList()
                     ' Nothing here makes DataFromClass show a fresh default entry.
                     _CrntData = Nothing
                     DataFromClass()
@@ -615,7 +622,7 @@ Public Class ucChldPersLohn2
                         If MsgRes = MsgBoxResult.Yes Then
                             ' The employment period is only ever widened: Eintritt moves earlier
                             ' and Austritt moves later, never the other way.
-                            If _ParentPers.Eintritt > MinDte Then
+                            If _ParentPers.Eintritt > MinDte AndAlso MinDte.Year > 1900 Then
                                 _ParentPers.Eintritt = MinDte
                             End If
                             If _ParentPers.Austritt < MaxDte Then
@@ -680,6 +687,12 @@ Public Class ucChldPersLohn2
         Dim MsgTxt As String
 
         If Not _GtwAcc.HandleRight("FtClt\1.0\Drv\Std\PaymCmm") Then Exit Sub
+
+        Dim IsListed As Boolean = False
+        For Each Dta As QuavitoPersonAddData01 In _AddDataCol
+            If Dta Is _CrntData Then IsListed = True
+        Next
+        If Not IsListed Then Exit Sub
 
         If Not DataToClass() Then
             MsgTxt = "Die Lohndaten konnten nicht zum Löschen vorgemerkt werden."
