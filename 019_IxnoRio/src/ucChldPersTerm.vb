@@ -22,7 +22,7 @@ Public Class ucChldPersTerm
 
 
     ''' <summary>
-    ''' Returns False only when an exception is thrown. When nothing is stored, it still returns
+    ''' Returns False when an exception is thrown or the stored dates cannot be loaded. When nothing is stored, it still returns
     ''' True and the default rows stay shown.
     ''' </summary>
     Friend Function QuavitoInitCtrl(ByVal GtwAcc As QuavitoGateWayAccess, _
@@ -48,11 +48,16 @@ Public Class ucChldPersTerm
 
 
             ' GetTermData also returns True when the gateway has no result, and RS is then
-            ' Nothing.
+            ' Nothing. After a failed load saving stays off, so the defaults shown cannot
+            ' overwrite the stored dates.
+            btnSave.Enabled = False
             If GetTermData(RS) = True Then
 
                 FillData(RS)
+                btnSave.Enabled = True
 
+            Else
+                QuavitoInitCtrl = False
             End If
 
         Catch ex As Exception
@@ -136,7 +141,7 @@ Public Class ucChldPersTerm
             End If
 
         Catch ex As Exception
-
+            QuavitoMsgBox.ShowError(Me, "Fehler bei der Datenspeicherung", "Die Termine konnten nicht gespeichert werden.", "ucChldPersTerm.btnSave", ex, ucQuavitoMsg.SymbolMode.Error)
         End Try
     End Sub
 
@@ -153,6 +158,7 @@ Public Class ucChldPersTerm
                     End If
                 Else
                     RS = Nothing
+                    GetTermData = False
                 End If
             End With
 
