@@ -274,8 +274,11 @@ Public Class ucChldRFID
 
         ' IgnorePers is False on the first attempt. RetCode starts at 0, so a save that gives back
         ' no row is handled as Case 0, with no message.
-        SaveData(0, Me.txtRfID.Text, 1,
-                 _PersID, Von, Bis, False, False, RetCode, RetMsg, RetDte)
+        If Not SaveData(_RfidID, Me.txtRfID.Text, 1,
+                 _PersID, Von, Bis, False, False, RetCode, RetMsg, RetDte) Then
+            QuavitoMsgBox.ShowHint(Me.ParentForm, "Speichern fehlgeschlagen." & vbNewLine & vbNewLine & RetMsg, "System-Meldung")
+            Return
+        End If
 
         ' -1000 to -1099 shows the message only. -1100 also moves the start fields to RetDte.
         ' -2001 asks the user about an overlap.
@@ -294,19 +297,21 @@ Public Class ucChldRFID
                 Dim RetVal As MsgBoxResult = QuavitoMsgBox.ShowYesNo(Me.ParentForm, RetMsg, "Datenüberschneidung - Nachfrage", ucQuavitoMsg.SymbolMode.Particular)
                 If RetVal = MsgBoxResult.Yes Then
                     ' Same save with IgnorePers True, made only after the user answers Yes. The
-                    ' outcome of this second call shows no message.
-                    SaveData(0, Me.txtRfID.Text, 1,
-                             _PersID, Von, Bis, False, True, RetCode, RetMsg, RetDte)
+                    ' outcome of this second call shows a message only when the call fails.
+                    If Not SaveData(_RfidID, Me.txtRfID.Text, 1,
+                             _PersID, Von, Bis, False, True, RetCode, RetMsg, RetDte) Then
+                        QuavitoMsgBox.ShowHint(Me.ParentForm, "Speichern fehlgeschlagen." & vbNewLine & vbNewLine & RetMsg, "System-Meldung")
+                    End If
                 End If
             Case Else
                 QuavitoMsgBox.ShowHint(Me.ParentForm, RetCode.ToString & vbNewLine & vbNewLine & RetMsg, _
                                    "Unerwartete System-Meldung")
         End Select
 
-        ' The list is reloaded and the mask cleared whatever RetCode was.
+        ' The list is reloaded whatever RetCode was; the mask is cleared only when RetCode is 0.
         FillList(GetList("", _PersID))
 
-        ClearMask()
+        If RetCode = 0 Then ClearMask()
     End Sub
 
     Private Sub ClearMask()
@@ -332,7 +337,7 @@ Public Class ucChldRFID
 
     ''' <summary>
     ''' Only the first result row is read. When the call fails or no row comes back, the ByRef
-    ''' values keep the caller's values.
+    ''' values keep the caller's values, except that an exception's message goes to RetMsg.
     ''' </summary>
     Private Function SaveData(ByVal ID As Integer,
                               ByVal RawOpID As String, ByVal RawOpType As Integer,
@@ -361,6 +366,8 @@ Public Class ucChldRFID
             Else : Return False
             End If
         Catch ex As Exception
+            RetMsg = ex.Message
+            Return False
         End Try
     End Function
 
