@@ -185,6 +185,7 @@ Public Class ucChld_BFData
                             ' or hides the BRF fields to match the loaded value.
                             _cmbArt.SelectedIndex = obj.ArtIDx
                             _cmbZhlg.SelectedIndex = obj.ZahlartID
+                            ret = True
                         Else
                             ' A line that has the prefix but fails to parse stops reading at once.
                             ' Fields set from earlier lines keep their values.
