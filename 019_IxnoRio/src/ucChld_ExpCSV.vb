@@ -221,7 +221,7 @@ Public Class ucChld_ExpCSV
         Dim tmp As String = String.Empty
         ucFleSel.DisplayMode = QuavitoFileFolderDlgMode.OpenFile
         With Me.ucFleSel
-            If _ExptMode = 4 Then 'Pause
+            If _ExptMode = 2 OrElse _ExptMode = 4 Then 'PDF, Pause
                 .Filter = "PDF-Dateien (*.PDF)|*.PDF|Alle Dateien (*.*)|*.*"
                 .FilterIndex = 1
                 .DefaultExt = "PDF"
@@ -268,13 +268,13 @@ Public Class ucChld_ExpCSV
                         With New IO.FileInfo(Me.quavitoTxtFile.Text)
                             If .Directory.Exists Then Me.ucFleSel.InitialDirectory = .DirectoryName
                         End With
-                        Me.quavitoTxtFile.Text = Me.GetFileName()
                     Catch ex As Exception
                     End Try
+                    Me.quavitoTxtFile.Text = Me.GetFileName()
                 ' A non-empty folder path is stored with a trailing "\".
                 Case 2 'Pflegerisch
-                    With New IO.DirectoryInfo(Me.quavitoTxtFile.Text)
-                        If .Exists Then Me.ucFleSel.InitialDirectory = .FullName
+                    If IO.Directory.Exists(Me.quavitoTxtFile.Text) Then Me.ucFleSel.InitialDirectory = IO.Path.GetFullPath(Me.quavitoTxtFile.Text)
+                    With Me.ucFleSel
                         Me.ucFleSel.DisplayMode = QuavitoFileFolderDlgMode.OpenFolder
                         If Me.ucFleSel.ShowDialog = Windows.Forms.DialogResult.OK Then
                             Dim tmp As String = Me.ucFleSel.SelectedPath
@@ -289,8 +289,8 @@ Public Class ucChld_ExpCSV
                 Case 3 'Disabled
                     'Do Nothing
                 Case 4 'Sugar
-                    With New IO.DirectoryInfo(Me.quavitoTxtFile.Text)
-                        If .Exists Then Me.ucFleSel.InitialDirectory = .FullName
+                    If IO.Directory.Exists(Me.quavitoTxtFile.Text) Then Me.ucFleSel.InitialDirectory = IO.Path.GetFullPath(Me.quavitoTxtFile.Text)
+                    With Me.ucFleSel
                         Me.quavitoTxtFile.Text = Me.GetFileName()
                     End With
             End Select
