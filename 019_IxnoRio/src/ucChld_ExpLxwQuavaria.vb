@@ -65,6 +65,7 @@ Public Class ucChld_ExpLxwQuavaria
             End If
 
             txtNumKasse.Focus()
+            Return True
         Catch ex As Exception
             Return False
         End Try
@@ -113,11 +114,15 @@ Public Class ucChld_ExpLxwQuavaria
 
     Private Sub ucFleSel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ucFleSel.Click
         Try
-            Dim FInfo As New FileInfo(Me.tmxTxtFile.Text)
+            Try
+                Dim FInfo As New FileInfo(Me.tmxTxtFile.Text)
 
-            ' The dialog starts in the folder of the current path only when that folder exists.
-            If FInfo.Directory.Exists Then Me.ucFleSel.InitialDirectory = FInfo.DirectoryName
-            FInfo = Nothing
+                ' The dialog starts in the folder of the current path only when that folder exists.
+                If FInfo.Directory.Exists Then Me.ucFleSel.InitialDirectory = FInfo.DirectoryName
+                FInfo = Nothing
+            Catch ex As Exception
+
+            End Try
             Me.tmxTxtFile.Text = GetFileName()
         Catch ex As Exception
 
