@@ -196,6 +196,7 @@ Public Class ucChld_PrsData
                             ' Setting the payment index raises _cmbZhlg_SelectedIndexChanged,
                             ' which shows the card or BRF fields that match the loaded data.
                             _cmbZhlg.SelectedIndex = bkDta.ZahlartID
+                            QuavitoSetData = True
                         Else
                             QuavitoSetData = False
                             Exit Function
