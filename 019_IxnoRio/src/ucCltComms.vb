@@ -86,7 +86,9 @@ Partial Public Class ucCltComms
       rc.Y += 1
       rc.Height -= 2
       rc.Width -= 2
-      e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), rc)
+      Using pn As New Pen(quavitoGuiColors.CtrlBorder, 2)
+        e.Graphics.DrawRectangle(pn, rc)
+      End Using
 
     Catch ex As Exception
     Finally
@@ -306,19 +308,28 @@ Partial Public Class ucCltComms
   End Function
 
   Private Sub btnSave_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As QuavitoGuiCommonEventArgs) Handles btnSave.QuavitoCtrlEvent
+    Dim OldData As New List(Of KeyValuePair(Of KsDataRow, String))
+    Dim Saved As Boolean = False
     Try
       Dim CommData As KsDataRowSet = Nothing
+
+      For Each Ctrl As Control In Me.Controls
+        If TypeOf Ctrl Is ccQuavitoTextBox AndAlso Not Ctrl.Tag Is Nothing Then
+          Dim drOld As KsDataRow = CType(Ctrl.Tag, KsDataRow)
+          OldData.Add(New KeyValuePair(Of KsDataRow, String)(drOld, drOld.Field(cCMMDTAFLDNME).GetString()))
+        End If
+      Next
 
       If GetCommResultData(CommData) Then
         ' With no new or changed entries, nothing is sent and the mask stays as it is.
         If CommData.RowCount > 0 Then
           If _GtwAcc.SetCltCommData(CommData) = True Then
+            Saved = True
             CommData = New KsDataRowSet
-            ' Clearing before the reload is required, or the old Tags would block FillData and the
+            ' Clearing before the refill is required, or the old Tags would block FillData and the
             ' fresh rows would be dropped.
-            ClearMask()
-            If _GtwAcc.GetCltCommList() Then
-              CommData = CType(_GtwAcc.Result, KsDataRowSet)
+            If GetCommData(CommData) Then
+              ClearMask()
               FillData(CommData)
             End If
           End If
@@ -327,7 +338,13 @@ Partial Public Class ucCltComms
       End If
 
     Catch ex As Exception
-
+      QuavitoMsgBox.ShowError(Me, "Fehler bei der Datenspeicherung", "Die Kommunikationsdaten konnten nicht gespeichert werden.", "ucCltComms.btnSave", ex, ucQuavitoMsg.SymbolMode.Error)
+    Finally
+      If Not Saved Then
+        For Each kv As KeyValuePair(Of KsDataRow, String) In OldData
+          kv.Key.Field(cCMMDTAFLDNME).Value = kv.Value
+        Next
+      End If
     End Try
   End Sub
 
