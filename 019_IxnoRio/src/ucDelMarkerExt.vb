@@ -43,7 +43,10 @@ Public Class ucDelMarkerExt
         g.DrawLine(penRed, 1, 1, Me.ClientSize.Width - 3, Me.ClientSize.Height - 3)
         g.DrawLine(penRed, 1, Me.ClientSize.Height - 3, Me.ClientSize.Width - 1, 3)
 
-        g.DrawString(Me.Text, New Font("Arial", cFONTSIZE, FontStyle.Italic), brushRed, strRect)
+        g.DrawString(Me.Text, fontArialRed, brushRed, strRect)
+        fontArialRed.Dispose()
+        penRed.Dispose()
+        sb.Dispose()
 
     End Sub
     Private Sub ucDelMarkerExt_Move(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Move
