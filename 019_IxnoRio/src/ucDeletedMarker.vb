@@ -26,9 +26,12 @@ Public Class ucDeletedMarker
             ' Inset by 1 and shortened by 3 so the 3-pixel pen stays inside the client area.
             .DrawRectangle(laufPen, 1, 1, Me.ClientSize.Width - 3, Me.ClientSize.Height - 3)
             .DrawLine(laufPen, 1, 1, Me.ClientSize.Width - 3, Me.ClientSize.Height - 3)
-            .DrawLine(laufPen, 1, Me.ClientSize.Height - 3, Me.ClientSize.Width - 1, 3)
+            .DrawLine(laufPen, 1, Me.ClientSize.Height - 3, Me.ClientSize.Width - 3, 1)
 
-            .DrawString(Me.Text, New System.Drawing.Font("Arial", cFONTSIZE, System.Drawing.FontStyle.Italic), laufBrush, laufRectF)
+            .DrawString(Me.Text, laufFont, laufBrush, laufRectF)
+
+            laufPen.Dispose()
+            laufFont.Dispose()
         End With
     End Sub
 
