@@ -436,7 +436,9 @@ Public Class ucExport
             rect.Y += 1
             rect.Height -= 2
             rect.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), rect)
+            Using borderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, rect)
+            End Using
         Catch ex As Exception
 
         End Try
@@ -630,7 +632,7 @@ Public Class ucExport
         If ShiftDisp.GetCheckedRowCount > 0 Then
             Me.quavitoTab.QuavitoEnable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK)
         Else
-            Me.quavitoTab.QuavitoDisable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK & ";" & cSEL_CSV)
+            Me.quavitoTab.QuavitoDisable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK)
         End If
     End Sub
 
@@ -1023,7 +1025,7 @@ Public Class ucExport
         Finally
             ' Runs in Finally so the tab state matches the check marks even when the loop threw.
             If Me.ShiftDisp.GetCheckedRowCount > 0 Then
-                Me.quavitoTab.QuavitoEnable(cSEL_PDF & ";" & cSEL_BRK)
+                Me.quavitoTab.QuavitoEnable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK)
             Else
                 Me.quavitoTab.QuavitoDisable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK)
             End If
@@ -1077,7 +1079,7 @@ Public Class ucExport
             QuavitoInvCheck = False
         Finally
             If Me.ShiftDisp.GetCheckedRowCount > 0 Then
-                Me.quavitoTab.QuavitoEnable(cSEL_PDF & ";" & cSEL_BRK)
+                Me.quavitoTab.QuavitoEnable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK)
             Else
                 Me.quavitoTab.QuavitoDisable(cSEL_PDF & ";" & cSEL_BRK & ";" & cSEL_ISK)
             End If
@@ -1195,15 +1197,15 @@ Public Class ucExport
                         Case 12 'QUARTAL_1
                             OutFile &= "Quartal_1_" & _GtwAcc.WorkYear.ToString & ".PDF"
                             start_Date = New System.DateTime(_GtwAcc.WorkYear, 1, 1)
-                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 3, 31)
+                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 4, 1)
                         Case 13 'QUARTAL_2
                             OutFile &= "Quartal_2_" & _GtwAcc.WorkYear.ToString & ".PDF"
                             start_Date = New System.DateTime(_GtwAcc.WorkYear, 4, 1)
-                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 6, 30)
+                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 7, 1)
                         Case 14 'QUARTAL_3
                             OutFile &= "Quartal_3_" & _GtwAcc.WorkYear.ToString & ".PDF"
                             start_Date = New System.DateTime(_GtwAcc.WorkYear, 7, 1)
-                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 9, 30)
+                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 10, 1)
                         Case 15 'QUARTAL_4
                             OutFile &= "Quartal_4_" & _GtwAcc.WorkYear.ToString & ".PDF"
                             start_Date = New System.DateTime(_GtwAcc.WorkYear, 10, 1)
@@ -1211,7 +1213,7 @@ Public Class ucExport
                         Case 16 ' 1TES_HALBJAHR
                             OutFile &= "1tes_Halbj_" & _GtwAcc.WorkYear.ToString & ".PDF"
                             start_Date = New System.DateTime(_GtwAcc.WorkYear, 1, 1)
-                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 6, 30)
+                            Ende_date = New System.DateTime(_GtwAcc.WorkYear, 7, 1)
                         Case 17 ' 2TES_HALBJAHR
                             OutFile &= "2tes_Halbj_" & _GtwAcc.WorkYear.ToString & ".PDF"
                             start_Date = New System.DateTime(_GtwAcc.WorkYear, 7, 1)
@@ -1227,7 +1229,7 @@ Public Class ucExport
                     End Select
 
                     If Not String.IsNullOrEmpty(_ShiftSelIDs) Then
-                        OutFile &= "Einzelauswahl_" & Now.ToString("yyyy\_MM\_dd\_HH\_mm\_ss") & ".PDF"
+                        OutFile = System.IO.Path.GetFileNameWithoutExtension(OutFile) & "_Einzelauswahl_" & Now.ToString("yyyy\_MM\_dd\_HH\_mm\_ss") & ".PDF"
                     End If
 
                     ' _ShiftSelIDs holds the IDs of the shifts that were checked when the shift
@@ -1330,7 +1332,7 @@ Public Class ucExport
 
             End Select
         Catch ex As Exception
-
+            QuavitoMsgBox.ShowHint(Me, "Der Export konnte nicht erstellt werden." & vbNewLine & vbNewLine & ex.Message, "Export", ucQuavitoMsg.SymbolMode.TMXMBSM_Hint)
         End Try
     End Sub
 
@@ -1482,7 +1484,7 @@ Public Class ucExport
                     EndeDat = EndeDat.AddDays(-1)
                 Case 11
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 12, 1)
-                    EndeDat = New System.DateTime(_GtwAcc.WorkYear + 1, 1, 31)
+                    EndeDat = New System.DateTime(_GtwAcc.WorkYear, 12, 31)
                 Case 12 'QUARTAL_1
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 1, 1)
                     EndeDat = New System.DateTime(_GtwAcc.WorkYear, 3, 31)
@@ -1494,19 +1496,19 @@ Public Class ucExport
                     EndeDat = New System.DateTime(_GtwAcc.WorkYear, 9, 30)
                 Case 15 'QUARTAL_4
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 10, 1)
-                    EndeDat = New System.DateTime(_GtwAcc.WorkYear + 1, 1, 31)
+                    EndeDat = New System.DateTime(_GtwAcc.WorkYear, 12, 31)
                 Case 16 ' 1TES_HALBJAHR
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 1, 1)
                     EndeDat = New System.DateTime(_GtwAcc.WorkYear, 6, 30)
                 Case 17 ' 2TES_HALBJAHR
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 7, 1)
-                    EndeDat = New System.DateTime(_GtwAcc.WorkYear + 1, 1, 31)
+                    EndeDat = New System.DateTime(_GtwAcc.WorkYear, 12, 31)
                 Case 18 ' FULL_YEAR
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 1, 1)
-                    EndeDat = New System.DateTime(_GtwAcc.WorkYear + 1, 1, 31)
+                    EndeDat = New System.DateTime(_GtwAcc.WorkYear, 12, 31)
                 Case Else
                     StrtDat = New System.DateTime(_GtwAcc.WorkYear, 1, 1)
-                    EndeDat = New System.DateTime(_GtwAcc.WorkYear + 1, 1, 31)
+                    EndeDat = New System.DateTime(_GtwAcc.WorkYear, 12, 31)
             End Select
             ' Moves the end to 23:59:59.900 of EndeDat's day so the whole last day is inside the
             ' range. Example: index 1 (February) gives the last day of February at 23:59:59.900.
