@@ -633,7 +633,9 @@ Public Class ucFhrAbr
             r.Y += 1
             r.Height -= 2
             r.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(tmxGuiColors.CtrlBorder, 2), r)
+            Using BorderPen As New Pen(tmxGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, r)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -646,7 +648,7 @@ Public Class ucFhrAbr
         Dim Ctrl As Control
         For Each Ctrl In Me.Controls
             Select Case True
-                Case Ctrl.Equals(_PersSel)
+                Case Ctrl.Equals(_PersSel), Ctrl.Equals(_PersSel2), Ctrl.Equals(_ShtAbrNeu)
                     Ctrl.Width = tmxStep.Width
                     Ctrl.Height = tmxMove.Top - Ctrl.Top - 10
                 Case Ctrl.Equals(_ShiftSel)
