@@ -104,7 +104,9 @@ Public Class ucFhrAuswUmsPrn
             myRect.Width -= 2
 
             myPen = New Pen(quavitoGuiColors.CtrlBorder, 2.0!)
-            e.Graphics.DrawRectangle(myPen, myRect)
+            Using myPen
+                e.Graphics.DrawRectangle(myPen, myRect)
+            End Using
 
         Catch ex As Exception
         Finally
