@@ -205,7 +205,9 @@ Partial Public Class ucFzgAktiv
             ' The 2 px pen is centred on the rectangle's edges, so insetting by 1 and shrinking by
             ' 2 keeps the whole line inside the client area. For example, a 1000 x 690 client
             ' gives the rectangle (1, 1, 998, 688), and its right edge covers x 998 to 1000.
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), MySize)
+            Using MyPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(MyPen, MySize)
+            End Using
 
         Catch ex As Exception
 
@@ -248,7 +250,7 @@ Partial Public Class ucFzgAktiv
                         e.SortMode = QuavitoCcListSortMode.SdA01
                 End Select
             Case 1 'Kennz
-                lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.NotSortable
+                lvwSel.Headers(3).SortMode = QuavitoCcListSortMode.NotSortable
                 lvwSel.Headers(2).SortMode = QuavitoCcListSortMode.NotSortable
                 lvwSel.Headers(0).SortMode = QuavitoCcListSortMode.NotSortable
                 Select Case _DisplMode
@@ -336,6 +338,7 @@ Partial Public Class ucFzgAktiv
                         .ShowInTaskbar = False
                         .StartPosition = FormStartPosition.CenterParent
                         .ShowDialog(Me)
+                        .Dispose()
                     End With
                 Case QuavitoShift.QuavitoActivityType.Fahrt, QuavitoShift.QuavitoActivityType.Fahrtende, QuavitoShift.QuavitoActivityType.Initialisierung, QuavitoShift.QuavitoActivityType.Leerfahrt, QuavitoShift.QuavitoActivityType.leereKasse, _
                      QuavitoShift.QuavitoActivityType.pause, QuavitoShift.QuavitoActivityType.Schichtbeginn, QuavitoShift.QuavitoActivityType.Schichtende, QuavitoShift.QuavitoActivityType.sonderfahrt, QuavitoShift.QuavitoActivityType.Taxameter, _
@@ -361,6 +364,7 @@ Partial Public Class ucFzgAktiv
                                     ' repaints and does not reload the list.
                                     .ShowDialog(Me.Parent)
                                     Me.Refresh()
+                                    .Dispose()
                                 End With
                             End If
                         Else
@@ -378,6 +382,7 @@ Partial Public Class ucFzgAktiv
                             .ShowInTaskbar = False
                             .StartPosition = FormStartPosition.CenterParent
                             .ShowDialog(Me)
+                            .Dispose()
                         End With
                     End If
                 Case Else
@@ -390,6 +395,7 @@ Partial Public Class ucFzgAktiv
                         .ShowInTaskbar = False
                         .StartPosition = FormStartPosition.CenterParent
                         .ShowDialog(Me)
+                        .Dispose()
                     End With
             End Select
         End If
