@@ -300,8 +300,8 @@ Public Class ucFzgList
 
                     If lvwSel.CheckBoxes Then
                         ' Checkbox images are drawn at the left edge and centred vertically for a
-                        ' 16-pixel image. A 24-pixel row gives y = 4.
-                        Dim BMP_Pnt As New Point((0), (e.Bounds.Height - 16) \ 2)
+                        ' 16-pixel image. A 24-pixel row gives y = 4 below the row's top.
+                        Dim BMP_Pnt As New Point((e.Bounds.X), e.Bounds.Y + (e.Bounds.Height - 16) \ 2)
                         If e.Item.Checked Then
                             e.Graphics.DrawImage(My.Resources.Control_Checkbox, BMP_Pnt)
                         Else
@@ -337,7 +337,7 @@ Public Class ucFzgList
                     End Try
 
                     If lvwSel.CheckBoxes Then
-                        Dim BMP_Pnt As New Point((0), (e.Bounds.Height - 16) \ 2)
+                        Dim BMP_Pnt As New Point((e.Bounds.X), e.Bounds.Y + (e.Bounds.Height - 16) \ 2)
                         If e.Item.Checked Then
                             e.Graphics.DrawImage(My.Resources.Control_Checkbox, BMP_Pnt)
                         Else
@@ -371,7 +371,7 @@ Public Class ucFzgList
                     End Try
 
                     If lvwSel.CheckBoxes Then
-                        Dim BMP_Pnt As New Point((0), (e.Bounds.Height - 16) \ 2)
+                        Dim BMP_Pnt As New Point((e.Bounds.X), e.Bounds.Y + (e.Bounds.Height - 16) \ 2)
                         If e.Item.Checked Then
                             e.Graphics.DrawImage(My.Resources.Control_Checkbox, BMP_Pnt)
                         Else
