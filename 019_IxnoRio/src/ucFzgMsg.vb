@@ -39,7 +39,9 @@ Public Class ucFzgMsg
             _Rect.Height -= 2
             _Rect.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), _Rect)
+            Using _Pen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(_Pen, _Rect)
+            End Using
 
         Catch ex As Exception
 
