@@ -528,6 +528,7 @@ Public Class ucFzgSel
                 End If
 
             Next
+            FillAddData = True
 
         Catch ex As Exception
 
@@ -767,7 +768,7 @@ Public Class ucFzgSel
 
 
             lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.tmxclNoSort
-        Else
+        ElseIf e.Column.ColumnIDX = 1 Then
 
 
             Select Case e.Column.SortMode
