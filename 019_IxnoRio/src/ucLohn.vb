@@ -51,7 +51,7 @@ Public Class ucLohn
     End Function
     ''' <summary>
     ''' Loads the shifts into the list. If none already has a deduction, it presets the input box
-    ''' from the person data valid today.
+    ''' from the person data valid today and books that preset on the shifts.
     ''' </summary>
     Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01, _
                                    ByVal VatList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol, _
@@ -98,6 +98,8 @@ Public Class ucLohn
                     ' Expanding the tab raises TabExpanded, which moves the input box and the list
                     ' into it.
                     quavitoTabCont.GetTab(0).Expanded = True
+                    ' The preset is booked on the listed shifts at once, as the calc button does.
+                    ReCalculate()
                 Case 2, 3
                     'direkte Eingabe, brutto, fixbetrag/netto
                     LhnInp.QuavitoPercentMode = False
@@ -108,6 +110,7 @@ Public Class ucLohn
                     If NumVal < Decimal.Zero Then NumVal = Decimal.Zero
                     LhnInp.QuavitoValue = NumVal
                     quavitoTabCont.GetTab(1).Expanded = True
+                    ReCalculate()
             End Select
         End If
         Return RetBool
@@ -790,10 +793,10 @@ Public Class ucLohn
         End Select
     End Sub
     Private Sub ucLohn_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
-        ' This fires on both showing and hiding. In the percentage and flat tabs, the current
-        ' input value is written into every listed shift's booking items each time visibility
-        ' changes.
-        ReCalculate()
+        ' This fires on both showing and hiding. Only individual mode is recalculated here; the
+        ' percentage and flat tabs write the input value into the shifts only on the calc button
+        ' or when QuavitoSetListData presets it from the person data.
+        If quavitoTabCont.GetSelectedTabIndex = 2 Then ReCalculate()
     End Sub
 #End Region
 End Class
