@@ -37,7 +37,7 @@ Public Class ucMonSel
             Return lvwSel.WithMouseHover
         End Get
         Set(ByVal value As Boolean)
-            lvwSel.WithMouseHover = False
+            lvwSel.WithMouseHover = value
         End Set
     End Property
 
