@@ -144,6 +144,11 @@ Public Class ucPSel2a
             ' InitList must run before FillListView, which reads Headers(1). The gateway must also
             ' be set before its person list is read.
             Me.InitList()
+            If SortByName Then
+                Me._SortMode = ucPSel2a.SortMode.NameAsc
+                Me.lvwSel.Headers(0).SortMode = QuavitoCcListSortMode.SearchField
+                Me.lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.Ascending
+            End If
             Me._GtwAcc = xGtwAcc
             Me._PersLst = Me._GtwAcc.ListOfPersons.MyClone
 
