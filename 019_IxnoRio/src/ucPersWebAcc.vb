@@ -91,7 +91,9 @@ Public Class ucPersWebAcc
             rc.Y += 1
             rc.Height -= 2
             rc.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(Weltenor.Common.Gui.quavitoGuiColors.CtrlBorder, 2), rc)
+            Using borderPen As New Pen(Weltenor.Common.Gui.quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, rc)
+            End Using
         Catch
         End Try
     End Sub
