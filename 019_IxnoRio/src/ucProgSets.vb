@@ -139,7 +139,9 @@ Public Class ucProgSets
             rec.Height -= 2
             rec.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(tmxGuiColors.CtrlBorder, 2), rec)
+            Using borderPen As New Pen(tmxGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(borderPen, rec)
+            End Using
         Catch ex As Exception
 
         End Try
