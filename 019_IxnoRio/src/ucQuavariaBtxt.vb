@@ -192,13 +192,16 @@ Public Class ucQuavariaBtxt
                         If ktoItem Is Nothing Then
                             lblKtoInfo.Text = "nicht gefunden!"
                             txtKto.Value = 0
+                            txtKto.Tag = Nothing
                         Else
                             lblKtoInfo.Text = ktoItem.KtoBez
                             txtKto.Value = ktoItem.KtoNr
                             txtKto.Tag = ktoItem
                         End If
                     Else
+                        txtKto.Value = 0
                         txtKto.Tag = Nothing
+                        lblKtoInfo.Text = "Kein Konto"
                     End If
                     _IsIntern = True
                     For Each ctl In Me.Controls
