@@ -28,6 +28,8 @@ Public Class ucQuavariaEing
     Private _SaveData As Boolean = False
     Private _IsExit As Boolean = False
     Private _LastMousePos As Point
+    Private _FontBold As Font
+    Private _FontStrike As Font
 
     Private WithEvents _cmbKto As New ComboBox
     Private WithEvents _cmbMwst As New ComboBox
@@ -68,6 +70,7 @@ Public Class ucQuavariaEing
     ''' </summary>
     Private Sub lvwSel_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwSel.DoubleClick
 
+        If Not _DataNew Is Nothing AndAlso lvwSel.GetItemAt(_LastMousePos.X, _LastMousePos.Y) Is Nothing Then Exit Sub
         _CrntLvw = lvwSel.GetItemAt(_LastMousePos.X, _LastMousePos.Y)
         If _CrntLvw Is Nothing Then
             NewItem()
@@ -90,7 +93,7 @@ Public Class ucQuavariaEing
     Private Sub lvwSel_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwSel.MouseUp
 
         Try
-            If lvwSel.GetItemAt(e.X, e.Y) Is Nothing Then
+            If _DataNew Is Nothing AndAlso lvwSel.GetItemAt(e.X, e.Y) Is Nothing Then
                 NewItem()
             End If
         Catch x As Exception
@@ -126,6 +129,11 @@ Public Class ucQuavariaEing
             _IsInternal = False
         End Try
 
+    End Sub
+
+    Private Sub ucQuavariaEing_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If Not _FontBold Is Nothing Then _FontBold.Dispose()
+        If Not _FontStrike Is Nothing Then _FontStrike.Dispose()
     End Sub
 
     Private Sub ucQuavariaEing_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
@@ -440,13 +448,17 @@ Public Class ucQuavariaEing
 
                 Case sender.Equals(_txtAus)
                     ' The row's cells change only when the text parses as a number.
-                    If Decimal.TryParse(_txtAus.Text, o.Ausgang) Then
+                    Dim betrAus As Decimal
+                    If Decimal.TryParse(_txtAus.Text, betrAus) Then
+                        o.Ausgang = betrAus
                         _CrntLvw.SubItems(cClmAG).Text = o.Ausgang.ToString(cBETRFMT)
                         _CrntLvw.SubItems(cClmEG).Text = o.Eingang.ToString(cBETRFMT)
                     End If
 
                 Case sender.Equals(_txtEin)
-                    If Decimal.TryParse(_txtEin.Text, o.Eingang) Then
+                    Dim betrEin As Decimal
+                    If Decimal.TryParse(_txtEin.Text, betrEin) Then
+                        o.Eingang = betrEin
                         _CrntLvw.SubItems(cClmAG).Text = o.Ausgang.ToString(cBETRFMT)
                         _CrntLvw.SubItems(cClmEG).Text = o.Eingang.ToString(cBETRFMT)
                     End If
@@ -480,6 +492,8 @@ Public Class ucQuavariaEing
                     Next
                     If Not _DataNew Is Nothing Then
                         lvwSel.Items.Remove(_CrntLvw)
+                    Else
+                        RefreshList()
                     End If
                     _CrntLvw = Nothing
                     _DataEdit = Nothing
@@ -633,11 +647,11 @@ Public Class ucQuavariaEing
             Try
                 Aitm = CType(lvwItm.Tag, quavitoAccItm)
 
-                ' Each row adds incoming minus outgoing, and a cancelled row counts with the sign
-                ' reversed. From a carry-over of 562.35, a row with 100.00 incoming gives 662.35;
-                ' once that row is cancelled it gives 462.35 instead.
+                ' Each row adds incoming minus outgoing, and a cancelled row counts nothing, as its
+                ' edited copy follows it. From a carry-over of 562.35, a row with 100.00 incoming
+                ' gives 662.35; once that row is cancelled it gives 562.35 instead.
                 bt = Aitm.Eingang - Aitm.Ausgang
-                If Aitm.Storno Then bt *= -1
+                If Aitm.Storno Then bt = 0
                 bs += bt
 
                 ' The running balance is written back into each item, so RefreshList shows the
@@ -662,13 +676,18 @@ Public Class ucQuavariaEing
             For Each lvwItm As ListViewItem In lvwSel.Items
                 Dim x As quavitoAccItm = CType(lvwItm.Tag, quavitoAccItm)
 
+                If _FontBold Is Nothing Then _FontBold = New Font(lvwSel.Font, FontStyle.Bold)
+                If _FontStrike Is Nothing Then _FontStrike = New Font(lvwSel.Font, FontStyle.Strikeout Or FontStyle.Bold)
                 If x.Storno Then
-                    lvwItm.Font = New Font(lvwSel.Font, FontStyle.Strikeout Or FontStyle.Bold)
-                    lvwItm.UseItemStyleForSubItems = True
+                    lvwItm.Font = _FontStrike
+                    lvwItm.UseItemStyleForSubItems = False
                 Else
-                    lvwItm.Font = New Font(lvwSel.Font, FontStyle.Bold)
-                    lvwItm.UseItemStyleForSubItems = True
+                    lvwItm.Font = _FontBold
+                    lvwItm.UseItemStyleForSubItems = False
                 End If
+                For Each si As ListViewItem.ListViewSubItem In lvwItm.SubItems
+                    si.Font = lvwItm.Font
+                Next
 
                 lvwItm.Text = x.Text
                 If x.Eingang > 0 Then
@@ -684,7 +703,7 @@ Public Class ucQuavariaEing
                 End If
 
                 lvwItm.SubItems(cClmBS).Text = x.Bestand.ToString(cBETRFMT)
-                If x.Bestand < 0 Then lvwItm.SubItems(cClmBS).ForeColor = Color.Red
+                lvwItm.SubItems(cClmBS).ForeColor = If(x.Bestand < 0, Color.Red, lvwItm.ForeColor)
 
                 If x.MwSt >= 0 Then
                     lvwItm.SubItems(cClmST).Text = x.MwSt.ToString("#0.0") & "%"
