@@ -26,6 +26,7 @@ Partial Public Class ucQuavariaKonten
             _GtwAcc = GtwAcc
             InitList()
             FillList()
+            If _ReadFailed Then QuavitoInitControl = False
             Me.Refresh()
 
         Catch ex As Exception
@@ -164,6 +165,7 @@ Partial Public Class ucQuavariaKonten
     End Sub
 
     Private _KtoList As QuavitoQuavariaKontenCol
+    Private _ReadFailed As Boolean = False
 
     ''' <summary>
     ''' If QuavariaGetKtoList itself returns False, this still returns True and _KtoList keeps its
@@ -172,6 +174,7 @@ Partial Public Class ucQuavariaKonten
     Private Function ReadActlAccounts() As Boolean
         Try
             ReadActlAccounts = True
+            _ReadFailed = False
             With _GtwAcc
                 If .QuavariaGetKtoList(QuavitoQuavariaKtoSortModes.KtoNr, True, False, True) Then
                     If .HasResult Then
@@ -183,6 +186,8 @@ Partial Public Class ucQuavariaKonten
                 End If
             End With
         Catch ex As Exception
+            _ReadFailed = True
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Fehler in der Datenabfrage")
             Return False
         End Try
 
@@ -214,12 +219,12 @@ Partial Public Class ucQuavariaKonten
         Try
             ' Rows from FillList always carry a QuavitoQuavariaKonto in their Tag.
             If TypeOf e.Row.Tag Is QuavitoQuavariaKonto Then
-                _CrntKto = CType(e.Row.Tag, QuavitoQuavariaKonto)
-                If _CrntKto.Deleted Then
+                If CType(e.Row.Tag, QuavitoQuavariaKonto).Deleted Then
                     MsgBox("Gelöschte Konten sind nur der Vollständigkeit (referenzielle Integrität)" & vbCrLf & _
                            "und können nicht mehr bearbeitet werden!", MsgBoxStyle.Information, "Beareitungshinweis")
                     Exit Sub
                 End If
+                _CrntKto = CType(e.Row.Tag, QuavitoQuavariaKonto)
 
 
                 With _CrntKto
@@ -325,6 +330,7 @@ Partial Public Class ucQuavariaKonten
             MsgBox("Fehler beim Speichern der Kontodaten", MsgBoxStyle.Exclamation, "Programm-Meldung")
             txtKtoNr.Focus()
         End If
+        _CrntKto.Deleted = False
     End Sub
 
 End Class
