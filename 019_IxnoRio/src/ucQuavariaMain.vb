@@ -118,7 +118,9 @@ Partial Public Class ucQuavariaMain
             RC.Height -= 2
             RC.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(Weltenor.Common.Gui.quavitoGuiColors.CtrlBorder, 2), RC)
+            Using BorderPen As New Pen(Weltenor.Common.Gui.quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(BorderPen, RC)
+            End Using
         Catch ex As Exception
         End Try
     End Sub
