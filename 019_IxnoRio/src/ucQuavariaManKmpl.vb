@@ -194,7 +194,7 @@ Public Class ucQuavariaManKmpl
     Private Sub FillList()
         With lvwSel
             Dim SumAmount As Decimal
-            Dim CrntBookItem As QuavitoQuavariaBookItemCol = Nothing
+            Dim CrntBookItem As QuavitoQuavariaBookItemCol = New QuavitoQuavariaBookItemCol
             Dim TmpBook As QuavitoQuavariaBookItem
             Dim TmpRow As QuavitoCcListRow = Nothing
             Dim TmpItem As QuavitoCcListItem = Nothing
@@ -215,7 +215,9 @@ Public Class ucQuavariaManKmpl
             TmpBook = Nothing
             'erste den Summenstand errechnen
             If CrntBookItem.Count > 0 Then
-                If _CrntBook.EingSoll Then
+                If CrntBookItem(0).IsDel Then
+                    SumAmount = 0
+                ElseIf _CrntBook.EingSoll Then
                     ' The first booking starts the balance on its own. Later rows add their net
                     ' amount to the previous balance.
                     SumAmount = CrntBookItem(0).SollB - CrntBookItem(0).HabenB
@@ -229,7 +231,8 @@ Public Class ucQuavariaManKmpl
                 ' the display loop can read it. With EingSoll and Soll/Haben pairs (100,0),
                 ' (0,30), (50,0), the stored balances are 100, 70 and 120.
                 For X = 1 To CrntBookItem.Count - 1
-                    If _CrntBook.EingSoll Then
+                    If CrntBookItem(X).IsDel Then
+                    ElseIf _CrntBook.EingSoll Then
                         SumAmount = SumAmount + CrntBookItem(X).SollB - CrntBookItem(X).HabenB
                     Else
                         SumAmount = SumAmount + CrntBookItem(X).HabenB - CrntBookItem(X).SollB
