@@ -83,6 +83,10 @@ Public Class ucQuavariaPrint
 
             Next
 
+            If _CrntBook Is Nothing Then
+                Return False
+            End If
+
             Call InitList()
 
             Call FillList()
@@ -198,7 +202,7 @@ Public Class ucQuavariaPrint
                         Case 1000 To 1999
                             pMsg = "Möchten Sie das Kassenbuch vom " & pBItm.DatBuch.ToString("dd/MM/yyyy") & " jetzt ausdrucken ?"
                         Case 2101 To 2112
-                            pMsg = "Möchten Sie das Kassenbuch vom Monat " & MonthName(pBItm.DatBuch.Month, False) & " jetzt ausdrucken ?"
+                            pMsg = "Möchten Sie das Kassenbuch vom Monat " & MonthName(pBItm.SatzArt - 2100, False) & " jetzt ausdrucken ?"
                         Case 2201
                             pMsg = "Möchten Sie das Kassenbuch des ersten Quartals jetzt ausdrucken ?"
                         Case 2202
@@ -229,7 +233,7 @@ Public Class ucQuavariaPrint
                 End If
 
             Catch ex As Exception
-
+                QuavitoMsgBox.ShowError(Me, "Druckfehler", ex.Message, "", Nothing, ucQuavitoMsg.SymbolMode.[Error])
             End Try
         End If
 
