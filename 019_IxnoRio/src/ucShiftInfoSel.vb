@@ -385,8 +385,9 @@ Partial Public Class ucShiftInfoSel
                 clientRect.Y += 1
                 clientRect.Height -= 2
                 clientRect.Width -= 2
-                Dim pen As New Pen(tmxGuiColors.CtrlBorder, 2)
-                .Graphics.DrawRectangle(pen, clientRect)
+                Using pen As New Pen(tmxGuiColors.CtrlBorder, 2)
+                    .Graphics.DrawRectangle(pen, clientRect)
+                End Using
             End With
         Catch ex As Exception
 
@@ -858,9 +859,10 @@ Partial Public Class ucShiftInfoSel
                     Try
                         ' Overall revenue per km is taken from the summed totals, not averaged
                         ' over rows: 1,000.00 over 2,000.0 km gives 0.50. With zero total km the
-                        ' division throws and this cell keeps its previous text.
+                        ' division throws and this cell is cleared.
                         .Item(7).Text = (UmsGes / KMTotal).ToString("#,##0.00")
                     Catch ex As Exception
+                        .Item(7).Text = ""
                     End Try
                 End With
             Else
@@ -1268,6 +1270,7 @@ Partial Public Class ucShiftInfoSel
             Me.tsmiWerkst.Enabled = False
             Me.tsmiFhrWechsel.Enabled = False
         Else
+            Me.tsmiBreakAll.Enabled = True
             If Me.ShiftDisp.SelectedIndex > -1 Then
                 Me.tsmiBreakSelected.Enabled = True
                 Me.tsmiTmWechsel.Enabled = True
