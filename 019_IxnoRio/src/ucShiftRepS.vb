@@ -258,11 +258,9 @@ Public Class ucShiftRepS
                     .TransActnSqNrFrom = D2.TransActnSqNrUpTo
                     .TransActnSqNrUpTo = D1.TransActnSqNrUpTo
                 End With
-            End If
-
-            ' When both fkRdStart and fkRdEnde are below 1, these end values overwrite the start
-            ' values set above, while IsShiftStart still stays True.
-            If _Row.Field("fkRdEnde").GetInt32 < 1 Then 'RdEnde not in the DB yet
+                ' When both fkRdStart and fkRdEnde are below 1, only the start values above are
+                ' set, matching IsShiftStart.
+            ElseIf _Row.Field("fkRdEnde").GetInt32 < 1 Then 'RdEnde not in the DB yet
                 With Data
                     .EventDate = _clcSE.Ende
                     .FahrPreis = _clcUmstz.Ende
@@ -323,8 +321,9 @@ Public Class ucShiftRepS
                 _clcTim4.CalcInputs()
             End If
 
-            ' Other queued events may run here. Any TextChanged raised by them is ignored because
-            ' _IsIntern is still True.
+            ' Other queued events may run here. _IsIntern is cleared first, so any TextChanged
+            ' raised by them is handled.
+            _IsIntern = False
             System.Windows.Forms.Application.DoEvents()
 
         Catch ex As Exception
