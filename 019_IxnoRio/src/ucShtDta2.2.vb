@@ -233,6 +233,8 @@ Partial Public Class ucShtDta2
                 End If 'data saved
             End If 'show next data or close
         Catch ex As Exception
+            QuavitoMsgBox.ShowHint(Me, "Fehler bei der Datenübernahme der Schichtnebendaten", "Verarbeitungsfehler", ucQuavitoMsg.SymbolMode.Stop_)
+            _ShiftNbr -= 1
         Finally
             quavitoNavNext.Enabled = True
         End Try
