@@ -544,7 +544,7 @@ Partial Public Class ucShtDta2
                                 .fkDataTypeID = 1140
                                 .Labelling = "Trinkgeld Fahrer"
                             End If
-                            .VatIDX = 1
+                            .VatIDX = 2
                             .VATRate = VatData.VatRates(.VatIDX)
                             .BasePrice = Preise.Tip
                             .Quantity = 1
@@ -621,7 +621,11 @@ Partial Public Class ucShtDta2
                         .BasePrice = .Amount
                         .Quantity = 1
                         If ZustzLabelling.Length = 0 Then
-                            .Labelling = "Krankenfahrt ohne Taxameter, kürzer 50 km"
+                            If ArtID = 8 Then
+                                .Labelling = "Krankenfahrt ohne Taxameter, kürzer 50 km"
+                            Else
+                                .Labelling = "Krankenfahrt ohne Taxameter, weiter als 50 km"
+                            End If
                         Else
                             .Labelling = ZustzLabelling
                         End If
