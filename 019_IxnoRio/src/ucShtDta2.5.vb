@@ -59,6 +59,7 @@ Partial Public Class ucShtDta2
                             lvwSelFare.Refresh()
                     End Select
                 End With
+                frm.Dispose()
             Case 10, 15, 18 'KPS
                 e.SuppressKeyPress = True
                 _LastEditTripRow = -2
@@ -128,6 +129,7 @@ Partial Public Class ucShtDta2
                             lvwSelFare.Refresh()
                     End Select
                 End With
+                frm.Dispose()
             Case 19 'T
                 e.SuppressKeyPress = True
                 _LastEditCostRow = -2
@@ -201,6 +203,7 @@ Partial Public Class ucShtDta2
                                 End If
                         End Select
                     End With
+                    frm.Dispose()
                 Else
                     Dim frm As New frmTank
                     _LastEditCostRow = -2
@@ -265,6 +268,7 @@ Partial Public Class ucShtDta2
                                 End If
                         End Select
                     End With
+                    frm.Dispose()
                 End If
             Case 0 'A
                 e.SuppressKeyPress = True
@@ -311,6 +315,7 @@ Partial Public Class ucShtDta2
                             End If
                     End Select
                 End With
+                frm.Dispose()
         End Select
     End Sub
 #End Region
@@ -374,14 +379,14 @@ Partial Public Class ucShtDta2
                             e.Row.ListItem("B19").Checked = False
                             ' The failure mark stays only while the chosen rate is the trip's own
                             ' rate. Here that means 7 %, which is index 2.
-                            If _trp.VatIDX <> 2 Then e.Row.ListItem("failure").Checked = False
+                            If _trp Is Nothing OrElse _trp.VatIDX <> 2 Then e.Row.ListItem("failure").Checked = False
                         Case "M19"
                             e.Row.ListItem("M00").Checked = False
                             e.Row.ListItem("M07").Checked = False
                             ' Choosing 19 % leaves the Boten mark alone, because a Boten row is
                             ' itself booked at 19 %.
                             e.Row.ListItem("M19").Checked = True
-                            If _trp.VatIDX <> 1 Then e.Row.ListItem("failure").Checked = False
+                            If _trp Is Nothing OrElse _trp.VatIDX <> 1 Then e.Row.ListItem("failure").Checked = False
                         Case "b19".ToUpper
                             If Not e.Row.Tag Is Nothing AndAlso TypeOf e.Row.Tag Is QuavitoTripItem Then
                                 ' Trips that arrived with VatIDX 1 (19 %) cannot become Boten
@@ -409,7 +414,7 @@ Partial Public Class ucShtDta2
                 Else
                     ' If unchecking leaves no VAT box set, the trip's own rate is put back, so a
                     ' trip row never ends up without a rate.
-                    If Not (e.Row.ListItem("M00").Checked Or e.Row.ListItem("M07").Checked Or e.Row.ListItem("M19").Checked) Then
+                    If _trp IsNot Nothing AndAlso Not (e.Row.ListItem("M00").Checked Or e.Row.ListItem("M07").Checked Or e.Row.ListItem("M19").Checked) Then
                         Select Case CType(e.Row.Tag, QuavitoTripItem).VatIDX
                             Case 0
                                 e.Row.ListItem("M00").Checked = True
@@ -465,7 +470,7 @@ Partial Public Class ucShtDta2
             If lvwSelFare.Rows.Count <= 8 Then
                 lvwSelFare.DisplayFromIndex = 1
             Else
-                lvwSelFare.DisplayFromIndex = 8 - e.Row.Index
+                lvwSelFare.DisplayFromIndex = e.Row.Index - 8
             End If
             ' Boten rows open the courier dialog. Otherwise only rows without the failure mark
             ' open the passenger dialog, and failure rows open nothing.
@@ -533,6 +538,7 @@ Partial Public Class ucShtDta2
                             Invalidate()
                     End Select
                 End With
+                frm.Dispose()
             ElseIf Not e.Row.ListItem("failure").Checked Then
                 Dim frm As New frmPFht
                 With frm
@@ -627,6 +633,7 @@ Partial Public Class ucShtDta2
                             Invalidate()
                     End Select
                 End With
+                frm.Dispose()
             End If
             Invalidate()
             Me.Parent.Refresh()
