@@ -262,6 +262,7 @@ Public Class TmxTimControlItemCol
     Public Shared Function Deserial(ByVal MS As System.IO.MemoryStream) As TmxTimControlItemCol
         Try
             Dim bF As BinaryFormatter = New BinaryFormatter()
+            bF.Binder = New TmxTimMonitorItemCol.TimMonitoringColBinder
             MS.Position = 0
             Return CType(bF.Deserialize(MS), TmxTimControlItemCol)
         Catch ex As Exception

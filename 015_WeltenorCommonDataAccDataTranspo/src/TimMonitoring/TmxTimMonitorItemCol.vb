@@ -271,6 +271,7 @@ Namespace TimMonitoring
 
             Try
                 Dim bf As New BinaryFormatter
+                bf.Binder = New TimMonitoringColBinder
                 MS.Position = 0
                 Return CType(bf.Deserialize(serializationStream:=MS), TmxTimMonitorItemCol)
 
@@ -346,6 +347,21 @@ Namespace TimMonitoring
                 Return cTAGID
             End Get
         End Property
+
+        ''' <summary>
+        ''' Used by the Deserial of both TimMonitoring collections: only their own collection and
+        ''' item types, the ArrayList inside CollectionBase and System.Object may be read.
+        ''' </summary>
+        Friend NotInheritable Class TimMonitoringColBinder
+            Inherits SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                For Each T As Type In New Type() {GetType(TmxTimMonitorItemCol), GetType(TmxTimMonitorItem), GetType(TmxTimControlItemCol), GetType(TmxTimControlItem), GetType(ArrayList), GetType(Object)}
+                    If typeName = T.FullName Then Return T
+                Next
+                Throw New SerializationException(typeName)
+            End Function
+        End Class
     End Class
 
 
