@@ -119,6 +119,7 @@ Namespace SvrControl
                     SW.Close()
                     SW.Dispose()
                 Catch ex As Exception
+                    ToDataFile = False
                 Finally
                     Try
                         FS.Flush()
