@@ -605,7 +605,7 @@ Namespace SvrControl
                        & _CertLock.ToString(myCulture) _
                       & _CertNotValid.ToString(myCulture) _
                      & _CltLockGtw.ToString(myCulture) _
-                     & _DataOnError.ToString
+                     & (_DataOnError + String.Empty)
 
                 Buffer = Encoding.UTF8.GetBytes(StringBuilder)
                 TmxHash = New SHA1Managed()
@@ -614,9 +614,8 @@ Namespace SvrControl
                 RetVal = Convert.ToBase64String(TmxHash.ComputeHash(Buffer))
 
             Catch ex As Exception
-                ' Any failure gives an empty string instead of a hash. This includes DataOnError
-                ' having been set to Nothing, because its setter, unlike the others, does not turn
-                ' Nothing into an empty string.
+                ' Any failure gives an empty string instead of a hash. A DataOnError of Nothing is
+                ' hashed as an empty string.
                 RetVal = String.Empty
 
             End Try
