@@ -155,6 +155,7 @@ Namespace SvrControl
       Try
         ' nur Events mit gültigem Key aufnehmen
         If Item.GetKey.Length() > 0 Then
+          SyncLock _ThrdObj
           TempList = Me(Item.GetKey)
           If TempList Is Nothing Then
             ' Liste noch nicht vorhanden, neu anlegen
@@ -173,6 +174,7 @@ Namespace SvrControl
               TempList.Add(Item)
             End SyncLock
           End If
+          End SyncLock
         End If
 
       Catch ex As Exception
