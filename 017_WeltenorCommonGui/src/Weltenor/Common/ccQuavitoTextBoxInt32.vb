@@ -209,11 +209,13 @@ Public Class ccQuavitoTextBoxInt32
                     Case "-"c, "+"c
                         ' A sign key never inserts itself. It replaces any leading signs wherever
                         ' the caret is, e.g. "-12" plus '+' gives "+12".
+                        Dim L_Tail As Integer = Me.Text.Length - Me.SelectionStart
                         If Me.Text.StartsWith("-") Or Me.Text.StartsWith("+") Then
                             Me.Text = e.KeyChar.ToString & Me.Text.TrimStart("-+".ToCharArray)
                         Else
                             Me.Text = e.KeyChar.ToString & Me.Text
                         End If
+                        Me.SelectionStart = Math.Max(1, Me.Text.Length - L_Tail)
                         e.Handled = True
                     Case Else
                         ' Backspace is allowed. Any other character is dropped.
