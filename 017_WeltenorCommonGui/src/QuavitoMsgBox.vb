@@ -25,7 +25,7 @@ Public Class QuavitoMsgBox
 
     '''<summary>Shows info dialog without buttons, width of text up to 500x500 pixel.</summary>
     Public Shared Sub Show(ByVal Owner As System.Windows.Forms.IWin32Window, ByVal Text As String)
-        Dim myMsg As frmMsg = New frmMsg
+        Using myMsg As frmMsg = New frmMsg
         With myMsg
             .ShowInTaskbar = False
             .Text = Text
@@ -37,6 +37,7 @@ Public Class QuavitoMsgBox
                 .ShowDialog(Owner)
             End If
         End With
+        End Using
     End Sub
 
 #End Region
