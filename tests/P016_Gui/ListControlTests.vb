@@ -90,6 +90,19 @@ Namespace P016_Gui
         End Sub
 
         <Fact>
+        Public Sub HoveredLastRowRemoved_PointerLeavingTheListRaisesNoError()
+            OnUiThread(Sub()
+                           Using frm As New Form With {.ClientSize = New Size(320, 280)}
+                               Dim lst As ScreenList = ShowList(frm, "Anna", "Berta", "Carl")
+                               Dim onMouse As Func(Of String, MethodInfo) = Function(n) GetType(Control).GetMethod(n, BindingFlags.Instance Or BindingFlags.NonPublic)
+                               onMouse("OnMouseMove").Invoke(lst, {New MouseEventArgs(MouseButtons.None, 0, 20, lst.RowY(2), 0)})
+                               lst.Rows.Remove(lst.Rows(2))   ' the hovered last row, e.g. a booking deleted by key
+                               onMouse("OnMouseLeave").Invoke(lst, {EventArgs.Empty})
+                           End Using
+                       End Sub)
+        End Sub
+
+        <Fact>
         Public Sub HeaderClick_OnSortMarkTakesHandlersSortMode_BesideItDoesNot()
             OnUiThread(Sub()
                            Using frm As New Form With {.ClientSize = New Size(320, 280)}
