@@ -228,15 +228,13 @@ Public Class ccQuavitoButton
     End Property
 
 
-    ''' <summary>
-    ''' No invalidate here. A new alignment shows at the next repaint.
-    ''' </summary>
     Public Property TextAlign() As System.Drawing.ContentAlignment
         Get
             Return _TextAlign
         End Get
         Set(ByVal Value As Drawing.ContentAlignment)
             _TextAlign = Value
+            Me.Invalidate()
         End Set
     End Property
 
