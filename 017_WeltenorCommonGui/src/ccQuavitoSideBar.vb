@@ -203,6 +203,7 @@ Partial Public Class ccQuavitoSideBar
         End Get
         Set(ByVal Value As ContentAlignment)
             Me._TextAlign = Value
+            Me.Invalidate()
         End Set
     End Property
     Public Sub InsertItem(ByVal Index As Integer, ByVal SelectItem As QuavitoCcNavSelectItem)
