@@ -98,7 +98,7 @@ Partial Public Class ccQuavitoSideBar
             BtnItem.IsSelected = False
         Next
         ' This only redraws; it raises no selection event.
-        quavitoDrawItems(Me.CreateGraphics)
+        quavitoDrawItems(Nothing)
     End Sub
 
     Public Sub QuavitoSetHomeChecked()
@@ -112,7 +112,7 @@ Partial Public Class ccQuavitoSideBar
             Next
             If BtnItem Is Nothing Then BtnItem = Me._BtnCol(0)
             BtnItem.IsSelected = True
-            quavitoDrawItems(Me.CreateGraphics)
+            quavitoDrawItems(Nothing)
             RaiseEvent QuavitoNewSelection(Me, New QuavitoMainSelectEventArgs(BtnItem.FctID, BtnItem.Text))
         Catch err As Exception
             Return
@@ -250,7 +250,7 @@ Partial Public Class ccQuavitoSideBar
 
                 End Try
                 Try
-                    quavitoDrawItems(Me.CreateGraphics)
+                    quavitoDrawItems(Nothing)
                 Catch err As Exception
 
                 End Try
