@@ -556,7 +556,7 @@ Partial Public Class ccQuavitoList
     ''' </summary>
     Protected Overrides Function IsInputKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
         Select Case keyData
-            Case Keys.Tab, Keys.Enter, Keys.Escape
+            Case Keys.Tab, Keys.Shift Or Keys.Tab, Keys.Enter, Keys.Escape
                 Return False
             Case Else
                 Return True
