@@ -441,10 +441,10 @@ Partial Public Class ccQuavitoCombo2
     End Sub
 
     Private Sub DrawMain(ByVal Grf As Graphics)
+        Dim disposeable As Boolean
         Try
             Dim height, Rows As Integer
             Dim rect As Rectangle
-            Dim disposeable As Boolean
             Me.RecalcSizes()
             disposeable = False
             ' Graphics created here are disposed at the end. A Graphics passed in, as from
@@ -490,13 +490,13 @@ Partial Public Class ccQuavitoCombo2
                 End If
                 _frmList.Show(Me)
             End If
-
-            If disposeable Then
-                Grf.Dispose()
-            End If
         Catch ex As Exception
             'do nothing
 
+        Finally
+            If disposeable AndAlso Grf IsNot Nothing Then
+                Grf.Dispose()
+            End If
         End Try
     End Sub
 #End Region
