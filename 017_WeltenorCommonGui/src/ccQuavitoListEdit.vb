@@ -761,7 +761,9 @@ Partial Public Class ccQuavitoList
         ' The border is drawn only during a real paint.
         If grf IsNot Nothing Then
             Dim pnts() As Point = New Point() {New Point(0, 0), New Point(Me.Width, 0), New Point(Me.Width, Me.Height), New Point(0, Me.Height), New Point(0, 0)}
-            grf.DrawLines(New Pen(quavitoGuiColors.CtrlBorder, 2), pnts)
+            Using BorderPen As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                grf.DrawLines(BorderPen, pnts)
+            End Using
         End If
 
         Me.DrawTitle(grf)
