@@ -455,9 +455,13 @@ Friend Class tmxCciItemDraw
                             ' The check state is read from the row's item at ColumnIDX, not from
                             ' Item.
                             If Line.ListItem(Column.ColumnIDX).Checked Then
-                                grf.DrawImage(My.Resources.check_sel_en, RectImg)
+                                Using img As Image = My.Resources.check_sel_en
+                                    grf.DrawImage(img, RectImg)
+                                End Using
                             Else
-                                grf.DrawImage(My.Resources.check_unsel_en, RectImg)
+                                Using img As Image = My.Resources.check_unsel_en
+                                    grf.DrawImage(img, RectImg)
+                                End Using
                             End If
                         Else
                             If Not _ImageList Is Nothing And Not String.IsNullOrEmpty(Item.ImageKey) Then
