@@ -176,6 +176,7 @@ Public Class ucQuavitoMsg
                         SymbolToDraw = My.Resources.ARZrot
                 End Select
                 e.Graphics.DrawImage(SymbolToDraw, SymbolRect)
+                SymbolToDraw.Dispose()
             End If
             '
         Catch ex As Exception
