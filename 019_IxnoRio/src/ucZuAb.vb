@@ -1415,7 +1415,7 @@ Partial Public Class ucZuAb
     End Sub
     ''' <summary>
     ''' Shows the shift days in a small list under the date box, or above it when it would pass the
-    ''' bottom of the primary screen's working area. The list is not modal, and the chosen date is
+    ''' bottom of the working area of the box's screen. The list is not modal, and the chosen date is
     ''' applied in _frmList_SelClosing.
     ''' </summary>
     Private Function GetSelectedDate() As Date
@@ -1462,7 +1462,7 @@ Partial Public Class ucZuAb
             offset = _frmList.ComboList.Rows.Count
             Dim txtRect As Rectangle = txtDat.ClientRectangle
             txtRect = txtDat.RectangleToScreen(txtRect)
-            If txtRect.Bottom + _frmList.Height > Screen.PrimaryScreen.WorkingArea.Height Then
+            If txtRect.Bottom + _frmList.Height > Screen.FromControl(txtDat).WorkingArea.Bottom Then
                 _frmList.Location = New Point(txtRect.Left, txtRect.Top - _frmList.Height)
             Else
                 _frmList.Location = New Point(txtRect.Left, txtRect.Bottom)
