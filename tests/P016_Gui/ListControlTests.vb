@@ -193,6 +193,23 @@ Namespace P016_Gui
                        End Sub)
         End Sub
 
+        <Fact>
+        Public Sub CheckBoxColumn_NotTheFirst_DrawsItsTextFromTheBoxToTheColumnEnd()
+            OnUiThread(Sub()
+                           Using frm As New Form With {.ClientSize = New Size(320, 280)}
+                               Dim lst As ScreenList = ShowList(frm, "Anna", "Berta")
+                               Dim nrCol As QuavitoCcListColumn = lst.Headers("Nr")
+                               nrCol.ColumnChecked = True
+                               lst.Refresh()
+                               Dim item As QuavitoCcListItem = lst.Rows(1).ListItem("Nr")
+                               Dim drawn As Rectangle = CType(item.GetType().GetProperty("DrawnRectangle", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(item), Rectangle)
+
+                               Assert.True(drawn.Left > nrCol.Start + lst.ColumnSpace)   ' right of the box
+                               Assert.Equal(nrCol.Start + nrCol.ColumnWidth - lst.ColumnSpace, drawn.Right)
+                           End Using
+                       End Sub)
+        End Sub
+
         ''' <summary>As the login dialog fills its year list in the designer and before it is shown: an early
         ''' window is never moved into the dialog under Mono, so the list would stay invisible.</summary>
         <Fact>
