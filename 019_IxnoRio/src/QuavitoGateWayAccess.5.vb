@@ -466,6 +466,7 @@ Partial Class QuavitoGateWayAccess
 
       GetBLhnPersShtListDALLAVEL = True
       RaiseEvent_Action(Me, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg("Lade Schichtauswahl ..."))
+      prtResult = Nothing
       If _DallavelConn Is Nothing Then
         Return False
 
