@@ -310,6 +310,7 @@ Partial Friend Class QuavitoGateWayAccess
 						GetFzgEmptyKmBtwnShifts = ShowQuavitoMsg(prtDataConn.ResultData)
 				End Select
 			Else
+				GetFzgEmptyKmBtwnShifts = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
 		Catch ex As Exception
@@ -386,6 +387,7 @@ Partial Friend Class QuavitoGateWayAccess
 						GetFzgEmptyKmInShifts = ShowQuavitoMsg(prtDataConn.ResultData)
 				End Select
 			Else
+				GetFzgEmptyKmInShifts = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
 		Catch ex As Exception
