@@ -399,7 +399,9 @@ Public Class ucStdPers2
             rect.Height -= 2
             rect.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), rect)
+            Using pn As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(pn, rect)
+            End Using
 
         Catch ex As Exception
 
