@@ -75,7 +75,9 @@ Public Class ucFzgStandz
             xRct.Y += 1
             xRct.Height -= 2
             xRct.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(tmxGuiColors.CtrlBorder, 2), xRct)
+            Using pn As New Pen(tmxGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(pn, xRct)
+            End Using
 
         Catch ex As Exception
 
