@@ -164,7 +164,9 @@ Public Class frmBlaEdit
             Rct.Width -= 2
             ' The 2-pixel pen is centred on the outline, so insetting by 1 keeps the whole border
             ' inside the client area. For a 690x700 client the rectangle is (1,1,688,698).
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2.0F), Rct)
+            Using pn As New Pen(quavitoGuiColors.CtrlBorder, 2.0F)
+                e.Graphics.DrawRectangle(pn, Rct)
+            End Using
         Catch ex As Exception
 
         End Try
