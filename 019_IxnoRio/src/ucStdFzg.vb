@@ -165,7 +165,9 @@ Public Class ucStdFzg
             R.Height -= 2
             R.Width -= 2
 
-            e.Graphics.DrawRectangle(New Pen(quavitoGuiColors.CtrlBorder, 2), R)
+            Using pn As New Pen(quavitoGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(pn, R)
+            End Using
         Catch ex As Exception
 
         End Try
