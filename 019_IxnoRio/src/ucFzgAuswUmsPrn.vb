@@ -31,7 +31,9 @@ Public Class ucFzgAuswUmsPrn
             srcRect.Y += 1
             srcRect.Height -= 2
             srcRect.Width -= 2
-            e.Graphics.DrawRectangle(New Pen(tmxGuiColors.CtrlBorder, 2), srcRect)
+            Using pn As New Pen(tmxGuiColors.CtrlBorder, 2)
+                e.Graphics.DrawRectangle(pn, srcRect)
+            End Using
 
         Catch ex As Exception
 
