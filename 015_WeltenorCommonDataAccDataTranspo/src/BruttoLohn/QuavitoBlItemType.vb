@@ -6,6 +6,7 @@ Namespace BruttoLohn
   ''' Pay-component type record. It converts to and from a KsDataRow, and through that row to and
   ''' from a data line. The constants above are the field names used in both directions.
   ''' </summary>
+  <Serializable()> _
   Public Class QuavitoBlItemType
 
 #Region " Constants "
