@@ -4,6 +4,7 @@ Namespace BruttoLohn
     ''' Each supplement is kept as a two-slot array: index 0 holds the current percentage and index
     ''' 1 its upper limit. The property setters cap index 0 to the range from zero to index 1.
     ''' </summary>
+    <Serializable()> _
     Public Class QuavitoBlAddData
 
 #Region "Private Namen fuer Datenfelder"
