@@ -234,6 +234,36 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>The same check left from the keyboard: Escape, pressed while its list has focus, cancels the dialog.</summary>
+        <Fact>
+        Public Sub VehicleEvaluation_KmBetweenShifts_EscapeInTheListCloses()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                Dim Seen As Boolean = False, Result As DialogResult = DialogResult.None
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        S.Open(5)
+                        Check(S.Find(Of Control)("FzgSel"), "B-TX 101")
+                        Pick(S.Find(Of Control)("MonSel"), "November")
+                        S.OnModal(Function(F As Form)
+                                      If Not TypeOf F Is IxnoRio.frmEmptKmSht Then Return False
+                                      Dim Lst As Control = F.Controls.Find("lvwSel", True)(0)
+                                      Lst.Focus()
+                                      ' The key's messages as the keyboard sends them to the focused list.
+                                      For Each Msg As Integer In {&H100, &H101}
+                                          GetType(Control).GetMethod("WndProc", All).Invoke(Lst, {Message.Create(Lst.Handle, Msg, New IntPtr(Keys.Escape), IntPtr.Zero)})
+                                      Next
+                                      Result = F.DialogResult
+                                      F.Close()
+                                      Seen = True
+                                      Return True
+                                  End Function)
+                        S.Click(S.Find(Of Control)("tmxBtnZwSht"))
+                        S.WaitFor(Function() Seen)
+                    End Sub)
+                Assert.Equal(DialogResult.Cancel, Result)
+            End Using
+        End Sub
+
         ''' <summary>Driver evaluation: the shift turnover report of Anna Becker for November; its text holds her sums.</summary>
         <Fact>
         Public Sub DriverEvaluation_ShiftReport_HoldsTheMonthsSums()
