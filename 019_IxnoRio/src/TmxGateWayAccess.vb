@@ -765,6 +765,7 @@ Partial Friend Class QuavitoGateWayAccess
                     Dim FlData As String = New UTF8Encoding().GetString(System.Convert.FromBase64String(Me.prtDataConn.ResultData))
                     Me.prtResult = FlData
                 Else
+                    RefreshServerList = False
                     If Me._ShowMsgBox Then MyBase.ShowMsgBox()
                 End If
             Catch ex As Exception
