@@ -535,8 +535,7 @@ Partial Class QuavitoGateWayAccess
                         Return ShowTmxMsg(prtDataConn.ResultData)
                 End Select
             Else
-                ' A failed send keeps the return value True. Callers must check the result, not
-                ' just the return value.
+                GetShiftTreeList = False
                 If _ShowMsgBox Then ShowMsgBox()
             End If
         Catch ex As Exception
@@ -582,6 +581,7 @@ Partial Class QuavitoGateWayAccess
                         Return ShowTmxMsg(prtDataConn.ResultData)
                 End Select
             Else
+                GetShiftTreeList2 = False
                 If _ShowMsgBox Then ShowMsgBox()
             End If
         Catch ex As Exception
