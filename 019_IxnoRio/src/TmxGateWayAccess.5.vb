@@ -209,6 +209,7 @@ Partial Friend Class QuavitoGateWayAccess
             Return ShowTmxMsg(prtDataConn.ResultData)
         End Select
       Else
+        GetFzgAktiv = False
         If _ShowMsgBox Then MyBase.ShowMsgBox()
       End If
 
@@ -252,6 +253,7 @@ Partial Friend Class QuavitoGateWayAccess
             Return ShowTmxMsg(prtDataConn.ResultData)
         End Select
       Else
+        GetFzgAktivData = False
         If _ShowMsgBox Then MyBase.ShowMsgBox()
       End If
 
