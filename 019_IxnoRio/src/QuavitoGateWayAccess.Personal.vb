@@ -213,6 +213,7 @@ Partial Class QuavitoGateWayAccess
                     Case Else
                 End Select
             Else
+                blnRet = False
                 If Me._ShowMsgBox Then MyBase.ShowMsgBox()
             End If
 
@@ -438,6 +439,7 @@ Partial Class QuavitoGateWayAccess
                     Case Else
                 End Select
             Else
+                blnRet = False
                 If Me._ShowMsgBox Then MyBase.ShowMsgBox()
             End If
 
@@ -509,6 +511,7 @@ Partial Class QuavitoGateWayAccess
                     Case Else
                 End Select
             Else
+                blnRet = False
                 If Me._ShowMsgBox Then MyBase.ShowMsgBox()
             End If
 
@@ -568,6 +571,7 @@ Partial Class QuavitoGateWayAccess
                     Case Else
                 End Select
             Else
+                blnRet = False
                 If Me._ShowMsgBox Then MyBase.ShowMsgBox()
             End If
 
