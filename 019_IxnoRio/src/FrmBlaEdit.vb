@@ -598,7 +598,7 @@ Public Class frmBlaEdit
                         DallavelErr = Nothing
                     Case Else
                         QuavitoMsgBox.ShowHint(Me, "Es wurde ein unerwartetes Objekt empfangen!" & vbNewLine & vbNewLine &
-                                           "Objekt: " & Prev.GetType.Name,
+                                           "Objekt: " & If(Prev Is Nothing, "Nothing", Prev.GetType.Name),
                                            "Verarbeitungsproblem",
                                            ucQuavitoMsg.SymbolMode.Information)
                 End Select
