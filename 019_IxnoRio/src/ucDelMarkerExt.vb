@@ -41,7 +41,7 @@ Public Class ucDelMarkerExt
         ' The 1-pixel inset and size minus 3 keep the 3-pixel pen inside the client area.
         g.DrawRectangle(penRed, 1, 1, Me.ClientSize.Width - 3, Me.ClientSize.Height - 3)
         g.DrawLine(penRed, 1, 1, Me.ClientSize.Width - 3, Me.ClientSize.Height - 3)
-        g.DrawLine(penRed, 1, Me.ClientSize.Height - 3, Me.ClientSize.Width - 1, 3)
+        g.DrawLine(penRed, 1, Me.ClientSize.Height - 3, Me.ClientSize.Width - 3, 1)
 
         g.DrawString(Me.Text, fontArialRed, brushRed, strRect)
         fontArialRed.Dispose()
