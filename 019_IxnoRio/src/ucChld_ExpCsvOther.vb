@@ -375,15 +375,15 @@ Public Class ucChld_ExpCsvOther
 
     Private Sub ucFleSel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ucFleSel.Click
         Try
-            ' An empty or malformed path throws here, and then the dialog is not shown at all.
+            ' An empty or malformed path throws here; the dialog then keeps its previous start folder.
             Dim FoundPath As New FileInfo(quavitoTxtFile.Text)
             If FoundPath.Directory.Exists Then
                 ucFleSel.InitialDirectory = FoundPath.DirectoryName
             End If
             FoundPath = Nothing
-            quavitoTxtFile.Text = GetFileName()
         Catch ex As Exception
         End Try
+        quavitoTxtFile.Text = GetFileName()
     End Sub
 
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
