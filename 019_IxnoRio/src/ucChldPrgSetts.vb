@@ -49,10 +49,9 @@ Public Class ucChldPrgSetts
     Private Function GetPath() As String
 
         Dim aPath As String = String.Empty
-        Dim sysIo As New IO.DirectoryInfo(Me.quavitoTxtBase.Text)
 
         '' Change the INitial DIR
-        If sysIo.Exists = True Then
+        If IO.Directory.Exists(Me.quavitoTxtBase.Text) Then
             Me.ucFldr.InitialDirectory = Me.quavitoTxtBase.Text
         Else
             Me.ucFldr.InitialDirectory = GblAppSetting.AppPath
