@@ -3,8 +3,7 @@ Partial Public Class ucExport
     ''' <summary>
     ''' First and last moment of the period chosen in MonSel within the work year, with the same
     ''' periods as the INSIKA export: index 0 to 11 the months, 12 to 15 the quarters, 16 and 17 the
-    ''' half years, 18 (and any other) the whole year. December, the fourth quarter, the second half
-    ''' year and the whole year run to 31 January of the next year.
+    ''' half years, 18 (and any other) the whole year. None runs past 31 December of the work year.
     ''' </summary>
     Private Sub GetStartEndOfSel(ByRef StrtDat As DateTime, ByRef EndeDat As DateTime)
         Dim Yr As Integer = _GtwAcc.WorkYear
@@ -15,11 +14,11 @@ Partial Public Class ucExport
                 EndeDat = New DateTime(Yr, Idx + 2, 1).AddDays(-1)
             Case 11
                 StrtDat = New DateTime(Yr, 12, 1)
-                EndeDat = New DateTime(Yr + 1, 1, 31)
+                EndeDat = New DateTime(Yr, 12, 31)
             Case 12 To 15
                 StrtDat = New DateTime(Yr, (Idx - 12) * 3 + 1, 1)
                 If Idx = 15 Then
-                    EndeDat = New DateTime(Yr + 1, 1, 31)
+                    EndeDat = New DateTime(Yr, 12, 31)
                 Else
                     EndeDat = StrtDat.AddMonths(3).AddDays(-1)
                 End If
@@ -28,10 +27,10 @@ Partial Public Class ucExport
                 EndeDat = New DateTime(Yr, 6, 30)
             Case 17
                 StrtDat = New DateTime(Yr, 7, 1)
-                EndeDat = New DateTime(Yr + 1, 1, 31)
+                EndeDat = New DateTime(Yr, 12, 31)
             Case Else
                 StrtDat = New DateTime(Yr, 1, 1)
-                EndeDat = New DateTime(Yr + 1, 1, 31)
+                EndeDat = New DateTime(Yr, 12, 31)
         End Select
         EndeDat = EndeDat.AddHours(23).AddMinutes(59).AddSeconds(59).AddMilliseconds(900)
     End Sub
