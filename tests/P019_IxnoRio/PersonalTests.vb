@@ -92,6 +92,42 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>"Abrechnung" tab (saving is behind the tariff): after an entry without payout of one driver is
+        ''' looked at, the next driver's entry with a payout per shift, chosen and saved unchanged, keeps its payout type.</summary>
+        <Fact>
+        Public Sub Wage_EntryWithPayoutChosenAfterOneWithout_SavedWithItsPayoutType()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv, Sub(S)
+                                   S.Open(104)
+                                   Dim Page As Control = S.Find(Of Control)("PersLohnData")
+                                   Dim Lst As ccQuavitoList = CType(Page.Controls.Find("LvwSel", True)(0), ccQuavitoList)
+                                   Dim Payout As ccQuavitoTextBoxDec = CType(Page.Controls.Find("txtBetrAb", True)(0), ccQuavitoTextBoxDec)
+                                   Dim ChooseEntry As Action = Sub()
+                                                                   S.WaitFor(Function() Lst.Rows.Count = 1)
+                                                                   GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Lst,
+                                                                       {New MouseEventArgs(MouseButtons.Left, 1, Lst.Headers(0).Start + Lst.ColumnSpace + 20, Lst.DataRectangle.Y + Lst.ItemHeight \ 2, 0)})
+                                                                   S.Pump(300)
+                                                               End Sub
+                                   ChooseDriver(S, "Becker, Anna")
+                                   ClickTab(S, 3)
+                                   ChooseEntry()
+                                   ClickTab(S, 1)
+                                   S.OnModal(Function(F As Form)
+                                                 If Not F.Text.Contains("verworfen") Then Return False
+                                                 S.MouseClick(F.Controls.Find("btn1", True)(0))
+                                                 Return True
+                                             End Function)
+                                   ChooseDriver(S, "Schulz, Jonas")
+                                   ClickTab(S, 3)
+                                   ChooseEntry()
+                                   Assert.Equal(50D, Payout.Value)
+                                   S.MouseClick(Page.Controls.Find("btnOK", True)(0))
+                                   S.WaitFor(Function() Payout.Value = 0D)
+                               End Sub)
+                Assert.Equal("2", Srv.Rows("driver_adddata.txt").Single(Function(r) r(0) = "Test" AndAlso r(1) = "2")(6))
+            End Using
+        End Sub
+
         ''' <summary>RFID tab: the driver's chip is listed; a new chip replaces it from now on.</summary>
         <Fact>
         Public Sub Rfid_NewChip_ListedFirstAndWrittenBack()
