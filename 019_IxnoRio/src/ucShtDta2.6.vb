@@ -141,6 +141,7 @@ Partial Public Class ucShtDta2
                         End Select
                     End If
                 End With
+                frm.Dispose()
             Case "sonst"
                 Dim frm As New frmSonst
                 With frm
@@ -192,6 +193,7 @@ Partial Public Class ucShtDta2
                         End Select
                     End If
                 End With
+                frm.Dispose()
             Case "tip"
                 Dim frm As New frmTip
                 With frm
@@ -246,6 +248,7 @@ Partial Public Class ucShtDta2
                         End Select
                     End If
                 End With
+                frm.Dispose()
         End Select
     End Sub
 
