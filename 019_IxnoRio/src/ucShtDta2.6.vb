@@ -62,8 +62,8 @@ Partial Public Class ucShtDta2
         ' Both the remembered index and DisplayFromIndex are set before the kind is checked, so
         ' they change even for kinds that open no dialog.
         _LastEditCostRow = e.Row.Index
-        ' For row index 1 this gives 3; for index 6 it gives -2.
-        Me.LvwSelKst.DisplayFromIndex = 4 - e.Row.Index
+        ' For row index 6 this gives 2; below index 4 the list starts at its top.
+        Me.LvwSelKst.DisplayFromIndex = e.Row.Index - 4
         ' Compared in lower case, so "Tanken" and "TANKEN" both match. Any other kind opens
         ' nothing.
         Select Case kst.ToLower
