@@ -208,6 +208,31 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>
+        ''' Jonas Schulz's advance of 50.00 (his wage data) is booked on the wage page of his shift (88.05) as it opens;
+        ''' Anna Becker, accounted next in the same session, has no advance: her shift of 81.89 gets no deduction.
+        ''' </summary>
+        <Fact>
+        Public Sub AdvanceOfOneDriver_NotBookedOnTheNextDriversShift()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        For Each Drv As String() In {({"Schulz, Jonas", "38.05"}), ({"Becker, Anna", "81.89"})}
+                            ChooseDriver(S, Abr, Drv(0))
+                            ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
+                            S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                            S.Pump(500)
+                            ShiftPagesToSummary(S, Abr, 1)
+                            Assert.Equal(Money(Decimal.Parse(Drv(1), Globalization.CultureInfo.InvariantCulture)), Text(Abr, "lblTotal"))
+                            Abr.Controls.Find("txtGiven", True)(0).Text = Money(20D)
+                            S.Click(Abr.Controls.Find("btnSave", True)(0))
+                            S.Pump(500)
+                        Next
+                    End Sub)
+            End Using
+        End Sub
+
+        ''' <summary>
         ''' "Weiter" with no driver chosen is greyed and Ctrl+W leaves the driver page open (no step without a driver).
         ''' </summary>
         <Fact>
