@@ -36,7 +36,7 @@ Namespace P019_IxnoRio
                         S.Open(109)
                         Dim After As String() = DriverNames(S)
 
-                        Assert.Equal({"Neues Personal anlegen", "Becker, Anna", "Schulz, Jonas", "Hoffmann, Marek"}, Before)
+                        Assert.Equal({"Neues Personal anlegen", "Becker, Anna", "Hoffmann, Marek", "Schulz, Jonas"}, Before)
                         Assert.Equal({"Neues Personal anlegen", "Becker, Anna", "Schulz, Jonas", "<- Wagner, Elif"}, After)
                     End Sub)
             End Using
