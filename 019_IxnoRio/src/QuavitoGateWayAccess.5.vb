@@ -477,9 +477,6 @@ Partial Class QuavitoGateWayAccess
 
       End If
 
-      prtResult = Nothing
-
-
       Dim resArray As KsJsnArray
       resArray = Nothing
 
