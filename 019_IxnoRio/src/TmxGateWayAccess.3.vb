@@ -313,44 +313,40 @@ Partial Class QuavitoGateWayAccess
             End If
 
             Select Case prtDataConn.ResultDataType.ToLower
+                Case "TmxAccountingItmBin".ToLower
+                    prtResult = ShiftTripMovement.TmxAccountItemList.Deserial(prtDataConn.ResultData)
+
+                Case "TmxAccountingItmExt01Bin".ToLower
+                    prtResult = ShiftTripMovement.TmxAccountItemList.Deserial(prtDataConn.ResultData)
+
+                Case "TmxDbAccResultBIN".ToLower
+                    Dim DAResult As DataTransportClasses.Misc.TmxDbAccResult
+                    DAResult = DataTransportClasses.Misc.TmxDbAccResult.Deserial(prtDataConn.ResultData)
+                    ' RetCode 1 with the data type TmxAccountingItmExt01Bin is the only
+                    ' combination that fills prtResult in this branch.
+                    If DAResult.RetCode = 1 Then
+                        If DAResult.DataType = "TmxAccountingItmExt01Bin" Then
+                            prtResult = ShiftTripMovement.TmxAccountItemExt01.Deserial(DAResult.DataStr)
+                        End If
+                    End If
+
+                Case "TmxDbAccResultTmxTLV".ToLower
+                    Dim DAResult As DataTransportClasses.Misc.TmxDbAccResult
+                    ' The result data is Base64 of UTF-8 text. prtResult is set only when
+                    ' RetCode is 1 and the carried data type is TmxAccountingItmExt01Bin;
+                    ' otherwise it is not assigned here.
+                    DAResult = New DataTransportClasses.Misc.TmxDbAccResult(New Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
+                    If DAResult.RetCode = 1 Then
+                        If DAResult.DataType = "TmxAccountingItmExt01Bin" Then
+                            prtResult = ShiftTripMovement.TmxAccountItemExt01.Deserial(DAResult.DataStr)
+                        End If
+                    End If
+
+                Case "TmxMsg".ToLower
+                    Return ShowTmxMsg(prtDataConn.ResultData)
+
                 Case Else
-
-                    Select Case prtDataConn.ResultDataType.ToLower
-                        Case "TmxAccountingItmBin".ToLower
-                            prtResult = ShiftTripMovement.TmxAccountItemList.Deserial(prtDataConn.ResultData)
-
-                        Case "TmxAccountingItmExt01Bin".ToLower
-                            prtResult = ShiftTripMovement.TmxAccountItemList.Deserial(prtDataConn.ResultData)
-
-                        Case "TmxDbAccResultBIN".ToLower
-                            Dim DAResult As DataTransportClasses.Misc.TmxDbAccResult
-                            DAResult = DataTransportClasses.Misc.TmxDbAccResult.Deserial(prtDataConn.ResultData)
-                            ' RetCode 1 with the data type TmxAccountingItmExt01Bin is the only
-                            ' combination that fills prtResult in this branch.
-                            If DAResult.RetCode = 1 Then
-                                If DAResult.DataType = "TmxAccountingItmExt01Bin" Then
-                                    prtResult = ShiftTripMovement.TmxAccountItemExt01.Deserial(DAResult.DataStr)
-                                End If
-                            End If
-
-                        Case "TmxDbAccResultTmxTLV".ToLower
-                            Dim DAResult As DataTransportClasses.Misc.TmxDbAccResult
-                            ' The result data is Base64 of UTF-8 text. prtResult is set only when
-                            ' RetCode is 1 and the carried data type is TmxAccountingItmExt01Bin;
-                            ' otherwise it is not assigned here.
-                            DAResult = New DataTransportClasses.Misc.TmxDbAccResult(New Text.UTF8Encoding().GetString(Convert.FromBase64String(prtDataConn.ResultData)))
-                            If DAResult.RetCode = 1 Then
-                                If DAResult.DataType = "TmxAccountingItmExt01Bin" Then
-                                    prtResult = ShiftTripMovement.TmxAccountItemExt01.Deserial(DAResult.DataStr)
-                                End If
-                            End If
-
-                        Case "TmxMsg".ToLower
-                            Return ShowTmxMsg(prtDataConn.ResultData)
-
-                        Case Else
-                            prtResult = Nothing
-                    End Select
+                    prtResult = Nothing
             End Select
 
         Catch ex As Exception
