@@ -703,9 +703,6 @@ Partial Friend Class QuavitoGateWayAccess
                             Return False
                         End If
 
-                    Case "PrgssMsg".ToLower
-                        Return False
-
                     Case Else
                         ' Any other result type returns False and leaves ResInfo as it was
                         ' passed in.
