@@ -164,10 +164,8 @@ Namespace SvrControl
               TempList.Add(Item)
             End SyncLock
 
-            SyncLock _ThrdObj
-              ' Liste neu, anhängen
-              Me.Add(TempList)
-            End SyncLock
+            ' Liste neu, anhängen
+            Me.Add(TempList)
           Else
             SyncLock TempList
               ' das Item anhängen
