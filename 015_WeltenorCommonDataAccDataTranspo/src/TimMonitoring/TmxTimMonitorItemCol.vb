@@ -349,8 +349,9 @@ Namespace TimMonitoring
         End Property
 
         ''' <summary>
-        ''' Used by the Deserial of both TimMonitoring collections: only their own collection and
-        ''' item types, the ArrayList inside CollectionBase and System.Object may be read.
+        ''' Used by the Deserial of both TimMonitoring collections and of TmxTimControlItem: only
+        ''' their collection and item types, the ArrayList inside CollectionBase and System.Object
+        ''' may be read.
         ''' </summary>
         Friend NotInheritable Class TimMonitoringColBinder
             Inherits SerializationBinder
@@ -733,7 +734,7 @@ Namespace TimMonitoring
 
             Try
                 Dim bf As New BinaryFormatter
-                bf.Binder = New TmxTimControlItemBinder
+                bf.Binder = New TmxTimMonitorItemCol.TimMonitoringColBinder
                 MS.Position = 0
                 Return CType(bf.Deserialize(serializationStream:=MS), TmxTimControlItem)
 
@@ -742,16 +743,6 @@ Namespace TimMonitoring
             End Try
 
         End Function
-
-        Private NotInheritable Class TmxTimControlItemBinder
-            Inherits SerializationBinder
-
-            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
-                If typeName = GetType(TmxTimControlItem).FullName AndAlso New System.Reflection.AssemblyName(assemblyName).Name = GetType(TmxTimControlItem).Assembly.GetName().Name Then Return GetType(TmxTimControlItem)
-                If typeName = GetType(Object).FullName Then Return GetType(Object)
-                Throw New SerializationException(typeName)
-            End Function
-        End Class
 
     End Class
 
