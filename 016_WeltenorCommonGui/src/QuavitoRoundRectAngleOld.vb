@@ -210,7 +210,6 @@ Public Class QuavitoRoundRectAngleOld
         Dim SavedMode As QuavitoDrawMode = _DrawMode
         Try
             Dim GrPath As Drawing2D.GraphicsPath
-            Dim DrawMode As QuavitoDrawMode = _DrawMode
             Dim RadF As Single
             Dim Rad As Integer
             GrPath = Nothing
@@ -219,17 +218,15 @@ Public Class QuavitoRoundRectAngleOld
             If _IsFloat Then
                 RadF = _RadiusF
                 If (RadF * 2 > _RectF.Width) Or (RadF * 2 > _RectF.Height) Or (RadF <= 0) Then
-                    DrawMode = QuavitoDrawMode.Normal
+                    _DrawMode = QuavitoDrawMode.Normal
                 End If
-                _DrawMode = DrawMode
                 GrPath = Me.GetPathF()
 
             Else
                 Rad = _Radius
                 If (Rad * 2 > _RectP.Width) Or (Rad * 2 > _RectP.Height) Or (Rad <= 0) Then
-                    DrawMode = QuavitoDrawMode.Normal
+                    _DrawMode = QuavitoDrawMode.Normal
                 End If
-                _DrawMode = DrawMode
                 GrPath = Me.GetPath()
             End If
             ' If the path builder returned Nothing, DrawPath throws and the empty Catch
