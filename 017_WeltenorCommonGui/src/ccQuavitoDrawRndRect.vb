@@ -106,27 +106,23 @@ Public Class ccQuavitoDrawRndRect
         ' not disposed here.
         Try
             Dim lPath As GraphicsPath
-            Dim fDrawMode As QuavitoDrawMode
             Dim fRadiusF As Single
             Dim fRadius As Integer
 
-            fDrawMode = _DrawMode
             Dim lSavedMode As QuavitoDrawMode = _DrawMode
             lPath = Nothing
 
             If _IsFloat Then
                 fRadiusF = _RadiusF
                 If fRadiusF * 2 > _RectF.Width Or fRadiusF * 2 > _RectF.Height Or fRadiusF <= 0 Then
-                    fDrawMode = QuavitoDrawMode.Normal
+                    _DrawMode = QuavitoDrawMode.Normal
                 End If
-                _DrawMode = fDrawMode
                 lPath = GetPathF()
             Else
                 fRadius = _Radius
                 If fRadius * 2 > _RectP.Width Or fRadius * 2 > _RectP.Height Or fRadius <= 0 Then
-                    fDrawMode = QuavitoDrawMode.Normal
+                    _DrawMode = QuavitoDrawMode.Normal
                 End If
-                _DrawMode = fDrawMode
                 lPath = GetPath()
             End If
             _DrawMode = lSavedMode
