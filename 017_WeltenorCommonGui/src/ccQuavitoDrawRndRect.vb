@@ -137,10 +137,9 @@ Public Class ccQuavitoDrawRndRect
     End Sub
 
     Public Sub DrawRect(Grf As Graphics, Top As Integer, Left As Integer)
-        ' Despite the parameter names, the first argument becomes X and the second becomes Y.
         ' Width and height stay as previously set.
-        _RectP.X = Top
-        _RectP.Y = Left
+        _RectP.X = Left
+        _RectP.Y = Top
         _IsFloat = False
         ' A new pen is built from BorderColor and BorderWidth on every call.
         Dim lPen As Pen = New Pen(_BorderColor)
@@ -154,8 +153,8 @@ Public Class ccQuavitoDrawRndRect
     ''' the float rectangle.
     ''' </summary>
     Public Sub DrawRect(Grf As Graphics, Top As Single, Left As Single)
-        _RectF.X = Top
-        _RectF.Y = Left
+        _RectF.X = Left
+        _RectF.Y = Top
         _IsFloat = True
         Dim lPen As Pen = New Pen(_BorderColor)
         lPen.Width = _BorderWidth
