@@ -130,7 +130,6 @@ Public Class QuavitoCcListRows
                 SearchExp = SearchExp.ToLower
             End If
             Dim LoadStr As String
-            LoadStr = String.Empty
 
             For Each Row As QuavitoCcListRow In List
                 Try
