@@ -101,14 +101,6 @@ Public Class QuavitoInpKennz
                 ' Prefixing String.Empty turns Nothing into an empty string, so Trim cannot fail
                 ' on a null value.
                 Value = (String.Empty & Value).Trim
-                If String.IsNullOrEmpty(Value) Then
-                    'Alles löschen
-                    Me.txtKrs.Text = String.Empty
-                    Me.txtB.Text = String.Empty
-                    Me.txtZ.Value = 1
-                    _IsInternal = False
-                    Exit Property
-                End If
 
                 'Teilen
                 ary = Value.Split(" "c)
