@@ -294,21 +294,11 @@ Public Class ccQuavitoTextBoxDec
     End Sub
 
     Private Sub Internal_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
-        _IsInternal = True
         Me.BackColor = _InpBackColor
-        _IsInternal = False
     End Sub
 
     Private Sub Internal_BackColorChanged(sender As Object, e As EventArgs) Handles Me.BackColorChanged
-        If Not _IsInternal Then
-            Try
-                _IsInternal = True
-                _InpBackColor = Me.BackColor
-            Catch ex As Exception
-            Finally
-                _IsInternal = False
-            End Try
-        End If
+        If Not _IsInternal Then _InpBackColor = Me.BackColor
     End Sub
 
     ''' <summary>
