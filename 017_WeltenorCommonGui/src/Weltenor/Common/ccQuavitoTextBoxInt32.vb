@@ -333,15 +333,7 @@ Public Class ccQuavitoTextBoxInt32
     End Sub
 
     Private Sub Internal_BackColorChanged(sender As Object, e As EventArgs) Handles Me.BackColorChanged
-        If Not _IsInternal Then
-            Try
-                _IsInternal = True
-                _InpBackColor = Me.BackColor
-            Catch ex As Exception
-            Finally
-                _IsInternal = False
-            End Try
-        End If
+        If Not _IsInternal Then _InpBackColor = Me.BackColor
     End Sub
 
 End Class
