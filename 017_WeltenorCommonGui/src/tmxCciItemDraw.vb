@@ -450,8 +450,11 @@ Friend Class tmxCciItemDraw
                             RectDrawImg.Width = 0
                         End If
 
+                        ' Text starts after the check box and image slot and ends ColumnSpace before
+                        ' the column's right edge. With Start 100, ColumnSpace 4, a 16-pixel image and
+                        ' no check box, the slot is 104 to 120, and a width of 80 leaves 56 for text.
+                        RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - (RectDrawImg.Right - Column.Start)), CSng(LineRect.Height - 4))
                         If Column.ColumnChecked Then
-                            RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - (RectDrawImg.Right - Column.Start)), CSng(LineRect.Height - 4))
                             ' The check state is read from the row's item at ColumnIDX, not from
                             ' Item.
                             If Line.ListItem(Column.ColumnIDX).Checked Then
@@ -462,17 +465,6 @@ Friend Class tmxCciItemDraw
                                 Using img As Image = My.Resources.check_unsel_en
                                     grf.DrawImage(img, RectImg)
                                 End Using
-                            End If
-                        Else
-                            If Not _ImageList Is Nothing And Not String.IsNullOrEmpty(Item.ImageKey) Then
-                                ' Text starts after the image slot and ends ColumnSpace before the
-                                ' column's right edge. With Start 100, ColumnSpace 4, a 16-pixel
-                                ' image and no check box, the slot is 104 to 120, and a width of
-                                ' 80 leaves 56 for text.
-                                RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - (RectDrawImg.Right - Column.Start)), CSng(LineRect.Height - 4))
-                            Else
-                                RectData = New RectangleF(CSng(RectDrawImg.Right), CSng(LineRect.Y + 2), CSng(Column.ColumnWidth - ColumnSpace - (RectDrawImg.Right - Column.Start)), CSng(LineRect.Height - 4))
-                                RectDrawImg.Width = 0
                             End If
                         End If
 
