@@ -158,7 +158,6 @@ Public Class ucQuavitoTxtDispl
             ' and disposed once the text fits again.
             If _PicTxt Is Nothing Then
                 _PicTxt = New System.Windows.Forms.PictureBox
-                _PicTxt.Size = newSZ
                 _PicTxt.Location = New Point(0, 0)
                 _PicTxt.Name = "TxtDspl"
                 _PicTxt.BackColor = Color.White
