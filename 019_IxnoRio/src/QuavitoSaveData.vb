@@ -240,6 +240,7 @@ Friend Class QuavitoSaveData
     ''' directly. Names follow yyyy_MM_dd_0001.ext, using the first number not yet taken that day.
     ''' </summary>
     Friend Function GetNewFileNameInDir(ByVal Dir As String, ByVal Ext As String) As String
+        _LastExcpt = Nothing
         Try
             ' The backslashes keep the underscores literal in the date format.
             Dim CheckValue As String = Now.ToString("yyyy\_MM\_dd\_")
