@@ -55,7 +55,7 @@ Friend Class QuavitoUpdCheck
 
 #Region "interne Variablen zum Verwalten der Updatedaten"
 
-    Private _UserAgent As String = "Quavito Update-Manager 0.9.1.0"
+    Private _UserAgent As String = "Quavito Update-Manager 0.9.1.0 <-> " + My.Application.Info.Version.ToString(4)
 
 
     Private _NwSetts As NwSettings
@@ -166,8 +166,6 @@ Friend Class QuavitoUpdCheck
                     Me._UpdateBase = "Quavito/Updt/" + My.Application.Info.Version.ToString(2) + "/"
             End Select
 
-            If Not Me._UserAgent.Contains(" <-> ") Then Me._UserAgent = Me._UserAgent + " <-> " + My.Application.Info.Version.ToString(4)
-
 
             Vers = My.Application.Info.Version.ToString(4)
             Me._Abbort = False
@@ -272,8 +270,6 @@ Friend Class QuavitoUpdCheck
                 Case Else   ' Public Builds
                     Me._UpdateBase = "Quavito/Updt/0.9/"
             End Select
-
-            If Not Me._UserAgent.Contains(" <-> ") Then Me._UserAgent = Me._UserAgent + " <-> " + My.Application.Info.Version.ToString(4)
 
 
             Vers = My.Application.Info.Version.ToString(4)
