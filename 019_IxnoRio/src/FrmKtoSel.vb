@@ -41,10 +41,6 @@ Public Class FrmKtoSel
 
         Me.StartPosition = FormStartPosition.CenterParent
         QuavitoShowDialog = Me.ShowDialog(Owner)
-        Select Case QuavitoShowDialog
-            Case Windows.Forms.DialogResult.OK
-            Case Windows.Forms.DialogResult.Cancel
-        End Select
     End Function
 
 
