@@ -68,9 +68,8 @@ Partial Public Class frmPrgrInfo
             If Not pCtrl Is Nothing Then
                 ParntLoc = pCtrl.Location
                 pSize = pCtrl.Size
-                ' With _PrntCtrl Nothing, GetMainForm returns Nothing from its catch, so a parent
-                ' form alone passes the first test; a control without a parent keeps its location.
-                If Not pCtrl.Equals(GetMainForm(_PrntCtrl)) AndAlso pCtrl.Parent IsNot Nothing Then
+                ' A control without a parent, such as a form, keeps its location.
+                If pCtrl.Parent IsNot Nothing Then
                     ParntLoc = pCtrl.Parent.PointToScreen(pCtrl.Location)
                 End If
             Else
@@ -198,16 +197,5 @@ Partial Public Class frmPrgrInfo
             End Try
         End Try
     End Sub
-
-    Private Function GetMainForm(ByVal Ctrl As Control) As Control
-        Try
-            ' The topmost control, one with no parent, is returned; a Nothing argument yields
-            ' Nothing.
-            If Ctrl.Parent Is Nothing Then Return Ctrl
-            Return GetMainForm(Ctrl.Parent)
-        Catch ex As Exception
-            Return Nothing
-        End Try
-    End Function
 
 End Class
