@@ -161,7 +161,6 @@ Public Class frmShiftRepair
                     ' repair be saved.
                     If _RowData.Field("AddSeqNr").GetInt64 < 1 Or _
                        _RowData.Field("AddRdID").GetInt32 < 1 Then
-                        Me.quavitoBtnOk.Enabled = False
                         iTxt = "Zu dieser Schicht liegen leider keine Anschlußdaten vor." & _
                                vbCrLf & "Daher kann diese Schicht nicht auf diesem Wege repariert werden." & _
                                vbCrLf & vbCrLf & "Bei Fragen hierzu wenden Sie sich bitte an unsere Mitarbeiter."
