@@ -186,8 +186,6 @@ Public Class frmTermin
                     End If
                 Next
             End With
-        Catch ex As Exception
-            Throw
         Finally
             ' Refresh runs even after a failure, so a partial list is still drawn.
             Me.lvwSel.Refresh()
