@@ -103,8 +103,6 @@ Friend Class ucAdrSelect
 
             If tmpList Is Nothing = False Then
                 If tmpList.Count > 0 Then
-                    Me.lvwSel.Items.Clear()
-
                     Dim LvItm As Windows.Forms.ListViewItem = Nothing
                     For Each CeItm As QuavitoSelectionItem In tmpList
                         Dim tmpVal As Int32 = CeItm.ValueNumeric
