@@ -87,36 +87,32 @@ Friend Class ucAdrSelect
     End Sub
 
     Private Sub FillListView(ByVal PersID As Int32)
-        Try
-            Dim tmpList As QuavitoSelectionItemCollection = Nothing
-            Me.lvwSel.Items.Clear()
+        Dim tmpList As QuavitoSelectionItemCollection = Nothing
+        Me.lvwSel.Items.Clear()
 
-            ' The list is cleared first and refilled only when the query returns a non-empty
-            ' collection. A failed call or an empty result leaves it empty.
-            If _GtwAcc.GetAddressList(PersID, False) = True Then
-                If _GtwAcc.HasResult = True Then
-                    tmpList = CType(_GtwAcc.Result, QuavitoSelectionItemCollection)
-                Else
-                    tmpList = Nothing
-                End If
+        ' The list is cleared first and refilled only when the query returns a non-empty
+        ' collection. A failed call or an empty result leaves it empty.
+        If _GtwAcc.GetAddressList(PersID, False) = True Then
+            If _GtwAcc.HasResult = True Then
+                tmpList = CType(_GtwAcc.Result, QuavitoSelectionItemCollection)
+            Else
+                tmpList = Nothing
             End If
+        End If
 
-            If tmpList Is Nothing = False Then
-                If tmpList.Count > 0 Then
-                    Dim LvItm As Windows.Forms.ListViewItem = Nothing
-                    For Each CeItm As QuavitoSelectionItem In tmpList
-                        Dim tmpVal As Int32 = CeItm.ValueNumeric
-                        ' The row text is the numeric value of the entry. The entry itself is kept
-                        ' in Tag for the selection events.
-                        LvItm = New ListViewItem(tmpVal.ToString)
-                        LvItm.Tag = CeItm.MyClone
-                        Me.lvwSel.Items.Add(LvItm)
-                    Next
-                End If
+        If tmpList Is Nothing = False Then
+            If tmpList.Count > 0 Then
+                Dim LvItm As Windows.Forms.ListViewItem = Nothing
+                For Each CeItm As QuavitoSelectionItem In tmpList
+                    Dim tmpVal As Int32 = CeItm.ValueNumeric
+                    ' The row text is the numeric value of the entry. The entry itself is kept
+                    ' in Tag for the selection events.
+                    LvItm = New ListViewItem(tmpVal.ToString)
+                    LvItm.Tag = CeItm.MyClone
+                    Me.lvwSel.Items.Add(LvItm)
+                Next
             End If
-        Catch ex As Exception
-            Throw
-        End Try
+        End If
     End Sub
 
     Private Sub lvwSel_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwSel.MouseDoubleClick
