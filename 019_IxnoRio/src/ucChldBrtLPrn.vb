@@ -284,8 +284,8 @@ Public Class ucChldBrtLPrn
   End Sub
 
   ''' <summary>
-  ''' Builds "PersNr - NachName" plus an initial. A first name of two or more letters adds ", X."
-  ''' with X its first letter, a one-letter name X adds ", X.", and an empty one adds nothing.
+  ''' Builds "PersNr - NachName" plus an initial. A first name adds ", X." with X its first
+  ''' letter, and an empty one adds nothing.
   ''' Nothing or any exception gives an empty string.
   ''' </summary>
   Private Function GetDrvrNme(ByVal Pers As PersListItem) As String
@@ -296,12 +296,8 @@ Public Class ucChldBrtLPrn
         Erg = String.Empty
       Else
         Vorname = Pers.VorName
-        If Vorname.Length > 1 Then
+        If Vorname.Length > 0 Then
           Vorname = ", " & Vorname.Substring(0, 1) & "."
-        Else
-          If Vorname.Length > 0 Then
-            Vorname = ", " & Vorname.Substring(0, 1) & "."
-          End If
         End If
         Erg = Pers.PersNr.ToString & " - " & Pers.NachName & Vorname
       End If
