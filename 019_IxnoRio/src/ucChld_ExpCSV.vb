@@ -274,25 +274,21 @@ Public Class ucChld_ExpCSV
                 ' A non-empty folder path is stored with a trailing "\".
                 Case 2 'Pflegerisch
                     If IO.Directory.Exists(Me.quavitoTxtFile.Text) Then Me.ucFleSel.InitialDirectory = IO.Path.GetFullPath(Me.quavitoTxtFile.Text)
-                    With Me.ucFleSel
-                        Me.ucFleSel.DisplayMode = QuavitoFileFolderDlgMode.OpenFolder
-                        If Me.ucFleSel.ShowDialog = Windows.Forms.DialogResult.OK Then
-                            Dim tmp As String = Me.ucFleSel.SelectedPath
-                            If Not String.IsNullOrEmpty(tmp) Then
-                                If Not tmp.EndsWith("\") Then tmp += "\"
-                            End If
-                            Me.quavitoTxtFile.Text = tmp
-                        Else
-                            Me.quavitoTxtFile.Text = String.Empty
+                    Me.ucFleSel.DisplayMode = QuavitoFileFolderDlgMode.OpenFolder
+                    If Me.ucFleSel.ShowDialog = Windows.Forms.DialogResult.OK Then
+                        Dim tmp As String = Me.ucFleSel.SelectedPath
+                        If Not String.IsNullOrEmpty(tmp) Then
+                            If Not tmp.EndsWith("\") Then tmp += "\"
                         End If
-                    End With
+                        Me.quavitoTxtFile.Text = tmp
+                    Else
+                        Me.quavitoTxtFile.Text = String.Empty
+                    End If
                 Case 3 'Disabled
                     'Do Nothing
                 Case 4 'Sugar
                     If IO.Directory.Exists(Me.quavitoTxtFile.Text) Then Me.ucFleSel.InitialDirectory = IO.Path.GetFullPath(Me.quavitoTxtFile.Text)
-                    With Me.ucFleSel
-                        Me.quavitoTxtFile.Text = Me.GetFileName()
-                    End With
+                    Me.quavitoTxtFile.Text = Me.GetFileName()
             End Select
         Catch ex As Exception
         End Try
