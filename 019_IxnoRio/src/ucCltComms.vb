@@ -325,7 +325,6 @@ Partial Public Class ucCltComms
         If CommData.RowCount > 0 Then
           If _GtwAcc.SetCltCommData(CommData) = True Then
             Saved = True
-            CommData = New KsDataRowSet
             ' Clearing before the refill is required, or the old Tags would block FillData and the
             ' fresh rows would be dropped.
             If GetCommData(CommData) Then
