@@ -29,7 +29,6 @@ Public Class ucDelMarkerExt
     Protected Overrides Sub OnPaintBackground(ByVal pevent As System.Windows.Forms.PaintEventArgs)
         Dim g As Graphics = pevent.Graphics
         Dim rslvRect As New RectangleF(0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
-        Dim sb As New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(0, 0, 0, 0))
         g.FillRectangle(Brushes.Transparent, rslvRect)
         Dim penRed As New Pen(Color.Red, 3)
         Dim brushRed As Brush = Brushes.Red
@@ -46,7 +45,6 @@ Public Class ucDelMarkerExt
         g.DrawString(Me.Text, fontArialRed, brushRed, strRect)
         fontArialRed.Dispose()
         penRed.Dispose()
-        sb.Dispose()
 
     End Sub
     Private Sub ucDelMarkerExt_Move(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Move
