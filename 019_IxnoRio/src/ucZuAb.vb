@@ -1167,7 +1167,11 @@ Partial Public Class ucZuAb
                         .BasePrice = .Amount
                         .Quantity = 1
                         If (ShitTxt.Length = 0) Then
-                            .Labelling = "Krankenfahrt ohne Taxameter, kürzer 50 km"
+                            If (cmbArt.SelectedIndex = 8) Then
+                                .Labelling = "Krankenfahrt ohne Taxameter, kürzer 50 km"
+                            Else
+                                .Labelling = "Krankenfahrt ohne Taxameter, weiter als 50 km"
+                            End If
                         Else
                             .Labelling = ShitTxt
                         End If
