@@ -567,11 +567,6 @@ Public Class ucQuavariaEing
                     Next
                     lvwSel.Items.Clear()
                     For Each neuItm As ListViewItem In colNew
-                        ' Cancelled rows are struck through.
-                        If CType(neuItm.Tag, quavitoAccItm).Storno Then
-                            neuItm.Font = New Font(lvwSel.Font, FontStyle.Strikeout)
-                            neuItm.UseItemStyleForSubItems = True
-                        End If
                         lvwSel.Items.Add(neuItm)
                     Next
                     Recalc()
