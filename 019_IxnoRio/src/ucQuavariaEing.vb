@@ -673,13 +673,8 @@ Public Class ucQuavariaEing
 
                 If _FontBold Is Nothing Then _FontBold = New Font(lvwSel.Font, FontStyle.Bold)
                 If _FontStrike Is Nothing Then _FontStrike = New Font(lvwSel.Font, FontStyle.Strikeout Or FontStyle.Bold)
-                If x.Storno Then
-                    lvwItm.Font = _FontStrike
-                    lvwItm.UseItemStyleForSubItems = False
-                Else
-                    lvwItm.Font = _FontBold
-                    lvwItm.UseItemStyleForSubItems = False
-                End If
+                lvwItm.Font = If(x.Storno, _FontStrike, _FontBold)
+                lvwItm.UseItemStyleForSubItems = False
                 For Each si As ListViewItem.ListViewSubItem In lvwItm.SubItems
                     si.Font = lvwItm.Font
                 Next
