@@ -653,7 +653,6 @@ Public Class ucQuavariaEing
                 ' values computed here.
                 Aitm.Bestand = bs
                 lvwItm.SubItems(cClmBS).Text = bs.ToString(cBETRFMT)
-                If bs < 0 Then lvwItm.SubItems(cClmBS).ForeColor = Color.Red
 
             Catch x As Exception
 
