@@ -204,9 +204,6 @@ Public Class ucQuavariaManKmpl
                 ' Das Ergebnis auswerten
                 If _GtwAcc.HasResult Then
                     CrntBookItem = _GtwAcc.Result
-                Else
-                    'Es wurden keine Sätze zurückgemeldet
-                    CrntBookItem = New QuavitoQuavariaBookItemCol
                 End If
             End If
 
