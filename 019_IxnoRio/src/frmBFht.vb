@@ -28,8 +28,8 @@ Public Class frmBFht
     Private _ZhlgArt As Integer = 0
 
     ''' <summary>
-    ''' Reading returns the current selection. A value set here only takes effect when InitLists
-    ''' fills an empty list.
+    ''' Reading returns the current selection. A value set here is the start index for InitLists
+    ''' and, once the list is filled, is also selected, clamped into the list.
     ''' </summary>
     Friend Property TmxZhlgArt() As Integer
         Get
@@ -37,6 +37,9 @@ Public Class frmBFht
         End Get
         Set(ByVal Value As Integer)
             _ZhlgArt = Value
+            If cmbZhlg.Rows.Count > 0 Then
+                cmbZhlg.SelectedIndex = Math.Max(0, Math.Min(Value, cmbZhlg.Rows.Count - 1))
+            End If
         End Set
     End Property
 
