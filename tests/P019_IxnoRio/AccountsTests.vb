@@ -135,6 +135,37 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>
+        ''' The same card trip made a courier run ("Bote") and marked "unbar", then opened, a cost centre entered and OK
+        ''' pressed; the trip stays "unbar".
+        ''' </summary>
+        <Fact>
+        Public Sub CourierTripMarkedUnbar_OpenedAndConfirmed_StaysUnbar()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        ChooseDriver(S, Abr, "Becker, Anna")
+                        ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
+                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+                        S.Pump(500)
+                        Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
+                        ClickCheck(S, Fares, 2, 7)
+                        ClickCheck(S, Fares, 2, 8)
+                        S.OnModal(Function(F As Form)
+                                      F.Controls.Find("txtKst", True)(0).Text = "4711"
+                                      CType(F.Controls.Find("tmxOK", True)(0), ccQuavitoButton).QuavitoClickExtern()
+                                      Return True
+                                  End Function)
+                        Fares.SelectedIndex = 2
+                        S.Key(Fares, Keys.Enter)
+                        S.OnModal(Nothing)
+                        Assert.True(Fares.Rows(2).ListItem(7).Checked)
+                        Assert.True(Fares.Rows(2).ListItem(8).Checked)
+                    End Sub)
+            End Using
+        End Sub
+
+        ''' <summary>
         ''' Jonas Schulz's shift of 03.11.2026 with a trip without taximeter of 23.40 that holds a tip of 2.00, fuel 45.60
         ''' for 24 l, a tip of 6.50, a car wash of 12.00 and his advance, 20.00 given, saved; opened again, the trip confirmed
         ''' unchanged and saved, it shows and keeps the same figures: each earlier booking is cancelled once and booked anew as it was.
