@@ -173,6 +173,11 @@ Public Class ucFzgSel
 
             ' InitList must run before FillListView, which needs Headers(1) as search header.
             InitList()
+            If SortByName Then
+                _SortMode = SortMode.KennzAsc
+                lvwSel.Headers(0).SortMode = QuavitoCcListSortMode.tmxclNoSort
+                lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.tmxclSortAsc
+            End If
             ' The vehicle list is taken from the gateway here, and again only on reload through
             ' the context menu.
             _FzgList = _GtwAcc.ListOfVehicle.MyClone
