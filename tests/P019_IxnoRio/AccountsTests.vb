@@ -106,59 +106,50 @@ Namespace P019_IxnoRio
         End Sub
 
         ''' <summary>
-        ''' Anna Becker's first open shift of November 2026: its card trip marked "unbar", then opened, a passenger named
-        ''' and OK pressed; the trip stays "unbar".
+        ''' Anna Becker's first open shift of November 2026: its card trip (row 2) with the given columns ticked, then
+        ''' opened, a text typed into the dialog's box and its OK pressed; gives the list of the shift's trips.
         ''' </summary>
+        Private Shared Function ConfirmCardTrip(ByVal S As ClientSession, ByVal Cols As Integer(), ByVal Box As String, ByVal Value As String, ByVal OkName As String) As ccQuavitoList
+            Dim Abr As Control = S.Open(1)
+            ChooseDriver(S, Abr, "Becker, Anna")
+            ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
+            S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
+            S.Pump(500)
+            Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
+            For Each Col As Integer In Cols
+                ClickCheck(S, Fares, 2, Col)
+            Next
+            S.OnModal(Function(F As Form)
+                          F.Controls.Find(Box, True)(0).Text = Value
+                          CType(F.Controls.Find(OkName, True)(0), ccQuavitoButton).QuavitoClickExtern()
+                          Return True
+                      End Function)
+            Fares.SelectedIndex = 2
+            S.Key(Fares, Keys.Enter)
+            S.OnModal(Nothing)
+            Return Fares
+        End Function
+
+        ''' <summary>The card trip marked "unbar", then opened, a passenger named and OK pressed; it stays "unbar".</summary>
         <Fact>
         Public Sub CardTripMarkedUnbar_OpenedAndConfirmed_StaysUnbar()
             Using Srv As New StandInServer(GrantTariff:=True)
                 ClientSession.Run(Srv,
                     Sub(S)
-                        Dim Abr As Control = S.Open(1)
-                        ChooseDriver(S, Abr, "Becker, Anna")
-                        ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
-                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
-                        S.Pump(500)
-                        Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
-                        ClickCheck(S, Fares, 2, 8)
-                        S.OnModal(Function(F As Form)
-                                      F.Controls.Find("txtFG", True)(0).Text = "Meier"
-                                      CType(F.Controls.Find("quavitoOK", True)(0), ccQuavitoButton).QuavitoClickExtern()
-                                      Return True
-                                  End Function)
-                        Fares.SelectedIndex = 2
-                        S.Key(Fares, Keys.Enter)
-                        S.OnModal(Nothing)
+                        Dim Fares As ccQuavitoList = ConfirmCardTrip(S, {8}, "txtFG", "Meier", "quavitoOK")
                         Assert.True(Fares.Rows(2).ListItem(8).Checked)
                     End Sub)
             End Using
         End Sub
 
-        ''' <summary>
-        ''' The same card trip made a courier run ("Bote") and marked "unbar", then opened, a cost centre entered and OK
-        ''' pressed; the trip stays "unbar".
-        ''' </summary>
+        ''' <summary>The card trip made a courier run ("Bote") and marked "unbar", then opened, a cost centre entered and
+        ''' OK pressed; it stays "unbar".</summary>
         <Fact>
         Public Sub CourierTripMarkedUnbar_OpenedAndConfirmed_StaysUnbar()
             Using Srv As New StandInServer(GrantTariff:=True)
                 ClientSession.Run(Srv,
                     Sub(S)
-                        Dim Abr As Control = S.Open(1)
-                        ChooseDriver(S, Abr, "Becker, Anna")
-                        ClickCheck(S, Lst(Abr.Controls.Find("ShiftSel", True)(0), "lvwSel"), 0)
-                        S.Click(Abr.Controls.Find("tmxBtnNext", True)(0))
-                        S.Pump(500)
-                        Dim Fares As ccQuavitoList = Lst(Abr, "lvwSelFare")
-                        ClickCheck(S, Fares, 2, 7)
-                        ClickCheck(S, Fares, 2, 8)
-                        S.OnModal(Function(F As Form)
-                                      F.Controls.Find("txtKst", True)(0).Text = "4711"
-                                      CType(F.Controls.Find("tmxOK", True)(0), ccQuavitoButton).QuavitoClickExtern()
-                                      Return True
-                                  End Function)
-                        Fares.SelectedIndex = 2
-                        S.Key(Fares, Keys.Enter)
-                        S.OnModal(Nothing)
+                        Dim Fares As ccQuavitoList = ConfirmCardTrip(S, {7, 8}, "txtKst", "4711", "tmxOK")
                         Assert.True(Fares.Rows(2).ListItem(7).Checked)
                         Assert.True(Fares.Rows(2).ListItem(8).Checked)
                     End Sub)
