@@ -968,14 +968,7 @@ Friend Class QuavitoUpdCheck
 
             Result = True
 
-            Select Case Svr.SvrProtocoll.ToLower()
-                Case "http"
-                    Server = "http://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
-                Case "https"
-                    Server = "https://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
-                Case Else
-                    Server = "http://" + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
-            End Select
+            Server = If(Svr.SvrProtocoll.ToLower() = "https", "https://", "http://") + Svr.SvrIp + ":" + Svr.SvrPort.ToString() + Svr.SvrBaseURL
             If Not Server.EndsWith("/") Then Server += "/"
             Server += Me._UpdateBase + "UpdateFile/" + FileName
 
