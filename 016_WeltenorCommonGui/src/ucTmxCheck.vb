@@ -419,37 +419,13 @@ Public Class ucTmxCheck
 
         Dim Rec As New RectangleF(MarginL, MarginH, Me.ClientRectangle.Width - (MarginL + MarginR), Me.ClientRectangle.Height - (MarginB + MarginH))
 
-        Dim SF As New StringFormat
         ' The caption is placed inside Rec as set by TextAlign.
-        SF.Alignment = HorzAlign(_TextAlign)
-        SF.LineAlignment = VertAlign(_TextAlign)
+        Dim SF As StringFormat = New QuavitoCciPblcDrawHlep().GetFormatClass(_TextAlign)
 
         G.DrawString(_Text, Me.Font, B, Rec, SF)
         SF.Dispose()
         B.Dispose()
     End Sub
-
-    Private Shared Function HorzAlign(ByVal A As ContentAlignment) As StringAlignment
-        Select Case A
-            Case ContentAlignment.TopLeft, ContentAlignment.MiddleLeft, ContentAlignment.BottomLeft
-                Return StringAlignment.Near
-            Case ContentAlignment.TopRight, ContentAlignment.MiddleRight, ContentAlignment.BottomRight
-                Return StringAlignment.Far
-            Case Else
-                Return StringAlignment.Center
-        End Select
-    End Function
-
-    Private Shared Function VertAlign(ByVal A As ContentAlignment) As StringAlignment
-        Select Case A
-            Case ContentAlignment.TopLeft, ContentAlignment.TopCenter, ContentAlignment.TopRight
-                Return StringAlignment.Near
-            Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
-                Return StringAlignment.Far
-            Case Else
-                Return StringAlignment.Center
-        End Select
-    End Function
 
     ''' <summary>
     ''' The BtnArr modes use different images for checked and unchecked states. The Arrow modes use
