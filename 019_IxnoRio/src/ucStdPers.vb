@@ -89,7 +89,7 @@ Partial Public Class ucStdPers
                 .Visible = False
             End With
             Me.Controls.Add(_PersSel)
-            Weltenor.Common.Gui.QuavitoGuiHelper.StepHandlerControling(_PersDta, _DelCtrlHdl, Me._KeyDownHdl, True)
+            Weltenor.Common.Gui.QuavitoGuiHelper.StepHandlerControling(_PersSel, _DelCtrlHdl, Me._KeyDownHdl, True)
 
             _PersDta = New ucChldPersData
             With _PersDta
