@@ -79,6 +79,7 @@ Public Class ucTnkSonst
         End If
 
         Try
+            _Ok = True
             Me.cmbZuord.Rows.Clear()
             For Each sht As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 In _ShiftList
                 sht.DisplayMode = 3
@@ -89,7 +90,7 @@ Public Class ucTnkSonst
             Me.cmbZuord.Refresh()
 
         Catch ex As Exception
-
+            _Ok = False
         Finally
 
         End Try
@@ -265,7 +266,7 @@ Public Class ucTnkSonst
                     Select Case True
                         Case sender.Equals(txtBetr)
                             'Prüfen gegen Preis tanken, ist eig. der Labelwert, erlaube evt. negative Liter(rückgabe)
-                            If cmbArt.SelectedIndex = 0 And _val < 0 Then
+                            If (cmbArt.SelectedIndex = 0 Or cmbArt.SelectedIndex = 1) And _val < 0 Then
                                 TmxMsgBox.ShowHint(Me, "Bei Tankbelegen sind nur positive Beträge als Eingabe zulässig!", "Hinweis zur Dateneingabe", ucTmxMsg.SymbolMode.Exclamation)
                                 e.Cancel = True
                             End If
@@ -742,6 +743,14 @@ rueck:
                     'nichts ausgewählt ?!
             End Select
 
+            If _CrntBookItem IsNot Nothing AndAlso _ShiftList IsNot Nothing Then
+                For Each sheet As Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 In _ShiftList
+                    For Each bkItm As Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem In sheet.BookItemCol
+                        If bkItm Is _CrntBookItem Then _sht = sheet
+                    Next
+                Next
+            End If
+
             If _sht IsNot Nothing And _CrntBookItem IsNot Nothing Then
                 ' With -2 the booking is not refilled from the form. The call only checks that a
                 ' VAT set exists for the shift date and returns the booking as the single entry of
@@ -856,6 +865,7 @@ rueck:
             Return
         End If
 
+        If Me.cmbZuord.SelectedRow IsNot Nothing Then
         Select Case True
             ' A trip row is resolved to its shift by fkIdShift, and a shift row is used directly.
             ' Anything else leaves _sht empty and nothing is saved.
@@ -867,6 +877,7 @@ rueck:
             Case Else
                 'nichts ausgewählt ?!
         End Select
+        End If
 
         ' With no booking selected a new one is created; otherwise the selected booking is changed
         ' in place.
