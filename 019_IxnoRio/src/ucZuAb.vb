@@ -387,7 +387,7 @@ Partial Public Class ucZuAb
                     cmbZuord.Enabled = False
                 End If
                 Try
-                    cmbZuord.Text = CType(cmbZuord.SelectedRow.ListItem(0).Tag, QuavitoShiftAccountListExt01).ToString
+                    cmbZuord.Text = CType(cmbZuord.SelectedRow.ListItem(0).Value, QuavitoShiftAccountItemExt01).ToString
                 Catch ex As System.Exception
                 End Try
                 quavitoBtnSave.Enabled = True
@@ -848,7 +848,7 @@ Partial Public Class ucZuAb
                 Else
                     Dim cbk As QuavitoShiftAddBookItem = Nothing
                     For Each sbk As QuavitoShiftAddBookItem In delColl
-                        If (sbk.RelationID = TmpBkItm.RelationID) Then
+                        If (sbk.RelationID.EndsWith(itmRelID)) Then
                             Try
                                 ' The reversal is a clone under a new temporary index, pointing
                                 ' back through fkStornoID. Its amount is negated, so 25.00 is
@@ -1406,6 +1406,7 @@ Partial Public Class ucZuAb
                             Dim BkInfoForm As New frmBkAddInfo
                             BkInfoForm.SetData(CType(Row.Tag, QuavitoShiftAddBookItem).AddData)
                             BkInfoForm.ShowDialog(Me)
+                            BkInfoForm.Dispose()
                             BkInfoForm = Nothing
                         End If
                     End If
@@ -1685,7 +1686,7 @@ Partial Public Class ucZuAb
                     res.Add(dt)
                     dt = dt.AddDays(1D)
 
-                Loop Until (dt.Date >= Me.End.Date)
+                Loop Until (dt.Date > Me.End.Date)
                 Return res
             Catch ex As System.Exception
                 If Not res Is Nothing Then
