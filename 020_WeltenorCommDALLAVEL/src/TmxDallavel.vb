@@ -407,6 +407,8 @@ Public Class TmxDallavel
             End If
             LogIn = False
             GoTo _LogIn_Exit
+          Case Else
+            LogIn = False
         End Select
 
       Else
@@ -1951,11 +1953,14 @@ _GetEmplGrossPymList_Exit:
   ''' </summary>
   Private Function SendRequestNew(DallavelCmd As Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelCommand, ByRef DallavelResp As Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelResponse, xTimeOut As Integer) As Boolean
 
+    ' A client dropped for an answer without keep-alive. The answer lives in the client, so it is
+    ' disposed only in the Finally below, once the answer is read.
+    Dim xDropConn As ObleZa.Net.KsHttpClient2 = Nothing
     Try
       SendRequestNew = True
       If xTimeOut < 3000 Then xTimeOut = 3000
-      ' The client and its file logger are built once and then reused across requests. Only the
-      ' Catch below drops them.
+      ' The client and its file logger are built once and then reused across requests. The
+      ' Catch below and a response without keep-alive drop them.
       If Me._HttpConn Is Nothing Then
         Me._HttpConn = New ObleZa.Net.KsHttpClient2
         Me._HttpConn.FireEvents = True
@@ -1977,10 +1982,10 @@ _GetEmplGrossPymList_Exit:
       ' These four limits are rewritten on every request because IsAvailNew sets the same shared
       ' connection to 2000 ms. Without this, a request that follows an availability check would
       ' run with the short limits.
-      Me._HttpConn.ConnTimeOut = 120000
-      Me._HttpConn.DataTimeOut = 120000
-      Me._HttpConn.RecvTimeOut = 120000
-      Me._HttpConn.SendTimeOut = 120000
+      Me._HttpConn.ConnTimeOut = xTimeOut
+      Me._HttpConn.DataTimeOut = xTimeOut
+      Me._HttpConn.RecvTimeOut = xTimeOut
+      Me._HttpConn.SendTimeOut = xTimeOut
       Me._HttpConn.TcpLoopOkWaitTime = 1
       Me._HttpConn.TcpLoopWaitTime = 50
 
@@ -2010,7 +2015,10 @@ _GetEmplGrossPymList_Exit:
         xResponse = Me._HttpConn.Response
         If (Not xResponse Is Nothing) Then
           With CType(xResponse, ObleZa.Net.Data.Http.KsHttpMessageBase)
-            If Not .KeepAlive Then Me._HttpConn.Dispose()
+            If Not .KeepAlive Then
+              xDropConn = Me._HttpConn
+              Me._HttpConn = Nothing
+            End If
           End With
 
           With xResponse
@@ -2071,6 +2079,14 @@ _GetEmplGrossPymList_Exit:
       Catch exx As Exception
       End Try
       SendRequestNew = False
+    Finally
+      If Not xDropConn Is Nothing Then
+        Try
+          If (Not (xDropConn.Logger Is Nothing)) Then xDropConn.Logger.Dispose()
+          xDropConn.Dispose()
+        Catch exx As Exception
+        End Try
+      End If
     End Try
 
 _SendRequestNew_Exit:
@@ -2143,7 +2159,8 @@ _SendRequestNew_Exit:
       Loop While ((MyTO = False) And (Me._Abort = False) And (h_State.Response Is Nothing))
 
       If (MyTO = True) Or (Me._Abort = True) Then
-        h_State.Response.Close()
+        tmx_HttpRqst.Abort()
+        If Not h_State.Response Is Nothing Then h_State.Response.Close()
         SendRequestOld = False
         GoTo _SendRequestOld_Exit
       End If
@@ -2166,12 +2183,14 @@ _SendRequestNew_Exit:
         If Not .ContentType.ToLower.Equals(cContTypeJsn.ToLower) Then
           Dim Typ As String = .ContentType.ToLower
           Dim JsnErrStr As String = String.Empty
+          RequestStream = .GetResponseStream
           Do
             tmpRead = RequestStream.Read(tmpBuff, 0, tmpBuff.Length)
             tmpNumBytes += tmpRead
             rcvStream.Write(tmpBuff, 0, tmpRead)
-          Loop While ((tmpNumBytes < ContentLenght) And (Me._Abort = False))
+          Loop While ((tmpRead > 0) And (tmpNumBytes < ContentLenght) And (Me._Abort = False))
           JsnErrStr = New System.Text.UTF8Encoding().GetString(rcvStream.ToArray)
+          .Close()
           SendRequestOld = False
           GoTo _SendRequestOld_Exit
         End If
@@ -2197,7 +2216,7 @@ _SendRequestNew_Exit:
           ' wait loop after the first pass and return False.
           If Not Me._Abort Then Me._Abort = YY.Abort
         End If
-      Loop While ((tmpNumBytes < ContentLenght) And (Me._Abort = False))
+      Loop While ((tmpRead > 0) And ((ContentLenght < 0) Or (tmpNumBytes < ContentLenght)) And (Me._Abort = False))
 
       RequestStream.Close()
       RequestStream.Dispose()
@@ -2307,6 +2326,7 @@ _SendRequestOld_Exit:
         ' description, for example "NotFound -> Not Found".
         If (.StatusCode <> HttpStatusCode.OK) Then
           Result = .StatusCode.ToString & " -> " & .StatusDescription
+          .Close()
           IsAvailOld = False
           GoTo _IsAvailOld_Exit
         End If
@@ -2316,11 +2336,11 @@ _SendRequestOld_Exit:
       End With
 
 
-      ' Reading stops at the first read that returns fewer than 8192 bytes.
+      ' Reading stops at the first read that returns no bytes.
       Do
         tmpRead = RequestStream.Read(tmpBuff, 0, tmpBuff.Length)
         rcvStream.Write(tmpBuff, 0, tmpRead)
-      Loop While tmpRead >= tmpBuff.Length
+      Loop While tmpRead > 0
 
       RequestStream.Close()
       RequestStream.Dispose()
