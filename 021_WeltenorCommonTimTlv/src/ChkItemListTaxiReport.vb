@@ -271,11 +271,15 @@ Public Class ChkItemListTaxiReport
 
             If xmlAna.AnalizeData(Data) Then
                 sDataStr = xmlAna.ItemList
-                ' Decoding still goes on after this message. An empty string decodes to zero
-                ' bytes, and then the missing-tag checks fail.
-                If String.IsNullOrEmpty(sDataStr) Then _ErrMsgs = "ERROR: NO ITEMDATA FOUND IN XML-STRING!" & vbCrLf & vbCrLf
+                ' Decoding stops after this message. An empty string would decode to zero
+                ' bytes, and then the missing-tag checks would fail.
+                If String.IsNullOrEmpty(sDataStr) Then
+                    _ErrMsgs = "ERROR: NO ITEMDATA FOUND IN XML-STRING!" & vbCrLf & vbCrLf
+                    Return False
+                End If
             Else
                 _ErrMsgs = "ERROR: CAN'T ANALYSE XML-DATA!" & vbCrLf & vbCrLf
+                Return False
             End If
 
         Else
