@@ -102,8 +102,8 @@ Public Class ChkItemListTaxiTransact
                 ' -1 means no B0 tag was decoded.
                 Return -1
             Else
-                ' Integer division drops the remainder. Example: a B0 value of 12345 gives 12.
-                Return CDec(Me._tlvB0.IntValue \ 1000)
+                ' Meters to kilometers, keeping the fraction. Example: a B0 value of 12345 gives 12.345.
+                Return CDec(Me._tlvB0.IntValue) / 1000D
             End If
         End Get
     End Property
@@ -362,10 +362,13 @@ Public Class ChkItemListTaxiTransact
             Dim ClsXml As New quavitoXmlAnalyst
             If ClsXml.AnalizeData(Data) Then
                 sBase64 = ClsXml.ItemList
-                If String.IsNullOrEmpty(sBase64) Then _
-                     Me._ErrMsgs = "ERROR: NO ITEMDATA FOUND IN XML-STRING!" & vbNewLine & vbNewLine
+                If String.IsNullOrEmpty(sBase64) Then
+                    Me._ErrMsgs = "ERROR: NO ITEMDATA FOUND IN XML-STRING!" & vbNewLine & vbNewLine
+                    Return False
+                End If
             Else
                 Me._ErrMsgs = "ERROR: CAN'T ANALYSE XML-DATA!" & vbNewLine & vbNewLine
+                Return False
             End If
         Else
             ' Data is taken as base64 text directly. Nothing makes FromBase64String throw, and
