@@ -139,7 +139,7 @@ Public Class IxlaLinBcdSigned
                 Else
                     ' Math.Sign gives -1, 0 or 1, cast straight to QuavitoSignType. A zero value
                     ' therefore sets the enum's zero member.
-                    Me._Sign = CType(Sign(Value), QuavitoSignType)
+                    Me._Sign = CType(Math.Sign(Value), QuavitoSignType)
                 End If
                 ' Me.IntToByteArray resolves to the private encoder of this class, which flips the
                 ' value by the current _Sign before the base encoder sees it.
