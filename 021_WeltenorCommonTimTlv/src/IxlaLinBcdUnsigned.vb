@@ -95,7 +95,7 @@ Public Class IxlaLinBcdUnsigned
             Try
                 ' CInt rounds half to even, e.g. 2.5 becomes 2. Values beyond Integer range throw,
                 ' and the stored value is then emptied.
-                MyBase.IntValue = CInt(Value)
+                MyBase.TimValue = IntToBcdByteArray(CInt(Value))
             Catch ex As Exception
                 Me._LastExcept = ex
                 MyBase.TimValue = New Byte() {}
@@ -146,9 +146,11 @@ Public Class IxlaLinBcdUnsigned
             If Value.Length > 3 Then Exit Function
             If Value.Length = 3 Then
                 ' Three bytes give up to six digits. Example: 12 34 56 gives 123456.
+                If BcdToInt(Value(0)) < 0 OrElse BcdToInt(Value(1)) < 0 OrElse BcdToInt(Value(2)) < 0 Then Exit Function
                 Return BcdToInt(Value(0)) * 10000 + BcdToInt(Value(1)) * 100 _
                           + BcdToInt(Value(2))
             ElseIf Value.Length = 2 Then
+                If BcdToInt(Value(0)) < 0 OrElse BcdToInt(Value(1)) < 0 Then Exit Function
                 Return BcdToInt(Value(0)) * 100 + BcdToInt(Value(1))
             ElseIf Value.Length = 1 Then
                 Return BcdToInt(Value(0))
@@ -159,6 +161,17 @@ Public Class IxlaLinBcdUnsigned
             _LastExcept = ex
         End Try
 
+    End Function
+
+    Private Function IntToBcdByteArray(ByVal Value As Integer) As Byte()
+        If Value < 0 OrElse Value > 999999 Then Throw New System.ArgumentOutOfRangeException("Value")
+        Dim Digits As String = Value.ToString("D")
+        If Digits.Length Mod 2 = 1 Then Digits = "0" & Digits
+        Dim Result(Digits.Length \ 2 - 1) As Byte
+        For i As Integer = 0 To Result.Length - 1
+            Result(i) = Convert.ToByte(Digits.Substring(i * 2, 2), 16)
+        Next
+        Return Result
     End Function
 
 End Class
