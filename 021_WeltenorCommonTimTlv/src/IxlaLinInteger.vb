@@ -126,24 +126,23 @@ Public Class IxlaLinInteger
         IntToByteArray = New Byte() {}
         Try
             Dim fs As New MemoryStream(4)
-            ' Any negative Value lands in this branch. CByte then throws, and an empty array is
-            ' returned with _LastExcept set.
-            If Value < 256 Then
+            ' Negative values are written as four bytes (two's complement) in the last branch.
+            If Value >= 0 AndAlso Value < 256 Then
                 fs.WriteByte(CByte(Value))
-            ElseIf Value < 65536 Then
+            ElseIf Value >= 0 AndAlso Value < 65536 Then
                 ' Low byte first. Example: 300 gives 2C 01.
                 fs.WriteByte(CByte(Value Mod 256))
                 ' For 256..65535 this equals Value >> 8. Example: 300 >> 8 = 1.
                 fs.WriteByte(CByte(Sign(Value) * Abs(Value >> 8)))
-            ElseIf Value < 16777216 Then
-                fs.WriteByte(CByte(Value Mod 256))
-                fs.WriteByte(CByte(Sign(Value) * Abs(Value >> 8)))
-                fs.WriteByte(CByte(Value << 16))
+            ElseIf Value >= 0 AndAlso Value < 16777216 Then
+                fs.WriteByte(CByte(Value And &HFF))
+                fs.WriteByte(CByte((Value >> 8) And &HFF))
+                fs.WriteByte(CByte((Value >> 16) And &HFF))
             Else
-                fs.WriteByte(CByte(Value Mod 256))
-                fs.WriteByte(CByte(Sign(Value) * Abs(Value >> 8)))
-                fs.WriteByte(CByte(Value << 16))
-                fs.WriteByte(CByte(Value << 24))
+                fs.WriteByte(CByte(Value And &HFF))
+                fs.WriteByte(CByte((Value >> 8) And &HFF))
+                fs.WriteByte(CByte((Value >> 16) And &HFF))
+                fs.WriteByte(CByte((Value >> 24) And &HFF))
             End If
             ' MemoryStream.ToArray still works after Close, so the bytes can be read after the
             ' stream is closed.
