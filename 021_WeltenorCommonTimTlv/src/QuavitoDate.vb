@@ -125,6 +125,8 @@ Partial Public Structure QuavitoDate
             ' empty result.
             _Mode = Mode
 
+            If Not _IsValid Then Return String.Empty
+
             Select Case Mode
 
                 Case StrgMode.DateAndTime
