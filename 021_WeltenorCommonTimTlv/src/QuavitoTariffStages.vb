@@ -163,11 +163,11 @@ Implements IQuavitoTexDecoding
     End Function
     Public Property IsValid() As Boolean Implements Common.TimTlv.IQuavitoTexDecoding.IsValid
         Get
-            ' Valid means at least one stage is stored; the setter ignores its value.
-            Return _DtaCol.Count > 0
+            ' Valid means the stored flag is set and at least one stage is stored.
+            Return _IsValid AndAlso _DtaCol.Count > 0
         End Get
         Set(value As Boolean)
-
+            _IsValid = value
         End Set
     End Property
 #End Region
