@@ -170,17 +170,29 @@ Public Class QuavitoTimBaseObject
             ' that cannot seek throws here, and the exception is recorded below.
             Data.Position = Offset
             Dim vTagLen(1) As Byte
-            Data.Read(vTagLen, 0, 2)
+            If Not ReadFull(Data, vTagLen, 2) Then Throw New EndOfStreamException()
             ' The length byte is at most 255 and the buffer holds 256 bytes, so this read always
-            ' fits. Bytes left from a longer earlier value stay in the buffer, but TimValue and
-            ' ToTlv never return more than _TimLen bytes.
-            Data.Read(_TimValue, 0, CInt(vTagLen(1)))
+            ' fits. The value is read into a fresh buffer and copied only once all of it has
+            ' arrived; TimValue and ToTlv never return more than _TimLen bytes.
+            Dim vValue(255) As Byte
+            If Not ReadFull(Data, vValue, CInt(vTagLen(1))) Then Throw New EndOfStreamException()
+            Array.Copy(vValue, _TimValue, vValue.Length)
             _TimLen = vTagLen(1)
             _TimTag = vTagLen(0)
         Catch ex As Exception
             _LastExcept = ex
         End Try
     End Sub
+
+    Private Shared Function ReadFull(ByVal Data As IO.Stream, ByVal Buffer() As Byte, ByVal Count As Integer) As Boolean
+        Dim vDone As Integer = 0
+        Do While vDone < Count
+            Dim vRead As Integer = Data.Read(Buffer, vDone, Count - vDone)
+            If vRead <= 0 Then Return False
+            vDone += vRead
+        Loop
+        Return True
+    End Function
 
 
     ''' <summary>
