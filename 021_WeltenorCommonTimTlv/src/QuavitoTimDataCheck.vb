@@ -254,7 +254,7 @@ Partial Public Class QuavitoTimCheckObj
             .Add("D0", "TIM first month of periode")
             .Add("D1", "TIM last month of periode")
             .Add("D2", "TIM seq.nr. first trans. of periode")
-            .Add("D3", "TIM seq.nr. first trans. of periode")
+            .Add("D3", "TIM seq.nr. last trans. of periode")
             .Add("D4", "TIM Hashcode report")
 
             .Add("D8", "TIM turnover")
@@ -300,9 +300,9 @@ Partial Public Class QuavitoTimCheckObj
                 End If
                 _Itm = New QuavitoTimCheckObj
                 If _Itm.CheckData(_TimItm) = False Then
-                    ' Codes are dictionary keys, so a second failing child makes this Add throw.
-                    ' The catch then sets Result to Nothing and returns False.
-                    _DataErr.Add(106, "Container-Item conversion error!")
+                    ' Codes are dictionary keys, so further failing children keep a single entry
+                    ' for this code.
+                    _DataErr(106) = "Container-Item conversion error!"
                 End If
                 Result.Add(_Itm)
                 _LastPos += 2 + _ItemLen
