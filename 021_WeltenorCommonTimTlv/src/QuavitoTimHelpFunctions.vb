@@ -189,7 +189,7 @@ Public Class QuavitoTimHelpFunctions
                     SB.AppendLine("Fahrtende.......: " & .EndDate.ToString("dd/MM/yyyy HH:mm:ss") & vbCrLf)
                     SB.AppendLine("Fahrpreis.......: " & .Price.ToString("#,##0.00") & " Euro" & vbCrLf)
                     SB.AppendLine("Fahrer..........: " & X.Driver.ToString & vbCrLf)
-                    SB.AppendLine("Fahrer Rohdaten.: " & X.Driver.ToString & vbCrLf)
+                    SB.AppendLine("Fahrer Rohdaten.: " & X.DriverRaw & vbCrLf)
                     SB.AppendLine("Fahrtstrecke....: " & CDec(X.Distance / 1000).ToString("#,##0.0000") & vbCrLf)
                     SB.AppendLine("Fahrtstr.bes....: " & CDec(X.HiredDistance / 1000).ToString("#,##0.0000") & vbCrLf)
                     SB.AppendLine("UmsatzSt........: " & .VAT.ToString("#,##0.00") & " Euro" & vbCrLf)
