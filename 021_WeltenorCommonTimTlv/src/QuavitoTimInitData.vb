@@ -304,8 +304,8 @@ Public Class QuavitoTimInitData
                 .AppendLine("Report-SeqNr..: " & rd.ReportSeqNr.ToString)
                 .AppendLine("Steuerpfl.....: " & rd.TpId)
                 .AppendLine("TIM-Nr........: " & rd.TpIdNr.ToString)
-                .AppendLine("Start Seq.Nr..: " & rd.TransActSeqNrEnde.ToString)
-                .AppendLine("Ende Seq.Nr...: " & rd.TransActSeqNrStart.ToString)
+                .AppendLine("Start Seq.Nr..: " & rd.TransActSeqNrStart.ToString)
+                .AppendLine("Ende Seq.Nr...: " & rd.TransActSeqNrEnde.ToString)
 
                 Dim c As Weltenor.Common.TimTlv.QuavitoTimContainer
                 ' Indexes 0 to 9 cover the ten container slots, and empty slots are skipped.
@@ -459,6 +459,7 @@ Public Class QuavitoTimInitData
                                     End If
                                 Catch ex As Exception
                                     _X509 = Nothing
+                                    Return False
                                 End Try
                             Else
                                 Return False
