@@ -516,7 +516,7 @@ Partial Public Class QuavitoTimReport
 
             Do
                 dStr = cnt.ReadLine
-                If Not String.IsNullOrEmpty(dStr) Then
+                If dStr IsNot Nothing Then
                     i += 1
                     Select Case i
                         Case 1 To 10
@@ -535,8 +535,8 @@ Partial Public Class QuavitoTimReport
                         Case 13 : Me.TotalDistance = UInteger.Parse(dStr, _CI)
                         Case 14 : Me.HiredDistance = UInteger.Parse(dStr, _CI)
                         Case 15 : Me.Hirings = Integer.Parse(dStr, _CI)
-                        Case 16 : Me.Supplements = Integer.Parse(dStr, _CI)
-                        Case 17 : Me.TotalFare = Integer.Parse(dStr, _CI)
+                        Case 16 : Me.Supplements = Decimal.Parse(dStr, _CI)
+                        Case 17 : Me.TotalFare = Decimal.Parse(dStr, _CI)
                         Case 18 : Me.ShiftStartDate = DateTime.Parse(dStr, _CI)
                         Case 19 : Me.ReportDate = DateTime.Parse(dStr, _CI)
                         Case 20 : _Sig = dStr
@@ -547,15 +547,16 @@ Partial Public Class QuavitoTimReport
                         Case 25 : Me.TotKm = UInteger.Parse(dStr, _CI)
                         Case 26 : Me.BesKm = UInteger.Parse(dStr, _CI)
                         Case 27 : Me.Touren = Integer.Parse(dStr, _CI)
-                        Case 28 : Me.TotUms = Integer.Parse(dStr, _CI)
-                        Case 29 : Me.ShiftStart = DateTime.Parse(dStr, _CI)
-                        Case 30 : Me.ReportSeqNr = UInteger.Parse(dStr, _CI)
-                        Case 31 : Me.TransActSeqNrStart = UInteger.Parse(dStr, _CI)
-                        Case 32 : Me.TransActSeqNrEnde = UInteger.Parse(dStr, _CI)
-                        Case 33 : Me.IsOldFormat = dStr.Equals("1")
+                        Case 28 : Me.Zuschl = Decimal.Parse(dStr, _CI)
+                        Case 29 : Me.TotUms = Decimal.Parse(dStr, _CI)
+                        Case 30 : Me.ShiftStart = DateTime.Parse(dStr, _CI)
+                        Case 31 : Me.ReportSeqNr = UInteger.Parse(dStr, _CI)
+                        Case 32 : Me.TransActSeqNrStart = UInteger.Parse(dStr, _CI)
+                        Case 33 : Me.TransActSeqNrEnde = UInteger.Parse(dStr, _CI)
+                        Case 34 : Me.IsOldFormat = dStr.Equals("1")
                         ' Setting True through the property also creates containers for any slots
                         ' still empty.
-                        Case 34 : Me.IsDummy = dStr.Equals("1")
+                        Case 35 : Me.IsDummy = dStr.Equals("1")
                     End Select
                 End If
 
@@ -575,7 +576,7 @@ Partial Public Class QuavitoTimReport
     ''' <remarks>
     '''  updated: 14.01.2010
     ''' </remarks>
-    Public Function ToQuavitoString(ByVal IsOk As Boolean) As String
+    Public Function ToQuavitoString(ByRef IsOk As Boolean) As String
         Dim sb As StringBuilder
         Dim i As Integer
 
@@ -592,7 +593,7 @@ Partial Public Class QuavitoTimReport
                         _Container(i) = New QuavitoTimContainer
                         _Container(i).ContainerID = i
                     End If
-                    ' On reading, each container takes exactly one non-empty line, so a
+                    ' On reading, each container takes exactly one line, so a
                     ' container's text must be a single line with no line breaks.
                     sb.AppendLine(_Container(i).ToQuavitoString())
                 Next
