@@ -297,7 +297,7 @@ End Class
             ' A negative value or one above 99999999 is ignored, and the previous value stays.
             If _DecTmp < 0 Then Exit Property
             If _DecTmp > 99999999 Then Exit Property
-            _DecTmp = System.Math.Abs(value)
+            _DecTmp = Decimal.Truncate(System.Math.Abs(value))
             _ValStr = _DecTmp.ToString()
             ' Example: 12345 becomes "012345", stored as 01 23 45.
             If (_ValStr.Length / 2) <> (_ValStr.Length \ 2) Then _ValStr = "0" & _ValStr
