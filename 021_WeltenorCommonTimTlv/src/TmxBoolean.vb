@@ -53,16 +53,18 @@ Public Structure TmxBoolean
       Data = (String.Empty & Data).Trim
 
       ' Boolean.TryParse accepts "True"/"False" in any case. When it fails, it sets _Value to
-      ' False, and only "0" or "1" can still change it. Any other text leaves False.
+      ' False, and only "0" or "1" can still change it. Any other text is rejected.
       If Not Boolean.TryParse(Data, _Value) Then
         Data = (String.Empty & Data).Trim
         'May be 1/0 or On/Off
         If Data.Equals("0") Or Data.Equals("1") Then
           retVal = True
           _Value = Data.Equals("1")
+        Else
+          retVal = False
         End If
       End If
-      _IsValid = True
+      _IsValid = retVal
 
     Catch ex As Exception
       Infos &= "TmxTEXboolean - decoding ERROR -> " & ex.Message & vbCrLf
