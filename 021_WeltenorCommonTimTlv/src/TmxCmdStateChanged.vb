@@ -228,6 +228,7 @@ Read_Done:
          _TaxiOcc = Nothing
          _PowerFail = Nothing
          _EventTime = Nothing
+         _Speed = Nothing
 
 
          myMsg = String.Empty
@@ -242,6 +243,7 @@ Read_Done:
             _EventTime.SetData(.itmEventTime)
             _SeatContact.SetData(.itmSeatContact)
             _TaxiOcc.SetData(.itmTaxiOccupied)
+            _Speed.SetData(.itmSpeed)
             _PowerFail.SetData(.itmPowerFail)
             _DrvrAbsnt.SetData(.itmDriverAbsentTime)
             _DrvrAbsntKm.SetData(.itmDriverAbsentKm)
@@ -271,6 +273,7 @@ Read_Done:
          ok = ChkData(myMsg)
          ' The raw text is kept only for a valid driver-absent message, so GetDrvAbsObj can
          ' parse it again later.
+         _RawDataDrv = String.Empty
          If ok And (IsDriverAbsent) Then _RawDataDrv = Data
          prctFromDataString = ok
 

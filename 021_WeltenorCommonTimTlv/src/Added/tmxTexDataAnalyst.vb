@@ -36,6 +36,7 @@ Public Class tmxTexDataAnalyst
     Public ReadOnly Property itmEventTime As TmxDate
     Public ReadOnly Property itmEventSpan As TmxTimeSpan
     Public ReadOnly Property itmMaxSpeed As TmxNumeric
+    Public ReadOnly Property itmSpeed As TmxNumeric
     Public ReadOnly Property itmCarID As TmxNumeric
     Public ReadOnly Property itmShtNbrEmptTrips As TmxNumeric
     Public ReadOnly Property itmShtWaitTimeCosts As TmxNumeric
@@ -134,6 +135,7 @@ Public Class tmxTexDataAnalyst
             Case TmxTexDataFields.cEVENTTIME : tOk = _itmEventTime.FromDataString(Value, tInf)
             Case TmxTexDataFields.cEVENTSPAN : tOk = _itmEventSpan.FromDataString(Value, tInf)
             Case TmxTexDataFields.cMAXSPEED : tOk = _itmMaxSpeed.FromDataString(Value, tInf)
+            Case TmxTexDataFields.cSPEED : tOk = _itmSpeed.FromDataString(Value, tInf)
             Case TmxTexDataFields.cCARID : tOk = _itmCarID.FromDataString(Value, tInf)
             Case TmxTexDataFields.cSHTNBREMTTRPS : tOk = _itmShtNbrEmptTrips.FromDataString(Value, tInf)
             Case TmxTexDataFields.cSHTWAITTMECST : tOk = _itmShtWaitTimeCosts.FromDataString(Value, tInf)
