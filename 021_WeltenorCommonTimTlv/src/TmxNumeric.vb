@@ -79,7 +79,7 @@ Public Structure TmxNumeric
                                 CultureInfo.InvariantCulture, _
                                 Me._Value)
 
-      Me._IsValid = True
+      Me._IsValid = retVal
     Catch ex As Exception
       Infos &= "TmxTEXNumeric - decoding ERROR -> " & ex.Message & vbCrLf
       _IsValid = False
