@@ -131,7 +131,7 @@ Public Class TmxTexDataFields
       If AsXml Then
         ' For example, SequenceID 42 gives "<SequenceID>42</SequenceID>" in XML and "SequenceID:
         ' 42" as plain text.
-        myline = MakeXmlO(FieldName) & Data.ToDataString(IsOk) & MakeXmlC(FieldName)
+        myline = MakeXmlO(FieldName) & System.Security.SecurityElement.Escape(Data.ToDataString(IsOk)) & MakeXmlC(FieldName)
       Else
         myline = FieldName & ": " & Data.ToDataString(IsOk)
       End If
