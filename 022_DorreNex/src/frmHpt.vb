@@ -252,6 +252,7 @@ EndFor:
                 .KeepAlive = False
                 tmpResp = .GetResponse()
             End With
+            tmpResp.Close()
 
         Catch ex As Exception
             HasUpdate = False
@@ -289,6 +290,8 @@ EndFor:
             Dim tmpSR As New StreamReader(tmpResp.GetResponseStream, New System.Text.ASCIIEncoding())
 
             Dim tmpStrB64 As String = tmpSR.ReadToEnd
+            tmpSR.Close()
+            tmpResp.Close()
             Dim tmpStr As String = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(tmpStrB64))
 
             Dim tmpDta As New IO.StringReader(tmpStr)
@@ -362,6 +365,8 @@ EndFor:
             Dim tmpSR As New StreamReader(tmpResp.GetResponseStream, New System.Text.ASCIIEncoding())
 
             Dim tmpStr As String = tmpSR.ReadToEnd
+            tmpSR.Close()
+            tmpResp.Close()
 
             UpdLog = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(tmpStr))
 
@@ -401,6 +406,8 @@ EndFor:
             Dim tmpSR As New StreamReader(tmpResp.GetResponseStream, New System.Text.ASCIIEncoding())
 
             Dim tmpStrB64 As String = tmpSR.ReadToEnd
+            tmpSR.Close()
+            tmpResp.Close()
             Dim tmpStr As String = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(tmpStrB64))
 
             UpdList = tmpStr
@@ -503,6 +510,7 @@ EndFor:
     Private Function DownLoadFile(ByVal Svr As QuavitoSvrInfo, ByVal FileName As String, ByVal FileSize As Integer, _
                                   ByVal TargetPath As String, ByRef ProgrBar As ProgressBar, ByVal Fakt As Integer) As Boolean
         Dim wFs As FileStream = Nothing
+        Dim tmpBR As BinaryReader = Nothing
 
         Try
             Dim tmpDirInf As New DirectoryInfo(TargetPath)
@@ -527,7 +535,7 @@ EndFor:
             End With
 
             Dim tmpBD(8191) As Byte
-            Dim tmpBR As New BinaryReader(tmpResp.GetResponseStream)
+            tmpBR = New BinaryReader(tmpResp.GetResponseStream)
 
             wFs = New FileStream(TargetPath & FileName, FileMode.Create)
             Dim tmpBW As New BinaryWriter(wFs)
@@ -551,7 +559,11 @@ EndFor:
                 ProgrBar.Update()
                 Application.DoEvents()
 
-            Loop Until (tmpGesAnz >= FileSize) Or _Abbort
+            Loop Until (tmpGesAnz >= FileSize) Or _Abbort Or tmpAnz = 0
+
+            If tmpAnz = 0 AndAlso tmpGesAnz < FileSize Then
+                DownLoadFile = False
+            End If
 
             tmpBW.Flush()
             wFs.Flush()
@@ -566,6 +578,12 @@ EndFor:
             If Not wFs Is Nothing Then
                 Try
                     wFs.Close()
+                Catch ex As Exception
+                End Try
+            End If
+            If Not tmpBR Is Nothing Then
+                Try
+                    tmpBR.Close()
                 Catch ex As Exception
                 End Try
             End If
@@ -739,7 +757,7 @@ EndFor:
             Else
                 MsgBox(System.AppDomain.CurrentDomain.BaseDirectory, MsgBoxStyle.OkOnly)
 
-                If _UpdType.Type.ToLower = "cnp" Then
+                If _UpdType.Type.ToLower = "cnp" AndAlso Not tmpHasError Then
 
                     For Each itm As FileItem In tmpCol
                         Me.Label1.Text = "Kopiere Datei """ & itm.FileName & """"

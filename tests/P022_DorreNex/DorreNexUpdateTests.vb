@@ -56,10 +56,10 @@ Namespace P022_DorreNex
             End Using
         End Sub
 
-        ''' <summary>The line drops partway through the second file: DownLoadFile keeps waiting for the missing bytes
-        ''' until the user presses "Abbruch"; the update then ends as cancelled and nothing is copied.</summary>
+        ''' <summary>The line drops partway through the second file: DownLoadFile stops at the missing bytes without the
+        ''' user pressing "Abbruch"; the update then ends with an error and nothing is copied.</summary>
         <Fact>
-        Public Sub UpdateRun_DownloadBreaksPartway_AbortLeavesInstalledFilesAlone()
+        Public Sub UpdateRun_DownloadBreaksPartway_ReportsErrorAndLeavesInstalledFilesAlone()
             Using env As New UpdateEnvironment()
                 env.AddUpdateFile("p022_alpha.txt", Text.Encoding.UTF8.GetBytes("neue Fassung"))
                 env.AddUpdateFile("p022_beta.bin", RandomBytes(150000))
@@ -69,8 +69,8 @@ Namespace P022_DorreNex
 
                 Dim seen As UiSeen = RunUpdater(clickNews:=False, clickUpdate:=True, abortWhenStalled:=True)
 
-                Assert.True(seen.AbortPressed)
-                Assert.Contains("Das Update wurde abgebrochen...!", seen.Messages)
+                Assert.DoesNotContain("Das Update wurde abgebrochen...!", seen.Messages)
+                Assert.Contains("Beim Update traten Fehler auf!", seen.Messages)
                 Assert.Equal("Download Datei 2 von 2", seen.FinalLabel)
                 Assert.Equal("alte Fassung", File.ReadAllText(env.InstalledFile("p022_alpha.txt")))
                 Assert.Equal("alte Fassung", File.ReadAllText(env.InstalledFile("p022_beta.bin")))
@@ -170,7 +170,7 @@ Namespace P022_DorreNex
             Private _Still As Integer
 
             Public Function Run(ByVal clickNews As Boolean, ByVal clickUpdate As Boolean, ByVal abortWhenStalled As Boolean) As UiSeen
-                ' DorreNex.exe.config raises the connection limit (frmHpt leaves its answers open); this domain
+                ' DorreNex.exe.config raises the connection limit; this domain
                 ' does not read that file, so the same limit is set here.
                 ServicePointManager.DefaultConnectionLimit = 64
                 _AbortWhenStalled = abortWhenStalled
