@@ -126,16 +126,16 @@ Partial Public Class ucShtDta2
                             Case Windows.Forms.DialogResult.Cancel
                             Case Windows.Forms.DialogResult.Yes
                                 storno = True
-                                ' Errors while deserializing or deleting are swallowed, and the
-                                ' row is removed from the list whether or not the deletion
+                                ' An error while deserializing is shown to the user,
+                                ' and the row is removed from the list only when the deletion
                                 ' succeeded.
                                 Try
                                     Dim kstDta As tdt.ShiftTripMovement.QuavitoShiftAddBookItem
                                     kstDta = tdt.ShiftTripMovement.QuavitoShiftAddBookItem.Deserial(e.Row.Tag)
-                                    Me.DeleteCrntData(kstDta)
+                                    If Me.DeleteCrntData(kstDta) Then LvwSelKst.Rows.Remove(e.Row)
                                 Catch ex As Exception
+                                    tgg.QuavitoMsgBox.ShowError(Me, "Verarbeitungsfehler", "", "[ucShtDta2].[LvwSelKst_QuavitoRowDoubleClicked]", ex, tgg.ucQuavitoMsg.SymbolMode.Critical)
                                 End Try
-                                LvwSelKst.Rows.Remove(e.Row)
                                 Me.LvwSelKst.Invalidate()
                                 Me.Invalidate()
                         End Select
@@ -184,10 +184,10 @@ Partial Public Class ucShtDta2
                                 Try
                                     Dim kstDta As tdt.ShiftTripMovement.QuavitoShiftAddBookItem
                                     kstDta = tdt.ShiftTripMovement.QuavitoShiftAddBookItem.Deserial(e.Row.Tag)
-                                    Me.DeleteCrntData(kstDta)
+                                    If Me.DeleteCrntData(kstDta) Then LvwSelKst.Rows.Remove(e.Row)
                                 Catch ex As Exception
+                                    tgg.QuavitoMsgBox.ShowError(Me, "Verarbeitungsfehler", "", "[ucShtDta2].[LvwSelKst_QuavitoRowDoubleClicked]", ex, tgg.ucQuavitoMsg.SymbolMode.Critical)
                                 End Try
-                                LvwSelKst.Rows.Remove(e.Row)
                                 Me.LvwSelKst.Invalidate()
                                 Me.Invalidate()
                         End Select
@@ -239,10 +239,10 @@ Partial Public Class ucShtDta2
                                 Try
                                     Dim kstDta As tdt.ShiftTripMovement.QuavitoShiftAddBookItem
                                     kstDta = tdt.ShiftTripMovement.QuavitoShiftAddBookItem.Deserial(e.Row.Tag)
-                                    Me.DeleteCrntData(kstDta)
+                                    If Me.DeleteCrntData(kstDta) Then LvwSelKst.Rows.Remove(e.Row)
                                 Catch ex As Exception
+                                    tgg.QuavitoMsgBox.ShowError(Me, "Verarbeitungsfehler", "", "[ucShtDta2].[LvwSelKst_QuavitoRowDoubleClicked]", ex, tgg.ucQuavitoMsg.SymbolMode.Critical)
                                 End Try
-                                LvwSelKst.Rows.Remove(e.Row)
                                 Me.LvwSelKst.Invalidate()
                                 Me.Invalidate()
                         End Select
