@@ -290,6 +290,7 @@ Partial Public Class ucShtDta2
 
 
     Friend Function QuavitoSetListData(ByVal SelectedShifts As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol, ByVal PersAddData As Personal.TmxPersonAddData01Col) As Boolean
+        QuavitoSetListData = True
         InitLists()
 
         _VatItemCol = VATList
