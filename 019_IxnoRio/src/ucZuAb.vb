@@ -339,7 +339,7 @@ Partial Public Class ucZuAb
                     cmbZuord.Enabled = False
                 End If
                 Try
-                    cmbZuord.Text = CType(cmbZuord.SelectedRow.ListItem(0).Tag, QuavitoTripItem).ToString
+                    cmbZuord.Text = CType(cmbZuord.SelectedRow.ListItem(0).Value, QuavitoTripItem).ToString
                 Catch ex As System.Exception
                 End Try
                 quavitoBtnSave.Enabled = True
