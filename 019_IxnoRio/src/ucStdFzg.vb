@@ -334,18 +334,20 @@ Public Class ucStdFzg
             ' shows none.
             FzgMsg1.Visible = False
             FzgMsg2.Visible = False
+            Dim iCnt As Integer = 0
             For I As Integer = 1 To _RsFzgMsg.RowCount
                 If _RsFzgMsg(I)("FzgID").GetInt32() = FzgID Then
                     Dim iIdx As Integer = 0
                     yR = _RsFzgMsg(I)
-                    If Not FzgMsg1.Visible Then
+                    iCnt += 1
+                    If iCnt = 1 Then
                         FzgMsg1.QuavitoInitControl(_GtwAcc)
                         FzgMsg1.SetData(yR)
-                    ElseIf Not FzgMsg2.Visible Then
+                    ElseIf iCnt = 2 Then
                         FzgMsg2.QuavitoInitControl(_GtwAcc)
                         FzgMsg2.SetData(yR)
+                        Exit For
                     End If
-                    Exit For
                 End If
 
             Next I
