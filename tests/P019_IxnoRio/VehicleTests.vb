@@ -55,6 +55,26 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>B-TX 101 with a second open message (its certificate runs out, besides the lost data transfer): marked in
+        ''' the list, it shows both, one in each message panel.</summary>
+        <Fact>
+        Public Sub MasterData_VehicleWithTwoMessages_MarkedShowsBoth()
+            Using Srv As New StandInServer()
+                Dim Msg As DataServer.DataRecord = DataServer.DataStore.Table("vehicle_messages.txt").AddNew("Test")
+                Msg("vehicle") = "1" : Msg("type") = "1000" : Msg("created") = "2026-12-02 08:00"
+                Msg("text") = "Das Zertifikat der TIM-Karte TS-0011 läuft ab." : Msg("guid") = Guid.NewGuid.ToString
+                ClientSession.Run(Srv, Sub(S)
+                    S.Messages.Clear()  ' the current appointments shown after the login
+                    Dim Scr As Control = S.Open(102)
+                    Find(Of ccQuavitoList)(Scr, "lvwSel").SelectedIndex = 0
+                    S.Pump(300)
+                    Assert.True(Find(Of Control)(Scr, "FzgMsg2").Visible)
+                    Assert.Equal({"!!! KEINE DATENÜBERTRAGUNG !!!", "Zertifikat läuft ab!"},
+                                 {Find(Of Label)(Find(Of Control)(Scr, "FzgMsg1"), "lblType").Text, Find(Of Label)(Find(Of Control)(Scr, "FzgMsg2"), "lblType").Text})
+                End Sub)
+            End Using
+        End Sub
+
         <Fact>
         Public Sub Break_EnteredForAVehicle_WrittenBackAndShownAfterTheReload()
             Using Srv As New StandInServer()
