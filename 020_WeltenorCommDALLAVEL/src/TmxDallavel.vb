@@ -482,6 +482,8 @@ _LogIn_Exit:
             End If
             LogOut = False
             GoTo _LogOut_Exit
+          Case Else
+            LogOut = False
         End Select
 
       Else
@@ -541,6 +543,8 @@ _LogOut_Exit:
             End If
             GetEmplList = False
             GoTo _GetEmplList_Exit
+          Case Else
+            GetEmplList = False
         End Select
 
       Else
@@ -602,6 +606,8 @@ _GetEmplList_Exit:
             End If
             GetVehilceList = False
             GoTo _GetVehilceList_Exit
+          Case Else
+            GetVehilceList = False
         End Select
 
       Else
@@ -664,6 +670,8 @@ _GetVehilceList_Exit:
             End If
             GetShiftList = False
             GoTo _GetShiftList_Exit
+          Case Else
+            GetShiftList = False
         End Select
 
       Else
@@ -727,6 +735,8 @@ _GetShiftList_Exit:
             End If
             GetShiftData = False
             GoTo _GetShiftData_Exit
+          Case Else
+            GetShiftData = False
         End Select
 
       Else
@@ -780,6 +790,8 @@ _GetShiftData_Exit:
             End If
             GetBaseData = False
             GoTo _GetBaseData_Exit
+          Case Else
+            GetBaseData = False
         End Select
 
       Else
@@ -846,6 +858,8 @@ _GetBaseData_Exit:
             End If
             GetInsikaData = False
             GoTo _GetInsikaData_Exit
+          Case Else
+            GetInsikaData = False
         End Select
 
       Else
@@ -903,6 +917,8 @@ _GetInsikaData_Exit:
             End If
             GetEmplAccData = False
             GoTo _GetEmplAccData_Exit
+          Case Else
+            GetEmplAccData = False
         End Select
 
       Else
@@ -988,6 +1004,8 @@ _GetEmplAccData_Exit:
             GetEmplGptData = False
             GoTo _GetEmplGptData_Exit
 
+          Case Else
+            GetEmplGptData = False
         End Select
 
       Else
@@ -1071,6 +1089,8 @@ _GetEmplGptData_Exit:
             GetEmplGptSelData = False
             GoTo _GetEmplGptSelData_Exit
 
+          Case Else
+            GetEmplGptSelData = False
         End Select
 
       Else
@@ -1163,6 +1183,8 @@ _GetEmplGptSelData_Exit:
             GetEmplGptShftList = False
             GoTo _GetEmplGptShftList_Exit
 
+          Case Else
+            GetEmplGptShftList = False
         End Select
 
       Else
@@ -1218,6 +1240,8 @@ _GetEmplGptShftList_Exit:
             End If
             GetEmplRfidData = False
             GoTo _GetEmplRfidData_Exit
+          Case Else
+            GetEmplRfidData = False
         End Select
 
       Else
@@ -1309,6 +1333,8 @@ _GetEmplRfidData_Exit:
             End If
             SetPersonData = False
             GoTo _SetPerson_Exit
+          Case Else
+            SetPersonData = False
         End Select
 
       Else
@@ -1382,6 +1408,8 @@ _SetPerson_Exit:
             End If
             SetPersAdd01Data = False
             GoTo _SetPersAdd01_Exit
+          Case Else
+            SetPersAdd01Data = False
         End Select
 
       Else
@@ -1489,6 +1517,8 @@ _SetPersAdd01_Exit:
             GoTo _SetEmplGptData_Exit
 
 
+          Case Else
+            SetEmplGptData = False
         End Select
 
       Else
@@ -1558,6 +1588,8 @@ _SetEmplGptData_Exit:
             End If
             SetPersRfidData = False
             GoTo _SetPersRfid_Exit
+          Case Else
+            SetPersRfidData = False
         End Select
 
       Else
@@ -1668,6 +1700,8 @@ _SetPersRfid_Exit:
             GenEmplGrossPym = True
             GoTo _GenEmplGrossPym_Exit
 
+          Case Else
+            GenEmplGrossPym = False
         End Select
 
       Else
@@ -1745,6 +1779,8 @@ _GenEmplGrossPym_Exit:
           Case "TmxGPEmplBLAedt"
             Me._LastRespData = RespObj.RespValue
 
+          Case Else
+            GetEmplGrossPym = False
         End Select
 
       Else
@@ -1818,6 +1854,8 @@ _GetEmplGrossPym_Exit:
             DelEmplGrossPym = True
             GoTo _DelEmplGrossPym_Exit
 
+          Case Else
+            DelEmplGrossPym = False
         End Select
 
       Else
@@ -1901,6 +1939,8 @@ _DelEmplGrossPym_Exit:
             GetEmplGrossPymList = True
             GoTo _GetEmplGrossPymList_Exit
 
+          Case Else
+            GetEmplGrossPymList = False
         End Select
 
       Else
