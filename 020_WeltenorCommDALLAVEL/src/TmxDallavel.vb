@@ -2350,7 +2350,8 @@ _SendRequestOld_Exit:
                   (h_State.Response Is Nothing))
 
       If (MyTO = True) Or (Me.Abort = True) Then
-        h_State.Response.Close()
+        tmx_HttpRqst.Abort()
+        If Not h_State.Response Is Nothing Then h_State.Response.Close()
         IsAvailOld = False
         GoTo _IsAvailOld_Exit
       End If
