@@ -2406,6 +2406,9 @@ _IsAvailOld_Exit:
   ''' ms limits.
   ''' </summary>
   Private Function IsAvailNew(ByRef Result As String) As Boolean
+    ' As in SendRequestNew, a client dropped for an answer without keep-alive is disposed only in
+    ' the Finally below, once the answer is read.
+    Dim xDropConn As ObleZa.Net.KsHttpClient2 = Nothing
     Try
       IsAvailNew = True
 
@@ -2460,7 +2463,10 @@ _IsAvailOld_Exit:
       If Me._HttpConn.SendRequest(xRequest, xResponse) Then
         If (Not xResponse Is Nothing) Then
           With CType(xResponse, ObleZa.Net.Data.Http.KsHttpMessageBase)
-            If Not .KeepAlive Then Me._HttpConn.Dispose()
+            If Not .KeepAlive Then
+              xDropConn = Me._HttpConn
+              Me._HttpConn = Nothing
+            End If
           End With
           With xResponse
             ' Any status below 500 counts as available, including 4xx answers, and the body is
@@ -2490,6 +2496,14 @@ _IsAvailOld_Exit:
       Catch exx As Exception
       End Try
       Return False
+    Finally
+      If Not xDropConn Is Nothing Then
+        Try
+          If (Not (xDropConn.Logger Is Nothing)) Then xDropConn.Logger.Dispose()
+          xDropConn.Dispose()
+        Catch exx As Exception
+        End Try
+      End If
     End Try
   End Function
 
