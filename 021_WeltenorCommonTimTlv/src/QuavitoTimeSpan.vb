@@ -205,6 +205,7 @@ Public Structure QuavitoTimeSpan
     Public Function ToDataString(ByRef IsOk As Boolean) As String Implements Common.TimTlv.IQuavitoTexDecoding.ToDataString
         Try
             IsOk = True
+            If Not _IsValid Then Return String.Empty
             ' Swaps the stored halves when start is later than end, so writing changes this
             ' instance. Start 20090921 with end 20090719 gives "20090719 20090921".
             CheckDates()
