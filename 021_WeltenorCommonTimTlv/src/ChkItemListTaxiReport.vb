@@ -49,9 +49,9 @@ Public Class ChkItemListTaxiReport
         Get
             If _tlvA5 Is Nothing Then Return -1
 
-            ' The value is divided by 1000 with integer division, so it truncates. For
-            ' example, 123456 gives 123 km. A missing tag returns -1.
-            Return _tlvA5.IntValue \ 1000
+            ' Meters to kilometers, keeping the fraction. For example, 123456 gives
+            ' 123.456 km. A missing tag returns -1.
+            Return CDec(_tlvA5.IntValue) / 1000D
         End Get
     End Property
 
@@ -59,7 +59,7 @@ Public Class ChkItemListTaxiReport
         Get
             If _tlvA6 Is Nothing Then Return -1
 
-            Return _tlvA6.IntValue \ 1000
+            Return CDec(_tlvA6.IntValue) / 1000D
         End Get
     End Property
 
