@@ -229,6 +229,8 @@ Read_Done:
          _PowerFail = Nothing
          _EventTime = Nothing
          _Speed = Nothing
+         _DrvrAbsnt = Nothing
+         _DrvrAbsntKm = Nothing
 
 
          myMsg = String.Empty
