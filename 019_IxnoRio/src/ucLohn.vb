@@ -72,6 +72,7 @@ Public Class ucLohn
         Dim FoundPaym As Boolean = False
         ' This must run before the presets below, since FoundPaym decides whether they apply.
         FillSelList(_ShiftList, _VatItemCol, FoundPaym)
+        RetBool = True
         ' Runs only when no listed shift already carries a deduction and GetFeeAdvPayAtDate
         ' returns True. When FoundPaym is True, OrElse skips the lookup and the input box keeps
         ' its current values.
