@@ -47,6 +47,7 @@ Partial Public Class ucZuAb
     ''' starts on the first of those days, or on today when there is none.
     ''' </summary>
     Friend Function QuavitoSetListData(ByVal SelectedShifts As QuavitoShiftAccountListExt01, ByVal VATList As Weltenor.Common.DataAcc.DataTransportClasses.Misc.TmxVatDataItemCol) As Boolean
+        QuavitoSetListData = True
         InitLists()
         txtDat.WorkYear = _BearbJahr
         _ShiftList = SelectedShifts
