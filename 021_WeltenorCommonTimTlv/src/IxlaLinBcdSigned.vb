@@ -183,8 +183,8 @@ Public Class IxlaLinBcdSigned
         _LastExcept = Nothing
         IntToByteArray = New Byte() {}
         Try
-            ' The base encoder only accepts values from 0 upward. For Minus the value is negated
-            ' so the magnitude is stored, e.g. -250 becomes 250, one byte FA.
+            ' For Minus the value is negated so the magnitude is stored, e.g. -250 becomes 250,
+            ' one byte FA.
             If Me._Sign = QuavitoSignType.tmxtkSignMinus Then
                 Value = Value * -1
             ElseIf Me._Sign = QuavitoSignType.tmxtkFree Then

@@ -93,7 +93,7 @@ Public Class IxlaLinBcdUnsigned
         Set(ByVal Value As Decimal)
             Me._LastExcept = Nothing
             Try
-                ' CInt rounds half to even, e.g. 2.5 becomes 2. Values beyond Integer range throw,
+                ' CInt rounds half to even, e.g. 2.5 becomes 2. Values outside 0..999999 throw,
                 ' and the stored value is then emptied.
                 MyBase.TimValue = IntToBcdByteArray(CInt(Value))
             Catch ex As Exception
