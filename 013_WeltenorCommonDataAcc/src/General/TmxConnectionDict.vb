@@ -205,13 +205,13 @@ Namespace General
                Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", _
                                                      TagID, TmxConnectionDict.cTAGID)
             End If
-            SourceStrm.Read(ReadBytes, 0, 4)
+            If SourceStrm.Read(ReadBytes, 0, 4) < 4 Then Throw New System.IO.EndOfStreamException()
             Dim DataLen As UInteger = BitConverter.ToUInt32(ReadBytes, 0)
             If DataLen > 0 Then
                ReadBytes = New Byte(DataLen - 1) {}
                ' The body starts at Tag.cByteHeaderLen, not directly after the length field.
                SourceStrm.Position = Tag.cByteHeaderLen
-               SourceStrm.Read(ReadBytes, 0, ReadBytes.Length)
+               If SourceStrm.Read(ReadBytes, 0, ReadBytes.Length) < ReadBytes.Length Then Throw New System.IO.EndOfStreamException()
             End If
             Dim TlvFact As New KsTlvBinNativeTypeFactory(ReadBytes)
             Dim Ok As Boolean = False
