@@ -181,7 +181,7 @@ Namespace TlvHandling
         Public Shared Function FromTlv(ByVal Data As MemoryStream, ByVal Info As KsTlvBinInfoEx, ByRef Obj As Object) As Boolean
             Dim Part(Info.TotLength - 1) As Byte
             Data.Position = Info.Start
-            Data.Read(Part, 0, Part.Length)
+            If Data.Read(Part, 0, Part.Length) < Part.Length Then Throw New QuavitoTlvSerializeException("Die TLV-Struktur ist unvollständig", "TmxTlvHandler.FromTlv")
             Return FromTlv(Part, Obj)
         End Function
 
