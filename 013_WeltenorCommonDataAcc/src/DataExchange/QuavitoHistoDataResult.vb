@@ -136,13 +136,13 @@ Public Class QuavitoHistoDataResult
                     'Fehler
                     Throw New Weltenor.Common.DataAcc.TlvHandling.QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", TlvTyp, cTAGID)
                 End If
-                ms.Read(BufData, 0, 4)
+                If ms.Read(BufData, 0, 4) < 4 Then Throw New EndOfStreamException()
                 TlvTypLen = BitConverter.ToUInt32(BufData, 0)
                 If TlvTypLen > 0 Then
                     'Daten holen
                     ReDim BufData(CInt(TlvTypLen) - 1)
                     ms.Position = 9
-                    ms.Read(BufData, 0, BufData.Length)
+                    If ms.Read(BufData, 0, BufData.Length) < BufData.Length Then Throw New EndOfStreamException()
                 End If
                 Dim bRes As Boolean = False
                 Dim FacHisDataResult As KsTlvBinNativeTypeFactory
