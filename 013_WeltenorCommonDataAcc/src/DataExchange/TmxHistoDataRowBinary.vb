@@ -235,7 +235,7 @@ Public Class TmxHistoDataRowBinary
             End If
 
             'Daten-Feld-Länge lesen (laut Header)
-            MS.Read(B, 0, 4)
+            If MS.Read(B, 0, 4) < 4 Then Throw New EndOfStreamException()
             Dim DataLen As UInt32 = BitConverter.ToUInt32(B, 0)
 
             'Inhaltsdaten übertragen...
@@ -246,7 +246,7 @@ Public Class TmxHistoDataRowBinary
                 ReDim Dat(DataLen - 1)
 
                 MS.Position = 9
-                MS.Read(Dat, 0, Dat.Length)
+                If MS.Read(Dat, 0, Dat.Length) < Dat.Length Then Throw New EndOfStreamException()
             End If
             'TLV-Factory benutzen um aus den Inhalts-Daten TLV-Strukturen auszupacken
             Dim TLVfab As New TlvBinary.KsTlvBinNativeTypeFactory(Dat)
