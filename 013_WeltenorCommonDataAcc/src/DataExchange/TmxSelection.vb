@@ -148,13 +148,13 @@ Namespace DataExchange
 				mIntTagId = mIntTagId And 16777215				'only the lower 24 Bits represent the real TagID
 
 				If mIntTagId <> cTAGID Then Throw New TlvHandling.QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mIntTagId, cTAGID)
-				ms.Read(buffer, 0, 4)							'Länge des Laufzeit-Wertes
+				If ms.Read(buffer, 0, 4) < 4 Then Throw New IO.EndOfStreamException()							'Länge des Laufzeit-Wertes
 				mLngValueLen = BitConverter.ToUInt32(buffer, 0) ' Eventuell benötigen wir diese Information noch, um zusätzliche Array-Bytes nach dem eigentlichen _Value
 				'In mLngValueLen ist auch noch das für die weitere Analyse völlig irrelevante TypeCode-Byte enthalten (es sei denn es wurden mehrere Values geschrieben)
 				If mLngValueLen > 0 Then
 					buffer = New Byte(CInt(mLngValueLen) - 1) {}	'Puffer muß Value+TypeCodeByte aufnehmen können
 					ms.Position = 9
-					ms.Read(buffer, 0, buffer.Length)
+					If ms.Read(buffer, 0, buffer.Length) < buffer.Length Then Throw New IO.EndOfStreamException()
 				End If
 
 				Dim mClsFact As New KsTlvBinNativeTypeFactory(buffer)		'zur interen Datenanalyse nutzen wir einen MemberSatz der TypeFactory
@@ -426,13 +426,13 @@ Namespace DataExchange
 					If mIntTagId <> _CollectionTag Then Throw New TlvHandling.QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mIntTagId, _CollectionTag)
 				End If
 
-				ms.Read(buffer, 0, 4)							'Länge des Laufzeit-Wertes
+				If ms.Read(buffer, 0, 4) < 4 Then Throw New IO.EndOfStreamException()							'Länge des Laufzeit-Wertes
 				mLngValueLen = BitConverter.ToUInt32(buffer, 0) ' Eventuell benötigen wir diese Information noch, um zusätzliche Array-Bytes nach dem eigentlichen _Value
 				'In mLngValueLen ist auch noch das für die weitere Analyse völlig irrelevante TypeCode-Byte enthalten (es sei denn es wurden mehrere Values geschrieben)
 				If mLngValueLen > 0 Then
 					buffer = New Byte(CInt(mLngValueLen) - 1) {}	'Puffer muß Value+TypeCodeByte aufnehmen können
 					ms.Position = 9
-					ms.Read(buffer, 0, buffer.Length)
+					If ms.Read(buffer, 0, buffer.Length) < buffer.Length Then Throw New IO.EndOfStreamException()
 				End If
 
 				Dim mClsFact As New KsTlvBinNativeTypeFactory(buffer)		'zur interen Datenanalyse nutzen wir einen MemberSatz der TypeFactory
