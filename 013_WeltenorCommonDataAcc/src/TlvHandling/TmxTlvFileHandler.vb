@@ -787,7 +787,7 @@ Namespace TlvHandling
                 ' AnalyseFile on the same file content.
                 aryRead = New Byte(Info.TotLength - 1) {}
                 fs.Position = Info.Start
-                fs.Read(aryRead, 0, aryRead.Length)
+                If fs.Read(aryRead, 0, aryRead.Length) < aryRead.Length Then Throw New EndOfStreamException()
                 aryRet = aryRead
 
             Catch ex
