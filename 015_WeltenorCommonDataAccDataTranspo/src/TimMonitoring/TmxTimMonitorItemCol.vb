@@ -161,13 +161,13 @@ Namespace TimMonitoring
                 If MyValue <> cTAGID Then Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", MyValue, cTAGID)
 
                 'Read data length
-                MyData.Read(GlobalCopyData, 0, 4)
+                If MyData.Read(GlobalCopyData, 0, 4) < 4 Then Throw New EndOfStreamException()
                 MyDataLength = BitConverter.ToUInt32(GlobalCopyData, 0)
 
                 If MyDataLength > 0 Then
                     GlobalCopyData = New Byte(CType(MyDataLength, Int32) - 1) {}
                     MyData.Position = 9
-                    MyData.Read(GlobalCopyData, 0, GlobalCopyData.Length)
+                    If MyData.Read(GlobalCopyData, 0, GlobalCopyData.Length) < GlobalCopyData.Length Then Throw New EndOfStreamException()
                 End If
 
                 'INFO-Daten und DATA-Daten in TlvBlock eintragen und Analysieren
