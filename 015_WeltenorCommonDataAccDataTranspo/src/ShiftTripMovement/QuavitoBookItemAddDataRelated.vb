@@ -98,12 +98,12 @@ Namespace ShiftTripMovement
 				If CmdCode <> cTAGID Then
 					Throw New QuavitoTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", CmdCode, cTAGID)
 				End If
-				MS.Read(ByVar, 0, ByVar.Length)
+				If MS.Read(ByVar, 0, ByVar.Length) < ByVar.Length Then Throw New EndOfStreamException()
 				Dim DtaLen As UInt32 = BitConverter.ToUInt32(ByVar, 0)
 				If DtaLen > 0 Then
 					ReDim ByVar(CInt(DtaLen) - 1)
 					MS.Position = 9
-					MS.Read(ByVar, 0, ByVar.Length)
+					If MS.Read(ByVar, 0, ByVar.Length) < ByVar.Length Then Throw New EndOfStreamException()
 				End If
 
 				Dim IsAnalyseOk As Boolean

@@ -206,13 +206,13 @@ Public Class TmxShiftAccountList
             If Not tmpID = cTAGID Then
                 Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", tmpID, cTAGID)
             End If
-            tmpMs.Read(tmpArr2, 0, 4)
+            If tmpMs.Read(tmpArr2, 0, 4) < 4 Then Throw New IO.EndOfStreamException()
             Dim intLen As UInt32 = BitConverter.ToUInt32(tmpArr2, 0)
             If intLen > 0 Then
                 'Daten lesen
                 Dim retArr(intLen - 1) As Byte
                 tmpMs.Position = 9
-                tmpMs.Read(retArr, 0, retArr.Length)
+                If tmpMs.Read(retArr, 0, retArr.Length) < retArr.Length Then Throw New IO.EndOfStreamException()
                 'TLV-Struktur prüfen und auflisten
                 Dim succX As Boolean
                 Dim TlvAnalyser As New KsTlvBinNativeTypeFactory(retArr)

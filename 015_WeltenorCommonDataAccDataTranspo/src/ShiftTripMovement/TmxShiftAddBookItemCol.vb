@@ -437,12 +437,12 @@ Namespace ShiftTripMovement
                 Dim tmpTagID As Integer = BitConverter.ToInt32(tmpBuffer, 0)
                 tmpTagID = tmpTagID And &HFFFFFF
                 If Not tmpTagID = cTAGID Then Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", tmpTagID, cTAGID)
-                Ms.Read(tmpBuffer, 0, 4)
+                If Ms.Read(tmpBuffer, 0, 4) < 4 Then Throw New IO.EndOfStreamException()
                 Dim tmpLength As UInt32 = BitConverter.ToUInt32(tmpBuffer, 0)
                 If tmpLength > 0 Then
                     ReDim tmpBuffer(CType(tmpLength, Integer) - 1)
                     Ms.Position = &H9
-                    Ms.Read(tmpBuffer, 0, tmpBuffer.Length)
+                    If Ms.Read(tmpBuffer, 0, tmpBuffer.Length) < tmpBuffer.Length Then Throw New IO.EndOfStreamException()
                 End If
                 ' Jetzt analysieren der InneData-Structure:
                 Dim AnalyseOk As Boolean

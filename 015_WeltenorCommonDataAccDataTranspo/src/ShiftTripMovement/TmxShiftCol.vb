@@ -108,13 +108,14 @@ Namespace ShiftTripMovement
             If tagid <> cTAGID Then Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", tagid, cTAGID)
 
             ' *** #Byteanzahl der Nutzdaten#:
-            MS.Read(t4, 0, 4) : Dim lTot As UInt32 = BitConverter.ToUInt32(t4, 0)
+            If MS.Read(t4, 0, 4) < 4 Then Throw New IO.EndOfStreamException()
+            Dim lTot As UInt32 = BitConverter.ToUInt32(t4, 0)
 
             ' *** #Nutzdaten (gesamter 'inside' - Stream)
             If lTot > 0 Then
                ReDim t4(CInt(lTot) - 1)
                MS.Position = 9
-               MS.Read(t4, 0, t4.Length)
+               If MS.Read(t4, 0, t4.Length) < t4.Length Then Throw New IO.EndOfStreamException()
             End If
 
             Dim gc As ObleZa.Common.DAP.TlvBinary.KsGenericCollection(Of ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx) = New ObleZa.Common.DAP.TlvBinary.KsTlvBinNativeTypeFactory(t4).AnalyseData(analyseOk)
