@@ -28,13 +28,13 @@ Public Class TmxDtcInfoUserRights
                 Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", TagID, cTAGID)
             End If
 
-            MS.Read(BU, 0, 4)
+            If MS.Read(BU, 0, 4) < 4 Then Throw New EndOfStreamException()
             Dim Len As UInt32 = BitConverter.ToUInt32(BU, 0)
 
             If Len > 0 Then
                 ReDim BU(Len - 1)
                 MS.Position = 9
-                MS.Read(BU, 0, BU.Length)
+                If MS.Read(BU, 0, BU.Length) < BU.Length Then Throw New EndOfStreamException()
             End If
 
             Dim ok As Boolean
@@ -173,13 +173,13 @@ Public Class TmxDtcInfoUserGroups
                 Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", TagID, cTAGID)
             End If
 
-            MS.Read(BU, 0, 4)
+            If MS.Read(BU, 0, 4) < 4 Then Throw New EndOfStreamException()
             Dim Len As UInt32 = BitConverter.ToUInt32(BU, 0)
 
             If Len > 0 Then
                 ReDim BU(Len - 1)
                 MS.Position = 9
-                MS.Read(BU, 0, BU.Length)
+                If MS.Read(BU, 0, BU.Length) < BU.Length Then Throw New EndOfStreamException()
             End If
 
             Dim ok As Boolean
