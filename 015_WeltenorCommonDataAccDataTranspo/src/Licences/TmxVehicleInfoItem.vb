@@ -498,7 +498,7 @@ Namespace Licences
                     Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", TagID, cTAGID)
                 End If
 
-                myStream.Read(BytBuffer, 0, 4)
+                If myStream.Read(BytBuffer, 0, 4) < 4 Then Throw New IO.EndOfStreamException()
                 Dim ItemLen As UInteger = BitConverter.ToUInt32(BytBuffer, 0)
                 If ItemLen > 0 Then
                     ' The buffer is resized to exactly ItemLen bytes, the item data without the
@@ -506,7 +506,7 @@ Namespace Licences
                     ReDim BytBuffer(ItemLen - 1)
                     ' Skips the 9-byte header, including the type byte, which is not checked here.
                     myStream.Position = 9
-                    myStream.Read(BytBuffer, 0, BytBuffer.Length)
+                    If myStream.Read(BytBuffer, 0, BytBuffer.Length) < BytBuffer.Length Then Throw New IO.EndOfStreamException()
                 End If
                 Dim myHandler As New ObleZa.Common.DAP.TlvBinary.KsTlvBinNativeTypeFactory(BytBuffer)
                 Dim myCol As ObleZa.Common.DAP.TlvBinary.KsGenericCollection(Of ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx) = myHandler.AnalyseData(IsOk)

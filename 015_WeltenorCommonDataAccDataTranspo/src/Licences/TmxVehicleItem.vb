@@ -477,7 +477,7 @@ Namespace Licences
                     Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", Tag, cTAGID)
                 End If
 
-                MS.Read(BufferTM, 0, 4)
+                If MS.Read(BufferTM, 0, 4) < 4 Then Throw New EndOfStreamException()
 
                 vLen = BitConverter.ToUInt32(BufferTM, 0)
 
@@ -486,7 +486,7 @@ Namespace Licences
                     BufferTM = New Byte(vLen - 1) {}
 
                     MS.Position = 9
-                    MS.Read(BufferTM, 0, BufferTM.Length)
+                    If MS.Read(BufferTM, 0, BufferTM.Length) < BufferTM.Length Then Throw New EndOfStreamException()
                 End If
 
                 'if we have an tlv-container read all informations about the different objects in the container (data is informated by the analysis in TlvInfo)
