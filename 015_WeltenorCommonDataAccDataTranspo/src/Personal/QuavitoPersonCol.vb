@@ -151,12 +151,12 @@ Namespace Personal
                 End If
 
                 ' Datenlänge feststellen und die Daten lesen
-                MS.Read(Value, 0, 4)
+                If MS.Read(Value, 0, 4) < 4 Then Throw New EndOfStreamException()
                 DataLen = BitConverter.ToUInt32(Value, 0)
                 If DataLen > 0 Then
                     ReDim Value(CInt(DataLen - 1))
                     MS.Position = 9
-                    MS.Read(Value, 0, Value.Length)
+                    If MS.Read(Value, 0, Value.Length) < Value.Length Then Throw New EndOfStreamException()
                 End If
                 tlvListe = New KsTlvBinNativeTypeFactory(Value).AnalyseData(IsOk)
                 If Not IsOk Then

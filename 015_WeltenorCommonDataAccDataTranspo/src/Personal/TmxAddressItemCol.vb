@@ -105,12 +105,12 @@ Namespace Personal
                 MS.Read(TagIDArr, 0, 4)
                 Dim mTagID As Integer = BitConverter.ToInt32(TagIDArr, 0) And &HFFFFFF
                 If mTagID <> cTAGID Then Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", mTagID, cTAGID)
-                MS.Read(TagIDArr, 0, 4)
+                If MS.Read(TagIDArr, 0, 4) < 4 Then Throw New EndOfStreamException()
                 Dim mDataLength As UInt32 = BitConverter.ToUInt32(TagIDArr, 0)
                 If mDataLength > 0 Then
                     ReDim TagIDArr(CInt(mDataLength) - 1)
                     MS.Position = 9
-                    MS.Read(TagIDArr, 0, TagIDArr.Length)
+                    If MS.Read(TagIDArr, 0, TagIDArr.Length) < TagIDArr.Length Then Throw New EndOfStreamException()
                 End If
                 Dim _TStru As TlvBinary.KsGenericCollection(Of TlvBinary.KsTlvBinInfoEx) = (New TlvBinary.KsTlvBinNativeTypeFactory(TagIDArr)).AnalyseData(mIsOk)
                 If Not mIsOk Then Throw New TmxTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmcConntextionDict.FromTLV")

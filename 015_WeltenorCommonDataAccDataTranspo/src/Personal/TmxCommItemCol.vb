@@ -105,13 +105,13 @@ Public Class TmxCommItemCol
             lInt = BitConverter.ToInt32(lb, 0) And &HFFFFFF
             If (lInt <> cTAGID) Then Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", lInt, cTAGID)
             'Länge lesen
-            loData.Read(lb, 0, 4)
+            If loData.Read(lb, 0, 4) < 4 Then Throw New System.IO.EndOfStreamException()
             luiValue = BitConverter.ToUInt32(lb, 0)
 
             If (luiValue > 0) Then
                 ReDim lb(CType(luiValue - 1, Int32))
                 loData.Position = 9
-                loData.Read(lb, 0, lb.Length)
+                If loData.Read(lb, 0, lb.Length) < lb.Length Then Throw New System.IO.EndOfStreamException()
             End If
 
             Dim lIsOk As Boolean

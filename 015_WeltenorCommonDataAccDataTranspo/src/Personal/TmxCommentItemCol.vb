@@ -183,13 +183,13 @@ Namespace Personal
 					Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", tagID, cTAGID)
 				End If
 
-				ms.Read(tmp, 0, 4)
+				If ms.Read(tmp, 0, 4) < 4 Then Throw New EndOfStreamException()
 				Dim nLen As UInteger = BitConverter.ToUInt32(tmp, 0)
 
 				If nLen > 0 Then
 					ReDim tmp(CInt(nLen) - 1)
 					ms.Position = 9
-					ms.Read(tmp, 0, tmp.Length)
+					If ms.Read(tmp, 0, tmp.Length) < tmp.Length Then Throw New EndOfStreamException()
 				End If
 
 				Dim TypeFact As New ObleZa.Common.DAP.TlvBinary.KsTlvBinNativeTypeFactory(tmp)

@@ -274,11 +274,12 @@ Namespace Personal
             Dim ID32 As Integer : Dim bu As Byte() = New Byte(3) {} : Dim ByteLen As UInt32
             MS.Read(bu, 0, 4) : ID32 = BitConverter.ToInt32(bu, 0) : ID32 = ID32 And &HFFFFFF
             If ID32 <> cTAGID Then Throw New TmxTlvInvalidTagIDException("Übergebene TagID paßt nicht zur geforderten TagID", ID32, cTAGID)
-            MS.Read(bu, 0, 4) : ByteLen = BitConverter.ToUInt32(bu, 0)
+            If MS.Read(bu, 0, 4) < 4 Then Throw New EndOfStreamException()
+            ByteLen = BitConverter.ToUInt32(bu, 0)
             If CLng(ByteLen) > 0 Then
                 ReDim bu(CInt(ByteLen) - 1)
                 MS.Position = 9 'Tag + Laenge + Teilkopf des Collectiontags auslassen
-                MS.Read(bu, 0, bu.Length)
+                If MS.Read(bu, 0, bu.Length) < bu.Length Then Throw New EndOfStreamException()
             End If
             Dim KsTlvCol As ObleZa.Common.DAP.TlvBinary.KsGenericCollection(Of ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx) = _
                 New ObleZa.Common.DAP.TlvBinary.KsTlvBinNativeTypeFactory(bu).AnalyseData(bOk)
