@@ -173,7 +173,7 @@ Namespace Misc
                 End If
 
                 ' Länge in Bytes
-                MStream.Read(rdBuf, 0, 4)
+                If MStream.Read(rdBuf, 0, 4) < 4 Then Throw New System.IO.EndOfStreamException()
                 Dim seglen As UInt32 = BitConverter.ToUInt32(rdBuf, 0)
 
 
@@ -183,7 +183,7 @@ Namespace Misc
                     ReDim rdBuf(CType(seglen, Integer) - 1)
 
                     MStream.Position = 9
-                    MStream.Read(rdBuf, 0, rdBuf.Length)
+                    If MStream.Read(rdBuf, 0, rdBuf.Length) < rdBuf.Length Then Throw New System.IO.EndOfStreamException()
                 End If
 
                 Dim bOk As Boolean
