@@ -81,7 +81,7 @@ Namespace TlvBinary
 					' A fresh 9-byte buffer is used per header.
 					tmpData = New Byte(8) {}
 					Me.MyStream.Position = num
-					Me.MyStream.Read(tmpData, 0, 9)
+					If Me.MyStream.Read(tmpData, 0, 9) < 9 Then Throw New EndOfStreamException()
 					tmpTlvInfo = New KsTlvBinInfoEx(num, tmpData)
 					' Add returning False stops the analysis with False; InfoCol keeps the earlier
 					' records.
