@@ -2120,18 +2120,25 @@ _GetEmplGrossPymList_Exit:
       End Try
       SendRequestNew = False
     Finally
-      If Not xDropConn Is Nothing Then
-        Try
-          If (Not (xDropConn.Logger Is Nothing)) Then xDropConn.Logger.Dispose()
-          xDropConn.Dispose()
-        Catch exx As Exception
-        End Try
-      End If
+      DisposeDroppedConn(xDropConn)
     End Try
 
 _SendRequestNew_Exit:
 
   End Function
+
+  ''' <summary>
+  ''' Disposes the logger and the client of a connection dropped for an answer without keep-alive,
+  ''' once its answer is read.
+  ''' </summary>
+  Private Shared Sub DisposeDroppedConn(ByVal Conn As KsHttpClient2)
+    If Conn Is Nothing Then Return
+    Try
+      If (Not (Conn.Logger Is Nothing)) Then Conn.Logger.Dispose()
+      Conn.Dispose()
+    Catch exx As Exception
+    End Try
+  End Sub
 
   ''' <summary>
   ''' Posts the command with HttpWebRequest and waits for the callback by polling. It reads the
@@ -2497,13 +2504,7 @@ _IsAvailOld_Exit:
       End Try
       Return False
     Finally
-      If Not xDropConn Is Nothing Then
-        Try
-          If (Not (xDropConn.Logger Is Nothing)) Then xDropConn.Logger.Dispose()
-          xDropConn.Dispose()
-        Catch exx As Exception
-        End Try
-      End If
+      DisposeDroppedConn(xDropConn)
     End Try
   End Function
 
