@@ -17,11 +17,7 @@ Partial Public Class ucExport
                 EndeDat = New DateTime(Yr, 12, 31)
             Case 12 To 15
                 StrtDat = New DateTime(Yr, (Idx - 12) * 3 + 1, 1)
-                If Idx = 15 Then
-                    EndeDat = New DateTime(Yr, 12, 31)
-                Else
-                    EndeDat = StrtDat.AddMonths(3).AddDays(-1)
-                End If
+                EndeDat = StrtDat.AddMonths(3).AddDays(-1)
             Case 16
                 StrtDat = New DateTime(Yr, 1, 1)
                 EndeDat = New DateTime(Yr, 6, 30)
