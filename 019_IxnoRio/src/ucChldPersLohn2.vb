@@ -688,11 +688,7 @@ Public Class ucChldPersLohn2
 
         If Not _GtwAcc.HandleRight("FtClt\1.0\Drv\Std\PaymCmm") Then Exit Sub
 
-        Dim IsListed As Boolean = False
-        For Each Dta As QuavitoPersonAddData01 In _AddDataCol
-            If Dta Is _CrntData Then IsListed = True
-        Next
-        If Not IsListed Then Exit Sub
+        If Not _AddDataCol.Contains(_CrntData) Then Exit Sub
 
         If Not DataToClass() Then
             MsgTxt = "Die Lohndaten konnten nicht zum Löschen vorgemerkt werden."
