@@ -399,18 +399,17 @@ Friend Class tmxCciItemDraw
             Dim Column As TmxCcListColumn
             Dim Locfrmtdraw As StringFormat
             Dim RectData As RectangleF
+            ' A derived font is built only when the row's style flags differ from FntData.
+            ' FontStyle.Regular is zero, so the later Or steps combine cleanly.
+            If FntData.Bold <> Line.IsBold Or FntData.Strikeout <> Line.IsStrikeOut Or FntData.Italic <> Line.IsItalic Or FntData.Underline <> Line.IsUnderline Then
+                Dim FntSt As FontStyle = FontStyle.Regular
+                If Line.IsItalic Then FntSt = FontStyle.Italic
+                If Line.IsStrikeOut Then FntSt = (FntSt Or FontStyle.Strikeout)
+                If Line.IsBold Then FntSt = (FntSt Or FontStyle.Bold)
+                If Line.IsUnderline Then FntSt = (FntSt Or FontStyle.Underline)
+                NewFnt = New Font(FntData, FntSt)
+            End If
             For Each Item In Line
-                ' A derived font is built only when the row's style flags differ from FntData.
-                ' FontStyle.Regular is zero, so the later Or steps combine cleanly.
-                If FntData.Bold <> Line.IsBold Or FntData.Strikeout <> Line.IsStrikeOut Or FntData.Italic <> Line.IsItalic Or FntData.Underline <> Line.IsUnderline Then
-                    Dim FntSt As FontStyle = FontStyle.Regular
-                    If Line.IsItalic Then FntSt = FontStyle.Italic
-                    If Line.IsStrikeOut Then FntSt = (FntSt Or FontStyle.Strikeout)
-                    If Line.IsBold Then FntSt = (FntSt Or FontStyle.Bold)
-                    If Line.IsUnderline Then FntSt = (FntSt Or FontStyle.Underline)
-                    If NewFnt IsNot FntData Then NewFnt.Dispose()
-                    NewFnt = New Font(FntData, FntSt)
-                End If
                 Column = Item.Column
                 If Column IsNot Nothing Then
                     If Column.ColumnWidth > (2 * ColumnSpace) Then
