@@ -360,11 +360,9 @@ Namespace Server.DataClasses.Config
         '----------------------------------
         Public Property ValueDate() As Date
             Get
-                ' Parsing first tries the dd.MM.yyyy form the setter writes, independent of the
-                ' current culture, and otherwise falls back to the current culture.
-                Dim D As Date
-                If Date.TryParseExact(ItemRawValue, New String() {"dd.MM.yyyy", "dd.MM.yyyy HH:mm:ss"}, CultureInfo.InvariantCulture, DateTimeStyles.None, D) Then Return D.Date
-                Return Date.Parse(ItemRawValue).Date
+                ' Parsed as ValueDateTime parses it: first the dd.MM.yyyy form the setter writes,
+                ' independent of the current culture, and otherwise the current culture.
+                Return ValueDateTime.Date
             End Get
             Set(ByVal Value As Date)
                 ItemRawValue = Value.Date.ToString("dd.MM.yyyy")
