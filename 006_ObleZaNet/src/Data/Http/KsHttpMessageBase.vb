@@ -1537,27 +1537,23 @@ Partial Public Class KsHttpMessageBase
         If Me._FireChnkPrgrEvent Or (Not Me._DelegateProgress Is Nothing) Then
             Dim DoAbort As Boolean = False
             Dim args As KsHttpChnkPrgsEventArgs
-            Dim kilo As KsHttpChnkPrgr
-            Dim i32 As KsHttpChnkPrgr
-            Dim i64 As KsHttpChnkPrgr
+            Dim slot As KsHttpChnkPrgr
             For mappingkey As Integer = 0 To 2
-                kilo = prgChnk(mappingkey)
-                If Not kilo.IsEmpty Then
+                slot = prgChnk(mappingkey)
+                If Not slot.IsEmpty Then
                     If Me._FireChnkPrgrEvent Then
-                        args = New KsHttpChnkPrgsEventArgs(mappingkey, prgChnk(mappingkey))
+                        args = New KsHttpChnkPrgsEventArgs(mappingkey, slot)
                         RaiseEvent ChunkProgress(Me, args)
                         ' Abort requests are ORed into _CtrlAbortReqst. Any
                         ' listener can set the flag; none can clear it here.
                         Me._CtrlAbortReqst = Me._CtrlAbortReqst Or args.Abort
                     End If
                     If Not Me._DelegateProgress Is Nothing Then
-                        i32 = prgChnk(mappingkey)
-                        Me._DelegateProgress(Me, mappingkey, i32.MinI32, i32.MaxI32, i32.ValI32, i32.Message, DoAbort)
+                        Me._DelegateProgress(Me, mappingkey, slot.MinI32, slot.MaxI32, slot.ValI32, slot.Message, DoAbort)
                         Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
                     End If
                     If Not Me._DelegateProgress2 Is Nothing Then
-                        i64 = prgChnk(mappingkey)
-                        Me._DelegateProgress2(Me, mappingkey, i64.MinI64, i64.MaxI64, i64.ValI64, i64.Message, DoAbort)
+                        Me._DelegateProgress2(Me, mappingkey, slot.MinI64, slot.MaxI64, slot.ValI64, slot.Message, DoAbort)
                         Me._CtrlAbortReqst = Me._CtrlAbortReqst Or DoAbort
                     End If
                 End If
