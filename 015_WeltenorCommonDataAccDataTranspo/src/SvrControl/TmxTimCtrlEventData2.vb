@@ -605,7 +605,7 @@ Namespace SvrControl
                        & _CertLock.ToString(myCulture) _
                       & _CertNotValid.ToString(myCulture) _
                      & _CltLockGtw.ToString(myCulture) _
-                     & (_DataOnError + String.Empty)
+                     & _DataOnError
 
                 Buffer = Encoding.UTF8.GetBytes(StringBuilder)
                 TmxHash = New SHA1Managed()
