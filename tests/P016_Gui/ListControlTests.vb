@@ -36,6 +36,14 @@ Namespace P016_Gui
                 OnKeyPress(New KeyPressEventArgs(c))
             End Sub
 
+            Friend Sub MoveTo(ByVal x As Integer, ByVal y As Integer)
+                OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, x, y, 0))
+            End Sub
+
+            Friend Sub PointerLeaves()
+                OnMouseLeave(EventArgs.Empty)
+            End Sub
+
             ''' <summary>Y in the middle of displayed row n.</summary>
             Friend Function RowY(ByVal n As Integer) As Integer
                 Return DataRectangle.Y + n * ItemHeight + ItemHeight \ 2
@@ -94,10 +102,9 @@ Namespace P016_Gui
             OnUiThread(Sub()
                            Using frm As New Form With {.ClientSize = New Size(320, 280)}
                                Dim lst As ScreenList = ShowList(frm, "Anna", "Berta", "Carl")
-                               Dim onMouse As Func(Of String, MethodInfo) = Function(n) GetType(Control).GetMethod(n, BindingFlags.Instance Or BindingFlags.NonPublic)
-                               onMouse("OnMouseMove").Invoke(lst, {New MouseEventArgs(MouseButtons.None, 0, 20, lst.RowY(2), 0)})
+                               lst.MoveTo(20, lst.RowY(2))
                                lst.Rows.Remove(lst.Rows(2))   ' the hovered last row, e.g. a booking deleted by key
-                               onMouse("OnMouseLeave").Invoke(lst, {EventArgs.Empty})
+                               lst.PointerLeaves()
                            End Using
                        End Sub)
         End Sub
