@@ -231,6 +231,7 @@ Read_Done:
          _Speed = Nothing
          _DrvrAbsnt = Nothing
          _DrvrAbsntKm = Nothing
+         _RawDataDrv = String.Empty
 
 
          myMsg = String.Empty
@@ -275,7 +276,6 @@ Read_Done:
          ok = ChkData(myMsg)
          ' The raw text is kept only for a valid driver-absent message, so GetDrvAbsObj can
          ' parse it again later.
-         _RawDataDrv = String.Empty
          If ok And (IsDriverAbsent) Then _RawDataDrv = Data
          prctFromDataString = ok
 
