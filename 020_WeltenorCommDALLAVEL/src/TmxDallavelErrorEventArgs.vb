@@ -1,4 +1,20 @@
 ''' <summary>
-''' e is ByRef, so a handler can substitute the arguments the raiser reads back.
+''' Carries the error object of a failed DALLAVEL call (the one LastDallavelError holds) to the
+''' handlers of TmxApiError.
 ''' </summary>
-Public Delegate Sub TmxDallavelErrorEventHandler(Sender As Object, ByRef e As TmxDallavelErrorEventArgs)
+Public Class TmxDallavelErrorEventArgs
+  Inherits EventArgs
+
+  Private _Error As Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelErrorObj
+
+  Public Sub New(xError As Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelErrorObj)
+    _Error = xError
+  End Sub
+
+  Public ReadOnly Property DallavelError() As Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelErrorObj
+    Get
+      Return _Error
+    End Get
+  End Property
+
+End Class
