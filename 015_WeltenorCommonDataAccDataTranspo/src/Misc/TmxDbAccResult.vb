@@ -240,13 +240,13 @@ Namespace Misc
         End Sub
 
         Sub New(ByVal Msg As String)
-            _TmxSymbol = CType(-1, Integer)
+            _TmxSymbol = -1
             Me.Message = Msg
         End Sub
 
 
         Sub New(ByVal Msg As String, ByVal Title As String)
-            _TmxSymbol = CType(-1, Integer)
+            _TmxSymbol = -1
             Me.Message = Msg
             Me.Title = Title
         End Sub
@@ -308,7 +308,7 @@ Namespace Misc
         ''' Symbol zur Auswahl
         ''' </summary>
         ''' <remarks></remarks>
-        Private _TmxSymbol As Integer = CType(-1, Integer)
+        Private _TmxSymbol As Integer = -1
 
         Public Property Symbol() As Integer
             Get
