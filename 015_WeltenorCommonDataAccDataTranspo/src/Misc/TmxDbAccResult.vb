@@ -356,7 +356,7 @@ Namespace Misc
 
         Public Function ToDataString(ByRef IsOk As Boolean) As String
             Try
-                Dim ret As String = CInt(Me.Symbol).ToString() & vbCrLf
+                Dim ret As String = Me.Symbol.ToString() & vbCrLf
 
                 If _FunctionReturn Then
                     ret &= "1" & vbCrLf
