@@ -589,7 +589,7 @@ Public Class TmxJsStTaxiBriefItem
                 xChk.BoolVal = .GetValOfObjJsObject(xJsoOwn, cNmeMyGps, xJsoGps)
                 ' The fix is read into the existing MyGps instance. A caller still holding the old
                 ' reference sees the new values.
-                xChk.BoolVal = MyGps.SetItemDataFromJsnObj(CType(xJsoGps, KsJsnObject))
+                xChk.BoolVal = MyGps.SetItemDataFromJsnObj(xJsoGps)
 
 
                 xChk.BoolVal = .GetValOfObjString(xJsoOwn, cNmeStatus, Status)
