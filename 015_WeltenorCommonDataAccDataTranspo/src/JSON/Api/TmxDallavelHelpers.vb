@@ -51,36 +51,36 @@ Public Class TmxDallavelHelpers
        lSet.Value = obHndlr.SetValOfObjJsNULL(JsnObjs, RowName)
       Case RowType.Equals(GetType(System.Byte)), _
             RowType.Equals(GetType(System.Data.SqlTypes.SqlByte))
-       lSet.Value = obHndlr.SetValOfObjInt08(JsnObjs, RowName, CByte(.GetByte(i)))
+       lSet.Value = obHndlr.SetValOfObjInt08(JsnObjs, RowName, .GetByte(i))
       Case RowType.Equals(GetType(System.Int16)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlInt16))
-       lSet.Value = obHndlr.SetValOfObjInt16(JsnObjs, RowName, CShort(.GetInt16(i)))
+       lSet.Value = obHndlr.SetValOfObjInt16(JsnObjs, RowName, .GetInt16(i))
       Case RowType.Equals(GetType(System.Int32)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlInt32))
-       lSet.Value = obHndlr.SetValOfObjInt32(JsnObjs, RowName, CInt(.GetInt32(i)))
+       lSet.Value = obHndlr.SetValOfObjInt32(JsnObjs, RowName, .GetInt32(i))
       Case RowType.Equals(GetType(System.Int64)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlInt64))
-       lSet.Value = obHndlr.SetValOfObjInt64(JsnObjs, RowName, CLng(.GetInt64(i)))
+       lSet.Value = obHndlr.SetValOfObjInt64(JsnObjs, RowName, .GetInt64(i))
       Case RowType.Equals(GetType(System.Single)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlSingle))
        ' Single values are widened to Double. SqlMoney goes through the Decimal case below.
        lSet.Value = obHndlr.SetValOfObjDouble(JsnObjs, RowName, CDbl(.GetFloat(i)))
       Case RowType.Equals(GetType(System.Double)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlDouble))
-       lSet.Value = obHndlr.SetValOfObjDouble(JsnObjs, RowName, CDbl(.GetDouble(i)))
+       lSet.Value = obHndlr.SetValOfObjDouble(JsnObjs, RowName, .GetDouble(i))
       Case RowType.Equals(GetType(System.Decimal)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlDecimal)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlMoney))
-       lSet.Value = obHndlr.SetValOfObjDecimal(JsnObjs, RowName, CDec(.GetDecimal(i)))
+       lSet.Value = obHndlr.SetValOfObjDecimal(JsnObjs, RowName, .GetDecimal(i))
       Case RowType.Equals(GetType(System.DateTime)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlDateTime))
        ' DteFmt is applied to every date column of the row.
-       lSet.Value = obHndlr.SetValOfObjDate(JsnObjs, RowName, DteFmt, CDate(.GetDateTime(i)))
+       lSet.Value = obHndlr.SetValOfObjDate(JsnObjs, RowName, DteFmt, .GetDateTime(i))
       Case RowType.Equals(GetType(System.String)), _
            RowType.Equals(GetType(System.Data.SqlTypes.SqlString))
        ' Columns of any other type, such as bit, binary or Guid, match no case and are left out of
        ' the object.
-       lSet.Value = obHndlr.SetValOfObjString(JsnObjs, RowName, CStr(.GetString(i)))
+       lSet.Value = obHndlr.SetValOfObjString(JsnObjs, RowName, .GetString(i))
      End Select
 
     Next
