@@ -401,15 +401,15 @@ Namespace Misc
                 Dim SR As New System.IO.StringReader(Data)
 
 
-                Me.Symbol = CType(Integer.Parse(SR.ReadLine()), Integer)
+                Me.Symbol = Integer.Parse(SR.ReadLine())
                 Me.FunctionReturn = SR.ReadLine.Equals("1")
                 _MsgAsBase64 = SR.ReadLine.Equals("1")
-                Me.Title = CType(SR.ReadLine(), String)
+                Me.Title = SR.ReadLine()
 
                 If _MsgAsBase64 Then
                     Me.Message = New System.Text.UTF8Encoding().GetString(Convert.FromBase64String(SR.ReadToEnd))
                 Else
-                    Me.Message = CType(SR.ReadToEnd(), String)
+                    Me.Message = SR.ReadToEnd()
                 End If
 
 
