@@ -592,7 +592,7 @@ Public Class ChkItemListTaxiTransact
                     Return iResult
                 End Try
                 ' Moves past tag, length and value to the next tag byte.
-                iPos += CInt(iLen + 2)
+                iPos += iLen + 2
             Loop
 
             ' A tag seen more than once makes the result False. Its last value is still kept.
