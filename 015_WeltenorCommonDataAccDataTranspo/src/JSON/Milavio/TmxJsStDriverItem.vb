@@ -416,7 +416,7 @@ Namespace JSON.Milavio
           If (String.IsNullOrEmpty(lSalut)) Then
             Try
               Dim lNmes() As String = lVorName.Split(" ".ToCharArray())
-              Firstname = CStr(lNmes(0))
+              Firstname = lNmes(0)
             Catch ex As Exception
               Firstname = "./."
             End Try
