@@ -177,7 +177,7 @@ Imports System.Xml
             Me._ShtTotPaymCardTO = Nothing
             Me._ShtSpecTripKm = Nothing
 
-            Dim Dini As String = String.Empty
+            Dim ChkInfos As String = String.Empty
             Infos = String.Empty
 
             Dim Analyst As New tmxTexDataAnalyst
@@ -207,9 +207,9 @@ Imports System.Xml
                 End With
                 ' The result of the dependency check becomes the return value, and its messages
                 ' are appended after those of the analyst.
-                RetVal = Me.ChkData(Dini)
-                If Not String.IsNullOrEmpty(Dini) Then
-                    Infos &= Dini
+                RetVal = Me.ChkData(ChkInfos)
+                If Not String.IsNullOrEmpty(ChkInfos) Then
+                    Infos &= ChkInfos
                 End If
             End If
         Catch ex As Exception
@@ -230,7 +230,7 @@ Imports System.Xml
                 Return RetVal
             End If
 
-            Dim Dini As String = String.Empty
+            Dim DataText As String = String.Empty
             Dim Line As String = String.Empty
             Dim Daten As String = String.Empty
 
@@ -284,21 +284,21 @@ Imports System.Xml
             If AsXml Then
                 ' The declaration names ISO-8859-1, but this only returns a .NET string. Whoever
                 ' writes it out must use that encoding for the header to match the bytes.
-                Dini = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "ISO-8859-1" & Chr(34) & "?>" & ControlChars.NewLine
-                Dini &= "<TmxTEXxml vers=" & Chr(34) & "1.0" & Chr(34) & ">" & ControlChars.NewLine
+                DataText = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "ISO-8859-1" & Chr(34) & "?>" & ControlChars.NewLine
+                DataText &= "<TmxTEXxml vers=" & Chr(34) & "1.0" & Chr(34) & ">" & ControlChars.NewLine
                 ' Shift records use a Trip element; the state-change and driver-absence commands
                 ' use StateChanged.
-                Dini &= TmxTexDataFields.MakeXmlO("Trip") & ControlChars.NewLine
+                DataText &= TmxTexDataFields.MakeXmlO("Trip") & ControlChars.NewLine
 
-                Dini &= Line
+                DataText &= Line
 
-                Dini &= ControlChars.NewLine & TmxTexDataFields.MakeXmlC("Trip")
-                Dini &= ControlChars.NewLine & "</TmxTEXxml>"
+                DataText &= ControlChars.NewLine & TmxTexDataFields.MakeXmlC("Trip")
+                DataText &= ControlChars.NewLine & "</TmxTEXxml>"
             Else
-                Dini = Line
+                DataText = Line
             End If
 
-            RetVal = Dini.Trim(ControlChars.NewLine.ToCharArray)
+            RetVal = DataText.Trim(ControlChars.NewLine.ToCharArray)
         Catch ex As Exception
             RetVal = String.Empty
             IsOk = False
@@ -414,7 +414,7 @@ End Class
             Me._PowerFail = Nothing
             Me._EventTime = Nothing
 
-            Dim Dini As String = String.Empty
+            Dim ChkInfos As String = String.Empty
             Infos = String.Empty
 
             Dim Analyst As New tmxTexDataAnalyst
@@ -430,9 +430,9 @@ End Class
                     Me._TaxiOcc.SetData(.itmTaxiOccupied)
                     Me._PowerFail.SetData(.itmPowerFail)
                 End With
-                RetVal = Me.ChkData(Dini)
-                If Not String.IsNullOrEmpty(Dini) Then
-                    Infos &= Dini
+                RetVal = Me.ChkData(ChkInfos)
+                If Not String.IsNullOrEmpty(ChkInfos) Then
+                    Infos &= ChkInfos
                 End If
             End If
         Catch ex As Exception
@@ -449,7 +449,7 @@ End Class
                 Return RetVal
             End If
 
-            Dim Dini As String = String.Empty
+            Dim DataText As String = String.Empty
             Dim Line As String = String.Empty
 
             TmxTexDataFields.MakeLine(Line, Me._SequenceID, "SequenceID", AsXml)
@@ -462,19 +462,19 @@ End Class
 
             Line = Line.Trim(ControlChars.NewLine.ToCharArray)
             If AsXml Then
-                Dini = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "ISO-8859-1" & Chr(34) & "?>" & ControlChars.NewLine
-                Dini &= "<TmxTEXxml vers=" & Chr(34) & "1.0" & Chr(34) & ">" & ControlChars.NewLine
-                Dini &= TmxTexDataFields.MakeXmlO("StateChanged") & ControlChars.NewLine
+                DataText = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "ISO-8859-1" & Chr(34) & "?>" & ControlChars.NewLine
+                DataText &= "<TmxTEXxml vers=" & Chr(34) & "1.0" & Chr(34) & ">" & ControlChars.NewLine
+                DataText &= TmxTexDataFields.MakeXmlO("StateChanged") & ControlChars.NewLine
 
-                Dini &= Line
+                DataText &= Line
 
-                Dini &= ControlChars.NewLine & TmxTexDataFields.MakeXmlC("StateChanged")
-                Dini &= ControlChars.NewLine & "</TmxTEXxml>"
+                DataText &= ControlChars.NewLine & TmxTexDataFields.MakeXmlC("StateChanged")
+                DataText &= ControlChars.NewLine & "</TmxTEXxml>"
             Else
-                Dini = Line
+                DataText = Line
             End If
 
-            RetVal = Dini.Trim(ControlChars.NewLine.ToCharArray)
+            RetVal = DataText.Trim(ControlChars.NewLine.ToCharArray)
         Catch ex As Exception
             RetVal = String.Empty
             IsOk = False
@@ -587,7 +587,7 @@ Public Class TmxCmdDriverAbsent
             Me._PosDataE = Nothing
             Me._PosDataType = Nothing
 
-            Dim Dini As String = String.Empty
+            Dim ChkInfos As String = String.Empty
             Infos = String.Empty
 
             Dim convertDate As DateTime
@@ -637,9 +637,9 @@ Public Class TmxCmdDriverAbsent
 
                 End With
 
-                RetVal = Me.ChkData(Dini)
-                If Not String.IsNullOrEmpty(Dini) Then
-                    Infos &= Dini
+                RetVal = Me.ChkData(ChkInfos)
+                If Not String.IsNullOrEmpty(ChkInfos) Then
+                    Infos &= ChkInfos
                 End If
             End If
         Catch ex As Exception
@@ -656,7 +656,7 @@ Public Class TmxCmdDriverAbsent
                 Return RetVal
             End If
 
-            Dim Dini As String = String.Empty
+            Dim DataText As String = String.Empty
             Dim Line As String = String.Empty
 
             TmxTexDataFields.MakeLine(Line, Me._SequenceID, "SequenceID", AsXml)
@@ -669,19 +669,19 @@ Public Class TmxCmdDriverAbsent
 
             Line = Line.Trim(ControlChars.NewLine.ToCharArray)
             If AsXml Then
-                Dini = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "ISO-8859-1" & Chr(34) & "?>" & ControlChars.NewLine
-                Dini &= "<TmxTEXxml vers=" & Chr(34) & "1.0" & Chr(34) & ">" & ControlChars.NewLine
-                Dini &= TmxTexDataFields.MakeXmlO("StateChanged") & ControlChars.NewLine
+                DataText = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "ISO-8859-1" & Chr(34) & "?>" & ControlChars.NewLine
+                DataText &= "<TmxTEXxml vers=" & Chr(34) & "1.0" & Chr(34) & ">" & ControlChars.NewLine
+                DataText &= TmxTexDataFields.MakeXmlO("StateChanged") & ControlChars.NewLine
 
-                Dini &= Line
+                DataText &= Line
 
-                Dini &= ControlChars.NewLine & TmxTexDataFields.MakeXmlC("StateChanged")
-                Dini &= ControlChars.NewLine & "</TmxTEXxml>"
+                DataText &= ControlChars.NewLine & TmxTexDataFields.MakeXmlC("StateChanged")
+                DataText &= ControlChars.NewLine & "</TmxTEXxml>"
             Else
-                Dini = Line
+                DataText = Line
             End If
 
-            RetVal = Dini.Trim(ControlChars.NewLine.ToCharArray)
+            RetVal = DataText.Trim(ControlChars.NewLine.ToCharArray)
         Catch ex As Exception
             RetVal = String.Empty
             IsOk = False
