@@ -2219,7 +2219,7 @@ _SendRequestNew_Exit:
       Dim tmpRead As Integer = 0
       Dim tmpNumBytes As Long = 0
       Dim tmpProgress As Long = 0
-      Dim YY As TmxDallavelProgressEventArgs = Nothing
+      Dim ProgressArgs As TmxDallavelProgressEventArgs = Nothing
       With (h_State.Response)
         If (.StatusCode <> HttpStatusCode.OK) Then
         End If
@@ -2255,13 +2255,13 @@ _SendRequestNew_Exit:
         ' flag.
         If Me._FireEvents Then
           tmpProgress += tmpRead
-          YY = New TmxDallavelProgressEventArgs(tmpProgress, ContentLenght)
-          RaiseEvent TmxDownLoad(Me, YY)
+          ProgressArgs = New TmxDallavelProgressEventArgs(tmpProgress, ContentLenght)
+          RaiseEvent TmxDownLoad(Me, ProgressArgs)
           ' The guard keeps an Abort already set by the caller from being reset by a handler
-          ' that leaves YY.Abort False. This class never clears the flag again. Until the caller
+          ' that leaves ProgressArgs.Abort False. This class never clears the flag again. Until the caller
           ' resets the Abort property, later calls of SendRequestOld and IsAvailOld leave their
           ' wait loop after the first pass and return False.
-          If Not Me._Abort Then Me._Abort = YY.Abort
+          If Not Me._Abort Then Me._Abort = ProgressArgs.Abort
         End If
       Loop While ((tmpRead > 0) And ((ContentLenght < 0) Or (tmpNumBytes < ContentLenght)) And (Me._Abort = False))
 
@@ -2367,7 +2367,7 @@ _SendRequestOld_Exit:
       Dim tmpBuff(8191) As Byte   '  8 kB
       Dim tmpRead As Integer = 0
       Dim tmpNumBytes As Long = 0
-      Dim YY As TmxDallavelProgressEventArgs = Nothing
+      Dim ProgressArgs As TmxDallavelProgressEventArgs = Nothing
       With (h_State.Response)
         ' Only status 200 counts as available. Any other status that reaches here, including
         ' error statuses saved by RespCallback, fills Result with the status name and
