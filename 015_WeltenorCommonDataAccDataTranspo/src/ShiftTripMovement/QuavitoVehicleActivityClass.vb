@@ -322,8 +322,7 @@ Namespace ShiftTripMovement
                     Dim ms As MemoryStream = New MemoryStream()
                     bf.Serialize(ms, Me)
                     ms.Position = 0
-                    Dim obj As QuavitoVehicleActivityData = DirectCast(bf.Deserialize(ms), QuavitoVehicleActivityData)
-                    Return obj
+                    Return DirectCast(bf.Deserialize(ms), QuavitoVehicleActivityData)
                 Catch ex As Exception
                     Return Nothing
                 End Try
@@ -383,8 +382,7 @@ Namespace ShiftTripMovement
                 Dim bf As BinaryFormatter = New BinaryFormatter()
                 bf.Binder = New VehicleActivityTypeBinder()
                 MS.Position = 0
-                Dim obj As QuavitoVehicleActivityData = DirectCast(bf.Deserialize(MS), QuavitoVehicleActivityData)
-                Return obj
+                Return DirectCast(bf.Deserialize(MS), QuavitoVehicleActivityData)
             Catch ex As Exception
                 Return Nothing
             End Try
@@ -1041,8 +1039,7 @@ Namespace ShiftTripMovement
                     Dim ms As MemoryStream = New MemoryStream()
                     bf.Serialize(ms, Me)
                     ms.Position = 0
-                    Dim obj As QuavitoVehicleActivityDataList = DirectCast(bf.Deserialize(ms), QuavitoVehicleActivityDataList)
-                    Return obj
+                    Return DirectCast(bf.Deserialize(ms), QuavitoVehicleActivityDataList)
                 Catch ex As Exception
                     Return Nothing
                 End Try
@@ -1098,8 +1095,7 @@ Namespace ShiftTripMovement
                 Dim bf As BinaryFormatter = New BinaryFormatter()
                 bf.Binder = New VehicleActivityTypeBinder()
                 MS.Position = 0
-                Dim obj As QuavitoVehicleActivityDataList = DirectCast(bf.Deserialize(MS), QuavitoVehicleActivityDataList)
-                Return obj
+                Return DirectCast(bf.Deserialize(MS), QuavitoVehicleActivityDataList)
             Catch ex As Exception
                 Return Nothing
             End Try
