@@ -78,8 +78,7 @@ Public Structure TmxBoolean
   ''' A yes/no value has no range, so this check always passes.
   ''' </summary>
   Public Function CheckRange(StartVal As Object, EndVal As Object, ByRef Infos As String) As Boolean Implements ITmxTexDecoding.CheckRange
-    Dim retVal As Boolean = True
-    Return retVal
+    Return True
   End Function
 
   Public Property IsValid() As Boolean Implements ITmxTexDecoding.IsValid
