@@ -483,8 +483,7 @@ ByRef TmpObj As ObleZa.Common.Json.KsJsnObject, ByRef FlgTrg As ObleZa.Common.Js
                 ' BinarySearch is only correct on a list sorted ascending. FromJsonInherited fills
                 ' this list in stored order, so it must be sorted before this is called. A miss
                 ' returns a negative complement, so any value above -1 means the ID was found.
-                Dim tmpPos As Int32 = _ListOfUsdShifts.BinarySearch(ID)
-                Return tmpPos > -1
+                Return _ListOfUsdShifts.BinarySearch(ID) > -1
             Catch ex As Exception
                 Return False
             End Try
