@@ -75,12 +75,12 @@ Namespace ShiftTripMovement
 
             MS.WriteByte(143) ' Subclass / 0x8f
 
-            Dim bar As Byte() = Nothing
+            Dim ItemTlv As Byte() = Nothing
             For Each ssm As TmxShiftItem In Me
                Dim itemOk As Boolean = False
-               bar = TmxTlvHandler.ToTlv(ssm, itemOk)
+               ItemTlv = TmxTlvHandler.ToTlv(ssm, itemOk)
                If Not itemOk Then IsOk = False
-               If Not bar Is Nothing AndAlso bar.Length > 0 Then MS.Write(bar, 0, bar.Length) : LenTot += CType(bar.Length, UInt32)
+               If Not ItemTlv Is Nothing AndAlso ItemTlv.Length > 0 Then MS.Write(ItemTlv, 0, ItemTlv.Length) : LenTot += CType(ItemTlv.Length, UInt32)
             Next
             MS.Position = 4
             MS.Write(BitConverter.GetBytes(LenTot), 0, 4)
