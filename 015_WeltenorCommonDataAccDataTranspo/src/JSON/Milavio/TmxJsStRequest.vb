@@ -728,7 +728,7 @@ Namespace JSON.Milavio
       Dim xFlg As FlgBoolean
       Dim xJsnObj As KsJsnObject
       '
-      Dim xX As Object
+      Dim xVal As Object
       Dim xKy As String
       '
       Try
@@ -763,26 +763,26 @@ Namespace JSON.Milavio
             xFlg.BoolVal = .SetValOfObjString(xJsnObj, cNmeCompID, CompanyID)
           End If
           '
-          xX = Nothing
+          xVal = Nothing
           ' SetAddData only stores String, Integer, Boolean and Date, so every entry matches one
           ' case. Dates are written with cDTEFORMAT, the same format used for reading.
           For Each xKy In _AddData.Keys
             '
-            xX = _AddData.Item(xKy)
+            xVal = _AddData.Item(xKy)
             '
             Select Case True
 
-              Case TypeOf (xX) Is String
-                xFlg.BoolVal = .SetValOfObjString(xJsnObj, xKy, xX)
+              Case TypeOf (xVal) Is String
+                xFlg.BoolVal = .SetValOfObjString(xJsnObj, xKy, xVal)
 
-              Case TypeOf (xX) Is Integer
-                xFlg.BoolVal = .SetValOfObjInt32(xJsnObj, xKy, xX)
+              Case TypeOf (xVal) Is Integer
+                xFlg.BoolVal = .SetValOfObjInt32(xJsnObj, xKy, xVal)
 
-              Case TypeOf (xX) Is Boolean
-                xFlg.BoolVal = .SetValOfObjBool(xJsnObj, xKy, xX)
+              Case TypeOf (xVal) Is Boolean
+                xFlg.BoolVal = .SetValOfObjBool(xJsnObj, xKy, xVal)
 
-              Case TypeOf (xX) Is Date
-                xFlg.BoolVal = .SetValOfObjDate(xJsnObj, xKy, cDTEFORMAT, xX)
+              Case TypeOf (xVal) Is Date
+                xFlg.BoolVal = .SetValOfObjDate(xJsnObj, xKy, cDTEFORMAT, xVal)
 
             End Select
             '
