@@ -386,7 +386,7 @@ Namespace ShiftTripMovement
                 Select Case CalcMode
                     Case QuavitoShiftTipModeEnm.TipTriver
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1122 Or MyItem.fkDataTypeID = 1121 Or MyItem.fkDataTypeID = 1120 Or MyItem.fkDataTypeID = 1142 Or MyItem.fkDataTypeID = 1141 Or MyItem.fkDataTypeID = 1140 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced_nb Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal_nb Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand_nb Then
                                 TmpRes += MyItem.GetValue
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
                                 TmpAddData = New QuavitoSpecialBookData
@@ -399,7 +399,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipTriverCash
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1120 Or MyItem.fkDataTypeID = 1140 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand_nb Then
                                 TmpRes += MyItem.GetValue
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
                                 TmpAddData = New QuavitoSpecialBookData
@@ -412,7 +412,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipTriverCCard
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1122 Or MyItem.fkDataTypeID = 1142 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced_nb Then
                                 TmpRes += MyItem.GetValue
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
                                 TmpAddData = New QuavitoSpecialBookData
@@ -425,7 +425,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipTriverOther
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1121 Or MyItem.fkDataTypeID = 1141 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal_nb Then
                                 TmpRes += MyItem.GetValue
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
                                 TmpAddData = New QuavitoSpecialBookData
@@ -438,7 +438,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipOwnerTot
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1122 Or MyItem.fkDataTypeID = 1121 Or MyItem.fkDataTypeID = 1142 Or MyItem.fkDataTypeID = 1141 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced_nb Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal_nb Then
                                 TmpRes += MyItem.GetValue
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
                                 TmpAddData = New QuavitoSpecialBookData
@@ -465,7 +465,7 @@ Namespace ShiftTripMovement
                 Select Case TipMode
                     Case QuavitoShiftTipModeEnm.TipTriver
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1122 Or MyItem.fkDataTypeID = 1121 Or MyItem.fkDataTypeID = 1120 Or MyItem.fkDataTypeID = 1142 Or MyItem.fkDataTypeID = 1141 Or MyItem.fkDataTypeID = 1140 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced_nb Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal_nb Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand_nb Then
                                 HasTip = True
                                 Exit Function
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
@@ -480,7 +480,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipTriverCash
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1120 Or MyItem.fkDataTypeID = 1140 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_ToHand_nb Then
                                 HasTip = True
                                 Exit Function
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
@@ -495,7 +495,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipTriverCCard
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1122 Or MyItem.fkDataTypeID = 1142 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced_nb Then
                                 HasTip = True
                                 Exit Function
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
@@ -510,7 +510,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipTriverOther
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1121 Or MyItem.fkDataTypeID = 1141 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal_nb Then
                                 HasTip = True
                                 Exit Function
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
@@ -525,7 +525,7 @@ Namespace ShiftTripMovement
                         Next
                     Case QuavitoShiftTipModeEnm.TipOwnerTot
                         For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
-                            If MyItem.fkDataTypeID = 1122 Or MyItem.fkDataTypeID = 1121 Or MyItem.fkDataTypeID = 1142 Or MyItem.fkDataTypeID = 1141 Then
+                            If MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatReduced_nb Or MyItem.fkDataTypeID = TmxBkMoneyTyp.TipsInc_VatNormal_nb Then
                                 HasTip = True
                                 Exit Function
                             ElseIf Not String.IsNullOrEmpty(MyItem.AddData) Then
@@ -561,17 +561,17 @@ Namespace ShiftTripMovement
             For Each MyItem As QuavitoShiftAddBookItem In _BookItemColl
 
                 Select Case MyItem.fkDataTypeID
-                    Case 1101, 1111
+                    Case TmxBkMoneyTyp.Sales, TmxBkMoneyTyp.TakeOutFl
                         _UmsU1.CorrValue += MyItem.GetValue
-                    Case 1102, 1112
+                    Case TmxBkMoneyTyp.SalesLargeTr, TmxBkMoneyTyp.TakeOutFlLargeTr
                         _UmsU2.CorrValue += MyItem.GetValue
-                    Case 1103
+                    Case TmxBkMoneyTyp.SalesDirectDebit
                         _UmsU3.CorrValue += MyItem.GetValue
-                    Case 1104, 1114
+                    Case TmxBkMoneyTyp.SalesCC, TmxBkMoneyTyp.TakeOutFlCC
                         _UmsU4.CorrValue += MyItem.GetValue
-                    Case 1105
+                    Case TmxBkMoneyTyp.SalesCheque
                         _UmsU5.CorrValue += MyItem.GetValue
-                    Case 1106
+                    Case TmxBkMoneyTyp.SalesVoucher
                         _UmsU6.CorrValue += MyItem.GetValue
                     Case 1200 To 1299, 1600 To 1699
                         _TmpCosts += MyItem.GetValue
