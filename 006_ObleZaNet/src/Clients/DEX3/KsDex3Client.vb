@@ -1287,7 +1287,7 @@ Namespace Clients.DEX3
                     ' The transmit-date delegate set above is called by the package during the
                     ' write. It keeps _TcpLastTransission current for the idle timeout and the
                     ' ping timer.
-                    Select Case CType(.ToTransmStream(Me._WorkStream), KsDx3DataHandleResults)
+                    Select Case .ToTransmStream(Me._WorkStream)
                         Case KsDx3DataHandleResults.EndTrnspOK, KsDx3DataHandleResults.HasFullPackage
                             ' Übertragung erfolgreich beendet
                             Select Case Package.PackageType
