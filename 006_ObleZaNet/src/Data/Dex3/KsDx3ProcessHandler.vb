@@ -1858,13 +1858,13 @@ Namespace Data.Dex3
                     If _RespData Is Nothing Then
                         Return 0
                     Else
-                        Return CLng(_RqstData.Length)
+                        Return _RqstData.Length
                     End If
                 Else
                     If _RespData Is Nothing Then
                         Return 0
                     Else
-                        Return CLng(_RespData.Length)
+                        Return _RespData.Length
                     End If
                 End If
 
