@@ -203,7 +203,7 @@ Partial Public Class KsHttpMessageBase
             Return _Headers(sHdrNames(Header))
         End Get
         Set(ByVal value As String)
-            _Headers(sHdrNames(Header)) = CStr(String.Empty + value).Trim
+            _Headers(sHdrNames(Header)) = (String.Empty + value).Trim
         End Set
     End Property
 
@@ -214,7 +214,7 @@ Partial Public Class KsHttpMessageBase
         Set(ByVal value As String)
             ' Nothing becomes "" through the concatenation before Trim, so stored values are never
             ' Nothing.
-            _Headers(sHdrNames(Header)) = CStr(String.Empty + value).Trim
+            _Headers(sHdrNames(Header)) = (String.Empty + value).Trim
         End Set
     End Property
 
@@ -223,7 +223,7 @@ Partial Public Class KsHttpMessageBase
             Return _EpLoc
         End Get
         Set(value As String)
-            _EpLoc = CStr(String.Empty + value).Trim
+            _EpLoc = (String.Empty + value).Trim
         End Set
     End Property
 
@@ -232,7 +232,7 @@ Partial Public Class KsHttpMessageBase
             Return _EpRem
         End Get
         Set(value As String)
-            _EpRem = CStr(String.Empty + value).Trim
+            _EpRem = (String.Empty + value).Trim
         End Set
     End Property
 
