@@ -343,7 +343,7 @@ Partial Public Class KsTcpConnection : Implements IDisposable
         Try
             _LastExcpt = Nothing
             ' Concatenating with "" turns a Nothing host into an empty string before Trim.
-            _Host = CStr("" & Host).Trim
+            _Host = ("" & Host).Trim
             If String.IsNullOrEmpty(_Host) Then _LastExcpt = New System.ApplicationException("No valid host!")
             ' For an out-of-range port, _Port keeps its previous value.
             If Port < 1 Or Port > 65535 Then
@@ -714,7 +714,7 @@ Partial Public Class KsTcpConnection : Implements IDisposable
             _LastExcpt = ex
             Return False
         Finally
-            If vHC > -1 Then _TcpConn.ReceiveTimeout = CInt(vHC)
+            If vHC > -1 Then _TcpConn.ReceiveTimeout = vHC
         End Try
     End Function
 
