@@ -537,7 +537,7 @@ Namespace ProgAcc
         Dim tStream As New System.IO.MemoryStream
 
         If (GetBytes(CType(tStream, System.IO.Stream))) Then
-          GetBytes = DirectCast(tStream, System.IO.MemoryStream).ToArray
+          GetBytes = tStream.ToArray
         Else
           GetBytes = New Byte() {}
         End If
