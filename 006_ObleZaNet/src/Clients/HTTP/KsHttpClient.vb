@@ -843,8 +843,7 @@ Namespace Clients.HTTP
             If String.IsNullOrEmpty(CommandLink) Then
                 TotalURL = strUrl
             Else
-                Dim predPrefxExtrFields As Boolean = True
-                Select Case predPrefxExtrFields
+                Select Case True
                     Case strUrl.EndsWith("/") And CommandLink.StartsWith("/")
                         ' Both have "/" in url: one has "/" so we would have "//" -> skip one "/"
                         TotalURL = strUrl & CommandLink.Substring(1)
@@ -1015,8 +1014,7 @@ Namespace Clients.HTTP
             ' http[s]://host:port[/uri]
             strUrl = _TcpCnnData.GetHttpURL
             Dim TotalURL As String = String.Empty
-            Dim predPrefxExtrFields As Boolean = True
-            Select Case predPrefxExtrFields
+            Select Case True
                 ' Unlike SendRequest, CommandLink is used here as given. Nothing raises in
                 ' StartsWith, and the call ends in the Catch with code 4.
                 Case strUrl.EndsWith("/") And CommandLink.StartsWith("/")
