@@ -109,7 +109,7 @@ Namespace Data.Http
       Dim res As Boolean = True
       Try
         Dim NetDta() As Byte
-        Dim HdrValPhi As String = String.Empty
+        Dim HdrValue As String = String.Empty
         Dim HdrBfr As New StringBuilder
         Dim HdrFld As KsHttpHeaderFields
 
@@ -165,10 +165,10 @@ Namespace Data.Http
         Else ' If HeaderContainsKeepAlive = False
           If String.IsNullOrEmpty(HeaderValue(KsHttpHeaderFields.KeepAlive)) = False Then
             ' If KeepAlive in Hdr, missing in Connection
-            HdrValPhi = HeaderValue(KsHttpHeaderFields.Connection)
-            HdrValPhi &= ", Keep-Alive"
+            HdrValue = HeaderValue(KsHttpHeaderFields.Connection)
+            HdrValue &= ", Keep-Alive"
             ' The trim keeps an empty Connection value from producing ", Keep-Alive".
-            HeaderValue(KsHttpHeaderFields.Connection) = HdrValPhi.Trim(", ".ToCharArray)
+            HeaderValue(KsHttpHeaderFields.Connection) = HdrValue.Trim(", ".ToCharArray)
           Else
             If (_KeepAliveMax > 0) Or (_KeepAliveTimeout > 0) Then  ' Remove CloseConn if keep-alive params set
               Dim newHdrValue As String = String.Empty
@@ -187,13 +187,13 @@ Namespace Data.Http
         For Each HdrFld In [Enum].GetValues(GetType(KsHttpHeaderFields))
           ' A field whose lookup throws is left out instead of failing the whole header.
           Try
-            HdrValPhi = HeaderValue(HdrFld)
+            HdrValue = HeaderValue(HdrFld)
           Catch ex As Exception
-            HdrValPhi = String.Empty
+            HdrValue = String.Empty
           End Try
           ' Fields are written in enum order and only when they have a value.
-          If String.IsNullOrEmpty(HdrValPhi) = False Then
-            HdrBfr.AppendLine(sHdrNames(HdrFld) & ": " & HdrValPhi)
+          If String.IsNullOrEmpty(HdrValue) = False Then
+            HdrBfr.AppendLine(sHdrNames(HdrFld) & ": " & HdrValue)
           End If
         Next
         '
@@ -249,7 +249,7 @@ Namespace Data.Http
     ''' raw stream. The raw stream is still reset. An exception gives an empty array.
     ''' </summary>
     Public Function GetHeaderData() As Byte()
-      Dim HdrValPhi As String = String.Empty
+      Dim HdrValue As String = String.Empty
       Dim HdrBfr As New StringBuilder
       Dim HdrFld As KsHttpHeaderFields
       '
@@ -294,9 +294,9 @@ Namespace Data.Http
         Else ' If HeaderContainsKeepAlive = False
           If String.IsNullOrEmpty(HeaderValue(KsHttpHeaderFields.KeepAlive)) = False Then
             ' If KeepAlive in Hdr, missing in Connection
-            HdrValPhi = HeaderValue(KsHttpHeaderFields.Connection)
-            HdrValPhi &= ", Keep-Alive"
-            HeaderValue(KsHttpHeaderFields.Connection) = HdrValPhi.Trim(", ".ToCharArray)
+            HdrValue = HeaderValue(KsHttpHeaderFields.Connection)
+            HdrValue &= ", Keep-Alive"
+            HeaderValue(KsHttpHeaderFields.Connection) = HdrValue.Trim(", ".ToCharArray)
           Else
             If (_KeepAliveMax > 0) Or (_KeepAliveTimeout > 0) Then  ' Remove CloseConn if keep-alive params set
               Dim newHdrValue As String = String.Empty
@@ -314,12 +314,12 @@ Namespace Data.Http
         '
         For Each HdrFld In [Enum].GetValues(GetType(KsHttpHeaderFields))
           Try
-            HdrValPhi = HeaderValue(HdrFld)
+            HdrValue = HeaderValue(HdrFld)
           Catch ex As Exception
-            HdrValPhi = String.Empty
+            HdrValue = String.Empty
           End Try
-          If String.IsNullOrEmpty(HdrValPhi) = False Then
-            HdrBfr.AppendLine(sHdrNames(HdrFld) & ": " & HdrValPhi)
+          If String.IsNullOrEmpty(HdrValue) = False Then
+            HdrBfr.AppendLine(sHdrNames(HdrFld) & ": " & HdrValue)
           End If
         Next
         '
