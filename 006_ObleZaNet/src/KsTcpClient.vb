@@ -574,7 +574,7 @@ Public Class KsTcpClient
       Dim SendSize As Integer = 0
       Dim RcVRate As Integer = 0
       Dim RecBuffLevel As Decimal = 0D
-      Dim SwupFirst As Boolean = True
+      Dim LastRecCompl As Boolean = True
       Dim SwRecAct As Decimal = 0D
       Dim SwRecW As Date = Date.UtcNow
 
@@ -636,10 +636,10 @@ Public Class KsTcpClient
 
             StepCnt = 20
 
-            ' SwupFirst holds RecCompl from the previous pass, so this fires once when RecCompl
+            ' LastRecCompl holds RecCompl from the previous pass, so this fires once when RecCompl
             ' turns False. That pass restarts the transfer clock and the soft-timeout watch and
             ' counts one more request.
-            If .RecCompl <> SwupFirst Then
+            If .RecCompl <> LastRecCompl Then
               If Not .RecCompl Then
                 ' === Resett Receive start ===================================================
                 _ActTransStart = Date.UtcNow
@@ -647,7 +647,7 @@ Public Class KsTcpClient
                 _TotalRequests += 1
               End If
             End If
-            SwupFirst = .RecCompl
+            LastRecCompl = .RecCompl
 
             If .ReadyToRead Then
               Dim RecVal As Integer = 0
@@ -913,7 +913,7 @@ Public Class KsTcpClient
       Dim SendSize As Integer = 0
       Dim RcVRate As Integer = 0
       Dim RecBuffLevel As Decimal = 0D
-      Dim SwupFirst As Boolean = True
+      Dim LastRecCompl As Boolean = True
       Dim SwRecAct As Decimal = 0D
       Dim SwRecW As Date = Date.UtcNow
 
@@ -973,7 +973,7 @@ Public Class KsTcpClient
 
             StepCnt = 20
 
-            If .RecCompl <> SwupFirst Then
+            If .RecCompl <> LastRecCompl Then
               If Not .RecCompl Then
                 ' === Resett Receive start ===================================================
                 _ActTransStart = Date.UtcNow
@@ -981,7 +981,7 @@ Public Class KsTcpClient
                 _TotalRequests += 1
               End If
             End If
-            SwupFirst = .RecCompl
+            LastRecCompl = .RecCompl
 
             If .ReadyToRead Then
               Dim RecVal As Integer = 0
