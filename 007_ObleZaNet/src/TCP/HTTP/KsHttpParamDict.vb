@@ -122,11 +122,11 @@ Public Class KsHttpParamDict
             ToParamString = String.Empty
             IsOk = True
             tRes = String.Empty
-            Dim tres2 As Boolean = False
+            Dim ParamIsOk As Boolean = False
             Dim tParStr As String = String.Empty
             For Each param As KsHttpParameter In Me.Values
-                tParStr = param.ToParamString(tres2)
-                If tres2 Then
+                tParStr = param.ToParamString(ParamIsOk)
+                If ParamIsOk Then
                     tRes = tRes & tParStr & "&"
                 Else
                     IsOk = False
@@ -159,11 +159,11 @@ Public Class KsHttpParamDict
             ToHeaderString = String.Empty
             IsOk = True
             tRes = String.Empty
-            Dim tres2 As Boolean = False
+            Dim ParamIsOk As Boolean = False
             Dim tParStr As String = String.Empty
             For Each param As KsHttpParameter In Me.Values
-                tParStr = param.ToHeaderString(tres2)
-                If tres2 Then
+                tParStr = param.ToHeaderString(ParamIsOk)
+                If ParamIsOk Then
                     tRes = tRes & tParStr & vbCrLf
                 Else
                     IsOk = False
