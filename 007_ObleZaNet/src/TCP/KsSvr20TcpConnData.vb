@@ -413,8 +413,7 @@ Namespace TCP
       End Get
       Set(ByVal Value As Integer)
         If Value < 1024 Then Value = 1024
-        Dim Bff As Integer = Value
-        If Bff < 1 Then
+        If Value < 1 Then
           Value = 0
         End If
         _BffSizeSnd = Value
@@ -426,8 +425,7 @@ Namespace TCP
         Return _BffSizeRec
       End Get
       Set(ByVal Value As Integer)
-        Dim Bff As Integer = Value
-        If Bff < 1 Then
+        If Value < 1 Then
           Value = 0
         End If
         _BffSizeRec = Value
