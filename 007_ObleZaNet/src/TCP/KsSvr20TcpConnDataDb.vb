@@ -803,9 +803,7 @@ Namespace TCP
                 Do
                     strLine = sStrRead.ReadLine
                     If Not String.IsNullOrEmpty(strLine) AndAlso (Not strLine.Trim.StartsWith("'") Or Not strLine.Trim.ToUpper.StartsWith("REM")) Then
-                        Dim x As Boolean = True
-
-                        Select Case x
+                        Select Case True
                             Case strLine.ToUpper.StartsWith(cPrmActnTO.ToUpper)
                                 TimeoutAction = Int32.Parse(strLine.Trim().Substring(cPrmActnTO.Length + 1).Trim())
                             Case strLine.ToUpper.StartsWith(cPrmBaseLink.ToUpper)
