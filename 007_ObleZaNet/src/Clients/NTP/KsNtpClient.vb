@@ -186,8 +186,7 @@ Public Class KsNtpClient
             ' Cleared before every request so that HasLastException describes only this call.
             _LastExcpt = Nothing
             Dim rq As TimeSpan = GetNetworkTimeStamp(ntpServer)
-            Dim tmp As DateTime = _BaseDateTime.Add(rq)
-            Result = tmp
+            Result = _BaseDateTime.Add(rq)
         Catch ex As Exception
             _LastExcpt = ex
             IsOk = False
