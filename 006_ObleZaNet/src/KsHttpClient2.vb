@@ -718,18 +718,18 @@ Public Class KsHttpClient2 : Implements IDisposable
                             ' only by the timeouts checked below. Any other code ends the loop as
                             ' a receive error.
                             Select Case SErr.ErrorCode
-                                Case 10053   ' An established connection was aborted by the software in your host machine.
+                                Case System.Net.Sockets.SocketError.ConnectionAborted   ' An established connection was aborted by the software in your host machine.
                                     ' Client side breaks down communication by an self-initiated disconnect (via Logout) or by running shutdown procedures.
                                     _ServerReachable = False
                                     _XConn.Dispose()
                                     _XConn = Nothing
                                     RetryConnErr = True
-                                Case 10060   '  A connection attempt failed because the connected party did not properly respond after a period of time, or established connection failed because connected host has failed to respond
+                                Case System.Net.Sockets.SocketError.TimedOut   '  A connection attempt failed because the connected party did not properly respond after a period of time, or established connection failed because connected host has failed to respond
                                     ' Server side stopped (gracefully) by an controlled shutdown or otherwise more TimeConnectPrblm 
                                     ' .. too much load or server has gone off, restart server on other machine ...
                                     Thread.Sleep(50)
                                     RetryConnErr = False
-                                Case 10035   ' A non-blocking socket operation could not be completed immediately.
+                                Case System.Net.Sockets.SocketError.WouldBlock   ' A non-blocking socket operation could not be completed immediately.
                                     ' Server currently not response because no data is available for now, retry ...
                                     _Logger.AddTrace("Socketerror ""10035"" - NO ERROR, no further action", myID)
                                     Thread.Sleep(50)
