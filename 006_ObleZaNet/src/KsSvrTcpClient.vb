@@ -1257,7 +1257,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
 
                 Catch ex As System.Net.Sockets.SocketException
                     ' 10035 == WSAEWOULDBLOCK
-                    If ex.NativeErrorCode = 10035 Then
+                    If ex.NativeErrorCode = System.Net.Sockets.SocketError.WouldBlock Then
                         TcpIsConnected = True
                         SendBlock = True
                     Else

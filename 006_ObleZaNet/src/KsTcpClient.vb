@@ -1354,7 +1354,7 @@ Public Class KsTcpClient
         Catch ex As System.Net.Sockets.SocketException
           ' 10035 is the Winsock would-block code. The socket is alive but its send path would
           ' block, so this counts as connected and sets SendBlock.
-          If ex.NativeErrorCode = 10035 Then
+          If ex.NativeErrorCode = System.Net.Sockets.SocketError.WouldBlock Then
             TcpIsConnected = True
             SendBlock = True
 

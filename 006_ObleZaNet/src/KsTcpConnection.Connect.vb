@@ -54,7 +54,7 @@ Partial Public Class KsTcpConnection
                     _TcpConn.Client.Send(New Byte() {}, 0, SocketFlags.None)
                     pvtCnnChk0 = True
                 Catch ex As SocketException
-                    If ex.NativeErrorCode = 10035 Then
+                    If ex.NativeErrorCode = SocketError.WouldBlock Then
                         pvtCnnChk0 = True
                         SendBlock = True
                     Else

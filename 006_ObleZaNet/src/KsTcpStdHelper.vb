@@ -185,7 +185,7 @@ Public Class KsTcpStdHelper
 
                     ' Durch Aufruf von Send() kann Blockade (NativeError 10035) auftreten.
 
-                    If ex.NativeErrorCode = 10035 Then
+                    If ex.NativeErrorCode = SocketError.WouldBlock Then
 
                         TcpIsConnected = True
                         SendBlock = True
