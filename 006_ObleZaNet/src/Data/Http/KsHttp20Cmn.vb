@@ -801,16 +801,16 @@ Namespace Data.Http
 			Try
 				' 128 KiB copy buffer. Copying stops at the first read shorter than the buffer.
 				Dim Buff(131072 - 1) As Byte
-				Dim Cout As Integer = 0
+				Dim ReadCount As Integer = 0
 
 				' The source must be seekable. If it is not, the exception is swallowed and the
 				' stream stays empty.
 				Data.Position = 0
 
 				Do
-					Cout = Data.Read(Buff, 0, Buff.Length)
-					_Strm.Write(Buff, 0, Cout)
-				Loop While Not Cout < Buff.Length
+					ReadCount = Data.Read(Buff, 0, Buff.Length)
+					_Strm.Write(Buff, 0, ReadCount)
+				Loop While Not ReadCount < Buff.Length
 			Catch ex As Exception
 
 			End Try
@@ -858,14 +858,14 @@ Namespace Data.Http
 
 			Try
 				Dim Buff(131072 - 1) As Byte
-				Dim Cout As Integer = 0
+				Dim ReadCount As Integer = 0
 
 				Data.Position = 0
 
 				Do
-					Cout = Data.Read(Buff, 0, Buff.Length)
-					_Strm.Write(Buff, 0, Cout)
-				Loop While Not Cout < Buff.Length
+					ReadCount = Data.Read(Buff, 0, Buff.Length)
+					_Strm.Write(Buff, 0, ReadCount)
+				Loop While Not ReadCount < Buff.Length
 			Catch ex As Exception
 
 			End Try
