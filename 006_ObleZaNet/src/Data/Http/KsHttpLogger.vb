@@ -1380,22 +1380,22 @@ Namespace Data.Http
         _FS.Read(orig, 0, orig.Length)
 
         'check dat
-        Dim eins As Integer
-        For eins = 0 To orig.Length - 1
+        Dim Idx As Integer
+        For Idx = 0 To orig.Length - 1
           ' Only the first differing byte is reported. The position is fpStart plus the index:
           ' fpStart 10,000 and index 25 give "FilePosition: 10,025", with the group separator of
           ' the current culture.
-          If (Not Data(eins) = orig(eins)) Then
+          If (Not Data(Idx) = orig(Idx)) Then
             Dim msg As String = "CONTROLDATA DIFFERS!" & vbCrLf & _
-                "Data-array-indes: " & eins.ToString("#,##0") & vbCrLf & _
+                "Data-array-indes: " & Idx.ToString("#,##0") & vbCrLf & _
                 "FileName: " & _FI.FullName & vbCrLf & _
-                "FilePosition: " & (fpStart + eins).ToString("#,##0") & "Add new empty lines to separate"
+                "FilePosition: " & (fpStart + Idx).ToString("#,##0") & "Add new empty lines to separate"
             _Logger.AddError(msg, srcName)
             ' The mismatching entry stays in the file. The entry already ends with CrLf, so the
             ' two CrLf pairs appended here leave two empty lines after it.
             _FS.Position = _FS.Length
-            Dim n0 As Byte() = _Enc.GetBytes(vbCrLf & vbCrLf)
-            _FS.Write(n0, 0, n0.Length)
+            Dim EmptyLines As Byte() = _Enc.GetBytes(vbCrLf & vbCrLf)
+            _FS.Write(EmptyLines, 0, EmptyLines.Length)
             _FS.Flush()
             WriteData = False
             Exit Function
