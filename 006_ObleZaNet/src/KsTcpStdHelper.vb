@@ -168,7 +168,7 @@ Public Class KsTcpStdHelper
                 ' The blocking mode is saved here and restored after the probe. The inner
                 ' Catch blocks take every exception from Send, so the restore is always
                 ' reached.
-                Dim dmy As Boolean = Socket.Blocking
+                Dim OrgBlocking As Boolean = Socket.Blocking
                 Dim buffer(0) As Byte
 
                 SendBlock = False
@@ -209,7 +209,7 @@ Public Class KsTcpStdHelper
 
                 End Try
 
-                Socket.Blocking = dmy
+                Socket.Blocking = OrgBlocking
 
             End SyncLock
 
