@@ -3057,7 +3057,7 @@ Namespace Clients.DEX3
         ''' <remarks></remarks>
         Private Sub TcpDisconnect(Reuse As Boolean)
             Dim FncName As String
-            Dim C1 As Date
+            Dim LingerStart As Date
 
             FncName = KsStdHelper.GetSourceName(Me._instanceID)
             ' While this flag is set, TcpIsConnected reports False. Other threads therefore stop
@@ -3087,10 +3087,10 @@ Namespace Clients.DEX3
                     If Not Me._Disposing AndAlso Me._TcpCnnData IsNot Nothing Then
                         ' Zeitdifferenz interner Berechnung bis zum Endpunkt (Download und Verarbeitung)
                         ' wenn noch nicht lange genug her, den Thread quälen und warten ...
-                        C1 = Now
+                        LingerStart = Now
                         Do
                             Threading.Thread.Sleep(10)
-                        Loop While (Now.Subtract(C1).TotalMilliseconds) <= Me._TcpCnnData.LingerTime()
+                        Loop While (Now.Subtract(LingerStart).TotalMilliseconds) <= Me._TcpCnnData.LingerTime()
                     End If
                     ' Shutdown in both directions comes first, then Disconnect and Close. Each
                     ' step has its own Try block, so one failing step does not keep the socket or
