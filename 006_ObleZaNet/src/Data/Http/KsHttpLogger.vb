@@ -574,7 +574,7 @@ Namespace Data.Http
         'get data
         Dim dta() As Byte = Nothing
         Dim hexstr As String = String.Empty
-        Dim datit As String
+        Dim DataTag As String
         Dim prefix As String
 
 
@@ -602,8 +602,8 @@ Namespace Data.Http
           Exit Function
         End If
 
-        datit = String.Empty
-        If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+        DataTag = String.Empty
+        If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
         ' The DataHEX:/DataB64: label is always written, but the body is encoded only for a
         ' positive length, so an empty body leaves the bare label. For 1,000 bytes, hex gives
         ' 2,000 characters and Base64 gives 1,336 (4 per started group of 3 bytes).
@@ -623,7 +623,7 @@ Namespace Data.Http
 
         ' Each entry ends with a single CrLf and is UTF-8 encoded, then handed to WriteData as one
         ' block.
-        prefix = prefix & datit & hexstr & vbCrLf
+        prefix = prefix & DataTag & hexstr & vbCrLf
 
         'write log
         If (OpenFile) Then
@@ -714,7 +714,7 @@ Namespace Data.Http
         Dim hostName As String = "not available"
         Dim methodName As String = "not available"
         Dim ctrlUri As String = "not available"
-        Dim iix As Integer
+        Dim QryPos As Integer
 
         If (Response Is Nothing) Then
           _Logger.AddError("No valid Response-object", srcName)
@@ -732,8 +732,8 @@ Namespace Data.Http
           ctrlUri = Request.CtrlUri
           ' The RESP line shows the URI without its query, so "/a/b?x=1" becomes "/a/b". A "?" at
           ' index 0 is left in place.
-          iix = ctrlUri.IndexOf("?")
-          If (iix > 0) Then ctrlUri = ctrlUri.Substring(0, iix)
+          QryPos = ctrlUri.IndexOf("?")
+          If (QryPos > 0) Then ctrlUri = ctrlUri.Substring(0, QryPos)
         End If
         methodName = methodName
         If (Not allow) Then Return True
@@ -741,7 +741,7 @@ Namespace Data.Http
         'get data
         Dim dta() As Byte = Nothing
         Dim hexstr As String
-        Dim datit As String
+        Dim DataTag As String
         Dim prefix As String
 
         'get date and start text
@@ -769,8 +769,8 @@ Namespace Data.Http
         End If
 
         hexstr = String.Empty
-        datit = String.Empty
-        If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+        DataTag = String.Empty
+        If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
         If (Response.ContentLenI32 > 0) Then
           If (_DataHasHex) Then
             If (Not _DtaHdl.DataToHexStr(dta, False, hexstr)) Then
@@ -783,7 +783,7 @@ Namespace Data.Http
           End If
         End If
 
-        prefix = prefix & datit & hexstr & vbCrLf
+        prefix = prefix & DataTag & hexstr & vbCrLf
 
         'write log
         If (OpenFile) Then
@@ -851,7 +851,7 @@ Namespace Data.Http
         Dim hostName As String = "not available"
         Dim methodName As String = "not available"
         Dim ctrlUri As String = "not available"
-        Dim iix As Integer
+        Dim QryPos As Integer
         Dim reqOrResp As String = String.Empty
 
         If (AsResponse) Then
@@ -874,8 +874,8 @@ Namespace Data.Http
         methodName = MethodID.ToString
         hostName = Host
         ctrlUri = URI
-        iix = ctrlUri.IndexOf("?")
-        If (iix > 0) Then ctrlUri = ctrlUri.Substring(0, iix)
+        QryPos = ctrlUri.IndexOf("?")
+        If (QryPos > 0) Then ctrlUri = ctrlUri.Substring(0, QryPos)
         methodName = methodName
 
         'get date and start text
@@ -901,8 +901,8 @@ Namespace Data.Http
                                                          " - "
 
         Dim hexstr As String = String.Empty
-        Dim datit As String = String.Empty
-        If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+        Dim DataTag As String = String.Empty
+        If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
         If (ContentLen > 0) Then
 
           ' A positive ContentLen requires a non-empty PayLoadBin, and the whole array is encoded
@@ -925,7 +925,7 @@ Namespace Data.Http
         End If
 
         'complete line
-        reqOrResp = reqOrResp & datit & hexstr & vbCrLf
+        reqOrResp = reqOrResp & DataTag & hexstr & vbCrLf
 
         'write log
         If (OpenFile) Then
@@ -1023,8 +1023,8 @@ Namespace Data.Http
 
         'bodies
         Dim hexstr As String = String.Empty
-        Dim datit As String = String.Empty
-        If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+        Dim DataTag As String = String.Empty
+        If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
         If (ContentLen > 0) Then
 
           'check
@@ -1046,7 +1046,7 @@ Namespace Data.Http
         End If
 
         'complete line
-        reqOrResp = reqOrResp & datit & hexstr & vbCrLf
+        reqOrResp = reqOrResp & DataTag & hexstr & vbCrLf
 
         'write log
         If (OpenFile) Then
@@ -1071,14 +1071,14 @@ Namespace Data.Http
           Dim hostName As String = "not available"
           Dim methodName As String = "not available"
           Dim ctrlUri As String = "not available"
-          Dim iix As Integer
+          Dim QryPos As Integer
 
           'get additional data
           methodName = MethodID.ToString
           hostName = Host
           ctrlUri = URI
-          iix = ctrlUri.IndexOf("?")
-          If (iix > 0) Then ctrlUri = ctrlUri.Substring(0, iix)
+          QryPos = ctrlUri.IndexOf("?")
+          If (QryPos > 0) Then ctrlUri = ctrlUri.Substring(0, QryPos)
 
           'get date and start text
           reqOrResp = "EROT - " & LogDate.ToString(cFmtDate, _CI) & " UTC - " & _
@@ -1096,8 +1096,8 @@ Namespace Data.Http
                           " - "
 
           hexstr = String.Empty
-          datit = String.Empty
-          If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+          DataTag = String.Empty
+          If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
           ' The response body follows the same rule as the request body, using SvrContentLen and
           ' SvrPayLoadBin.
           If (SvrContentLen > 0) Then
@@ -1121,7 +1121,7 @@ Namespace Data.Http
           End If
 
           'complete line
-          reqOrResp = reqOrResp & datit & hexstr & vbCrLf
+          reqOrResp = reqOrResp & DataTag & hexstr & vbCrLf
 
           'write log
           If (OpenFile) Then
@@ -1206,7 +1206,7 @@ Namespace Data.Http
 
         Dim dta() As Byte = Nothing
         Dim hexstr As String = String.Empty
-        Dim datit As String
+        Dim DataTag As String
         ' The request body must be readable even when its content length is 0.
         If (Not Request.GetPayLoad(dta)) Then
           _Logger.AddError("Can not read data from request-item!", srcName)
@@ -1214,8 +1214,8 @@ Namespace Data.Http
           Exit Function
         End If
 
-        datit = String.Empty
-        If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+        DataTag = String.Empty
+        If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
         If (Request.ContentLenI32 > 0) Then
           If (_DataHasHex) Then
             If (Not _DtaHdl.DataToHexStr(dta, False, hexstr)) Then
@@ -1228,7 +1228,7 @@ Namespace Data.Http
           End If
         End If
 
-        reqOrResp = reqOrResp & datit & hexstr & vbCrLf
+        reqOrResp = reqOrResp & DataTag & hexstr & vbCrLf
 
 
         'write log
@@ -1253,14 +1253,14 @@ Namespace Data.Http
           Dim hostName As String = "not available"
           Dim methodName As String = "not available"
           Dim ctrlUri As String = "not available"
-          Dim iix As Integer
+          Dim QryPos As Integer
 
           'get additional data
           methodName = Request.Method.ToString
           hostName = Request.Host
           ctrlUri = Request.CtrlUri
-          iix = ctrlUri.IndexOf("?")
-          If (iix > 0) Then ctrlUri = ctrlUri.Substring(0, iix)
+          QryPos = ctrlUri.IndexOf("?")
+          If (QryPos > 0) Then ctrlUri = ctrlUri.Substring(0, QryPos)
 
           'get date and start text
           entryDate = GetLogDate(Response, LogDate)
@@ -1287,8 +1287,8 @@ Namespace Data.Http
             Exit Function
           End If
 
-          datit = String.Empty
-          If (_DataHasHex) Then datit = "DataHEX:" Else datit = "DataB64:"
+          DataTag = String.Empty
+          If (_DataHasHex) Then DataTag = "DataHEX:" Else DataTag = "DataB64:"
           If (Response.ContentLenI32 > 0) Then
             If (_DataHasHex) Then
               If (Not _DtaHdl.DataToHexStr(dta, False, hexstr)) Then
@@ -1301,7 +1301,7 @@ Namespace Data.Http
             End If
           End If
 
-          reqOrResp = reqOrResp & datit & hexstr & vbCrLf
+          reqOrResp = reqOrResp & DataTag & hexstr & vbCrLf
 
           'write log
           If (OpenFile) Then
@@ -1679,10 +1679,10 @@ Namespace Data.Http
         End If
 
         'Link
-        Dim iix As Integer = Link.IndexOf("?")
+        Dim QryPos As Integer = Link.IndexOf("?")
         ' The query string is cut before matching, so "/a/b?x=1" is compared as "/A/B". Here a "?"
         ' at index 0 also cuts, leaving an empty link.
-        If (iix > -1) Then Link = Link.Substring(0, iix)
+        If (QryPos > -1) Then Link = Link.Substring(0, QryPos)
         Dim link2 As String = Link.ToUpper
         Dim found As String
         If (_LogLinksExcl) Then
