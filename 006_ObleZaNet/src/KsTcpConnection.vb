@@ -926,14 +926,14 @@ Partial Public Class KsTcpConnection : Implements IDisposable
             dbgLc = 3
 
             'Rechenvorgaben zum Einlesen
-            Dim cwh As Int32 = CInt((Data.Length - Offset) * 0.1)
-            ' cwh is a tenth of the free space in Data and ewh is eight such chunks. For example,
-            ' with 10240 bytes free from Offset 0, cwh = 1024 and the loop stops once 8192 bytes
+            Dim ChunkLen As Int32 = CInt((Data.Length - Offset) * 0.1)
+            ' ChunkLen is a tenth of the free space in Data and StopLen is eight such chunks. For example,
+            ' with 10240 bytes free from Offset 0, ChunkLen = 1024 and the loop stops once 8192 bytes
             ' have arrived. Because the last read still takes up to 1024 bytes, at most 9215 land,
             ' inside the 10240.
-            Dim ewh As Int32 = cwh * 8
+            Dim StopLen As Int32 = ChunkLen * 8
 
-            Dim buf(cwh - 1) As Byte
+            Dim buf(ChunkLen - 1) As Byte
             Dim leng As Int32 = 0
 
             Dim st As DateTime = DateTime.UtcNow
@@ -941,22 +941,22 @@ Partial Public Class KsTcpConnection : Implements IDisposable
             If _UseSSL Then
                 If _SslStream.CanRead Then
                     Do
-                        leng = _SslStream.Read(buf, 0, cwh)
+                        leng = _SslStream.Read(buf, 0, ChunkLen)
                         Array.Copy(buf, 0, Data, Offset, leng)
                         Offset += leng
                         Received += leng
                         If leng > 0 Then _LastTransmit = Date.UtcNow Else Thread.Sleep(5)
-                    Loop While Not (Received >= ewh Or DateTime.UtcNow.Subtract(_LastTransmit).TotalMilliseconds > _RecWaitTime)
+                    Loop While Not (Received >= StopLen Or DateTime.UtcNow.Subtract(_LastTransmit).TotalMilliseconds > _RecWaitTime)
                 End If
             Else
                 If _NwStream.CanRead Then
                     Do
-                        leng = _NwStream.Read(buf, 0, cwh)
+                        leng = _NwStream.Read(buf, 0, ChunkLen)
                         Array.Copy(buf, 0, Data, Offset, leng)
                         Offset += leng
                         Received += leng
                         If leng > 0 Then _LastTransmit = Date.UtcNow Else Thread.Sleep(5)
-                    Loop While Not (Received >= ewh Or DateTime.UtcNow.Subtract(_LastTransmit).TotalMilliseconds > _RecWaitTime)
+                    Loop While Not (Received >= StopLen Or DateTime.UtcNow.Subtract(_LastTransmit).TotalMilliseconds > _RecWaitTime)
                 End If
             End If
 
