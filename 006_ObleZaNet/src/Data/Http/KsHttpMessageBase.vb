@@ -1276,14 +1276,14 @@ Partial Public Class KsHttpMessageBase
     Private Function HandleStatusLine(ByVal Line As String) As Boolean
         Dim splt() As String
         Dim cpos As Integer
-        Dim padels As Char()
+        Dim Blanks As Char()
         Try
             HandleStatusLine = True
             Me._LastErr = Nothing
-            padels = (" " & vbTab).ToCharArray
+            Blanks = (" " & vbTab).ToCharArray
             ' Splits on every space and tab. Fields are found by position, so runs of separators
             ' create empty entries and shift them.
-            splt = Line.Split(padels)
+            splt = Line.Split(Blanks)
             If Line.ToUpper.StartsWith("HTTP") Then
                 Me._IsRequest = False
                 Me._ReceivedProtocol = splt(0)
@@ -1292,13 +1292,13 @@ Partial Public Class KsHttpMessageBase
                 ' Not Found" gives "Not Found".
                 cpos = Line.IndexOf(splt(1)) + splt(1).Length + 1
                 If Line.Length - 1 > cpos Then
-                    Me._StatusMsg = Line.Substring(cpos).Trim(padels)
+                    Me._StatusMsg = Line.Substring(cpos).Trim(Blanks)
                 Else
                     Me._StatusMsg = String.Empty
                 End If
             Else
                 Me._IsRequest = True
-                splt(0) = splt(0).ToUpper.Trim(padels)
+                splt(0) = splt(0).ToUpper.Trim(Blanks)
                 Me._Method = KsHttpMethods.Unknown
                 ' All entries after UNKNOWN are compared; a name not in the table stays Unknown.
                 ' The index is stored as the enum value, so sMethodNames must follow the order of
@@ -1311,7 +1311,7 @@ Partial Public Class KsHttpMessageBase
                 Next
                 ' A request line with fewer than three fields throws here, and the catch returns
                 ' False.
-                Me._ReceivedProtocol = splt(2).Trim(padels)
+                Me._ReceivedProtocol = splt(2).Trim(Blanks)
                 HandleStatusLine = Me.ParseComplURI(splt(1))
                 Exit Function
             End If
@@ -1327,8 +1327,8 @@ Partial Public Class KsHttpMessageBase
         Try
             ParseComplURI = True
             Me._LastErr = Nothing
-            Dim padels As Char() = (" " & vbTab).ToCharArray
-            Me._complURI = Data.Trim(padels)
+            Dim Blanks As Char() = (" " & vbTab).ToCharArray
+            Me._complURI = Data.Trim(Blanks)
             Dim tmp As String = String.Empty
             Dim ipos As Integer = -1
             If Me._complURI.ToLower.StartsWith("http://") Then
