@@ -352,7 +352,7 @@ Partial Public Class KsHttpMessageBase
 
     Public ReadOnly Property CtrlHeaderText As String
         Get
-            Dim red As String
+            Dim HdrText As String
             Dim pos As Long
             Dim ex As Exception
 
@@ -361,17 +361,17 @@ Partial Public Class KsHttpMessageBase
                     pos = Me._HdrStream.Position
                     ' ToArray returns the entire buffer regardless of Position. The result is
                     ' empty until the header is complete.
-                    red = Me._AscEnc.GetString(Me._HdrStream.ToArray)
+                    HdrText = Me._AscEnc.GetString(Me._HdrStream.ToArray)
                     If pos <> Me._HdrStream.Position Then
                         Me._HdrStream.Position = pos
                     End If
                 Catch ex
-                    red = "!!!PROERTY-ERROR!!!"
+                    HdrText = "!!!PROERTY-ERROR!!!"
                 End Try
             Else
-                red = String.Empty
+                HdrText = String.Empty
             End If
-            Return red
+            Return HdrText
         End Get
     End Property
 
