@@ -921,7 +921,7 @@ Partial Public Class KsHttpMessageBase
                         ' For an empty stream this yields an empty array (upper bound -1).
                         ReDim Data(0 To length - 1)
                         Me._DtaStream.Position = 0
-                        Dim red As Integer = Me._DtaStream.Read(Data, 0, Data.Length)
+                        Me._DtaStream.Read(Data, 0, Data.Length)
                     Catch ex As Exception
                         ' A failing read is recorded in LastError while the result stays True;
                         ' callers also check HasError.
