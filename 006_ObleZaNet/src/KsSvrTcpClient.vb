@@ -216,7 +216,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
             _DataReceiver = value
             If _DataReceiver IsNot Nothing Then
                 _ActTransStart = DateTime.UtcNow
-                _ReturnCode = 0
+                _ReturnCode = KsTcpReturnCodes.Accepted
                 _ReturnMsg = String.Empty
             End If
 
@@ -711,7 +711,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
             _ReturnCode = ex.ErrorCode
             ' A SocketException without an error code becomes -1, so a failed run never leaves
             ' ReturnCode at 0.
-            If _ReturnCode = 0 Then _ReturnCode = -1
+            If _ReturnCode = KsTcpReturnCodes.Accepted Then _ReturnCode = -1
             _Logger.AddEntryErr(ex, _ReturnCode, MyMethodName & "." & ErrCounter.ToString & ")", True)
             _ReturnMsg = ex.Message
             'Bei den folgenden Fehlern anhalten!
@@ -803,7 +803,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
             End Select
 
             'Falls ein HTTP-Returncode festgestellt wurde, diesen dem Fehler vorziehen!
-            If _ReturnCode = 0 Then _ReturnCode = -4
+            If _ReturnCode = KsTcpReturnCodes.Accepted Then _ReturnCode = -4
 
             _Logger.AddEntryErr(ex, _ReturnCode, MyMethodName & "." & ErrCounter.ToString & ")", True)
         Catch ex As InvalidOperationException
@@ -983,7 +983,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
 
         Catch ex As System.Net.Sockets.SocketException
             _ReturnCode = ex.ErrorCode
-            If _ReturnCode = 0 Then _ReturnCode = -1
+            If _ReturnCode = KsTcpReturnCodes.Accepted Then _ReturnCode = -1
             _Logger.AddEntryErr(ex, _ReturnCode, MyMethodName & "." & ErrCounter.ToString & ")", True)
             _ReturnMsg = ex.Message
             'Bei den folgenden Fehlern anhalten!
@@ -1075,7 +1075,7 @@ Public Class KsSvrTcpClient : Implements IDisposable
             End Select
 
             'Falls ein HTTP-Returncode festgestellt wurde, diesen dem Fehler vorziehen!
-            If _ReturnCode = 0 Then _ReturnCode = -4
+            If _ReturnCode = KsTcpReturnCodes.Accepted Then _ReturnCode = -4
 
             _Logger.AddEntryErr(ex, _ReturnCode, MyMethodName & "." & ErrCounter.ToString & ")", True)
         Catch ex As InvalidOperationException
