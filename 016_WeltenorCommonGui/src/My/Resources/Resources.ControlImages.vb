@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 ' The part of the resource module that 017's controls use (message lights, check marks, folder
-' icon, side-bar logo). The module itself is built from 016's My/Resources/Resources.Designer.vb;
+' icon, side-bar logo). The module itself is built from Resources.Designer.vb beside this file;
 ' 017's copy of it stays out of the build.
 Namespace My.Resources
 
