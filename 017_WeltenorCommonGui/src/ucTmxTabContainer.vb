@@ -184,7 +184,7 @@
                             ' Restack: each tab's Top is the previous tab's Top + Height, starting
                             ' at 0.
                             TmpCtrl.Top = TmpYCoor
-                            TmpYCoor = DirectCast(TmpCtrl, Control).Top + DirectCast(TmpCtrl, Control).Height
+                            TmpYCoor = TmpCtrl.Top + TmpCtrl.Height
                             DirectCast(TmpCtrl, ucTmxTabH).Expanded = False
                         Next
                     Catch ex As Exception
