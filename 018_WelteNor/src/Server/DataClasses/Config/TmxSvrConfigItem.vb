@@ -392,7 +392,7 @@ Namespace Server.DataClasses.Config
                 Return ItemRawValue
             End Get
             Set(ByVal Value As String)
-                ItemRawValue = CStr(Value)
+                ItemRawValue = Value
             End Set
         End Property
 
