@@ -47,7 +47,7 @@ Public Class TmxKdCtrlClient
 
 	Private _IsDataGWItem As Boolean = False
 
-	<TmxDbData("ClientName", SqlDbType.NVarChar), TmxHandleTlv(&H10001, CType(32, KsTlvBinDataTypes))>
+	<TmxDbData("ClientName", SqlDbType.NVarChar), TmxHandleTlv(&H10001, KsTlvBinDataTypes.String)>
 	Public Property ClientName As String
 		Set(value As String)
 			_ClientName = StringTrim(value, 128)
@@ -57,7 +57,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("ClientID", SqlDbType.NVarChar), TmxHandleTlv(&H10002, CType(32, KsTlvBinDataTypes))>
+	<TmxDbData("ClientID", SqlDbType.NVarChar), TmxHandleTlv(&H10002, KsTlvBinDataTypes.String)>
 	Public Property ClientID As String
 		Set(value As String)
 			_ClientID = StringTrim(value, 64)
@@ -67,7 +67,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("ValidFrom", SqlDbType.DateTime), TmxHandleTlv(&H10003, CType(48, KsTlvBinDataTypes))>
+	<TmxDbData("ValidFrom", SqlDbType.DateTime), TmxHandleTlv(&H10003, KsTlvBinDataTypes.DateTMX)>
 	Public Property ValidFrom As Date
 		Set(value As Date)
 			Select Case value
@@ -84,7 +84,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("ValidUpTo", SqlDbType.DateTime), TmxHandleTlv(&H10004, CType(48, KsTlvBinDataTypes))>
+	<TmxDbData("ValidUpTo", SqlDbType.DateTime), TmxHandleTlv(&H10004, KsTlvBinDataTypes.DateTMX)>
 	Public Property ValidUpTo As Date
 		Set(value As Date)
 			Select Case value
@@ -101,7 +101,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("StNr", SqlDbType.NVarChar), TmxHandleTlv(&H10005, CType(32, KsTlvBinDataTypes))>
+	<TmxDbData("StNr", SqlDbType.NVarChar), TmxHandleTlv(&H10005, KsTlvBinDataTypes.String)>
 	Public Property StNr As String
 		Set(value As String)
 			_StNr = StringTrim(value, 64)
@@ -111,7 +111,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("UStID", SqlDbType.NVarChar), TmxHandleTlv(&H10006, CType(32, KsTlvBinDataTypes))>
+	<TmxDbData("UStID", SqlDbType.NVarChar), TmxHandleTlv(&H10006, KsTlvBinDataTypes.String)>
 	Public Property UStID As String
 		Set(value As String)
 			_UStID = StringTrim(value, 64)
@@ -121,7 +121,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("Comment", SqlDbType.NVarChar), TmxHandleTlv(&H10007, CType(32, KsTlvBinDataTypes))>
+	<TmxDbData("Comment", SqlDbType.NVarChar), TmxHandleTlv(&H10007, KsTlvBinDataTypes.String)>
 	Public Property Comment As String
 		Set(value As String)
 			_Comment = (String.Empty + value).Trim()
@@ -131,7 +131,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("IsToEdit", SqlDbType.Bit), TmxHandleTlv(&H10008, CType(13, KsTlvBinDataTypes))>
+	<TmxDbData("IsToEdit", SqlDbType.Bit), TmxHandleTlv(&H10008, KsTlvBinDataTypes.Bool)>
 	Public Property IsToEdit As Boolean
 		Set(value As Boolean)
 			_IsToEdit = value
@@ -141,7 +141,7 @@ Public Class TmxKdCtrlClient
 		End Get
 	End Property
 
-	<TmxDbData("Locked", SqlDbType.Bit), TmxHandleTlv(&H10009, CType(13, KsTlvBinDataTypes))>
+	<TmxDbData("Locked", SqlDbType.Bit), TmxHandleTlv(&H10009, KsTlvBinDataTypes.Bool)>
 	Public Property Locked As Boolean
 		Set(value As Boolean)
 			_Locked = value
