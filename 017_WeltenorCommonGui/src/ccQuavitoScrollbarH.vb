@@ -56,9 +56,9 @@ Public Class ccQuavitoScrollbarH
             ' the range without a redraw or event.
             _Min = value
             If _Min > _Max Then
-                Dim _tem As Int32 = _Min
+                Dim Swapped As Int32 = _Min
                 _Min = _Max
-                _Max = _tem
+                _Max = Swapped
             End If
             If _Value < _Min Then _Value = _Min
             If _Value > _Max Then _Value = _Max
@@ -72,9 +72,9 @@ Public Class ccQuavitoScrollbarH
         Set(value As Int32)
             _Max = value
             If _Max < _Min Then
-                Dim _tem As Int32 = _Max
+                Dim Swapped As Int32 = _Max
                 _Max = _Min
-                _Min = _tem
+                _Min = Swapped
             End If
             If _Value < _Min Then _Value = _Min
             If _Value > _Max Then _Value = _Max
@@ -162,8 +162,8 @@ Public Class ccQuavitoScrollbarH
 
     Private Sub quavitoScrollbarV_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         'links/rechts
-        Dim _Tem As Int32 = _Value
-        Dim _AdTem As Int32 = _SldRct.Y
+        Dim OldValue As Int32 = _Value
+        Dim OldSliderY As Int32 = _SldRct.Y
 
         If e.X < 23 Then
             _Value -= _Step
@@ -172,16 +172,16 @@ Public Class ccQuavitoScrollbarH
             _Value += _Step
             DrawSlider(Me.CreateGraphics)
         End If
-        If _Value <> _Tem Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-        If _AdTem <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+        If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+        If OldSliderY <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
     End Sub
 
     Private Sub quavitoScrollbarV_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         ' Taking focus lets the control receive MouseWheel events, which go to the focused
         ' control.
         If Not Me.Focused Then Me.Focus()
-        Dim _Tem As Int32 = _Value
-        Dim _AdTem As Int32 = _SldRct.X
+        Dim OldValue As Int32 = _Value
+        Dim OldSliderX As Int32 = _SldRct.X
 
         'Slider
         Dim _Crn As Int32 = e.X
@@ -206,8 +206,8 @@ Public Class ccQuavitoScrollbarH
     Private Sub quavitoScrollbarV_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If Not Me.Focused Then Me.Focus()
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
-            Dim _Tem As Int32 = _Value
-            Dim _AdTem As Int32 = _SldRct.X
+            Dim OldValue As Int32 = _Value
+            Dim OldSliderX As Int32 = _SldRct.X
 
             Dim _Crn As Int32 = e.X
             If _Crn >= 0 AndAlso _Crn <= 23 Then Exit Sub
@@ -235,14 +235,14 @@ Public Class ccQuavitoScrollbarH
                 'calc value 
                 _Value = (_CrnSldX - 23) / (Me.ClientSize.Width - 23) * (_Max - _Min)
                 If _Value > _Max - _ShownItems + 1 Then _Value = _Max - _ShownItems + 1
-                If _Value <> _Tem Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-                If _AdTem <> _SldRct.X Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+                If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+                If OldSliderX <> _SldRct.X Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
             End If
         End If
     End Sub
 
     Private Sub quavitoScrollbarV_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
-        Dim _Tem As Int32 = _Value
+        Dim OldValue As Int32 = _Value
         ' A negative Delta (wheel turned toward the user) raises Value; here Scroll is raised
         ' before ValueChanged, the reverse of the click and drag handlers.
         If e.Delta < 0 Then
@@ -251,10 +251,10 @@ Public Class ccQuavitoScrollbarH
             _Value -= _WheelWidth
         End If
 
-        If _Value <> _Tem Then
+        If _Value <> OldValue Then
             Me.DrawSlider(Me.CreateGraphics())
-            RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-            RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+            RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+            RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
         End If
     End Sub
 

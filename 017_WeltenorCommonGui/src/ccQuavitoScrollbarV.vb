@@ -52,9 +52,9 @@ Public Class ccQuavitoScrollbarV
             ' or event.
             _Min = value
             If _Min > _Max Then
-                Dim _tem As Int32 = _Min
+                Dim Swapped As Int32 = _Min
                 _Min = _Max
-                _Max = _tem
+                _Max = Swapped
             End If
             If _Value < _Min Then _Value = _Min
             If _Value > _Max Then _Value = _Max
@@ -68,9 +68,9 @@ Public Class ccQuavitoScrollbarV
         Set(value As Int32)
             _Max = value
             If _Max < _Min Then
-                Dim _tem As Int32 = _Max
+                Dim Swapped As Int32 = _Max
                 _Max = _Min
-                _Min = _tem
+                _Min = Swapped
             End If
             If _Value < _Min Then _Value = _Min
             If _Value > _Max Then _Value = _Max
@@ -169,8 +169,8 @@ Public Class ccQuavitoScrollbarV
 
     Private Sub quavitoScrollbarV_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         'calc new value
-        Dim _Tem As Int32 = _Value
-        Dim _AdTem As Int32 = _SldRct.Y
+        Dim OldValue As Int32 = _Value
+        Dim OldSliderY As Int32 = _SldRct.Y
 
         If e.Y < 23 Then
             _Value -= _Step
@@ -179,15 +179,15 @@ Public Class ccQuavitoScrollbarV
             _Value += _Step
             DrawSlider(Me.CreateGraphics)
         End If
-        If _Value <> _Tem Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-        If _AdTem <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+        If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+        If OldSliderY <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
     End Sub
 
     Private Sub quavitoScrollbarV_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         ' Focus is taken so MouseWheel events, which go to the focused control, reach this bar.
         If Not Me.Focused Then Me.Focus()
-        Dim _Tem As Int32 = _Value
-        Dim _AdTem As Int32 = _SldRct.Y
+        Dim OldValue As Int32 = _Value
+        Dim OldSliderY As Int32 = _SldRct.Y
 
         'Slider
         Dim _Crn As Int32 = e.Y
@@ -206,16 +206,16 @@ Public Class ccQuavitoScrollbarV
         End If
         'draw movement
         DrawSlider(Me.CreateGraphics)
-        If _Value <> _Tem Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-        If _AdTem <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+        If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+        If OldSliderY <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
     End Sub
 
     Private Sub quavitoScrollbarV_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If Not Me.Focused Then Me.Focus()
         ' Dragging acts only while the left button is down and the pointer stays over the slider.
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
-            Dim _Tem As Int32 = _Value
-            Dim _AdTem As Int32 = _SldRct.Y
+            Dim OldValue As Int32 = _Value
+            Dim OldSliderY As Int32 = _SldRct.Y
 
             Dim _Crn As Int32 = e.Y
             If _Crn >= 0 AndAlso _Crn <= 23 Then Exit Sub
@@ -245,8 +245,8 @@ Public Class ccQuavitoScrollbarV
 
                 If _Value > _Max - _ShownItems + 1 Then _Value = _Max - _ShownItems + 1
 
-                If _Value <> _Tem Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-                If _AdTem <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+                If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+                If OldSliderY <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
             End If
         End If
     End Sub
@@ -256,17 +256,17 @@ Public Class ccQuavitoScrollbarV
     ''' ValueChanged here.
     ''' </summary>
     Private Sub quavitoScrollbarV_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
-        Dim _Tem As Int32 = _Value
+        Dim OldValue As Int32 = _Value
         If e.Delta < 0 Then
             _Value += _WheelWidth
         ElseIf e.Delta > 0 Then
             _Value -= _WheelWidth
         End If
 
-        If _Value <> _Tem Then
+        If _Value <> OldValue Then
             Me.DrawSlider(Me.CreateGraphics())
-            RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
-            RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, _Tem))
+            RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
+            RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
         End If
     End Sub
 
