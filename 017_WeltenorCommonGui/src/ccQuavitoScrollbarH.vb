@@ -160,7 +160,7 @@ Public Class ccQuavitoScrollbarH
 
 #Region "Scrollbar-Mode"
 
-    Private Sub quavitoScrollbarV_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
+    Private Sub quavitoScrollbarH_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         'links/rechts
         Dim OldValue As Int32 = _Value
         Dim OldSliderY As Int32 = _SldRct.Y
@@ -176,7 +176,7 @@ Public Class ccQuavitoScrollbarH
         If OldSliderY <> _SldRct.Y Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
     End Sub
 
-    Private Sub quavitoScrollbarV_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub quavitoScrollbarH_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         ' Taking focus lets the control receive MouseWheel events, which go to the focused
         ' control.
         If Not Me.Focused Then Me.Focus()
@@ -203,7 +203,7 @@ Public Class ccQuavitoScrollbarH
 
     End Sub
 
-    Private Sub quavitoScrollbarV_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Private Sub quavitoScrollbarH_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If Not Me.Focused Then Me.Focus()
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
             Dim OldValue As Int32 = _Value
@@ -241,7 +241,7 @@ Public Class ccQuavitoScrollbarH
         End If
     End Sub
 
-    Private Sub quavitoScrollbarV_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
+    Private Sub quavitoScrollbarH_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
         Dim OldValue As Int32 = _Value
         ' A negative Delta (wheel turned toward the user) raises Value; here Scroll is raised
         ' before ValueChanged, the reverse of the click and drag handlers.
