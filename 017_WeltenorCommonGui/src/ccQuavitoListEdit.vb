@@ -1207,17 +1207,16 @@ Partial Public Class ccQuavitoList
         End If
         Dim Col As QuavitoCcListColumn
         If Me._CrntEdtItm IsNot Nothing Then
-            Dim SKS As Boolean = True
-            If SKS = (TypeOf Sender Is ccQuavitoTextBox) Then
+            If TypeOf Sender Is ccQuavitoTextBox Then
                 Me._CrntEdtItm.Value = DirectCast(Sender, ccQuavitoTextBox).Text
             Else
-                If SKS = (TypeOf Sender Is ccQuavitoTextBoxDate) Then
+                If TypeOf Sender Is ccQuavitoTextBoxDate Then
                     Me._CrntEdtItm.Value = DirectCast(Sender, ccQuavitoTextBoxDate).Value
                 Else
-                    If SKS = (TypeOf Sender Is ccQuavitoTextBoxDec) Then
+                    If TypeOf Sender Is ccQuavitoTextBoxDec Then
                         Me._CrntEdtItm.Value = DirectCast(Sender, ccQuavitoTextBoxDec).Value
                     Else
-                        If SKS = (TypeOf Sender Is ccQuavitoTextBoxTime) Then
+                        If TypeOf Sender Is ccQuavitoTextBoxTime Then
                             Me._CrntEdtItm.Value = DirectCast(Sender, ccQuavitoTextBoxTime).Value
                         End If
                     End If
