@@ -163,7 +163,7 @@
                     If Me.Controls.Count > 1 Then
                         ' The new tab is last in Controls, so Count - 2 is the tab it is placed
                         ' below.
-                        Dim TmpAnchorTab As Control = DirectCast(Me.Controls(Me.Controls.Count - 2), Control)
+                        Dim TmpAnchorTab As Control = Me.Controls(Me.Controls.Count - 2)
                         TheTab.Location = New Point(0, TmpAnchorTab.Top + TmpAnchorTab.Height)
                     Else
                         TheTab.Location = New Point(0, 0)
