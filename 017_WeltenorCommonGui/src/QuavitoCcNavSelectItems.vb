@@ -159,8 +159,7 @@ Public Class QuavitoCcNavSelectItems
         ' If rectangles overlap, the first entry in list order wins. Returns Nothing when no entry
         ' contains the point.
         For Each reshItem As QuavitoCcNavSelectItem In List
-            Dim cRect As Rectangle = reshItem.MyRect
-            If cRect.Contains(Point) Then
+            If reshItem.MyRect.Contains(Point) Then
                 retItem = reshItem : Exit For
             End If
         Next
