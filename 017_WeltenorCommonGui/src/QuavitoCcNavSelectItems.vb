@@ -158,9 +158,9 @@ Public Class QuavitoCcNavSelectItems
         Dim retItem As QuavitoCcNavSelectItem = Nothing
         ' If rectangles overlap, the first entry in list order wins. Returns Nothing when no entry
         ' contains the point.
-        For Each reshItem As QuavitoCcNavSelectItem In List
-            If reshItem.MyRect.Contains(Point) Then
-                retItem = reshItem : Exit For
+        For Each NavItem As QuavitoCcNavSelectItem In List
+            If NavItem.MyRect.Contains(Point) Then
+                retItem = NavItem : Exit For
             End If
         Next
         Return retItem
@@ -172,8 +172,8 @@ Public Class QuavitoCcNavSelectItems
 
     Public Sub ResetHovered()
         Dim fireEvent As Boolean = _HoveredIDX <> -1
-        For Each reshItem As QuavitoCcNavSelectItem In List
-            If reshItem.IsHoovered Then reshItem.IsHoovered = False
+        For Each NavItem As QuavitoCcNavSelectItem In List
+            If NavItem.IsHoovered Then NavItem.IsHoovered = False
         Next
         ' The event is raised before the index is set to -1, so a handler reading HoveredIndex
         ' still sees the old value. The setter below updates the index first.
@@ -183,8 +183,8 @@ Public Class QuavitoCcNavSelectItems
 
     Public Sub ResetSelected()
         Dim fireEvent As Boolean = _SelectedIDX <> -1
-        For Each reshItem As QuavitoCcNavSelectItem In List
-            If reshItem.IsSelected Then reshItem.IsSelected = False
+        For Each NavItem As QuavitoCcNavSelectItem In List
+            If NavItem.IsSelected Then NavItem.IsSelected = False
         Next
         If fireEvent Then RaiseEvent SelectionChanged(Me, New QuavitoCcNavMarkEventArgs(_SelectedIDX, -1))
         _SelectedIDX = -1
