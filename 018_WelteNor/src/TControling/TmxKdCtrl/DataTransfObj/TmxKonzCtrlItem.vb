@@ -302,8 +302,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
 
                     bf.Serialize(ms, Me)
                     ms.Position = 0
-                    Dim tmp As TmxKonzCtrlItem = CType(bf.Deserialize(ms), TmxKonzCtrlItem)
-                    Return tmp
+                    Return CType(bf.Deserialize(ms), TmxKonzCtrlItem)
                 Catch ex As Exception
                     Return Nothing
                 End Try
@@ -345,8 +344,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
             Try
                 Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
                 MS.Position = 0
-                Dim RetVal As TmxKonzCtrlItem = CType(bf.Deserialize(MS), TmxKonzCtrlItem)
-                Return RetVal
+                Return CType(bf.Deserialize(MS), TmxKonzCtrlItem)
             Catch ex As Exception
                 Return Nothing
             End Try
