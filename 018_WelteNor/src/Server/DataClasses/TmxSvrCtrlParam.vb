@@ -277,8 +277,7 @@ Public Class TmxSvrCtrlParam
                     ._DataType = KS_TLV_Bin_DataTypes.[Decimal]
                 End With
             ElseIf TypeOf value Is Boolean Then ' - Boolean -> 1/0   : DataType 0x0D
-                Dim B As Boolean = CBool(value)
-                If B Then
+                If CBool(value) Then
                     _ParamVal = "1"
                 Else
                     _ParamVal = "0"
