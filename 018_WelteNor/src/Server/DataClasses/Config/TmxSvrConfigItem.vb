@@ -291,8 +291,7 @@ Namespace Server.DataClasses.Config
                     Return Boolean.Parse(ItemRawValue)
                 Catch ex As FormatException
                     Try
-                        Dim I As Integer = Int32.Parse(ItemRawValue)
-                        Return (I <> 0)
+                        Return (Int32.Parse(ItemRawValue) <> 0)
                     Catch ex2 As Exception
                         Throw New FormatException("Can't parse to boolean value", ex)
                     End Try
