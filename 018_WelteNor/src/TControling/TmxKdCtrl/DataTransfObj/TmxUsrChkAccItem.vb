@@ -93,10 +93,9 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
             End Get
             Set(ByVal value As DateTime)
                 ' Only the range is enforced here; ValidFrom is not checked against ValidUpTo.
-                Dim XTst As Date = value
-                If XTst < DATEMIN Then
+                If value < DATEMIN Then
                     value = DATEMIN
-                ElseIf XTst > DATEMAX Then
+                ElseIf value > DATEMAX Then
                     value = DATEMAX
                 End If
                 _From = value
@@ -108,10 +107,9 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
                 Return _UpTo
             End Get
             Set(ByVal value As DateTime)
-                Dim XTst As DateTime = value
-                If XTst < DATEMIN Then
+                If value < DATEMIN Then
                     value = DATEMIN
-                ElseIf XTst > DATEMAX Then
+                ElseIf value > DATEMAX Then
                     value = DATEMAX
                 End If
                 _UpTo = value
@@ -461,10 +459,9 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
                 Return _From
             End Get
             Set(ByVal value As Date)
-                Dim XTst As Date = value
-                If XTst < DATEMIN Then
+                If value < DATEMIN Then
                     value = DATEMIN
-                ElseIf XTst > DATEMAX Then
+                ElseIf value > DATEMAX Then
                     value = DATEMAX
                 End If
                 _From = value
@@ -477,10 +474,9 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
                 Return _UpTo
             End Get
             Set(ByVal value As Date)
-                Dim XTst As DateTime = value
-                If XTst < DATEMIN Then
+                If value < DATEMIN Then
                     value = DATEMIN
-                ElseIf XTst > DATEMAX Then
+                ElseIf value > DATEMAX Then
                     value = DATEMAX
                 End If
                 _UpTo = value
@@ -515,10 +511,9 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
                 Return _DataTime
             End Get
             Set(ByVal value As Date)
-                Dim XTst As Date = value
-                If XTst < DATEMIN Then
+                If value < DATEMIN Then
                     value = DATEMIN
-                ElseIf XTst > DATEMAX Then
+                ElseIf value > DATEMAX Then
                     value = DATEMAX
                 End If
                 _DataTime = value
