@@ -302,8 +302,6 @@ Public Class QuavitoCcListRows
     ''' </summary>
     Protected Overrides Sub OnRemoveComplete(ByVal index As Integer, ByVal value As Object)
         'Re set rowIdx
-        Dim rowx As Integer
-        rowx = 0
         For rowy As Integer = 0 To List.Count - 1
             Dim trow As QuavitoCcListRow
             trow = CType(List.Item(rowy), QuavitoCcListRow)
@@ -328,8 +326,6 @@ Public Class QuavitoCcListRows
     ''' grows with the row count.
     ''' </summary>
     Protected Overrides Sub OnInsertComplete(ByVal index As Integer, ByVal value As Object)
-        Dim rowx As Integer
-        rowx = 0
         For rowy As Integer = 0 To List.Count - 1
             Dim trow As QuavitoCcListRow
             trow = CType(List.Item(rowy), QuavitoCcListRow)
