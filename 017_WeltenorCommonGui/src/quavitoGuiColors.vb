@@ -809,17 +809,17 @@ Public Class quavitoGuiColors
                         ' AllowHexSpecifier reads each part as hex without a "0x" prefix. For
                         ' example, "0,84,1" gives R=0, G=132, B=1.
                         resultColor = _
-                         Color.FromArgb(CInt(Int32.Parse(colorComponents(0).Trim, Globalization.NumberStyles.AllowHexSpecifier)), _
-                          CInt(Int32.Parse((colorComponents(1).Trim), Globalization.NumberStyles.AllowHexSpecifier)), _
-                          CInt(Int32.Parse((colorComponents(2).Trim), Globalization.NumberStyles.AllowHexSpecifier)))
+                         Color.FromArgb(Int32.Parse(colorComponents(0).Trim, Globalization.NumberStyles.AllowHexSpecifier), _
+                          Int32.Parse((colorComponents(1).Trim), Globalization.NumberStyles.AllowHexSpecifier), _
+                          Int32.Parse((colorComponents(2).Trim), Globalization.NumberStyles.AllowHexSpecifier))
                     Case 1
                         ' Each part must fall within 0 to FF. A larger value makes Color.FromArgb
                         ' throw, and the Catch below turns that into IsOk False.
                         resultColor = _
-                        Color.FromArgb(CInt(Int32.Parse(colorComponents(0).Trim, Globalization.NumberStyles.AllowHexSpecifier)), _
-                         CInt(Int32.Parse((colorComponents(1).Trim), Globalization.NumberStyles.AllowHexSpecifier)), _
-                         CInt(Int32.Parse((colorComponents(2).Trim), Globalization.NumberStyles.AllowHexSpecifier)), _
-                         CInt(Int32.Parse((colorComponents(3).Trim), Globalization.NumberStyles.AllowHexSpecifier)))
+                        Color.FromArgb(Int32.Parse(colorComponents(0).Trim, Globalization.NumberStyles.AllowHexSpecifier), _
+                         Int32.Parse((colorComponents(1).Trim), Globalization.NumberStyles.AllowHexSpecifier), _
+                         Int32.Parse((colorComponents(2).Trim), Globalization.NumberStyles.AllowHexSpecifier), _
+                         Int32.Parse((colorComponents(3).Trim), Globalization.NumberStyles.AllowHexSpecifier))
                     Case Else
                         IsOk = False
                 End Select
