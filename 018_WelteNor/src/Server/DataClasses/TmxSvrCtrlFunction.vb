@@ -129,7 +129,7 @@ Public Class TmxSvrCtrlFunction
             Return _Data
         End Get
         Set(ByVal value As String)
-            _Data = CStr("" & value)
+            _Data = "" & value
         End Set
     End Property
     '
@@ -157,7 +157,7 @@ Public Class TmxSvrCtrlFunction
             Return _Function
         End Get
         Set(ByVal value As String)
-            _Function = CStr("" & value).Trim()
+            _Function = ("" & value).Trim()
         End Set
     End Property
     '

@@ -127,7 +127,7 @@ Public Class TmxSvrCtrlParam
         End Get
         Set(ByVal value As String)
             ' "" & value turns Nothing into an empty string before Trim.
-            _ParamName = CStr("" & value).Trim()
+            _ParamName = ("" & value).Trim()
         End Set
     End Property
     ' Datenkonvertierung:

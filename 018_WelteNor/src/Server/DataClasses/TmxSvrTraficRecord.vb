@@ -89,7 +89,7 @@ Public Class TmxSvrTraficRecord
             Return _SvrIp
         End Get
         Set(ByVal value As String)
-            _SvrIp = CStr("" & value).Trim()
+            _SvrIp = ("" & value).Trim()
         End Set
     End Property
 
@@ -109,7 +109,7 @@ Public Class TmxSvrTraficRecord
             Return _SvrTypeName
         End Get
         Set(ByVal value As String)
-            _SvrTypeName = CStr("" & value).Trim()
+            _SvrTypeName = ("" & value).Trim()
         End Set
     End Property
 
@@ -129,7 +129,7 @@ Public Class TmxSvrTraficRecord
             Return _ClntIp
         End Get
         Set(ByVal value As String)
-            _ClntIp = CStr("" & value).Trim()
+            _ClntIp = ("" & value).Trim()
         End Set
     End Property
     <TmxHandleTlvAttribute(&H10006, KsTlvBinDataTypes.StringUnitycode)> _
@@ -140,7 +140,7 @@ Public Class TmxSvrTraficRecord
         Set(ByVal value As String)
             ' Trim also drops leading and trailing whitespace and line breaks of the logged
             ' traffic.
-            _Data = CStr("" & value).Trim()
+            _Data = ("" & value).Trim()
         End Set
     End Property
 
