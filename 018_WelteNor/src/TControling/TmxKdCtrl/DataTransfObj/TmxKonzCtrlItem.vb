@@ -189,7 +189,7 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
         End Function
 
         Public Overrides Function HasDataChanged() As Boolean
-            Return Not CBool(Me.RowHash.Equals(Me.GetRowHashCode()))
+            Return Not Me.RowHash.Equals(Me.GetRowHashCode())
         End Function
 
 #End Region
