@@ -551,7 +551,6 @@ Partial Public Class ccQuavitoTabBar
     End Sub
     Private Function CalcNewRectAngle() As Rectangle
         Try
-            Dim h As Integer = cITEM_WIDTH
             ' Every new item starts at X 0 and Y 15 (cITEM_UPPERBORDER) with height 30. Until
             ' ItemWidth is set, _ItemWidth is 0, so earlier items get width 0 until the next
             ' ItemWidth change resizes them.
