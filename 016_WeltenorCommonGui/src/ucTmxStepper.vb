@@ -61,7 +61,6 @@ Partial Public Class ucTmxStepper
     ''' the last box or when nothing is checked.
     ''' </summary>
     Public Sub TmxNext()
-        Dim CheckedCtrl As ucTmxCheck = Nothing
         For Each ctlC As System.Windows.Forms.Control In Me.Controls
             If (TypeOf (ctlC) Is ucTmxCheck) Then
                 Dim ctlCc As ucTmxCheck = CType(ctlC, ucTmxCheck)
@@ -87,7 +86,6 @@ Partial Public Class ucTmxStepper
     ''' Mirrors TmxNext, stepping to TabIndex minus one, e.g. from 3 to 2, with the same stop rules.
     ''' </summary>
     Public Sub TmxPrevios()
-        Dim CheckedCtrl As ucTmxCheck = Nothing
         For Each ctlC As System.Windows.Forms.Control In Me.Controls
             If (TypeOf (ctlC) Is ucTmxCheck) Then
                 Dim ctlCc As ucTmxCheck = CType(ctlC, ucTmxCheck)
@@ -210,7 +208,6 @@ Partial Public Class ucTmxStepper
             AddHandler ctChk.TmxCheckChanged, AddressOf CheckChangeHandling
             AddHandler ctChk.TmxCtrlEvent, AddressOf CtrlHandling
         Catch ex As Exception
-            Dim x As Exception = ex
         End Try
     End Sub
     Private Sub ucTmxStepper_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles MyBase.ControlRemoved
