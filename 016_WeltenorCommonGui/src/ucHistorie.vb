@@ -228,7 +228,6 @@ Public Class ucHistorie
 
     Private Function pvtSetListData(ByVal Data As DataExchange.QuavitoHistoDataResult) As Boolean
         Try
-            Dim myOk As Boolean = True
             lvwHist.Items.Clear()
             Dim myFldDefsArr(Data.FieldDefs.Count - 1) As TmxHistoFieldDef
             For nrFld As Integer = 0 To Data.FieldDefs.Count - 1
