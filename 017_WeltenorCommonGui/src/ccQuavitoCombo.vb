@@ -163,7 +163,6 @@ Public Class ccQuavitoCombo
         ' Rows and Headers share one column collection, so headers added later apply to the rows
         ' too.
         _data.Columns = _Headers
-        Dim t = CanSelect
     End Sub
 
     Public Property UseHeader() As Boolean

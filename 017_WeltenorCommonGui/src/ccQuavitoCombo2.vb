@@ -74,7 +74,6 @@ Partial Public Class ccQuavitoCombo2
         ' Rows share the collection returned by Headers. Type-ahead and the selection event use
         ' its first column.
         _data.Columns = _Headers
-        Dim hadfocus As Boolean = CanSelect
     End Sub
 
 #Region "properties"
