@@ -180,8 +180,6 @@ Public Class ccQuavitoScrollbarH
         ' Taking focus lets the control receive MouseWheel events, which go to the focused
         ' control.
         If Not Me.Focused Then Me.Focus()
-        Dim OldValue As Int32 = _Value
-        Dim OldSliderX As Int32 = _SldRct.X
 
         'Slider
         Dim _Crn As Int32 = e.X
