@@ -223,7 +223,6 @@ Partial Public Class ccQuavitoSideBar
     Public Function QuavitoSelectFunction(ByVal FctnID As Integer) As Boolean
         Dim L_Rslt As Boolean = False
         Try
-            Dim l_Indx As Integer = Me._BtnCol.SelectedIndex
             Dim L_Item As QuavitoCcNavSelectItem = Nothing
             ' The loop does not stop at the first match, so with duplicate FctIDs the last one
             ' wins.
