@@ -140,7 +140,6 @@ Public Class UcQuavitoPrgBar
 
             'Rahmen
             pnB = New Pen(quavitoGuiColors.CtrlBorder, 2)
-            Dim bnds As Rectangle = Me.ClientRectangle
             grf.DrawRectangle(pnB, Me.ClientRectangle)
 
             'Text
