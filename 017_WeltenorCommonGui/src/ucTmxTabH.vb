@@ -123,7 +123,6 @@
         RaiseEvent TmxExpandedStateChanged(Me, New System.EventArgs)
     End Sub
     Private Sub ucTmxTabH_LocationChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LocationChanged
-        Dim TmpLocation As String = Me.Top.ToString & " // " & Me.Left
     End Sub
     Private Sub ucTmxTabH_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' Records only resizes that DrawNew did not cause.
