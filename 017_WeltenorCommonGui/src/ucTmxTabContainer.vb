@@ -213,7 +213,6 @@
                 ' Guards against re-entry while the other tabs change height.
                 _IsInternal = True
                 Dim TmpYCoor As Integer = 0
-                Dim TmpCnt As Integer = Me.Controls.Count
                 For Each TmpCtrl As Control In Me.Controls
                     TmpCtrl.Top = TmpYCoor
                     TmpYCoor = TmpCtrl.Top + TmpCtrl.Height
