@@ -468,7 +468,6 @@ Friend Class tmxCciItemDraw
                         End If
 
                         If Not _ImageList Is Nothing And Not String.IsNullOrEmpty(Item.ImageKey) Then
-                            Dim Img As Image = Nothing
                             Try
                                 ' A key missing from the list draws nothing, but the slot stays
                                 ' reserved, so the text does not move.
