@@ -34,7 +34,6 @@ Friend Class NwSettings
                 mReader = mFInfo.OpenText()
                 sLine = Nothing
                 Dim mSvrInf As QuavitoSvrInfo = Nothing
-                Dim lNr As Integer = 0
                 ' The last pass reads Nothing at end of file; FromDataLine rejects it as empty, so
                 ' no entry is added.
                 Do
