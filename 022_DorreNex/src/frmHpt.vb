@@ -542,7 +542,6 @@ EndFor:
             Dim tmpAnz As Integer = 0
             Dim tmpGesAnz As Integer = 0
             Dim tmpSumme As Long = 0
-            Dim tmpSummeAusgabe As Integer = 0
 
             Do
                 tmpAnz = tmpBR.Read(tmpBD, 0, tmpBD.Length)
@@ -672,7 +671,6 @@ EndFor:
             Dim tmpStrd As New IO.StringReader(_updList)
             Dim tmpLine As String = Nothing
             Dim tmpSize As Long = 0
-            Dim tmpAnzFile As Integer = 0
             Dim tmpCol As New Microsoft.VisualBasic.Collection
             Me.prgBar.Value = 0
 
