@@ -27,7 +27,7 @@ Partial Public Class ccQuavitoSideBar
 
     'Hoover -> not selected
     Private _ItmClr_HvrEnd As Color = Color.FromArgb(&HE6, &HE6, &HE6) ' E6 E6 E6
-    Private _ItmClr_HvrShdw As Color = Color.FromArgb(&HB8, cITEM_WIDTH, &HBA) ' B8 B9 BA
+    Private _ItmClr_HvrShdw As Color = Color.FromArgb(&HB8, &HB9, &HBA) ' B8 B9 BA
 
     ' Selected 
     Private _ItmClr_ActiveStart As Color = Color.FromArgb(&H48, &H9A, &HE2) '48 9A E2
