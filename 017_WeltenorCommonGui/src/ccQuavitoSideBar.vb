@@ -377,9 +377,9 @@ Partial Public Class ccQuavitoSideBar
             Dim LFnt As Font = Nothing
             ' Bold text marks hover only; selection changes colours but not the font weight.
             If Item.IsHoovered Then
-                LFnt = New Font("Arial", 11, FontStyle.Bold)
+                LFnt = New Font("Arial", cITEM_FONTSIZE, FontStyle.Bold)
             Else
-                LFnt = New Font("Arial", 11, FontStyle.Regular)
+                LFnt = New Font("Arial", cITEM_FONTSIZE, FontStyle.Regular)
             End If
 
 
