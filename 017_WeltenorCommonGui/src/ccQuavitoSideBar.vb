@@ -480,7 +480,7 @@ Partial Public Class ccQuavitoSideBar
             ' This replaces the X of 12 set by CalcNewRectAngle with 20 and recomputes the
             ' width from the current client width. Y and height are kept, so the vertical
             ' stacking stays as it was.
-            Dim RectAngle As New Rectangle(20, NewRct.Y, Me.ClientSize.Width - 20 - 20, NewRct.Height)
+            Dim RectAngle As New Rectangle(cITIM_LEFTBORDER, NewRct.Y, Me.ClientSize.Width - cITIM_LEFTBORDER - cITIM_RIGHTBORDER, NewRct.Height)
             Me._BtnCol(R).MyRect = RectAngle
         Next
     End Sub
