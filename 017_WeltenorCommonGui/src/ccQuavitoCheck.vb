@@ -196,7 +196,7 @@ Public Class ccQuavitoCheck
         Invalidate()
     End Sub
 
-    Private Sub ccQuavitoTextBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub ccQuavitoCheck_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Select Case e.KeyCode
             Case Keys.Enter
@@ -216,7 +216,7 @@ Public Class ccQuavitoCheck
 
     End Sub
 
-    Private Sub ccQuavitoTextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+    Private Sub ccQuavitoCheck_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         If _KeyHandled Then
             _KeyHandled = False
             e.Handled = True
