@@ -352,7 +352,7 @@ Public Class ccQuavitoCombo
     End Sub
 
 
-    Private Sub ccQuavitoList_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
+    Private Sub ccQuavitoCombo_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
 
         Focus()
         ' With ExpandOnFocus set, entering the control by Tab or by click opens the list.
@@ -360,7 +360,7 @@ Public Class ccQuavitoCombo
         DrawMain(Nothing)
     End Sub
 
-    Private Sub ccQuavitoList_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub ccQuavitoCombo_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Try
             ' KeyData includes modifiers, so Shift+Down or Ctrl+Up fall to Case Else and do not
             ' move the selection.
@@ -452,7 +452,7 @@ Public Class ccQuavitoCombo
         End Try
     End Sub
 
-    Private Sub ccQuavitoList_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
+    Private Sub ccQuavitoCombo_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         Focus()
 
         ' A click on the arrow or on the main area toggles the list; clicks anywhere else are
@@ -465,11 +465,11 @@ Public Class ccQuavitoCombo
         End If
     End Sub
 
-    Private Sub ccQuavitoList_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDoubleClick
+    Private Sub ccQuavitoCombo_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDoubleClick
         Focus()
     End Sub
 
-    Private Sub ccQuavitoList_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
+    Private Sub ccQuavitoCombo_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         ' The collapsed size is only recorded while the list is closed.
         If Not _IntExpanded Then _CollapsedSize = Size
         RecalcSizes()
