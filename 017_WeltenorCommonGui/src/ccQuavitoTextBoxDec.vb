@@ -160,7 +160,7 @@ Public Class ccQuavitoTextBoxDec
     End Property
 
 
-    Private Sub ccQuavitoTextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub ccQuavitoTextBoxDec_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 ' The check runs first. If it fails, the key is swallowed and focus stays here.
@@ -196,7 +196,7 @@ Public Class ccQuavitoTextBoxDec
         End Select
     End Sub
 
-    Private Sub ccQuavitoTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub ccQuavitoTextBoxDec_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         If _KeyHandled Then
             _KeyHandled = False
             e.Handled = True

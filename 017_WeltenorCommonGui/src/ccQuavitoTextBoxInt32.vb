@@ -159,7 +159,7 @@ Public Class ccQuavitoTextBoxInt32
     End Property
 
 
-    Private Sub ccQuavitoTextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub ccQuavitoTextBoxInt32_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 ' The check runs first. If it fails, the key is swallowed and focus stays here.
@@ -197,7 +197,7 @@ Public Class ccQuavitoTextBoxInt32
     End Sub
 
 
-    Private Sub ccQuavitoTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub ccQuavitoTextBoxInt32_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         If _KeyHandled Then
             _KeyHandled = False
             e.Handled = True

@@ -60,7 +60,7 @@ Public Class ccQuavitoTextBoxML
     End Property
 
 
-    Private Sub ccQuavitoTextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub ccQuavitoTextBoxML_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 ' Ctrl+Enter neither raises the event nor moves focus.
@@ -87,7 +87,7 @@ Public Class ccQuavitoTextBoxML
         End Select
     End Sub
 
-    Private Sub ccQuavitoTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub ccQuavitoTextBoxML_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         If _KeyHandled Then
             _KeyHandled = False
             e.Handled = True
