@@ -216,7 +216,7 @@ Public Class ccQuavitoTextBoxDate
 
 #Region "Local events Control"
 
-    Private Sub ccQuavitoTextBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub ccQuavitoTextBoxDate_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 If (CheckValue()) Then
@@ -251,7 +251,7 @@ Public Class ccQuavitoTextBoxDate
         End Select
     End Sub
 
-    Private Sub ccQuavitoTextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub ccQuavitoTextBoxDate_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         If (_KeyHandled) Then
             _KeyHandled = False
             e.Handled = True
@@ -288,7 +288,7 @@ Public Class ccQuavitoTextBoxDate
         End If
     End Function
 
-    Private Sub ccQuavitoTextBoxDec_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
+    Private Sub ccQuavitoTextBoxDate_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
         ' Cancelling keeps the focus in this box until the entry passes CheckValue.
         If (Not CheckValue()) Then
             e.Cancel = True
@@ -626,7 +626,7 @@ Public Class ccQuavitoTextBoxTime
 
 #Region "Local Events control"
 
-    Private Sub ccQuavitoTextBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub ccQuavitoTextBoxTime_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 If (CheckValue()) Then
@@ -656,7 +656,7 @@ Public Class ccQuavitoTextBoxTime
         End Select
     End Sub
 
-    Private Sub ccQuavitoTextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub ccQuavitoTextBoxTime_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         If (_KeyHandled) Then
             _KeyHandled = False
             e.Handled = True
@@ -707,7 +707,7 @@ Public Class ccQuavitoTextBoxTime
     End Function
 
 
-    Private Sub ccQuavitoTextBoxDec_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
+    Private Sub ccQuavitoTextBoxTime_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Validating
         ' Cancelling keeps the focus here until the time passes CheckValue.
         If (Not CheckValue()) Then
             e.Cancel = True
