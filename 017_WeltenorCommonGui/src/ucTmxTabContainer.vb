@@ -235,7 +235,7 @@
     ''' Unhooks the tab, renumbers MyIndex and closes the gap in the stack. A removed control that
     ''' is not a ucTmxTabH makes the first cast throw, and the rest is skipped.
     ''' </summary>
-    Private Sub ccTmxTabPanel_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
+    Private Sub ucTmxTabContainer_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
         Try
             RemoveHandler DirectCast(e.Control, ucTmxTabH).TmxExpandedStateChanged, AddressOf EventHandlerTabExpandChange
             'Reset the tab index
