@@ -283,23 +283,23 @@ Public Class ucTmxCheck
 
     End Sub
 
-    Private Sub TmxButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub TmxCheck_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         SetImage(MouseAction.MouseDown)
     End Sub
 
-    Private Sub TmxButton_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
+    Private Sub TmxCheck_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
         SetImage(MouseAction.MouseEnter)
     End Sub
 
-    Private Sub TmxButton_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseHover
+    Private Sub TmxCheck_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseHover
         SetImage(MouseAction.MouseHoover)
     End Sub
 
-    Private Sub TmxButton_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
+    Private Sub TmxCheck_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         SetImage(MouseAction.MouseLeave)
     End Sub
 
-    Private Sub TmxButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Private Sub TmxCheck_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         SetImage(MouseAction.MouseUp)
     End Sub
 
@@ -376,7 +376,7 @@ Public Class ucTmxCheck
         MouseUp = 5
     End Enum
 
-    Private Sub TmxButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub TmxCheck_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim G As Graphics = e.Graphics
 
         Dim B As Brush = New SolidBrush(_TextColor)
