@@ -604,7 +604,7 @@ Namespace Http2w
                                         End With
                                     End If
 
-                                    Dim Tschakdann As Date = Now
+                                    Dim WriteTryStart As Date = Now
                                     If SSLDataStream Is Nothing Then
                                         ' &H1FFFF is the upper bound, so the buffer holds 131072
                                         ' bytes. A 300000-byte reply goes out as 131072, 131072
@@ -624,18 +624,18 @@ Namespace Http2w
                                                 ' the exception passed to the outer handlers, which
                                                 ' close the socket.
                                                 Do
-                                                    Tschakdann = Now
+                                                    WriteTryStart = Now
                                                     Try
                                                         DataStream.Write(BufSend, 0, BufLen)
                                                         DataStream.Flush()
                                                         Exit Do
                                                     Catch excp As Exception
-                                                        If Now.Subtract(Tschakdann).TotalMilliseconds > 1000 Then
+                                                        If Now.Subtract(WriteTryStart).TotalMilliseconds > 1000 Then
                                                             Throw excp ' Reiche Exception weiter (unten abgefangen!)
                                                         End If
                                                         ThreadSleep(20)
                                                     End Try
-                                                Loop While Now.Subtract(Tschakdann).TotalMilliseconds <= 1000
+                                                Loop While Now.Subtract(WriteTryStart).TotalMilliseconds <= 1000
                                                 ' Auslaufbedienung:
                                                 If BufLen < BufSend.Length Then
                                                     Exit Do
@@ -658,18 +658,18 @@ Namespace Http2w
                                             Do
                                                 BufLen = Stream.Read(BufSend, 0, BufSend.Length)
                                                 Do
-                                                    Tschakdann = Now
+                                                    WriteTryStart = Now
                                                     Try
                                                         SSLDataStream.Write(BufSend, 0, BufLen)
                                                         SSLDataStream.Flush()
                                                         Exit Do
                                                     Catch excp As Exception
-                                                        If Now.Subtract(Tschakdann).TotalMilliseconds > 1000 Then
+                                                        If Now.Subtract(WriteTryStart).TotalMilliseconds > 1000 Then
                                                             Throw excp ' Reiche Exception weiter (unten abgefangen!)
                                                         End If
                                                         ThreadSleep(20)
                                                     End Try
-                                                Loop While Now.Subtract(Tschakdann).TotalMilliseconds <= 1000
+                                                Loop While Now.Subtract(WriteTryStart).TotalMilliseconds <= 1000
 
                                                 ' Auslaufbedienung:
                                                 If BufLen < BufSend.Length Then
