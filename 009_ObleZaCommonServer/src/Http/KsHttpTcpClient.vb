@@ -859,11 +859,11 @@ Public Class KsHttpTcpClient
     ''' apply to connections opened after that.
     ''' </summary>
     Private Function TcpConn(ByVal HostName As String, ByVal Port As Integer) As Net.Sockets.TcpClient
-        Dim RetVja As TcpClient = Nothing
+        Dim NewTcpClient As TcpClient = Nothing
         Try
             Try
-                RetVja = New Net.Sockets.TcpClient
-                With RetVja
+                NewTcpClient = New Net.Sockets.TcpClient
+                With NewTcpClient
                     ' Disables Nagle's algorithm so small requests leave at once.
                     .NoDelay = True
                     .ReceiveTimeout = Me._ReceiveTimeOut
@@ -876,25 +876,25 @@ Public Class KsHttpTcpClient
             Catch ex As Exception
                 ' The partly built client is closed so a failed connect leaves no open socket
                 ' behind.
-                If Not (RetVja Is Nothing) Then
+                If Not (NewTcpClient Is Nothing) Then
                     Try
-                        RetVja.Client.Shutdown(Net.Sockets.SocketShutdown.Both)
+                        NewTcpClient.Client.Shutdown(Net.Sockets.SocketShutdown.Both)
                     Catch shEx As Exception
                     Finally
                         Try
-                            RetVja.Client.Close()
+                            NewTcpClient.Client.Close()
                         Finally
                             Try
-                                RetVja.Close()
+                                NewTcpClient.Close()
                             Finally
-                                RetVja = Nothing
+                                NewTcpClient = Nothing
                             End Try
                         End Try
                     End Try
                 End If
             End Try
         Finally
-            TcpConn = RetVja
+            TcpConn = NewTcpClient
         End Try
     End Function
 #End Region
