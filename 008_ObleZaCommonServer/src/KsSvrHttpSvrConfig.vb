@@ -1098,11 +1098,11 @@ Public Class KsSvrHttpSvrConfig
         Dim FileTime As DateTime = New DateTime(1900, 1, 1, 0, 0, 0)
         Dim LastTime As DateTime = Now
         Dim tSpan As TimeSpan
-        Dim Actimme As DateTime
+        Dim CurTime As DateTime
         Try
             Do
-                Actimme = Now
-                tSpan = Actimme.Subtract(LastTime)
+                CurTime = Now
+                tSpan = CurTime.Subtract(LastTime)
                 If tSpan.TotalSeconds >= _SettingUpdtInterv Then
                     ' While a read is running, this check is skipped. LastTime is still reset
                     ' below, so the next attempt waits a full interval.
@@ -1113,8 +1113,8 @@ Public Class KsSvrHttpSvrConfig
                         ' began on another thread after the check above. The loop body always runs
                         ' once.
                         Do
-                            Actimme = Now
-                            tSpan = Actimme.Subtract(StartWait)
+                            CurTime = Now
+                            tSpan = CurTime.Subtract(StartWait)
                             HadTimeOut = (tSpan.TotalSeconds > 2)
                             Threading.Thread.Sleep(20)
                         Loop While _ReadBussy AndAlso (Not _StopAutoUpdte) AndAlso Not HadTimeOut
@@ -1356,8 +1356,8 @@ Public Class KsSvrHttpSvrConfig
                     _StopAutoUpdte = True
 
                     Do
-                        Dim Actimme = Now
-                        Dim tSpan = Actimme.Subtract(StartWait)
+                        Dim CurTime = Now
+                        Dim tSpan = CurTime.Subtract(StartWait)
                         HadTimeOut = (tSpan.TotalMilliseconds > 500)
                     Loop While (Not _MyThread Is Nothing) AndAlso Not HadTimeOut
                     If Not _MyThread Is Nothing Then
