@@ -851,11 +851,11 @@ Public Class KsHttpSmplCntntSequenzer
 
 
     Private Sub SendDataHttp()
-        Dim SltNam As Integer = 0
+        Dim StepNr As Integer = 0
         Try
             _IsSending = True
 
-            SltNam = 1
+            StepNr = 1
             ' A per-item URL wins over the sequencer URL.
             Dim U As String = _SendContent.URL
             If String.IsNullOrEmpty(U) Then
@@ -863,7 +863,7 @@ Public Class KsHttpSmplCntntSequenzer
             End If
 
 
-            SltNam = 2
+            StepNr = 2
             ' Created on first use and reused across items while KeepAlive is on and ConnHoldTime
             ' > 0.
             If _TcpSender Is Nothing Then
@@ -871,7 +871,7 @@ Public Class KsHttpSmplCntntSequenzer
                 _TcpSender.ConnectionHoldTime = ConnHoldTime
             End If
 
-            SltNam = 3
+            StepNr = 3
             ' HTTPS gets 5 immediate attempts, HTTP 3. These come on top of the item-level retries
             ' in DoWork.
             Dim IsSsl As Boolean = U.ToLower.StartsWith("https:")
@@ -883,7 +883,7 @@ Public Class KsHttpSmplCntntSequenzer
             End If
 
             Do
-                SltNam = 4
+                StepNr = 4
                 Dim cRtn As KsHttpResponse = Nothing
                 _ReturnedData = String.Empty
                 _ReturnedType = String.Empty
@@ -891,44 +891,44 @@ Public Class KsHttpSmplCntntSequenzer
                 ' POST always sends a body. PUT sends one only with Content present. Every other
                 ' method, and PUT without content, goes through the URL-only overload.
                 If _SendContent.Method.ToLower.Equals("post") Or (_SendContent.Method.ToLower.Equals("put") And Not _SendContent.Content Is Nothing) Then
-                    Dim xPD = New KsHttpRequest
-                    With xPD
-                        SltNam = 5
+                    Dim PostRqst = New KsHttpRequest
+                    With PostRqst
+                        StepNr = 5
                         .TotalRequestURL = U
                         .Headers(KsHttpHeaderFields.User_Agent) = _UserAgent
                         .KeepAlive = KeepAlive
 
-                        SltNam = 6
+                        StepNr = 6
                         If _SendContent.Method.ToLower.Equals("post") Then
                             .Method = KsHttpMethods.POST
                         Else
                             .Method = KsHttpMethods.PUT
                         End If
 
-                        SltNam = 7
+                        StepNr = 7
                         .ContentISO8859_1 = _SendContent.Content.ToContentString
                         .ContentType = _SendContent.Content.HttpContentType
 
                     End With
 
-                    SltNam = 8
+                    StepNr = 8
                     ' SendRequest can return True with cRtn Nothing. The codes then come from the
                     ' client itself.
-                    If _TcpSender.SendRequest(xPD, cRtn) Then
+                    If _TcpSender.SendRequest(PostRqst, cRtn) Then
                         If Not cRtn Is Nothing Then
-                            SltNam = 9
+                            StepNr = 9
                             _ReturnCode = cRtn.StatusCode
                             _ReturnMsg = cRtn.StatusMsg
-                            SltNam = 10
+                            StepNr = 10
                             _ReturnedData = Convert.ToBase64String(cRtn.ContentBinary)
                             _ReturnedType = cRtn.ContentType
                         Else
-                            SltNam = 11
+                            StepNr = 11
                             _ReturnCode = _TcpSender.ReturnCode
                             _ReturnMsg = _TcpSender.ReturnMessage
                         End If
                     Else
-                        SltNam = 12
+                        StepNr = 12
                         _ReturnCode = _TcpSender.ReturnCode
                         _ReturnMsg = _TcpSender.ReturnMessage
                     End If
@@ -937,22 +937,22 @@ Public Class KsHttpSmplCntntSequenzer
                     ' This path does not fill _ReturnedData and _ReturnedType.
                     If _TcpSender.SendRequest(U, cRtn) Then
                         If Not cRtn Is Nothing Then
-                            SltNam = 13
+                            StepNr = 13
                             _ReturnCode = cRtn.StatusCode
                             _ReturnMsg = cRtn.StatusMsg
                         Else
-                            SltNam = 14
+                            StepNr = 14
                             _ReturnCode = _TcpSender.ReturnCode
                             _ReturnMsg = _TcpSender.ReturnMessage
                         End If
                     Else
-                        SltNam = 15
+                        StepNr = 15
                         _ReturnCode = _TcpSender.ReturnCode
                         _ReturnMsg = _TcpSender.ReturnMessage
                     End If
                 End If
 
-                SltNam = 16
+                StepNr = 16
                 ' The counter advances per attempt, not per item.
                 _Logger.AddTraceEntryHTTP("KsHttpSmplCntntSequenzer.SendDataHttp: Sendresult@[" & _InstanceID & "](" & GetNextSendCounter.ToString & ") : " & _ReturnCode.ToString & " - " & KsSvrHelpers.ExceptMsgToLineFormat(_ReturnMsg))
 
@@ -1005,22 +1005,22 @@ Public Class KsHttpSmplCntntSequenzer
     Private Sub ReqstPostPutCallBack(AsyncRes As IAsyncResult)
         Try
             _ExceptionAsync = Nothing
-            Dim xPRS = CType(AsyncRes.AsyncState, HttpWebRequest)
-            Dim xPDNAQ As IO.Stream = xPRS.EndGetRequestStream(AsyncRes)
+            Dim WebRqst = CType(AsyncRes.AsyncState, HttpWebRequest)
+            Dim RqstStream As IO.Stream = WebRqst.EndGetRequestStream(AsyncRes)
 
             Try
                 ' ASCIIEncoding turns non-ASCII characters into "?".
-                Dim mSte As New MemoryStream(New ASCIIEncoding().GetBytes(_SendContent.Content.ToContentString))
+                Dim ContentStream As New MemoryStream(New ASCIIEncoding().GetBytes(_SendContent.Content.ToContentString))
 
                 Dim buff(8191) As Byte
                 Dim temp As Integer = 0
                 Do
-                    temp = mSte.Read(buff, 0, buff.Length)
-                    xPDNAQ.Write(buff, 0, temp)
+                    temp = ContentStream.Read(buff, 0, buff.Length)
+                    RqstStream.Write(buff, 0, temp)
                 Loop While temp >= buff.Length
 
-                mSte.Close()
-                xPDNAQ.Close()
+                ContentStream.Close()
+                RqstStream.Close()
             Catch ex As Exception
                 _ExceptionAsync = ex
                 _Logger.AddTraceEntryHTTP("KsHttpSmplCntntSequenzer.ReqstPostPutCallBack: UNEXPECTED ERROR (1)! -> " & KsSvrHelpers.ExceptMsgToLineFormat(ex.Message))
