@@ -550,17 +550,17 @@ Public Class KSSimpleContent
             Return Convert.ToBase64String(Data)
         End If
 
-        Dim hako As Byte()
+        Dim CryptKey As Byte()
         Dim sha As New SHA1Managed()
 
         Dim db As Byte() = sha.ComputeHash(New UnicodeEncoding().GetBytes(_UserPwd))
-        hako = New Byte(31) {}
+        CryptKey = New Byte(31) {}
 
-        db.CopyTo(hako, 0)
-        Array.Copy(db, 0, hako, 20, 12)
+        db.CopyTo(CryptKey, 0)
+        Array.Copy(db, 0, CryptKey, 20, 12)
 
         If CryptType = cCRPTSTANDARD OrElse CryptType.Length = 0 Then
-            Return Convert.ToBase64String(KsSvrCrypt.EncryptData((Data), (hako)))
+            Return Convert.ToBase64String(KsSvrCrypt.EncryptData((Data), (CryptKey)))
         Else
             Return CustomEncrpt(Data, db, CryptType)
         End If
@@ -585,19 +585,19 @@ Public Class KSSimpleContent
             Return Convert.ToBase64String(Data)
         End If
 
-        Dim hako As Byte()
+        Dim CryptKey As Byte()
         Dim sha As New SHA1Managed()
 
         Dim db As Byte() = sha.ComputeHash(New UnicodeEncoding().GetBytes(_UserPwd))
-        hako = New Byte(31) {}
+        CryptKey = New Byte(31) {}
 
-        db.CopyTo(hako, 0)
-        Array.Copy(db, 0, hako, 20, 12)
+        db.CopyTo(CryptKey, 0)
+        Array.Copy(db, 0, CryptKey, 20, 12)
 
         If CryptType = cCRPTSTANDARD OrElse CryptType.Length = 0 Then
             Try
 
-                Return Convert.ToBase64String(KsSvrCrypt.DecryptData((Data), (hako)))
+                Return Convert.ToBase64String(KsSvrCrypt.DecryptData((Data), (CryptKey)))
 
             Catch ex As Exception
                 Return String.Empty
@@ -624,20 +624,20 @@ Public Class KSSimpleContent
             Return Data
         End If
 
-        Dim hako As Byte()
+        Dim CryptKey As Byte()
         Dim sha As New SHA1Managed()
         ' Bugfix Version 1.1.0.0 modified 
         ' recover missing byte
         Dim db As Byte() = sha.ComputeHash(New UnicodeEncoding().GetBytes(_UserPwd))
-        hako = New Byte(31) {}
+        CryptKey = New Byte(31) {}
 
-        db.CopyTo(hako, 0)
-        Array.Copy(db, 0, hako, 20, 12)
+        db.CopyTo(CryptKey, 0)
+        Array.Copy(db, 0, CryptKey, 20, 12)
 
         If CryptType = cCRPTSTANDARD OrElse CryptType.Length = 0 Then
             Try
 
-                Return KsSvrCrypt.DecryptData((Data), (hako))
+                Return KsSvrCrypt.DecryptData((Data), (CryptKey))
 
             Catch ex As Exception
                 Return New Byte() {}
@@ -710,17 +710,17 @@ Public Class KSSimpleContent
         Try
             IsOk = True
 
-            Dim reto As New System.Text.StringBuilder
+            Dim Sb As New System.Text.StringBuilder
 
-            reto.AppendLine(cSTARTTOKKEN)
-            reto.AppendLine(Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(UserName)))
+            Sb.AppendLine(cSTARTTOKKEN)
+            Sb.AppendLine(Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(UserName)))
 
             If UserName.Length > 0 And UserPwd.Length > 0 Then
-                reto.AppendLine("1")
+                Sb.AppendLine("1")
                 If CryptType.Length = 0 Then
-                    reto.AppendLine(Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(cCRPTSTANDARD)))
+                    Sb.AppendLine(Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(cCRPTSTANDARD)))
                 Else
-                    reto.AppendLine(Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(CryptType)))
+                    Sb.AppendLine(Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(CryptType)))
                 End If
 
                 Dim Crtest As String = cCRYPTTEST
@@ -730,19 +730,19 @@ Public Class KSSimpleContent
 
                 Dim sha As New SHA1Managed()
                 Dim db As Byte() = sha.ComputeHash(New UnicodeEncoding().GetBytes(_UserPwd))
-                Dim hako(31) As Byte
+                Dim CryptKey(31) As Byte
 
-                db.CopyTo(hako, 0)
-                Array.Copy(db, 0, hako, 20, 12)
+                db.CopyTo(CryptKey, 0)
+                Array.Copy(db, 0, CryptKey, 20, 12)
                 Dim dt As String = String.Empty
 
                 dt = EncryptData(New UnicodeEncoding().GetBytes(Crtest))
-                reto.AppendLine(dt)
+                Sb.AppendLine(dt)
 
                 If String.IsNullOrEmpty(ServerKey) Then
-                    reto.AppendLine(".")
+                    Sb.AppendLine(".")
                 Else
-                    reto.AppendLine(ServerKey)
+                    Sb.AppendLine(ServerKey)
                 End If
 
                 dt = EncryptData(New System.Text.ASCIIEncoding().GetBytes(MakeDataLines(IsOk)))
@@ -750,27 +750,27 @@ Public Class KSSimpleContent
                     Return String.Empty
                 End If
 
-                reto.AppendLine(dt)
+                Sb.AppendLine(dt)
             Else
-                reto.AppendLine("0")
-                reto.AppendLine(String.Empty)
-                reto.AppendLine(String.Empty)
+                Sb.AppendLine("0")
+                Sb.AppendLine(String.Empty)
+                Sb.AppendLine(String.Empty)
                 If String.IsNullOrEmpty(ServerKey) Then
-                    reto.AppendLine(".")
+                    Sb.AppendLine(".")
                 Else
-                    reto.AppendLine(ServerKey)
+                    Sb.AppendLine(ServerKey)
                 End If
                 If Not IsOk Then
                     Return String.Empty
                 End If
 
-                reto.AppendLine(Convert.ToBase64String(New System.Text.ASCIIEncoding().GetBytes(MakeDataLines(IsOk))))
+                Sb.AppendLine(Convert.ToBase64String(New System.Text.ASCIIEncoding().GetBytes(MakeDataLines(IsOk))))
 
             End If
 
-            reto.Append(cENDTOKKEN)
+            Sb.Append(cENDTOKKEN)
 
-            Return reto.ToString()
+            Return Sb.ToString()
         Catch ex As Exception
             IsOk = False
             Return String.Empty
@@ -782,20 +782,20 @@ Public Class KSSimpleContent
         Try
             IsOk = True
 
-            Dim reto As New System.Text.StringBuilder
+            Dim Sb As New System.Text.StringBuilder
 
-            reto.AppendLine(cSTARTTOKKEN)
-            reto.AppendLine(cFMTVERS & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(cFMTENTR)))
+            Sb.AppendLine(cSTARTTOKKEN)
+            Sb.AppendLine(cFMTVERS & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(cFMTENTR)))
 
             ' username codierung is now general rule
-            reto.AppendLine(cUSERNAME & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(UserName)))
+            Sb.AppendLine(cUSERNAME & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(UserName)))
 
             If UserName.Length > 0 And UserPwd.Length > 0 Then
-                reto.AppendLine("IsCrypt=1")
+                Sb.AppendLine("IsCrypt=1")
                 If CryptType.Length = 0 Then
-                    reto.AppendLine(cCRYPTTYPE & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(cCRPTSTANDARD)))
+                    Sb.AppendLine(cCRYPTTYPE & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(cCRPTSTANDARD)))
                 Else
-                    reto.AppendLine(cCRYPTTYPE & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(CryptType)))
+                    Sb.AppendLine(cCRYPTTYPE & Convert.ToBase64String(New System.Text.UnicodeEncoding().GetBytes(CryptType)))
                 End If
 
                 Dim Crtest As String = cCRYPTTEST
@@ -805,48 +805,48 @@ Public Class KSSimpleContent
 
                 Dim sha As New SHA1Managed()
                 Dim db As Byte() = sha.ComputeHash(New UnicodeEncoding().GetBytes(_UserPwd))
-                Dim hako(31) As Byte
+                Dim CryptKey(31) As Byte
 
-                db.CopyTo(hako, 0)
-                Array.Copy(db, 0, hako, 20, 12)
+                db.CopyTo(CryptKey, 0)
+                Array.Copy(db, 0, CryptKey, 20, 12)
                 Dim dt As String = String.Empty
 
                 dt = EncryptData(New UnicodeEncoding().GetBytes(Crtest))
-                reto.AppendLine(cCRYPTENTRYTEST & dt)
+                Sb.AppendLine(cCRYPTENTRYTEST & dt)
 
-                reto.AppendLine(cSVRKEY & ServerKey)
+                Sb.AppendLine(cSVRKEY & ServerKey)
 
-                reto.AppendLine(cREQID & MakeIDDataLine())
+                Sb.AppendLine(cREQID & MakeIDDataLine())
 
-                reto.AppendLine(cDATASTART)
+                Sb.AppendLine(cDATASTART)
 
                 dt = EncryptData(New System.Text.ASCIIEncoding().GetBytes(MakeDataLines(IsOk)))
                 If Not IsOk Then
                     Return String.Empty
                 End If
 
-                reto.AppendLine(dt)
+                Sb.AppendLine(dt)
             Else
-                reto.AppendLine("IsCrypt=0")
-                reto.AppendLine(cCRYPTTYPE)
-                reto.AppendLine(cCRYPTENTRYTEST)
-                reto.AppendLine(cSVRKEY & ServerKey)
+                Sb.AppendLine("IsCrypt=0")
+                Sb.AppendLine(cCRYPTTYPE)
+                Sb.AppendLine(cCRYPTENTRYTEST)
+                Sb.AppendLine(cSVRKEY & ServerKey)
 
-                reto.AppendLine(cREQID & MakeIDDataLine())
+                Sb.AppendLine(cREQID & MakeIDDataLine())
 
-                reto.AppendLine(cDATASTART)
+                Sb.AppendLine(cDATASTART)
 
                 If Not IsOk Then
                     Return String.Empty
                 End If
 
-                reto.AppendLine(Convert.ToBase64String(New System.Text.ASCIIEncoding().GetBytes(MakeDataLines(IsOk))))
+                Sb.AppendLine(Convert.ToBase64String(New System.Text.ASCIIEncoding().GetBytes(MakeDataLines(IsOk))))
 
             End If
 
-            reto.Append(cENDTOKKEN)
+            Sb.Append(cENDTOKKEN)
 
-            Return reto.ToString()
+            Return Sb.ToString()
         Catch ex As Exception
             IsOk = False
             Return String.Empty
@@ -913,10 +913,10 @@ Public Class KSSimpleContent
                 End If
             Loop Until line Is Nothing
 
-            Dim ueu As New System.Text.UnicodeEncoding()
+            Dim UniEnc As New System.Text.UnicodeEncoding()
             Dim asc As New System.Text.ASCIIEncoding()
 
-            UserName = ueu.GetString(Convert.FromBase64String(CopyUName))
+            UserName = UniEnc.GetString(Convert.FromBase64String(CopyUName))
 
             If CopyIsCrypt.Equals("0") Then
                 ' not crypted data
@@ -931,7 +931,7 @@ Public Class KSSimpleContent
                 _DecryptError = False
                 ' extract data
                 Dim td As String = String.Empty
-                td = ueu.GetString(DecryptDataA(Convert.FromBase64String(CopyTest)))
+                td = UniEnc.GetString(DecryptDataA(Convert.FromBase64String(CopyTest)))
                 ' test verificaiton
                 If CryptTest.Length > 0 Then
                     If td = CryptTest Then
@@ -1025,10 +1025,10 @@ Public Class KSSimpleContent
 
             str.Dispose
 
-            Dim ueu As New System.Text.UnicodeEncoding()
+            Dim UniEnc As New System.Text.UnicodeEncoding()
             Dim asc As New System.Text.ASCIIEncoding()
 
-            UserName = ueu.GetString(Convert.FromBase64String(CopyUName))
+            UserName = UniEnc.GetString(Convert.FromBase64String(CopyUName))
 
             If CopyIsCrypt.Equals("0") Then
                 ' not crypted data
@@ -1043,7 +1043,7 @@ Public Class KSSimpleContent
                 _DecryptError = False
                 ' extract data
                 Dim td As String = String.Empty
-                td = ueu.GetString(DecryptDataA(Convert.FromBase64String(CopyTest)))
+                td = UniEnc.GetString(DecryptDataA(Convert.FromBase64String(CopyTest)))
                 ' test verificaiton
                 If CryptTest.Length > 0 Then
                     If td = CryptTest Then
@@ -1127,7 +1127,7 @@ Public Class KSSimpleContent
                 End If
             Loop Until line Is Nothing
 
-            Dim ueu As New System.Text.UnicodeEncoding()
+            Dim UniEnc As New System.Text.UnicodeEncoding()
             Dim asc As New System.Text.ASCIIEncoding()
 
             UserName = CopyUName
