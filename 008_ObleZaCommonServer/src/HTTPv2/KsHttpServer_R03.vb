@@ -320,7 +320,7 @@ Namespace HTTPv2
 
             Dim sSrc As String = KsSvrHelpers.GetSourceName(_InstanceID) + ": "
 
-            Dim Puff As Boolean
+            Dim HadWorked As Boolean
 
             Try
                 ' Prüfen, ob der Workerfact vorhanden ist
@@ -351,29 +351,29 @@ Namespace HTTPv2
                 End If
 
                 ' loop, bis Events dies erfordern
-                Puff = False
+                HadWorked = False
                 ' Each pass first accepts pending connections, then checks the listener, the
                 ' configuration and the factory, in that order. A check that returns False ends
                 ' the loop and with it the server. During stop or dispose the checks return True,
                 ' so the loop condition on _StopWork ends the loop instead.
                 Do
-                    Puff = False
+                    HadWorked = False
                     _CrntActn = "Waiting..."
 
                     ' Check für neue Verbindung -> Behandlung ...
-                    CheckForNewConns(_WorkerFact, Puff)
+                    CheckForNewConns(_WorkerFact, HadWorked)
 
                     ' Check Zustand des Listeners
-                    If Not CheckListener(Puff) Then Exit Do
+                    If Not CheckListener(HadWorked) Then Exit Do
 
                     ' Check Zustand und Änderung der Config ...
-                    If Not CheckConfig(Puff) Then Exit Do
+                    If Not CheckConfig(HadWorked) Then Exit Do
 
                     ' Zustand der WorkerFactory prüfen und herstellen
-                    If Not CheckWorkerFact(Puff) Then Exit Do
+                    If Not CheckWorkerFact(HadWorked) Then Exit Do
 
                     ' Prüfen, ob warten nötig ist
-                    If Not Puff Then
+                    If Not HadWorked Then
                         System.Threading.Thread.Sleep(_Settings.ServerLoopInterval)
                     End If
                 Loop While Not _StopWork
