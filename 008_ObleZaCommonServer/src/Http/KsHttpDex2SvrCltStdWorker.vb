@@ -1354,7 +1354,7 @@ Namespace Http
         ''' <param name="Resp">Die aktuelle Response (Nur der buffer wird ersetzt. Der Inhalt wird nur als Reserve im Fehlerfall verwendet</param>
         Protected Overridable Function ReadErrorSite(ByRef Resp As KsHttpResponse, ByVal Request As KsHttpRequest) As Boolean
             Try
-                Dim Rew As Boolean = True
+                Dim Result As Boolean = True
                 Dim FileName As String = _MyDir & cERRSITEDIR & "Code_" & Resp.StatusCode.ToString & ".htm"
                 Dim ErrPageFileInfo As New IO.FileInfo(FileName)
                 If Not ErrPageFileInfo.Exists Then
@@ -1372,7 +1372,7 @@ Namespace Http
                     Resp.ContentUTF8 = FoundErrCodeText
                     Resp.ContentType = "text/html; charset=utf8"
                 End If
-                Return Rew
+                Return Result
             Catch ex As Exception
                 ReadErrorSite = False
                 Resp.StatusCode = 500
@@ -1399,19 +1399,19 @@ Namespace Http
                     LastAction = "InitFileStream"
                     Dim ContFileStream As IO.FileStream = ContFileInfo.OpenRead
                     LastAction = "InitFileBuffer"
-                    Dim CuplRead As New IO.MemoryStream
+                    Dim FileData As New IO.MemoryStream
                     Dim Buffer(1024 * 1024 - 1) As Byte ' Read 1MB (buffer) at once
                     Dim ReadCount As Integer = 0
                     LastAction = "ReadFile"
                     Do
                         ReadCount = ContFileStream.Read(Buffer, 0, Buffer.Length)
-                        CuplRead.Write(Buffer, 0, ReadCount)
+                        FileData.Write(Buffer, 0, ReadCount)
                     Loop While ReadCount >= Buffer.Length
                     LastAction = "CloseFileStream"
                     ContFileStream.Close()
                     LastAction = "SetBufferToResponse"
-                    Resp.ContentBinary = CuplRead.ToArray
-                    Resp.ContentLength = CInt(CuplRead.Length)
+                    Resp.ContentBinary = FileData.ToArray
+                    Resp.ContentLength = CInt(FileData.Length)
                     LastAction = "SetContentType"
                     Resp.ContentType = GetContentTypeOfFile(FileName)
                 Else
