@@ -43,7 +43,7 @@ Namespace Http
             End Get
             Set(ByVal value As String)
                 ' Concatenating with String.Empty turns Nothing into an empty string before Trim.
-                _HostName = CStr(String.Empty & value).Trim()
+                _HostName = (String.Empty & value).Trim()
             End Set
         End Property
 
@@ -52,7 +52,7 @@ Namespace Http
                 Return _HostDir
             End Get
             Set(ByVal value As String)
-                _HostDir = CStr(String.Empty & value).Trim()
+                _HostDir = (String.Empty & value).Trim()
                 ' An empty directory stays empty. Any other value gets exactly one trailing
                 ' backslash, so "C:\web" becomes "C:\web\".
                 If (_HostDir.Length > 0) AndAlso (Not _HostDir.EndsWith("\")) Then _HostDir &= "\"
@@ -76,7 +76,7 @@ Namespace Http
                 Return _IndexFile
             End Get
             Set(ByVal value As String)
-                _IndexFile = CStr(String.Empty & value).Trim()
+                _IndexFile = (String.Empty & value).Trim()
                 ' An empty or blank name falls back to the default start page.
                 If (_IndexFile.Length = 0) Then _IndexFile = "Index.Htm"
             End Set
