@@ -130,8 +130,8 @@ Public Class KsNetBasicUser
                 Me._UserName = Me._UserName & UserName
             End If
 
-            Me._UserPwd = CType(String.Empty & UserPwd, String).Trim()
-            Me._Rights = CType(String.Empty & Rights, String).Trim()
+            Me._UserPwd = (String.Empty & UserPwd).Trim()
+            Me._Rights = (String.Empty & Rights).Trim()
             If Not Me._Rights.StartsWith(";") Then Me._Rights = ";" & Me._Rights
             If Not Me._Rights.EndsWith(";") Then Me._Rights = Me._Rights & ";"
 
