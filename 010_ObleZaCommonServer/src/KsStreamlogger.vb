@@ -36,7 +36,7 @@ Public Class KsStreamlogger
             Return Me._FilePath
         End Get
         Set(value As String)
-            Me._FilePath = CType(String.Empty & value, String).Trim()
+            Me._FilePath = (String.Empty & value).Trim()
 
             If Not String.IsNullOrEmpty(Me._FilePath) Then
                 If Not Me._FilePath.EndsWith("\") Then Me._FilePath = Me._FilePath & "\"
@@ -49,7 +49,7 @@ Public Class KsStreamlogger
             Return Me._FileName
         End Get
         Set(value As String)
-            Me._FileName = CType(String.Empty & value, String).Trim()
+            Me._FileName = (String.Empty & value).Trim()
         End Set
     End Property
 
