@@ -1030,8 +1030,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
         Try
           If TypeOf _MainConnWorkerFact Is IDisposable Then
             _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - WILL DISPOSE WORKERFACTORY")
-            Dim WFDisp As IDisposable = CType(_MainConnWorkerFact, IDisposable)
-            WFDisp.Dispose()
+            CType(_MainConnWorkerFact, IDisposable).Dispose()
             _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - WORKERFACTORY DISPOSED!")
           Else
             _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - WORKERFACTORY NOT TO DISPOSE")
