@@ -1176,8 +1176,7 @@ CLOSING_CONN:
             If Not _Worker Is Nothing Then
                 Try
                     If TypeOf _Worker Is IDisposable Then
-                        Dim tDispose As IDisposable = CType(_Worker, IDisposable)
-                        tDispose.Dispose()
+                        CType(_Worker, IDisposable).Dispose()
                         _Logger.AddTraceEntryHTTP("KsHttpConnection.TcpClose: Worker disposed")
                     End If
 
