@@ -151,14 +151,14 @@ Public Class KsHttpGtwFwdConn : Implements IDisposable
                 Dim TmpRetState As KsMsgReceiveState
                 Do
                     If TcpReceive(TmpBuffer, 0, TmpCount) = False Then
-                        ' 99 marks a failed read and ends the loop.
-                        TmpRetState = 99
+                        ' Exception (99) marks a failed read and ends the loop.
+                        TmpRetState = KsMsgReceiveState.Exception
                     Else
                         ' Only the TcpCount bytes actually read are passed on, as Base64.
                         TmpRetState = TmpResp.AddReceivedData(System.Convert.ToBase64String(TmpBuffer, 0, TmpCount))
                     End If
 
-                Loop Until (TmpRetState = KsMsgReceiveState.CompleteMessageReceived) Or (TmpRetState = 99) Or _StopWork
+                Loop Until (TmpRetState = KsMsgReceiveState.CompleteMessageReceived) Or (TmpRetState = KsMsgReceiveState.Exception) Or _StopWork
                 ' A failed read or a stop request leaves the response incomplete. The connection
                 ' is dropped so the next check starts from a fresh socket.
                 If TmpRetState <> KsMsgReceiveState.CompleteMessageReceived Then
