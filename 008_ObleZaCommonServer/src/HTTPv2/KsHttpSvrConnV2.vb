@@ -383,7 +383,7 @@ Namespace HTTPv2
 		Private Sub DoWork()
 			Dim _LogPrefix As String = KsSvrHelpers.GetSourceName(_InstanceID) & ": "
 			Dim _DelayBase As Boolean = False
-			Dim _MsgReceiveState As KsMsgReceiveState = 0
+			Dim _MsgReceiveState As KsMsgReceiveState = KsMsgReceiveState.NoData
 
 			Try
 
@@ -412,7 +412,7 @@ Namespace HTTPv2
 				Do
 					Dim _NewRequest As New KsHttpRequest
 
-					_MsgReceiveState = 0
+					_MsgReceiveState = KsMsgReceiveState.NoData
 					Do
 						' Receive data
 						If TcpReceive(_TempBuff, 0, _ReceivedBytes) AndAlso _ReceivedBytes > 0 Then
