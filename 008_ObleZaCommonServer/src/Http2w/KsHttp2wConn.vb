@@ -429,7 +429,7 @@ Namespace Http2w
 
                         If _X509Cert Is Nothing Then
                             ' Reads until the stop flag is set, the receive state leaves the
-                            ' numeric values 0 to 2, or no bytes arrive for longer than
+                            ' values 0 to 2 (NoData, Receiving, ReadyHeader), or no bytes arrive for longer than
                             ' GenActionTimeOut seconds. RespState is declared once per DoWork and
                             ' is not reset between requests.
                             Do
@@ -448,7 +448,7 @@ Namespace Http2w
                                     ThreadSleep(1)
                                 End If
 
-                            Loop While Not (_StopSend Or Not (RespState = 0 Or RespState = 1 Or RespState = 2) Or Now.Subtract(_LastActionTime).TotalSeconds > _Params.GenActionTimeOut)
+                            Loop While Not (_StopSend Or Not (RespState = KsMsgReceiveState.NoData Or RespState = KsMsgReceiveState.Receiving Or RespState = KsMsgReceiveState.ReadyHeader) Or Now.Subtract(_LastActionTime).TotalSeconds > _Params.GenActionTimeOut)
                         Else
                             ' SSL-decryption
 
@@ -472,7 +472,7 @@ Namespace Http2w
                                         ThreadSleep(1)
                                     End If
 
-                                Loop While Not (_StopSend Or Not (RespState = 0 Or RespState = 1 Or RespState = 2) Or Now.Subtract(_LastActionTime).TotalSeconds > _Params.GenActionTimeOut)
+                                Loop While Not (_StopSend Or Not (RespState = KsMsgReceiveState.NoData Or RespState = KsMsgReceiveState.Receiving Or RespState = KsMsgReceiveState.ReadyHeader) Or Now.Subtract(_LastActionTime).TotalSeconds > _Params.GenActionTimeOut)
 
 
                             Catch excp As Exception
