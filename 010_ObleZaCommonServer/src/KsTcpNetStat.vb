@@ -301,7 +301,7 @@ Public Class KsTcpNetStat
                 Select Case CurState
                     Case TCP_STATE_TOTCOUNTER To TCP_STATE_DELETE_TCB
                         Return _StateCount(CurState)
-                    Case 99
+                    Case KsTcpConnStates.Unknown
                         Return _StateCount(TCP_STATE_DELETE_TCB + 1)
                     Case Else
                         Return -1
