@@ -279,7 +279,7 @@ Public Class KsDx2TskControler
                     End Try
                 End If
 
-                Dim _Jdrem As New Collection
+                Dim _UsedBlobNames As New Collection
                 Dim _tmpDir As New System.IO.DirectoryInfo(_tmpPath)
                 Dim _fkey As String = String.Empty
                 SyncLock _HndlerDict
@@ -299,7 +299,7 @@ Public Class KsDx2TskControler
                         For Each _fil As System.IO.FileInfo In _tmpDir.GetFiles("*.BLOB")
                             If _stop Then
                                 Exit For
-                            ElseIf Not _Jdrem.Contains(_fil.Name) Then
+                            ElseIf Not _UsedBlobNames.Contains(_fil.Name) Then
                                 Try : _fil.Delete() : Catch ex As Exception : : End Try
                             End If
                         Next
