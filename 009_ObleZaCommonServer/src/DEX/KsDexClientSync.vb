@@ -1114,8 +1114,8 @@ Public Class KsDexClientSync
     ''' never fail the caller.
     ''' </summary>
     Private Sub WriteLog(ByVal Text As String)
-        Dim myCcstr As System.IO.FileStream = Nothing
-        Dim myCctw As System.IO.StreamWriter = Nothing
+        Dim myLogStream As System.IO.FileStream = Nothing
+        Dim myLogWriter As System.IO.StreamWriter = Nothing
         Try
             If String.IsNullOrEmpty(_LogFileName) Then Exit Sub
             Dim myFi As New System.IO.FileInfo(_LogFileName)
@@ -1123,53 +1123,53 @@ Public Class KsDexClientSync
                 If Not myFi.Directory.Exists Then
                     myFi.Directory.Create()
                 End If
-                myCcstr = New System.IO.FileStream(_LogFileName, IO.FileMode.Create)
+                myLogStream = New System.IO.FileStream(_LogFileName, IO.FileMode.Create)
             Else
-                myCcstr = New System.IO.FileStream(_LogFileName, IO.FileMode.Append)
+                myLogStream = New System.IO.FileStream(_LogFileName, IO.FileMode.Append)
             End If
             ' The parameterless UTF8Encoding writes no byte order mark, so appending to an
             ' existing file adds no stray marker bytes.
-            myCctw = New System.IO.StreamWriter(myCcstr, New System.Text.UTF8Encoding)
+            myLogWriter = New System.IO.StreamWriter(myLogStream, New System.Text.UTF8Encoding)
             myFi = Nothing
             ' Each line takes the form "dd/MM/yy HH:mm:ss.fff -> <local endpoints> --> <text>".
             Text = Now.ToString("dd/MM/yy HH:mm:ss.fff\ \-\>\ ") & LocalEndPoint & " --> " & Text
-            myCctw.WriteLine(Text)
+            myLogWriter.WriteLine(Text)
         Catch ex As Exception
         Finally
             ' Closing the writer also closes the file stream. CanWrite is then False, so the
             ' stream's own flush and close are skipped and only Dispose runs.
-            If Not myCctw Is Nothing Then
+            If Not myLogWriter Is Nothing Then
                 Try
-                    myCctw.Flush()
+                    myLogWriter.Flush()
                 Finally
                     Try
-                        myCctw.Close()
+                        myLogWriter.Close()
                     Finally
                         Try
-                            myCctw.Dispose()
+                            myLogWriter.Dispose()
                         Finally
-                            myCctw = Nothing
+                            myLogWriter = Nothing
                         End Try
                     End Try
                 End Try
             End If
-            If Not myCcstr Is Nothing Then
+            If Not myLogStream Is Nothing Then
                 Try
-                    If myCcstr.CanWrite Then
+                    If myLogStream.CanWrite Then
                         Try
-                            myCcstr.Flush()
+                            myLogStream.Flush()
                         Finally
                             Try
-                                myCcstr.Close()
+                                myLogStream.Close()
                             Catch ex As Exception
                             End Try
                         End Try
                     End If
                 Finally
                     Try
-                        myCcstr.Dispose()
+                        myLogStream.Dispose()
                     Finally
-                        myCcstr = Nothing
+                        myLogStream = Nothing
                     End Try
                 End Try
             End If
