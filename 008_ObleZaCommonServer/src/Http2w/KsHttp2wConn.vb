@@ -375,9 +375,9 @@ Namespace Http2w
                     ' 1. 200 ms gives 0 and is raised to 1, 1499 ms gives 1, and 1500 ms gives 2.
                     Dim Secs As Integer = Fix((_CloseDelayTime + 500) \ 1000)
                     If Secs < 1 Then Secs = 1
-                    Dim Lingo As New Net.Sockets.LingerOption(True, Secs)
+                    Dim LingerOpt As New Net.Sockets.LingerOption(True, Secs)
                     ' This linger applies unless TcpClose replaces it for a delayed close.
-                    _TcpClient.LingerState = Lingo
+                    _TcpClient.LingerState = LingerOpt
                 End If
 
                 ' Set timeout for reading data:
