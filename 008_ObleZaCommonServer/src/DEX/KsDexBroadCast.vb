@@ -424,7 +424,7 @@ Namespace DEX
                                 ' Aufzeichnung der Complettlaufzeit
 
                                 Dim RequestMsg As New KsDexRequest
-                                Dim State As KsMsgReceiveState = 0
+                                Dim State As KsMsgReceiveState = KsMsgReceiveState.NoData
                                 ' Status der Datenannahme
                                 Dim NoBytes As Integer = 0
                                 ' Gelesene Daten
@@ -806,7 +806,7 @@ Namespace DEX
 
                                                         Dim Response As New KsDexResponse
                                                         ' Neue Antwortmessage
-                                                        Dim State As KsMsgReceiveState = 0
+                                                        Dim State As KsMsgReceiveState = KsMsgReceiveState.NoData
                                                         ' Status der Datenannahme
                                                         Dim NoBytes As Integer = 0
                                                         ' Gelesene Daten
