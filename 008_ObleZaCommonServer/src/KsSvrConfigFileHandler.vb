@@ -276,8 +276,7 @@ Public Class KsSvrConfigFileHandler
                         Case "B" 'Boolean 
                             ' Only "1" means true. Any other text, such as "true" or "yes", is
                             ' stored as False.
-                            Dim _b As Boolean = (_aryP(2).Trim.Equals("1"))
-                            _DictVals.Add(_aryP(1).Trim.ToUpper, _b)
+                            _DictVals.Add(_aryP(1).Trim.ToUpper, _aryP(2).Trim.Equals("1"))
                     End Select
                 Catch ex As Exception
 
