@@ -413,8 +413,7 @@ Namespace Http
                 If _CloseDelayTime > 0 Then
                     Dim ldelay As Integer = Fix((_CloseDelayTime + 500) \ 1000)
                     If ldelay < 1 Then ldelay = 1
-                    Dim lstate As Net.Sockets.LingerOption = New Net.Sockets.LingerOption(True, ldelay)
-                    _TcpClient.LingerState = lstate
+                    _TcpClient.LingerState = New Net.Sockets.LingerOption(True, ldelay)
                 End If
                 _TcpClient.Client.ReceiveTimeout = _Params.GenActionTimeOut * 1000
                 _TcpClient.Client.SendTimeout = _Params.GenActionTimeOut * 1000
