@@ -211,8 +211,7 @@ Namespace Http
         ''' </summary>
         Protected Function GetHeaderLine(ByVal Index As Integer, ByVal ReturnEmpty As Boolean) As String
             Try
-                Dim tmpTst As String = Me.HeaderValue(Index).Trim
-                If tmpTst.Length > 0 Then
+                If Me.HeaderValue(Index).Trim.Length > 0 Then
                     Return String.Concat(HdrNms(Index), ": ", Me.HeaderValue(Index))
                 Else
                     If ReturnEmpty Then
@@ -1518,8 +1517,7 @@ Namespace Http
                         End If
                         Dim byt(Count - 1) As Byte
                         DtaStrm.Read(byt, 0, byt.Length)
-                        Dim strOut As String = Convert.ToBase64String(byt)
-                        GetNextChunk = strOut
+                        GetNextChunk = Convert.ToBase64String(byt)
                         'जाँचें की कौनसी संदेशे वाहक Expansion है
                         If Not String.IsNullOrEmpty(Expansion) Then
                             'जाँचें की कोई KS संदेश दिया गया है
