@@ -65,8 +65,7 @@ Namespace DEX2
                 Str = Data.Split("|".ToCharArray)
 
                 Dim Tmp As Integer
-                Dim ii As Integer = Str.GetUpperBound(0)
-                For Tmp = 0 To ii
+                For Tmp = 0 To Str.GetUpperBound(0)
                     Select Case Tmp
                         Case 0 : _start = DateTime.FromBinary(Long.Parse(Str(Tmp)))
                         Case 1 : _End = DateTime.FromBinary(Long.Parse(Str(Tmp)))
