@@ -131,8 +131,7 @@ Public Class KsHttpResponse
                 PozPart(1) = HeaderLine.IndexOf(" ", PozPart(0) + 1)
                 If PozPart(1) > 0 And PozPart(1) > PozPart(0) Then
                     _Protocol = HeaderLine.Substring(0, PozPart(0))
-                    Dim INT2 As String = HeaderLine.Substring(PozPart(0) + 1, PozPart(1) - (PozPart(0) + 1))
-                    Dim StatusCodeStr As String = String.Empty & INT2
+                    Dim StatusCodeStr As String = String.Empty & HeaderLine.Substring(PozPart(0) + 1, PozPart(1) - (PozPart(0) + 1))
                     ' The code is written to the field directly, so the rule in StatusCode that
                     ' turns values above 999 into 0 does not apply here. A failed TryParse leaves
                     ' _StatusCode at 0, and _Protocol has already been replaced.
