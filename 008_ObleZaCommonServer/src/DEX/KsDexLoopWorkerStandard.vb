@@ -147,8 +147,7 @@ Namespace DEX
                         ' An interval of zero or less turns off reloading after the first
                         ' successful load.
                         If _Settings.UserDataUpdateInterval > 0 Then
-                            Dim dtm As DateTime = Now
-                            Dim span As TimeSpan = dtm.Subtract(_LastUserRead)
+                            Dim span As TimeSpan = Now.Subtract(_LastUserRead)
 
                             ' The interval is in seconds and must be strictly exceeded; with 300,
                             ' a reload happens only after more than five minutes.
