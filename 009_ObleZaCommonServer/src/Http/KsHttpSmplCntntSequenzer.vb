@@ -653,8 +653,7 @@ Public Class KsHttpSmplCntntSequenzer
                         ' content file.
                         c = _ItemQueue.Dequeue.ToDataString
 
-                        Dim dt2 As Date = Now
-                        Dim ts As TimeSpan = dt2.Subtract(lastWork)
+                        Dim ts As TimeSpan = Now.Subtract(lastWork)
                         ' Logs at most once per interval, e.g. with 120 one line per 2 minutes
                         ' while items are flowing.
                         If ts.TotalSeconds > _itmCntInterv Then
