@@ -771,8 +771,7 @@ Public Class KsHttpTcpClient
                     Do
 
                         Threading.Thread.Sleep(10)
-                        Dim xNow As DateTime = Now
-                        xTimeWaited = xNow.Subtract(xShutDownTime)
+                        xTimeWaited = Now.Subtract(xShutDownTime)
                     Loop While Not (xTimeWaited.TotalMilliseconds > Me._LingerTime)
                     Me._TcpConn.Client.Shutdown(System.Net.Sockets.SocketShutdown.Both)
                 Finally
