@@ -309,8 +309,8 @@ Friend Class KsDexTcpSyncBroadCastChannel
                                 ' for incomplete messages. An interval of 0 removes this exit.
                                 If _HeartBeatInterv > 0 Then
                                     Dim RecNowTime As Date = Now
-                                    Dim RecTimeSpam As TimeSpan = RecNowTime.Subtract(_LastActionTime)
-                                    If RecTimeSpam.TotalSeconds > _HeartBeatInterv Then
+                                    Dim RecTimeSpan As TimeSpan = RecNowTime.Subtract(_LastActionTime)
+                                    If RecTimeSpan.TotalSeconds > _HeartBeatInterv Then
                                         Exit Do
                                     End If
                                 End If
@@ -594,11 +594,11 @@ Friend Class KsDexTcpSyncBroadCastChannel
                         End If
 
                         Dim NowTime As Date = Now
-                        Dim TmpTimeSpam As TimeSpan = NowTime.Subtract(_LastActionTime)
+                        Dim TmpTimeSpan As TimeSpan = NowTime.Subtract(_LastActionTime)
 
                         ' The inactivity timeout counts from _LastActionTime, which every read and
                         ' send resets. An interval of 0 disables it.
-                        connClosed = _HeartBeatInterv > 0 AndAlso TmpTimeSpam.TotalSeconds > _HeartBeatInterv
+                        connClosed = _HeartBeatInterv > 0 AndAlso TmpTimeSpan.TotalSeconds > _HeartBeatInterv
 
                     Loop While (Not _StopWork And Not _CloseConn And Not connClosed)
 
@@ -655,12 +655,12 @@ Friend Class KsDexTcpSyncBroadCastChannel
         Dim StartTime, NowTime As Date
         StartTime = Now
         _StopWork = True
-        Dim TmpTimeSpam As TimeSpan
+        Dim TmpTimeSpan As TimeSpan
 
         Do
             NowTime = Now
-            TmpTimeSpam = NowTime.Subtract(StartTime)
-        Loop Until (TmpTimeSpam.TotalSeconds > StopTime) Or MyBase.IsCompleted
+            TmpTimeSpan = NowTime.Subtract(StartTime)
+        Loop Until (TmpTimeSpan.TotalSeconds > StopTime) Or MyBase.IsCompleted
         If Not MyBase.IsCompleted Then
             MyBase.Stop()
         End If
