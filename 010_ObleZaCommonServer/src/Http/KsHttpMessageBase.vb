@@ -1518,9 +1518,9 @@ Namespace Http
                         Dim byt(Count - 1) As Byte
                         DtaStrm.Read(byt, 0, byt.Length)
                         GetNextChunk = Convert.ToBase64String(byt)
-                        'जाँचें की कौनसी संदेशे वाहक Expansion है
+                        'Check which extension the chunk carries
                         If Not String.IsNullOrEmpty(Expansion) Then
-                            'जाँचें की कोई KS संदेश दिया गया है
+                            'Check whether a KS message is given
                             If Expansion.StartsWith("KsMSG") Then
                                 'Dann die Daten in das Return einzeilig einlesen.
                                 _ChnkMsg = New KsHttpChnkMsg
