@@ -758,7 +758,7 @@ Namespace Http
                         .URI = .GetUriOfTotReqStr()
                         .Host = .GetServerOfTotReqStr()
                     End With
-                    ' Ggf. verschl√ºsseln
+                    ' Ggf. verschlüsseln
                     If UserCrypt Then
                         Req1.ContentBinary = _User.EncryptDataA(Req1.ContentBinary)
                         Req1.Headers(KsHttpHeaderFields.kshfT_USERINFO) = _User.MakeAuthHeader(_TaskID)
