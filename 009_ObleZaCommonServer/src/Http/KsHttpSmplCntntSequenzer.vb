@@ -890,8 +890,8 @@ Public Class KsHttpSmplCntntSequenzer
                 ' POST always sends a body. PUT sends one only with Content present. Every other
                 ' method, and PUT without content, goes through the URL-only overload.
                 If _SendContent.Method.ToLower.Equals("post") Or (_SendContent.Method.ToLower.Equals("put") And Not _SendContent.Content Is Nothing) Then
-                    Dim PostRqst = New KsHttpRequest
-                    With PostRqst
+                    Dim BodyRqst = New KsHttpRequest
+                    With BodyRqst
                         StepNr = 5
                         .TotalRequestURL = U
                         .Headers(KsHttpHeaderFields.User_Agent) = _UserAgent
@@ -913,7 +913,7 @@ Public Class KsHttpSmplCntntSequenzer
                     StepNr = 8
                     ' SendRequest can return True with cRtn Nothing. The codes then come from the
                     ' client itself.
-                    If _TcpSender.SendRequest(PostRqst, cRtn) Then
+                    If _TcpSender.SendRequest(BodyRqst, cRtn) Then
                         If Not cRtn Is Nothing Then
                             StepNr = 9
                             _ReturnCode = cRtn.StatusCode
