@@ -412,13 +412,13 @@ Public Class KsHttpServerPrgr : Inherits KsSvrThreadWrapperBase
             ' every 200 ms for up to 30 s before the server gives up.
             If Not .ThreadIsRunning Then
                If .StartFactory(True) Then
-                  Dim BgnOfWty As Date = Now
+                  Dim BgnOfFactoryWait As Date = Now
                   Do
                      ThreadSleep(200)
-                  Loop Until (.ThreadIsRunning) Or (Now.Subtract(BgnOfWty).TotalSeconds > 30)
+                  Loop Until (.ThreadIsRunning) Or (Now.Subtract(BgnOfFactoryWait).TotalSeconds > 30)
 
                   If .ThreadIsRunning Then
-                     _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - Start - Waited for external tasks " & Now.Subtract(BgnOfWty).TotalSeconds.ToString("0.00") & " seconds")
+                     _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - Start - Waited for external tasks " & Now.Subtract(BgnOfFactoryWait).TotalSeconds.ToString("0.00") & " seconds")
                   Else
                      _MainLogWrp.AddTraceEntryHTTP("MAIN WORK SUB - Start - Wait more then 30 seconds for workerfactory-start. Waiting aborted. Stop Server")
                      Throw New System.InvalidOperationException("Workerfactory not started within 30 seconds")
