@@ -4,6 +4,6 @@
 ''' </summary>
 Friend Structure ServerConfig
     Friend SvrLocalIP As String
-    Friend SvrLacalEP As Integer
+    Friend SvrLocalEP As Integer
     Friend SvrUseSSL As Boolean
 End Structure
