@@ -195,7 +195,7 @@ Public Class KsBinRowWrapper
           _DataChanged = _DataChanged Or (tmpEntry.ValueBool <> CBool(Value))
 
         Case GetType(Byte)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueByte <> CByte(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueByte <> CByte(Value))
 
         Case GetType(Byte())
           Dim bb() As Byte
@@ -225,35 +225,35 @@ Public Class KsBinRowWrapper
           tmpEntry.ValueBytes = bb
 
         Case GetType(SByte)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueSByte <> CSByte(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueSByte <> CSByte(Value))
 
         Case GetType(DateTime)
           Dim dtVal As DateTime = CDate(Value)
           _DataChanged = _DataChanged Or (tmpEntry.ValueDate <> dtVal)
 
         Case GetType(Decimal)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueDecimal <> CDec(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueDecimal <> CDec(Value))
 
         Case GetType(Double)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueDouble <> CDbl(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueDouble <> CDbl(Value))
 
         Case GetType(Short)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueInt16 <> CShort(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueInt16 <> CShort(Value))
 
         Case GetType(Integer)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueInt32 <> CInt(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueInt32 <> CInt(Value))
 
         Case GetType(Long)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueInt64 <> CLng(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueInt64 <> CLng(Value))
 
         Case GetType(Single)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueSingle <> CSng(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueSingle <> CSng(Value))
 
         Case GetType(String)
           Try
             ' VB string comparison treats Nothing and "" as equal, so writing "" over a Nothing
             ' string is not counted as a change.
-            _DataChanged = _DataChanged Or CBool(tmpEntry.ValueString <> CStr(Value))
+            _DataChanged = _DataChanged Or (tmpEntry.ValueString <> CStr(Value))
           Catch ex As Exception
             _DataChanged = True
           End Try
@@ -261,16 +261,16 @@ Public Class KsBinRowWrapper
 
 
         Case GetType(TimeSpan)
-          Me._DataChanged = Me._DataChanged Or CBool(tmpEntry.ValueTimeSpan <> CType(Value, TimeSpan))
+          Me._DataChanged = Me._DataChanged Or (tmpEntry.ValueTimeSpan <> CType(Value, TimeSpan))
 
         Case GetType(UShort)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueUInt16 <> CUShort(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueUInt16 <> CUShort(Value))
 
         Case GetType(UInteger)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueUInt32 <> CUInt(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueUInt32 <> CUInt(Value))
 
         Case GetType(ULong)
-          _DataChanged = _DataChanged Or CBool(tmpEntry.ValueUInt64 <> CULng(Value))
+          _DataChanged = _DataChanged Or (tmpEntry.ValueUInt64 <> CULng(Value))
 
 
         ' Types without a case, such as Char or Guid, are not stored, and the call returns False.
