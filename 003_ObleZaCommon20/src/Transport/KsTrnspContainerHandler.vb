@@ -1738,7 +1738,7 @@ Public Class KsTrnspContainerHandler
             Thread.Sleep(10)
             ' DoWork sets _MyThread to Nothing as its last statement. That, not ThreadState, is
             ' the signal waited for here.
-            myEndFlag = CBool(_MyThread Is Nothing)
+            myEndFlag = _MyThread Is Nothing
             myStop = Date.UtcNow
             myTiming = myStop.Subtract(myStart)
           Loop Until myEndFlag _
@@ -1753,7 +1753,7 @@ Public Class KsTrnspContainerHandler
               ' - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - -
               Do
                 Thread.Sleep(10)
-                myEndFlag = CBool(_MyThread Is Nothing)
+                myEndFlag = _MyThread Is Nothing
                 myStop = Date.UtcNow
                 myTiming = myStop.Subtract(myStart)
               Loop Until myEndFlag _
