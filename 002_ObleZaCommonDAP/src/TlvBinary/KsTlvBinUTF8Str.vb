@@ -445,9 +445,9 @@ Namespace TlvBinary
                                 For i As Integer = 0 To Data.GetUpperBound(0)
                                     'Für jeden Byte Wert
                                     If WithFormat Then
-                                        retStr &= CStr(Data(i).ToString("000")) & "."
+                                        retStr &= Data(i).ToString("000") & "."
                                     Else
-                                        retStr &= CStr(Data(i).ToString) & "."
+                                        retStr &= Data(i).ToString & "."
                                     End If
                                 Next
                             End If
