@@ -322,21 +322,21 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(255, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.Unknown)
         End Sub
 
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(255, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.Unknown)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal value As Byte())
-            MyBase.New(CType(255, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.Unknown)
             Me.Value = value
         End Sub
         ''' <summary>
@@ -392,27 +392,27 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(160, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiString)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As String)
-            MyBase.New(CType(160, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiString)
             Me.Value = Value
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(160, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiString)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As String, ByVal TAG As Integer)
-            MyBase.New(CType(160, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiString)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -457,27 +457,27 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(161, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiInteger)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As Long)
-            MyBase.New(CType(161, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiInteger)
             Me.Value = Value
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(161, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiInteger)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As Long, ByVal TAG As Integer)
-            MyBase.New(CType(161, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiInteger)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -517,27 +517,27 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(162, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiFloat)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As Double)
-            MyBase.New(CType(162, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiFloat)
             Me.Value = Value
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(162, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiFloat)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As Double, ByVal TAG As Integer)
-            MyBase.New(CType(162, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiFloat)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -579,13 +579,13 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(163, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiDate)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As Date)
-            MyBase.New(CType(163, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiDate)
             Me.Value = Value
         End Sub
 
@@ -594,14 +594,14 @@ Namespace TLV
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(163, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiDate)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As Date, ByVal TAG As Integer)
-            MyBase.New(CType(163, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiDate)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -655,13 +655,13 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(164, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiBinary)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As Byte())
-            MyBase.New(CType(164, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiBinary)
             Me.Value = Value
         End Sub
 
@@ -670,14 +670,14 @@ Namespace TLV
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(164, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiBinary)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As Byte(), ByVal TAG As Integer)
-            MyBase.New(CType(164, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiBinary)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -713,27 +713,27 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(165, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiUnicode)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As String)
-            MyBase.New(CType(165, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiUnicode)
             Me.Value = Value
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(165, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiUnicode)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As String, ByVal TAG As Integer)
-            MyBase.New(CType(165, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiUnicode)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -782,13 +782,13 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(166, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionShort)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Major As Int16, ByVal Minor As Int16)
-            MyBase.New(CType(166, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionShort)
             Me.Major = Major
             Me.Minor = Minor
         End Sub
@@ -796,14 +796,14 @@ Namespace TLV
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(166, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionShort)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Major As Int16, ByVal Minor As Int16, ByVal TAG As Integer)
-            MyBase.New(CType(166, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionShort)
             Me.Major = Major
             Me.Minor = Minor
             TAGdec = TAG
@@ -912,13 +912,13 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(167, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersion)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Major As Int16, ByVal Minor As Int16, ByVal Revision As Int16)
-            MyBase.New(CType(167, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersion)
             Me.Major = Major
             Me.Minor = Minor
             Me.Revision = Revision
@@ -929,14 +929,14 @@ Namespace TLV
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(167, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersion)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Major As Int16, ByVal Minor As Int16, ByVal Revision As Int16, ByVal TAG As Integer)
-            MyBase.New(CType(167, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersion)
             Me.Major = Major
             Me.Minor = Minor
             Me.Revision = Revision
@@ -1065,13 +1065,13 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(168, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionLong)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Major As Int16, ByVal Minor As Int16, ByVal Revision As Int16, ByVal Build As Int16)
-            MyBase.New(CType(168, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionLong)
             Me.Major = Major
             Me.Minor = Minor
             Me.Revision = Revision
@@ -1081,14 +1081,14 @@ Namespace TLV
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(168, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionLong)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Major As Int16, ByVal Minor As Int16, ByVal Revision As Int16, ByVal Build As Int16, ByVal TAG As Integer)
-            MyBase.New(CType(168, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiVersionLong)
             Me.Major = Major
             Me.Minor = Minor
             Me.Revision = Revision
@@ -1228,27 +1228,27 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(169, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiMD5)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As String)
-            MyBase.New(CType(169, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiMD5)
             Me.Value = Value
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(169, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiMD5)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As String, ByVal TAG As Integer)
-            MyBase.New(CType(169, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiMD5)
             Me.Value = Value
             TAGdec = TAG
         End Sub
@@ -1293,27 +1293,27 @@ Namespace TLV
         ''' Konstruktor
         ''' </summary>
         Public Sub New()
-            MyBase.New(CType(170, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiIP)
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten
         ''' </summary>
         Public Sub New(ByVal Value As String)
-            MyBase.New(CType(170, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiIP)
             Me.Value = Value
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe des Tags 
         ''' </summary>
         Public Sub New(ByVal TAG As Integer)
-            MyBase.New(CType(170, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiIP)
             TAGdec = TAG
         End Sub
         ''' <summary>
         ''' Konstruktor mit Übergabe der Daten und des TAGS
         ''' </summary>
         Public Sub New(ByVal Value As String, ByVal TAG As Integer)
-            MyBase.New(CType(170, DapTlvDataTypes))
+            MyBase.New(DapTlvDataTypes.AsciiIP)
             Me.Value = Value
             TAGdec = TAG
         End Sub
