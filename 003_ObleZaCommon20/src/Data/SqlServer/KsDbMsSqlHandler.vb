@@ -74,7 +74,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
             cmd = New SqlClient.SqlCommand
             cmd.Connection = CNN
             For Each Drow As DataRow In Schema.Rows
-                Dim IsTable As Boolean = CType(Drow.Field(Of String)(3).ToLower.Equals("base table"), Boolean)
+                Dim IsTable As Boolean = Drow.Field(Of String)(3).ToLower.Equals("base table")
                 Stbl = New KsDbTableShortInfo
                 With Stbl
                     .TableName = Drow.Field(Of String)(2)
@@ -251,7 +251,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
 
             If Reader.HasRows Then
                 Reader.Read()
-                Result = CType(Reader.GetInt64(0), Long)
+                Result = Reader.GetInt64(0)
             End If
             Reader.Close()
             Reader = Nothing
@@ -600,7 +600,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
                     If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = bin
                 Case "bit"
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.Bit, Fld.Size)
-                    If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = CType(Data.Equals("1"), Boolean)
+                    If IsNull Then Prm.Value = DBNull.Value Else Prm.Value = Data.Equals("1")
 
                 Case "char"
                     Prm = New SqlClient.SqlParameter("@" & Fld.Name, SqlDbType.Char, Fld.Size)
@@ -764,7 +764,7 @@ Public Class KsDbMsSqlHandler : Implements IKsDbBackupSysInterface
             End With
             If Reader.HasRows Then
                 Reader.Read()
-                Return CType(Reader.GetInt32(0) > 0, Boolean)
+                Return Reader.GetInt32(0) > 0
             Else
                 Return False
             End If
