@@ -1059,7 +1059,7 @@ Namespace Data
                             Case TextLine.StartsWith(cRowNbr)
                                 ' A value that is not a number throws here. The catch returns
                                 ' False, keeps the fields read so far, and leaves HasError unset.
-                                _RowNr = CType(Int32.Parse(TextLine.Substring(cRowNbr.Length)), Integer)
+                                _RowNr = Int32.Parse(TextLine.Substring(cRowNbr.Length))
                             Case TextLine.StartsWith(cRowKey)
                                 ' The key is taken as it stands and is not trimmed, unlike values
                                 ' passed to the RowKey setter.
