@@ -297,34 +297,34 @@ Namespace Server
                 Select Case TlvInf.TAGdec
 
 					Case ADC_BIBL
-                        CType(mclsBibl, ObleZa.Common.DAP.TLV.DAPTLVBase64Unicode).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mclsBibl.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_END
-						CType(mClsEnd, ObleZa.Common.DAP.TLV.DAPTLVAsciiDate).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+						mClsEnd.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_NAME
-                        CType(mClsName, ObleZa.Common.DAP.TLV.DAPTLVBase64Unicode).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mClsName.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_RESTYPE
-                        CType(mClsResType, ObleZa.Common.DAP.TLV.DAPTLVBase64Unicode).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mClsResType.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_START
-                        CType(mclsStart, ObleZa.Common.DAP.TLV.DAPTLVAsciiDate).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mclsStart.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_SUBSET
-                        CType(mClsSubSet, ObleZa.Common.DAP.TLV.DAPTLVBase64Unicode).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mClsSubSet.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_VERS
-                        CType(mclsVers, ObleZa.Common.DAP.TLV.DAPTLVAsciiVersion).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mclsVers.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADP_LIST
-						CType(mclsParams, DAP_AppDefParamList).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+						mclsParams.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADR_LIST
-                        CType(mClsRight, DAP_AppDefRightList).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mClsRight.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					Case ADC_MUSTANNOUNCE
-                        CType(mClsAnnounce, ObleZa.Common.DAP.TLV.DAPTLVAsciiInteger).FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
+                        mClsAnnounce.FromTLV(ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, Position, [Next], IsOK))
 
 					' An unknown tag stops decoding with an exception. Members already read keep
 					' their new values.
