@@ -175,15 +175,15 @@ Public Class KsSvrLogIndexItem
             Dim StrDate As String = Line.Substring(27, 23)
             ' The invariant culture fixes "/" and ":" as the separators whatever the thread
             ' culture is.
-            Dim Pferd As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+            Dim InvCulture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
             ' ParseExact yields kind Unspecified. In the UTC branch it stays so, and DateLOCAL's
             ' ToLocalTime then treats it as UTC; the other branch treats the text as local time.
             If Flag = "UTC" Then
                 ' Datum von String nach DateTime wandeln
-                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", Pferd)
+                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", InvCulture)
             Else
                 ' Lokales Datum in UTC wandeln
-                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", Pferd).ToUniversalTime
+                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", InvCulture).ToUniversalTime
             End If
             ' -1 means the item has no known position in the protocol file.
             Me._ProtAddress = -1

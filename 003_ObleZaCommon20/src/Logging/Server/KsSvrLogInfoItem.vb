@@ -277,15 +277,15 @@ Public Class KsSvrLogInfoItem
                 StrPayload = String.Empty
             End Try
             ' Date
-            Dim Pferd As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+            Dim InvCulture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
             ' The date rule matches KsSvrLogIndexItem.FromLine: the UTC branch keeps kind
             ' Unspecified, and the other branch converts from local time.
             If Flag = "UTC" Then
                 ' Datum von String nach DateTime wandeln
-                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", Pferd)
+                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", InvCulture)
             Else
                 ' Lokales Datum in UTC wandeln
-                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", Pferd).ToUniversalTime
+                Me._Date = DateTime.ParseExact(StrDate, "dd/MM/yyyy HH:mm:ss.fff", InvCulture).ToUniversalTime
             End If
             ' "UTF" keeps the payload as raw text and "JSN" is parsed; any other kind leaves
             ' message, source and endpoints untouched.
