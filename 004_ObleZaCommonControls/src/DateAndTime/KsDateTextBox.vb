@@ -214,7 +214,7 @@ Namespace DateAndTime
             Try
                 ' Formatting the current value once makes an unusable pattern fail here as
                 ' ArgumentException instead of when the text is next written.
-                Dim blabla As String = _DteValue.ToString(_StrFormat)
+                Dim Formatted As String = _DteValue.ToString(_StrFormat)
             Catch ex As System.Exception
                 Throw New System.ArgumentException("Der Formatstring enthält keinen gültigen Eintrag und wird auf ""dd/MM/yyyy"" zurückgesetzt", "ksDateTextBox.FormatString")
             End Try
