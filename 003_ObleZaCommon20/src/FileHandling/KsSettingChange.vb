@@ -139,11 +139,11 @@ Namespace FileHandling
     Private Function ParseVers(ByVal Data As String) As Version
       Try
         Dim DatTmp = Data.Trim.Split(".".ToCharArray)
-        Dim Vati(3) As Integer
+        Dim VersParts(3) As Integer
         For z As Integer = 1 To DatTmp.GetUpperBound(0) + 1
-          If z < 5 Then Vati(z - 1) = Integer.Parse(DatTmp(z - 1))
+          If z < 5 Then VersParts(z - 1) = Integer.Parse(DatTmp(z - 1))
         Next
-        Return New Version(Vati(0), Vati(1), Vati(2), Vati(3))
+        Return New Version(VersParts(0), VersParts(1), VersParts(2), VersParts(3))
       Catch ex As Exception
         Return New Version
       End Try
