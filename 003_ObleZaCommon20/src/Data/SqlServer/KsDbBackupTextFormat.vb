@@ -2259,20 +2259,20 @@ Namespace Data.SqlServer
                     AddLogEntry("Es wurde kein Hashcode gefunden!")
                     Return False
                 End If
-                Dim zzHash As String = String.Empty
+                Dim DataHash As String = String.Empty
                 DataFile.Refresh()
                 If Not DataFile.Exists Then
                     AddLogEntry("Die Datei-Datei (2) """ & DataFile.FullName & """ konnte nicht gefunden werden!")
                     Return False
                 End If
-                If Not MakeFileHash(DataFile, zzHash) Then
+                If Not MakeFileHash(DataFile, DataHash) Then
                     AddLogEntry("Es konnte kein Hashcode für die Datei """ & DataFile.FullName & _
                                 """ berechnet werden")
                     Return False
                 End If
                 ' The comparison is ordinal and case-sensitive, as Base64 requires.
-                If Not zzHash.Equals(xHashCode) Then
-                    AddLogEntry("Die Hashcodes stimmen nicht überein! (Daten: """ & zzHash & """, Kode-Datei: """ & _
+                If Not DataHash.Equals(xHashCode) Then
+                    AddLogEntry("Die Hashcodes stimmen nicht überein! (Daten: """ & DataHash & """, Kode-Datei: """ & _
                                 xHashCode & """)")
                     Return False
                 Else
