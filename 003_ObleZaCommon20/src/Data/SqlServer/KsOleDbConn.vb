@@ -763,13 +763,13 @@ Namespace Data.SqlServer
         Public Function GetInfoItem() As KsSqlConnInfoItem Implements IKsSqlServerConnection.GetInfoItem
 
             ' --- Lokale Variablen ------
-            Dim xZ As KsSqlConnInfoItem
+            Dim ConnInfo As KsSqlConnInfoItem
             ' --- Ende Lokale Variablen -
 
             Try
                 '
-                xZ = New KsSqlConnInfoItem
-                With xZ
+                ConnInfo = New KsSqlConnInfoItem
+                With ConnInfo
                     .ConnectionName = Me.ConnectionName
                     .ConnDurationActual = Me.ConnDurationActual
                     .ConnDurationTotal = Me.ConnDurationTotal
@@ -788,7 +788,7 @@ Namespace Data.SqlServer
                 End With
 
                 ' Result
-                Return xZ
+                Return ConnInfo
 
             Catch ex As Exception
                 Return New KsSqlConnInfoItem
