@@ -305,7 +305,6 @@ Namespace Logging.Server
         Private Function ExceptFromB64(ByVal Data As String) As Exception
             Dim xBin As BinaryFormatter
             Dim xMss As MemoryStream
-            Dim Ase As Exception
 
             Try
                 If String.IsNullOrEmpty(Data.Trim) Then
@@ -316,8 +315,7 @@ Namespace Logging.Server
                 xBin.Binder = New ExceptTypeBinder()
                 xMss = New MemoryStream(System.Convert.FromBase64String(Data))
                 xMss.Position = 0
-                Ase = DirectCast(xBin.Deserialize(xMss), Exception)
-                Return (Ase)
+                Return DirectCast(xBin.Deserialize(xMss), Exception)
                 '
             Catch ex As Exception
                 Return Nothing
