@@ -420,19 +420,19 @@ Namespace Transport
         ''' </summary>
         Private Function pvtKsStdCrpt(ByVal Key As String, ByVal Inp() As Byte, ByRef Out() As Byte, ByRef Hash As String, ByRef CryptType As String, ByVal Encrypt As Boolean) As Boolean
             Try
-                Dim objStringem As New KsCryption
+                Dim objCrypt As New KsCryption
                 Dim KeyParam() As Byte = KsCryption.KsMakeKeyS(Key)
                 If Encrypt Then
                     'verschlüsseln
                     If _dlgtHash(New MemoryStream(Inp), Hash, Me.HashType) Then
-                        Out = objStringem.Encrypt(Inp, KeyParam)
+                        Out = objCrypt.Encrypt(Inp, KeyParam)
                         'Testen
                         Dim scrtyHashCode As String = String.Empty
                         Dim scrtyHashType As String = String.Empty
                         ' The ciphertext is decrypted again at once and rehashed, so a key or
                         ' cipher that cannot reproduce the plaintext is rejected before the
                         ' payload is replaced.
-                        Dim str As Byte() = objStringem.Decrypt(New MemoryStream(Out), KeyParam)
+                        Dim str As Byte() = objCrypt.Decrypt(New MemoryStream(Out), KeyParam)
                         If _dlgtHash(New MemoryStream(str), scrtyHashCode, scrtyHashType) Then
                             If scrtyHashCode.Equals(Hash) And scrtyHashType.ToUpper.Equals(Me.HashType) Then
                                 Return True
@@ -447,7 +447,7 @@ Namespace Transport
                     End If
                 Else
                     'nicht verschlüsseln (decrypt)
-                    Out = objStringem.Decrypt(Inp, KeyParam)
+                    Out = objCrypt.Decrypt(Inp, KeyParam)
                     'Testen
                     Dim scrtyHashCode As String = String.Empty
                     Dim scrtyHashType As String = String.Empty
