@@ -432,8 +432,8 @@ Namespace Transport
                         ' The ciphertext is decrypted again at once and rehashed, so a key or
                         ' cipher that cannot reproduce the plaintext is rejected before the
                         ' payload is replaced.
-                        Dim str As Byte() = objCrypt.Decrypt(New MemoryStream(Out), KeyParam)
-                        If _dlgtHash(New MemoryStream(str), scrtyHashCode, scrtyHashType) Then
+                        Dim RoundTrip As Byte() = objCrypt.Decrypt(New MemoryStream(Out), KeyParam)
+                        If _dlgtHash(New MemoryStream(RoundTrip), scrtyHashCode, scrtyHashType) Then
                             If scrtyHashCode.Equals(Hash) And scrtyHashType.ToUpper.Equals(Me.HashType) Then
                                 Return True
                             Else
