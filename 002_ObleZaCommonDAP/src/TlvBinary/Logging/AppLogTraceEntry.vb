@@ -13,10 +13,10 @@ Namespace TlvBinary.Logging
 
         ' Setzt die Verzeichnisse und andere Voreinstellungen
         Private Sub Initialize()
-            ' 65025 is the record tag for the whole trace entry. The three nested strings below
+            ' KsTagIdLogTrace (65025) is the record tag for the whole trace entry. The three nested strings below
             ' are registered under names that the property accessors and the decode handler look
             ' up, so the name keys and their tag ids (10, 11, 13) must stay in step with both.
-            TagID = 65025
+            TagID = KsTlvBinBasics.KsTagIdLogTrace
             ' Every decodable constructor calls this before anything else. Tags missing from
             ' incoming data therefore keep these empty defaults instead of leaving the dictionary
             ' without the key.
@@ -32,7 +32,7 @@ Namespace TlvBinary.Logging
         ''' <param name="Message">Fehlermeldung</param>
         Public Sub New(Message As String)
             Initialize()
-            TagID = 65025
+            TagID = KsTlvBinBasics.KsTagIdLogTrace
             LogLevel = KsLogLevel.Trace
             Me.Message = Message
         End Sub
