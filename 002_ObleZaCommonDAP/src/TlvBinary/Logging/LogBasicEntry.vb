@@ -423,7 +423,7 @@ Namespace TlvBinary.Logging
             ' Replaces the TagID of the base with this entry's own value. AppLogExceptEntry uses a
             ' different value, so the two kinds of entry carry distinct outer tags. Tags 10 and 11
             ' must match the Case values in AppLogEntry_StrctFormTlvEvt.
-            Me.TagID = &HFE03US
+            Me.TagID = KsTlvBinBasics.KsTagIdLogItem
             Me.TagDict.Add("Function", New KsTlvBinString(10))
             Me.TagDict.Add("Stack", New KsTlvBinString(11))
         End Sub
@@ -634,7 +634,7 @@ Namespace TlvBinary.Logging
             ' Uses the same keys and tag numbers as AppLogEntry for Function and Stack, plus tag
             ' 12 for the exception. These numbers must match the Case values in
             ' AppLogExceptEntry_StrctFormTlvEvt.
-            Me.TagID = &HFE02US
+            Me.TagID = KsTlvBinBasics.KsTagIdLogException
 
             Me.TagDict.Add("Function", New KsTlvBinString(10))
             Me.TagDict.Add("Stack", New KsTlvBinString(11))
