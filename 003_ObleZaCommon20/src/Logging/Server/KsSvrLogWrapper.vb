@@ -619,10 +619,9 @@ Namespace Logging.Server
             Dim ePos As Long
             Try
                 AddEntryXData = True
-                ' This is the same 10 MiB (10,485,760 bytes) limit as cMaxDataLen, written out
-                ' here, so the two must be changed together. Oversized requests are refused with
-                ' False and nothing is logged.
-                If (Length > 10 * 1024 * 1024) Then
+                ' The same 10 MiB (10,485,760 bytes) limit cMaxDataLen as for byte arrays.
+                ' Oversized requests are refused with False and nothing is logged.
+                If (Length > cMaxDataLen) Then
                     AddEntryXData = False
                     Exit Function
                 End If
