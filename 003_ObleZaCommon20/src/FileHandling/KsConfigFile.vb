@@ -874,82 +874,82 @@ Namespace FileHandling
       Dim HdrMake As String
       Dim SettChg As String
       Dim SettEnt As String
-      Dim EntEnst As String
+      Dim EntryLine As String
       Dim HshChge As String
       Dim HshSetts As String
       Dim HshClear As String 'hash of the clear header and data
 
-      Dim Seci As KsHashing
+      Dim Hasher As KsHashing
 
-      Dim Stc As System.Text.StringBuilder
-      Dim Sts As String
+      Dim HdrText As System.Text.StringBuilder
+      Dim HdrResult As String
 
       Dim Strdr As IO.StringReader
       Dim CLne As String
 
       Try
-        Stc = New StringBuilder
-        Seci = New KsHashing
+        HdrText = New StringBuilder
+        Hasher = New KsHashing
 
         'create the clear header and data hash
-        HshClear = Seci.GetSHA1Hash(_UTF8cdr.GetBytes(_Title + vbCrLf + _Desc))
+        HshClear = Hasher.GetSHA1Hash(_UTF8cdr.GetBytes(_Title + vbCrLf + _Desc))
         SettChg = Me.MakeChanges()
         'create the changes hash
-        HshChge = Seci.GetSHA1Hash(_UTF8cdr.GetBytes(SettChg))
+        HshChge = Hasher.GetSHA1Hash(_UTF8cdr.GetBytes(SettChg))
         'create the setting hash
         SettEnt = Me.MakeSetts
-        HshSetts = Seci.GetSHA1Hash(_UTF8cdr.GetBytes(SettEnt))
+        HshSetts = Hasher.GetSHA1Hash(_UTF8cdr.GetBytes(SettEnt))
         'create entry string
-        EntEnst = cHdrEntr & "    " & _MaxChge.ToString & ";"
+        EntryLine = cHdrEntr & "    " & _MaxChge.ToString & ";"
         If Me.HasCodedSets Then
-          EntEnst &= "1" & ";"
+          EntryLine &= "1" & ";"
         Else
-          EntEnst &= "0" & ";"
+          EntryLine &= "0" & ";"
         End If
         If Me._CryptHdr Then
-          EntEnst &= "1" & ";"
+          EntryLine &= "1" & ";"
         Else
-          EntEnst &= "0" & ";"
+          EntryLine &= "0" & ";"
         End If
-        EntEnst &= HshClear & ";" & HshChge & ";" & HshSetts
+        EntryLine &= HshClear & ";" & HshChge & ";" & HshSetts
 
-        Stc.AppendLine(cHdrTagO)
+        HdrText.AppendLine(cHdrTagO)
         ' The "<E>" line must come before the change lines, because reading them depends on the
         ' CryptHeader flag it carries.
-        Stc.AppendLine(EntEnst)
-        Stc.AppendLine(cHdrFVrs & _FleVers.ToString(3) & vbCrLf & vbCrLf & vbCrLf)
+        HdrText.AppendLine(EntryLine)
+        HdrText.AppendLine(cHdrFVrs & _FleVers.ToString(3) & vbCrLf & vbCrLf & vbCrLf)
 
-        Stc.AppendLine(cHdrTitle & "        " & _Title & vbCrLf)
+        HdrText.AppendLine(cHdrTitle & "        " & _Title & vbCrLf)
         Strdr = New StringReader(_Desc)
         CLne = Nothing
         Do
           CLne = Strdr.ReadLine
           If CLne Is Nothing = False Then
-            Stc.AppendLine(cHdrDesc & "    " & CLne)
+            HdrText.AppendLine(cHdrDesc & "    " & CLne)
           End If
           If CLne Is Nothing Then Exit Do
         Loop
 
-        Stc.AppendLine(vbCrLf)
+        HdrText.AppendLine(vbCrLf)
         ' Reading takes everything after the first colon in the line, so the label text before it
         ' must not contain a colon.
-        Stc.AppendLine(cHdrUser & "    Erstellt von ....: " & _User)
-        Stc.AppendLine(cHdrDate & "    Erstellt am .....: " & _InitDate.ToString("dd/MM/yyyy HH:mm:ss", _CI))
-        Stc.AppendLine(cHdrDVrs & "    Initalversion ...: " & _InitVers.ToString & vbCrLf & vbCrLf)
-        Stc.AppendLine(cHdrRemk & "    Änderungshistorie:")
-        Stc.AppendLine(cHdrRemk & "    ------------------")
-        Stc.AppendLine(SettChg)
+        HdrText.AppendLine(cHdrUser & "    Erstellt von ....: " & _User)
+        HdrText.AppendLine(cHdrDate & "    Erstellt am .....: " & _InitDate.ToString("dd/MM/yyyy HH:mm:ss", _CI))
+        HdrText.AppendLine(cHdrDVrs & "    Initalversion ...: " & _InitVers.ToString & vbCrLf & vbCrLf)
+        HdrText.AppendLine(cHdrRemk & "    Änderungshistorie:")
+        HdrText.AppendLine(cHdrRemk & "    ------------------")
+        HdrText.AppendLine(SettChg)
 
         ' Setting lines follow the closing tag. Blank lines in between are skipped on read.
-        Stc.AppendLine(cHdrTagC & vbCrLf & vbCrLf & vbCrLf & vbCrLf & SettEnt)
+        HdrText.AppendLine(cHdrTagC & vbCrLf & vbCrLf & vbCrLf & vbCrLf & SettEnt)
 
-        Sts = Stc.ToString
+        HdrResult = HdrText.ToString
 
       Catch ex As Exception
-        Sts = String.Empty
+        HdrResult = String.Empty
       End Try
 
-      Return Sts
+      Return HdrResult
 
     End Function
 
