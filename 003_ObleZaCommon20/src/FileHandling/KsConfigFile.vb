@@ -957,48 +957,48 @@ Namespace FileHandling
     ''' </summary>
     Private Function MakeChanges() As String
 
-      Dim InnSt As String
-      Dim Stc As Integer
+      Dim ChgText As String
+      Dim ChgCount As Integer
       Dim Strs As System.Text.StringBuilder
       Dim TMPs As String
-      Dim SClrpws As String
-      Dim InnCl As String
+      Dim ChgPwd As String
+      Dim ChgLine As String
 
       Try
-        Stc = 0
+        ChgCount = 0
         Strs = New Text.StringBuilder
-        InnSt = String.Empty
+        ChgText = String.Empty
         ' Sorts _Changes in place, ascending by date.
         Me._Changes.Sort(New SettChgeSort())
 
         'clear data and check change if pwd given
-        SClrpws = String.Empty
+        ChgPwd = String.Empty
         ' With CryptHeader set, change lines are written with the password. Title, description,
         ' user and date lines are written as plain text either way.
-        If Me._CryptHdr Then SClrpws = Me._Pwd
+        If Me._CryptHdr Then ChgPwd = Me._Pwd
 
-        InnCl = String.Empty
+        ChgLine = String.Empty
         TMPs = String.Empty
         For Each Anchg As KsSettingChange In Me._Changes
-          InnCl = Anchg.ToDataString(SClrpws)
-          Stc += 1
+          ChgLine = Anchg.ToDataString(ChgPwd)
+          ChgCount += 1
           ' Changes are sorted oldest first, so only the oldest MaxChangeEntries are written. With
           ' 30 changes and a limit of 25, the five newest are left out of the file.
-          If Stc > Me._MaxChge Then
+          If ChgCount > Me._MaxChge Then
             Exit For
           Else
-            TMPs &= Anchg.ToDataString(SClrpws) & vbNewLine
-            Strs.AppendLine(Anchg.ToDataString(SClrpws))
+            TMPs &= Anchg.ToDataString(ChgPwd) & vbNewLine
+            Strs.AppendLine(Anchg.ToDataString(ChgPwd))
           End If
         Next
 
-        InnSt = Strs.ToString.Trim(vbCrLf.ToCharArray)
+        ChgText = Strs.ToString.Trim(vbCrLf.ToCharArray)
 
       Catch ex As Exception
-        InnSt = String.Empty
+        ChgText = String.Empty
       End Try
 
-      Return InnSt
+      Return ChgText
 
     End Function
 
