@@ -1025,20 +1025,20 @@ Namespace FileHandling
     End Function
 
     Private Function HasCodedSets() As Boolean
-      Dim CyrpYes As Boolean
+      Dim CryptFound As Boolean
 
       Try
-        CyrpYes = False
+        CryptFound = False
         For Each Setts As KsSettingEntry In _dictSetts.Values
           ' One entry with a nonempty CryptEntry is enough to make the second "<E>" field "1".
-          If String.IsNullOrEmpty(Setts.CryptEntry) = False Then CyrpYes = True : Exit For
+          If String.IsNullOrEmpty(Setts.CryptEntry) = False Then CryptFound = True : Exit For
         Next
 
       Catch ex As Exception
-        CyrpYes = False
+        CryptFound = False
       End Try
 
-      Return CyrpYes
+      Return CryptFound
 
     End Function
 
