@@ -833,15 +833,15 @@ Namespace Logging.Server
         ''' </summary>
         Private Function WriteData(Entry As KsSvrLogEntryBase) As Boolean
 
-            Dim lDebg As Boolean
+            Dim LineOk As Boolean
             Try
                 WriteData = True
                 If (_Logger IsNot Nothing) Then
-                    ' On success the result is whatever lDebg holds after ProtLineOut. It starts
+                    ' On success the result is whatever LineOk holds after ProtLineOut. It starts
                     ' False. UseUTC takes effect only here, when the line is formatted;
                     ' TimeStampUTC is always taken from UtcNow.
-                    If (_Logger.AddData(Entry.ProtLineOut(lDebg, _UseUTC)) = True) Then
-                        WriteData = lDebg
+                    If (_Logger.AddData(Entry.ProtLineOut(LineOk, _UseUTC)) = True) Then
+                        WriteData = LineOk
                     Else
                         WriteData = False
                     End If
