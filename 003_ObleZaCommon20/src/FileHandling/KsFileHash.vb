@@ -550,13 +550,13 @@ Namespace FileHandling
       If Not Me.disposedValue Then ' dispose nur einmal aufrufen
         Dim StartDat As DateTime = DateTime.UtcNow ' Startzeit als Bezug zur Verplan
         Dim KeinThread As Boolean ' Flag: kein Thread oder Thread arbeitet nicht
-        Dim Ladenow As Date, DatDif As TimeSpan ' Vergleichsdaten aufnehmen
+        Dim TimeNow As Date, DatDif As TimeSpan ' Vergleichsdaten aufnehmen
         ' Polls every 20 ms for at most 1500 ms. If work is still running after that, Dispose
         ' returns anyway and marks the object disposed. The sleep comes first, so even an idle
         ' instance waits at least 20 ms.
         Do ' Vor Abräumen warten bis Threads gestorben und ggf. Aktion steuerlich abgeschlossen worden ist
           Threading.Thread.Sleep(20) : KeinThread = Not _ThreadArbeitet
-          Ladenow = DateTime.UtcNow : DatDif = Ladenow.Subtract(StartDat)
+          TimeNow = DateTime.UtcNow : DatDif = TimeNow.Subtract(StartDat)
         Loop Until KeinThread Or DatDif.TotalMilliseconds > 1500
       End If
       Me.disposedValue = True ' setzen, damit Dispose nur einmal aufgerufen wird
