@@ -506,12 +506,12 @@ Public Class KsBigTextFileHandler
     ''' <remarks>Calculates on first hash over all content over file, and then run a hash over all these hASHES</remarks>
     Public Function HashCode(ReadBufferSize As Integer) As String
         Try
-            Dim hShi As New KsHashing
+            Dim Hasher As New KsHashing
             ' Values below 1 hash the whole stream in one pass. Any other value selects the
             ' block-wise hash, whose block size is fixed at 1 MiB. The two modes give different
             ' strings for the same content, so compare only hashes made the same way.
             If ReadBufferSize < 1 Then
-                Return hShi.GetSHA1Hash(_FST)
+                Return Hasher.GetSHA1Hash(_FST)
             Else
                 Return pvtHashCode(_FST)
             End If
@@ -733,7 +733,7 @@ Public Class KsBigTextFileHandler
         Dim lPos As Long = -1
         Try
             Dim iCount As Integer
-            Dim hShi As New KsHashing()
+            Dim Hasher As New KsHashing()
 
             '-- need a beak when this routine is call on a filestream from a timeout object --
             lPos = FStrm.Position
@@ -757,7 +757,7 @@ Public Class KsBigTextFileHandler
                 iCount = FStrm.Read(Buffer, 0, BlockSize)
                 lReadCnt += iCount
                 '-- get hash over block of bytes -------
-                If iCount > 0 Then sbMem.Append(hShi.GetSHA1Hash(Buffer, 0, iCount))
+                If iCount > 0 Then sbMem.Append(Hasher.GetSHA1Hash(Buffer, 0, iCount))
 
                 '-- raise and update event (incl. first event)
                 If _FireEvents Then
@@ -766,7 +766,7 @@ Public Class KsBigTextFileHandler
                 End If
             Loop Until iCount < BlockSize
             '-- generate hash over hASHes, and reset source stream postion (just in case  ) --
-            Return hShi.GetSHA1Hash(New ASCIIEncoding().GetBytes(sbMem.ToString))
+            Return Hasher.GetSHA1Hash(New ASCIIEncoding().GetBytes(sbMem.ToString))
 
         Catch ex As Exception
             Return String.Empty
