@@ -974,12 +974,12 @@ Public Class KsBigTextFileHandler
             '-- some inits ---------------------------------
             Dim bBuffer(0 To 1024 * 1024 - 1) As Byte
             Dim iBuffCount As Integer = 0
-            Dim eShi As New KsCryption
+            Dim Crypter As New KsCryption
             Dim bChiff() As Byte
             Dim msCrypted As MemoryStream
             Dim bCryBuff() As Byte
             '-- prepare Encryption --
-            bChiff = eShi.KsMakeKey(PassWord)
+            bChiff = Crypter.KsMakeKey(PassWord)
             Dim lMax As Long = SourceStrm.Length
             Dim lAct As Long = 0
             '-- do the read, crypt, write, loop -------------------
@@ -990,7 +990,7 @@ Public Class KsBigTextFileHandler
                 lAct += iBuffCount
                 '-- crypting -------------------------------------
                 msCrypted = New MemoryStream(bBuffer, 0, iBuffCount)
-                bCryBuff = eShi.Encrypt(msCrypted, bChiff)
+                bCryBuff = Crypter.Encrypt(msCrypted, bChiff)
                 DestStrm.Write(bCryBuff, 0, bCryBuff.Length)
                 msCrypted.Close()
                 msCrypted.Dispose()
@@ -1019,12 +1019,12 @@ Public Class KsBigTextFileHandler
             '-- some inits ---------------------------------
             Dim bBuffer(0 To 1024 * 1024 + 15) As Byte
             Dim iBuffCount As Integer = 0
-            Dim eShi As New KsCryption
+            Dim Crypter As New KsCryption
             Dim bChiff() As Byte
             Dim msEcrypted As MemoryStream
             Dim bEcrBuff() As Byte
             '-- prepare Encryption --
-            bChiff = eShi.KsMakeKey(PassWord)
+            bChiff = Crypter.KsMakeKey(PassWord)
             Dim lMax As Long = SourceStrm.Length
             Dim lAct As Long = 0
             '-- do the read, crypt, write, loop -------------------
@@ -1035,7 +1035,7 @@ Public Class KsBigTextFileHandler
                 lAct += iBuffCount
                 '-- crypting -------------------------------------
                 msEcrypted = New MemoryStream(bBuffer, 0, iBuffCount)
-                bEcrBuff = eShi.Decrypt(msEcrypted, bChiff)
+                bEcrBuff = Crypter.Decrypt(msEcrypted, bChiff)
                 DestStrm.Write(bEcrBuff, 0, bEcrBuff.Length)
                 msEcrypted.Close()
                 msEcrypted.Dispose()
