@@ -821,8 +821,7 @@ Namespace TlvBinary
                     MS.Position = 0
                     Return CType(FMT.Deserialize(MS), T)
                 Catch ex As Exception
-                    Dim dummy As T = Nothing
-                    Return dummy
+                    Return Nothing
                 Finally
                     MS.Close()
                 End Try
