@@ -464,12 +464,10 @@ Namespace Data
     End Sub
     Protected Overridable Function ToSpecialObj(ByRef IsOk As Boolean) As Object
       IsOk = False
-      Dim mRetVal As Object = Nothing
-      Return mRetVal
+      Return Nothing
     End Function
     Protected Overridable Function FromSpecialObj(DtaObj As Object) As Boolean
-      Dim IsOk As Boolean = False
-      Return IsOk
+      Return False
     End Function
 #End Region ' Stream
 #End If
