@@ -493,8 +493,7 @@ Public Class KsBigTextFileHandler
             If Enc Is Nothing Then Enc = New UTF8Encoding
             ' The destination is always closed afterwards; the source only when KeepSourceOpen is
             ' False.
-            Dim lRet As Long = pvtMakeLineIndexFile(SourceStrm, DestStrm, LineSep, Enc, KeepSourceOpen, False)
-            Return lRet
+            Return pvtMakeLineIndexFile(SourceStrm, DestStrm, LineSep, Enc, KeepSourceOpen, False)
         Catch ex As Exception
             Return -1
         End Try
