@@ -81,8 +81,7 @@ Namespace Logging
                     Case &HFE00
                         ' A 0xFE00 item must be a DAPLogBaseItem; any other class throws
                         ' InvalidCastException here.
-                        Dim o As DAPLogBaseItem = DirectCast(Itm, DAPLogBaseItem)
-                        TlvData &= o.ToTLV
+                        TlvData &= DirectCast(Itm, DAPLogBaseItem).ToTLV
                     Case &HFE01
                         'An Anachronism!!
                     Case &HFE02
@@ -222,8 +221,7 @@ Namespace Logging
                 For Each Itm In Me.ToArray()
                     Select Case DirectCast(Itm, IDapLogItem).DapTAG
                         Case &HFE00
-                            Dim o As DAPLogBaseItem = DirectCast(Itm, DAPLogBaseItem)
-                            TlvData &= o.ToTLV
+                            TlvData &= DirectCast(Itm, DAPLogBaseItem).ToTLV
                         Case &HFE01
                             'An Anachronism!!
                         Case &HFE02
