@@ -1993,8 +1993,7 @@ Namespace Data.SqlServer
             Try
                 SyncLock _LogData
                     'Datum, Uhrzeit, Startzeichenfolge zu Protokollzeile hinzufügen
-                    Dim xDt As String = Date.UtcNow.ToString("dd/MM/yyyy HH:mm:ss:fff\ \-\ ")
-                    _LogData.Enqueue(xDt & Entry)
+                    _LogData.Enqueue(Date.UtcNow.ToString("dd/MM/yyyy HH:mm:ss:fff\ \-\ ") & Entry)
                 End SyncLock
                 ' Entries go to the file once 500 are queued, or when FlushLog is called.
                 If _LogData.Count >= _LogEntries Then WriteLogs()
