@@ -15,9 +15,9 @@ Namespace Global.ObleZa.Common.DAP.Tools
         ''' <returns>serialized data</returns>
         Public Shared Function Deserialize(Of T)(Data As Byte()) As T
             Dim mem As MemoryStream = New MemoryStream(Data)
-            Dim crt As BinaryFormatter = New BinaryFormatter
+            Dim Formatter As BinaryFormatter = New BinaryFormatter
             mem.Position = 0
-            Return crt.Deserialize(mem)
+            Return Formatter.Deserialize(mem)
         End Function
 
         ''' <summary>Deserializs from stream</summary>
@@ -25,9 +25,9 @@ Namespace Global.ObleZa.Common.DAP.Tools
         ''' <param name="Data">Stream</param>
         ''' <returns>serialized data</returns>
         Public Shared Function Deserialize(Of T)(Data As Stream) As T
-            Dim crt As BinaryFormatter = New BinaryFormatter
+            Dim Formatter As BinaryFormatter = New BinaryFormatter
             Data.Position = 0
-            Return crt.Deserialize(Data)
+            Return Formatter.Deserialize(Data)
         End Function
 
         ''' <summary>Deserializs from Base64 data</summary>
@@ -36,9 +36,9 @@ Namespace Global.ObleZa.Common.DAP.Tools
         ''' <returns>serialized data</returns>
         Public Shared Function Deserialize(Of T)(DataBase64 As String) As T
             Dim mem As MemoryStream = New MemoryStream(Convert.FromBase64String(DataBase64))
-            Dim crt As BinaryFormatter = New BinaryFormatter
+            Dim Formatter As BinaryFormatter = New BinaryFormatter
             mem.Position = 0
-            Return crt.Deserialize(mem)
+            Return Formatter.Deserialize(mem)
         End Function
 
         ''' <summary>Serializes tov byte array</summary>
@@ -46,9 +46,9 @@ Namespace Global.ObleZa.Common.DAP.Tools
         ''' <param name="Data">data</param>
         ''' <returns>Byte array</returns>
         Public Shared Function SerializeToBytes(Of T)(Data As T) As Byte()
-            Dim crt As BinaryFormatter = New BinaryFormatter
+            Dim Formatter As BinaryFormatter = New BinaryFormatter
             Dim mem As MemoryStream = New MemoryStream
-            crt.Serialize(mem, Data)
+            Formatter.Serialize(mem, Data)
             Return mem.ToArray
         End Function
 
@@ -57,9 +57,9 @@ Namespace Global.ObleZa.Common.DAP.Tools
         ''' <param name="Data">data</param>
         ''' <returns>memory stream object</returns>
         Public Shared Function SerializeToStream(Of T)(Data As T) As MemoryStream
-            Dim crt As BinaryFormatter = New BinaryFormatter
+            Dim Formatter As BinaryFormatter = New BinaryFormatter
             Dim mem As MemoryStream = New MemoryStream
-            crt.Serialize(mem, Data)
+            Formatter.Serialize(mem, Data)
             Return mem
         End Function
 
@@ -68,9 +68,9 @@ Namespace Global.ObleZa.Common.DAP.Tools
         ''' <param name="Data">data</param>
         ''' <returns>serialized binary data as string</returns>
         Public Shared Function SerializeToBase64(Of T)(Data As T) As String
-            Dim crt As BinaryFormatter = New BinaryFormatter
+            Dim Formatter As BinaryFormatter = New BinaryFormatter
             Dim mem As MemoryStream = New MemoryStream
-            crt.Serialize(mem, Data)
+            Formatter.Serialize(mem, Data)
             Return Convert.ToBase64String(mem.ToArray)
         End Function
 
