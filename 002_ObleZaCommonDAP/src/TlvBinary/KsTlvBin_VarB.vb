@@ -12,14 +12,14 @@ Namespace TlvBinary
         ''' place only would make records differ by constructor used.
         ''' </summary>
         Public Sub New()
-            Me.mBytTypId = 5
+            Me.mBytTypId = KsTlvBinDataTypes.Integer
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 5
+            Me.mBytTypId = KsTlvBinDataTypes.Integer
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As UInteger)
-            Me.mBytTypId = 5
+            Me.mBytTypId = KsTlvBinDataTypes.Integer
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -87,14 +87,14 @@ Namespace TlvBinary
         Inherits KsTlvBinBase
 
         Public Sub New()
-            Me.mBytTypId = 8
+            Me.mBytTypId = KsTlvBinDataTypes.LongIntSigned
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 8
+            Me.mBytTypId = KsTlvBinDataTypes.LongIntSigned
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As Long)
-            Me.mBytTypId = 8
+            Me.mBytTypId = KsTlvBinDataTypes.LongIntSigned
             Me.TagID = TagID
             Me.Value = Value
         End Sub
@@ -145,14 +145,14 @@ Namespace TlvBinary
         Public Sub New()
             ' Type id 7 is set by every constructor that builds a new UInt64 record. Reading from
             ' bytes takes the type from the data instead.
-            Me.mBytTypId = 7
+            Me.mBytTypId = KsTlvBinDataTypes.LongInt
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 7
+            Me.mBytTypId = KsTlvBinDataTypes.LongInt
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As ULong)
-            Me.mBytTypId = 7
+            Me.mBytTypId = KsTlvBinDataTypes.LongInt
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -201,14 +201,14 @@ Namespace TlvBinary
         Inherits KsTlvBinBase
 
         Public Sub New()
-            Me.mBytTypId = 9
+            Me.mBytTypId = KsTlvBinDataTypes.Single
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 9
+            Me.mBytTypId = KsTlvBinDataTypes.Single
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As Single)
-            Me.mBytTypId = 9
+            Me.mBytTypId = KsTlvBinDataTypes.Single
             Me.TagID = TagID
             Me.Value = Value
         End Sub
@@ -258,14 +258,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 10 for Double, written as 8 bytes by GetBytes.
-            Me.mBytTypId = 10
+            Me.mBytTypId = KsTlvBinDataTypes.Double
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 10
+            Me.mBytTypId = KsTlvBinDataTypes.Double
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As Double)
-            Me.mBytTypId = 10
+            Me.mBytTypId = KsTlvBinDataTypes.Double
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -315,14 +315,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 11, with the Date stored as the 8-byte ToBinary value.
-            Me.mBytTypId = 11
+            Me.mBytTypId = KsTlvBinDataTypes.Date
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 11
+            Me.mBytTypId = KsTlvBinDataTypes.Date
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As Date)
-            Me.mBytTypId = 11
+            Me.mBytTypId = KsTlvBinDataTypes.Date
             Me.TagID = TagID
             Me.Value = Value
         End Sub
@@ -377,14 +377,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 12, with the Decimal stored as 16 bytes from GetBits.
-            Me.mBytTypId = 12
+            Me.mBytTypId = KsTlvBinDataTypes.Decimal
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 12
+            Me.mBytTypId = KsTlvBinDataTypes.Decimal
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As Decimal)
-            Me.mBytTypId = 12
+            Me.mBytTypId = KsTlvBinDataTypes.Decimal
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -452,14 +452,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 13, with one data byte.
-            Me.mBytTypId = 13
+            Me.mBytTypId = KsTlvBinDataTypes.Bool
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 13
+            Me.mBytTypId = KsTlvBinDataTypes.Bool
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As Boolean)
-            Me.mBytTypId = 13
+            Me.mBytTypId = KsTlvBinDataTypes.Bool
             Me.TagID = TagID
             Me.Value = Value
         End Sub
@@ -510,14 +510,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 14, with 16 data bytes.
-            Me.mBytTypId = 14
+            Me.mBytTypId = KsTlvBinDataTypes.Guid
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 14
+            Me.mBytTypId = KsTlvBinDataTypes.Guid
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As System.Guid)
-            Me.mBytTypId = 14
+            Me.mBytTypId = KsTlvBinDataTypes.Guid
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -568,14 +568,14 @@ Namespace TlvBinary
         Inherits KsTlvBinBase
 
         Public Sub New()
-            Me.mBytTypId = 32
+            Me.mBytTypId = KsTlvBinDataTypes.String
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 32
+            Me.mBytTypId = KsTlvBinDataTypes.String
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As String)
-            Me.mBytTypId = 32
+            Me.mBytTypId = KsTlvBinDataTypes.String
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -632,14 +632,14 @@ Namespace TlvBinary
         Public Sub New()
             ' Type id 32 is the same one KsTlvBinString uses, so records from both classes carry
             ' the same type byte and the same UTF-16 data.
-            Me.mBytTypId = 32
+            Me.mBytTypId = KsTlvBinDataTypes.StringUC
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 32
+            Me.mBytTypId = KsTlvBinDataTypes.StringUC
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As String)
-            Me.mBytTypId = 32
+            Me.mBytTypId = KsTlvBinDataTypes.StringUC
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -689,14 +689,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 33, one byte per character.
-            Me.mBytTypId = 33
+            Me.mBytTypId = KsTlvBinDataTypes.StringAscii
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 33
+            Me.mBytTypId = KsTlvBinDataTypes.StringAscii
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As String)
-            Me.mBytTypId = 33
+            Me.mBytTypId = KsTlvBinDataTypes.StringAscii
             Me.TagID = TagID
             Me.value = Value
         End Sub
@@ -749,14 +749,14 @@ Namespace TlvBinary
 
         Public Sub New()
             ' Type id 49, with the number held as ASCII text rather than binary.
-            Me.mBytTypId = 49
+            Me.mBytTypId = KsTlvBinDataTypes.FloatAscii
         End Sub
         Public Sub New(ByVal TagID As Integer)
-            Me.mBytTypId = 49
+            Me.mBytTypId = KsTlvBinDataTypes.FloatAscii
             Me.TagID = TagID
         End Sub
         Public Sub New(ByVal TagID As Integer, ByVal Value As String)
-            Me.mBytTypId = 49
+            Me.mBytTypId = KsTlvBinDataTypes.FloatAscii
             Me.TagID = TagID
             Me.value = Value
         End Sub
