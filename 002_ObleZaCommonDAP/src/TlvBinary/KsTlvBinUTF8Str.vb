@@ -10,13 +10,13 @@ Namespace TlvBinary
         Public Sub New()
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 37
+            mBytTypId = KsTlvBinDataTypes.StringUTF8
         End Sub
 
         Public Sub New(ByVal TagID As Integer)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 37
+            mBytTypId = KsTlvBinDataTypes.StringUTF8
             'Setze den Tag - ID
             Me.TagID = TagID
         End Sub
@@ -24,7 +24,7 @@ Namespace TlvBinary
         Public Sub New(ByVal TagID As Integer, ByVal Value As String)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 37
+            mBytTypId = KsTlvBinDataTypes.StringUTF8
             'Setze den Tag - ID
             Me.TagID = TagID
             'Setze den Inhalt
@@ -85,13 +85,13 @@ Namespace TlvBinary
         Public Sub New()
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 38
+            mBytTypId = KsTlvBinDataTypes.StringUTF7
         End Sub
 
         Public Sub New(ByVal TagID As Integer)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 38
+            mBytTypId = KsTlvBinDataTypes.StringUTF7
             'Setze den Tag - ID
             Me.TagID = TagID
         End Sub
@@ -99,7 +99,7 @@ Namespace TlvBinary
         Public Sub New(ByVal TagID As Integer, ByVal Value As String)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 38
+            mBytTypId = KsTlvBinDataTypes.StringUTF7
             'Setze den Tag - ID
             Me.TagID = TagID
             'Setze den Inhalt
@@ -160,13 +160,13 @@ Namespace TlvBinary
         Public Sub New()
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 22
+            mBytTypId = KsTlvBinDataTypes.DateTimeTmx
         End Sub
 
         Public Sub New(ByVal TagID As Integer)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 22
+            mBytTypId = KsTlvBinDataTypes.DateTimeTmx
             'Setze den Tag - ID
             Me.TagID = TagID
         End Sub
@@ -174,7 +174,7 @@ Namespace TlvBinary
         Public Sub New(ByVal TagID As Integer, ByVal Value As DateTime)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 22
+            mBytTypId = KsTlvBinDataTypes.DateTimeTmx
             'Setze den Tag - ID
             Me.TagID = TagID
 
@@ -764,13 +764,13 @@ Namespace TlvBinary
         Public Sub New()
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 128
+            mBytTypId = KsTlvBinDataTypes.ObjContainer
         End Sub
 
         Public Sub New(ByVal TagID As Integer)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 128
+            mBytTypId = KsTlvBinDataTypes.ObjContainer
             'Setze den Tag - ID
             Me.TagID = TagID
         End Sub
@@ -778,7 +778,7 @@ Namespace TlvBinary
         Public Sub New(ByVal TagID As Integer, ByVal Value As T)
             MyBase.New()
             'Setze den Byte - Datentypen
-            mBytTypId = 128
+            mBytTypId = KsTlvBinDataTypes.ObjContainer
             'Setze den Tag - ID
             Me.TagID = TagID
 
