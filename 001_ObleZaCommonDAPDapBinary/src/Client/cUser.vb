@@ -12,7 +12,7 @@ Namespace Client
 
         Private Sub Initialize()
 
-            mBytTypId = &H8F
+            mBytTypId = KsTlvBinDataTypes.TLVstruct
             TagID = 4096
             TagDict = New KsTagCollector
 

@@ -14,7 +14,7 @@ Namespace Client
     ''' </summary>
     Private Sub Initialize()
         MyBase.TagID = &H1120
-        mBytTypId = 143
+        mBytTypId = KsTlvBinDataTypes.TLVstruct
         ' Initialize Tag Dictonary
         MyBase.TagDict = New KsTagCollector
         MyBase.TagDict.Add("TargetType", New KsTlvBinString(&H1114))

@@ -10,7 +10,7 @@ Namespace Client
         Inherits KsTlvBinBase
 
         Private Sub Initialize()
-            mBytTypId = &H8F
+            mBytTypId = KsTlvBinDataTypes.TLVstruct
             TagID = &H1111
             TagDict = New KsTagCollector
             TagDict.Add("TagID", New KsTlvBinInt32(&H1112))

@@ -19,7 +19,7 @@ Namespace Server
             ' every value set or decoded before.
             Me.TagID = 8192
 
-            Me.mBytTypId = 143
+            Me.mBytTypId = KsTlvBinDataTypes.TLVstruct
 
 
             ' Each child tag ID given here must match a Case in ServerAnswer_SetBytesNotify,

@@ -13,7 +13,7 @@ Namespace Server
     Private Sub Initialize()
 
       TagID = &H2100 'TAG_DAP_SERVER_RESPONSE 
-      mBytTypId = &H8F
+      mBytTypId = KsTlvBinDataTypes.TLVstruct
 
       TagDict = New KsTagCollector
       TagDict.Add("ReturnCode", New KsTlvBinInt32(&H2101)) 'TAG_DAP_RETURN_CODE 

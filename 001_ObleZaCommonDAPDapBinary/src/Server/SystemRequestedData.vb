@@ -18,7 +18,7 @@ Namespace Server
             ' decoded before.
             Me.TagID = 8960
 
-            Me.mBytTypId = 143
+            Me.mBytTypId = KsTlvBinDataTypes.TLVstruct
 
             Me.TagDict = New KsTagCollector
 

@@ -16,7 +16,7 @@ Namespace Server
 
             Me.TagID = 8704
 
-            Me.mBytTypId = 143
+            Me.mBytTypId = KsTlvBinDataTypes.TLVstruct
 
             Me.TagDict = New KsTagCollector
 
