@@ -108,7 +108,7 @@ Namespace Client
             TagDict.GetTag(Of KsTlvBinArray)("Data").Value = Data
         End Sub
 
-        Private Sub DbAccParameter_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyClass.SetBytesNotify
+        Private Sub fParameter_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyClass.SetBytesNotify
 
             Dim byTemp() As Byte = GetDataBytes()
 
