@@ -134,7 +134,7 @@ Namespace Server
 
 #Region "Underlying Serialization Handlers"
 
-    Private Sub fData_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyBase.SetBytesNotify
+    Private Sub ServerResponse_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyBase.SetBytesNotify
 
       Try
         e.IsHandled = True

@@ -22,7 +22,7 @@ Namespace Server
 
             Me.TagDict = New KsTagCollector
 
-            ' These tag IDs must match the Cases in fData_SetBytesNotify, or the field is not
+            ' These tag IDs must match the Cases in SystemRequestedData_SetBytesNotify, or the field is not
             ' filled when decoding.
             Me.TagDict.Add("TargetType", New KsTlvBinString(8961))
             Me.TagDict.Add("CryptType", New KsTlvBinInt32(8962))        'This should hold the encoder/decoder object
@@ -226,7 +226,7 @@ Namespace Server
         ''' <summary>
         ''' Data set tlv deserialization: Here we analyse the tlv bytes
         ''' </summary>
-        Private Sub fData_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyBase.SetBytesNotify
+        Private Sub SystemRequestedData_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyBase.SetBytesNotify
             Try
                 ' The Initialize call below also sets TagID back to 8960, and no earlier TagID is
                 ' restored in this handler.

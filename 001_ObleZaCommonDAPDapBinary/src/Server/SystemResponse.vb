@@ -20,7 +20,7 @@ Namespace Server
 
             Me.TagDict = New KsTagCollector
 
-            ' These tag IDs must match the Cases in fData_SetBytesNotify, or that field stays at
+            ' These tag IDs must match the Cases in SystemResponse_SetBytesNotify, or that field stays at
             ' its default after decoding.
             Me.TagDict.Add("ReturnCode", New KsTlvBinInt32(8705))
             Me.TagDict.Add("TargetType", New KsTlvBinString(8706))
@@ -151,7 +151,7 @@ Namespace Server
         ''' <summary>
         ''' Data set tlv deserialization: Here we analyse the tlv bytes
         ''' </summary>
-        Private Sub fData_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyBase.SetBytesNotify
+        Private Sub SystemResponse_SetBytesNotify(ByVal sender As Object, ByRef e As KsTlvBinBase.GetSetTlvHandlerEventArgs) Handles MyBase.SetBytesNotify
             Try
                 ' The Initialize call below also resets TagID to 8704 and clears all fields, so
                 ' tags missing from the bytes read back as defaults.
