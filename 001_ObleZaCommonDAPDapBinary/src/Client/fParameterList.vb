@@ -4,7 +4,7 @@ Imports ObleZa.Common.DAP.Tools
 Imports ObleZa.Common.DAP.TlvBinary
 
 Namespace Client
-#Region ":==: DbAccFunction :==========================================================================================================="
+#Region ":==: ParameterList :==========================================================================================================="
     <Serializable> _
     Public Class fParameterList
         Inherits KsTlvBinArray
