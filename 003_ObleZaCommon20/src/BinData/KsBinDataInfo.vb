@@ -34,15 +34,15 @@ Namespace BinData
         Public ReadOnly Property IsArray() As Boolean
             Get
                 ' Bit 30 of the type ID marks an array record.
-                Return (_Typ And &H40000000) = &H40000000
+                Return (_Typ And KsBinDataValueType.KsArrayFlag) = KsBinDataValueType.KsArrayFlag
             End Get
         End Property
 
         Public ReadOnly Property IsUserDef() As Boolean
             Get
-                ' &H80000000 is the Integer sign bit, so any negative type ID counts as
-                ' user-defined.
-                Return (_Typ And &H80000000) = &H80000000
+                ' KsExternDefFlag (&H80000000) is the Integer sign bit, so any negative type ID
+                ' counts as user-defined.
+                Return (_Typ And KsBinDataValueType.KsExternDefFlag) = KsBinDataValueType.KsExternDefFlag
             End Get
         End Property
 
