@@ -786,10 +786,10 @@ Namespace Logging.Server
                 If String.IsNullOrEmpty(LogExt) = True Then LogExt = ".TXT"
 
                 Dim fname As String
-                Dim strYear As Integer = StartUTC.Year
-                Dim strMonth As Integer = StartUTC.Month
+                Dim intYear As Integer = StartUTC.Year
+                Dim intMonth As Integer = StartUTC.Month
 
-                fname = strYear.ToString("0000") & "_Year" & LogExt
+                fname = intYear.ToString("0000") & "_Year" & LogExt
                 Dim fil As New FileInfo(Path.Combine(ProtDir.FullName, fname))
                 If (fil.Exists) Then
                     Me.OpenLog(fil)
@@ -798,10 +798,10 @@ Namespace Logging.Server
                 End If
 
                 ' Months 1-6 use S01 and months 7-12 use S02.
-                If (strMonth < 7) Then
-                    fname = strYear.ToString("0000") & "_S01" & LogExt
+                If (intMonth < 7) Then
+                    fname = intYear.ToString("0000") & "_S01" & LogExt
                 Else
-                    fname = strYear.ToString("0000") & "_S02" & LogExt
+                    fname = intYear.ToString("0000") & "_S02" & LogExt
                 End If
                 fil = New FileInfo(Path.Combine(ProtDir.FullName, fname))
                 If (fil.Exists) Then
@@ -810,15 +810,15 @@ Namespace Logging.Server
                     Exit Function
                 End If
 
-                Select Case strMonth
+                Select Case intMonth
                     Case 1, 2, 3
-                        fname = strYear.ToString("0000") & "_Q01" & LogExt
+                        fname = intYear.ToString("0000") & "_Q01" & LogExt
                     Case 4, 5, 6
-                        fname = strYear.ToString("0000") & "_Q02" & LogExt
+                        fname = intYear.ToString("0000") & "_Q02" & LogExt
                     Case 7, 8, 9
-                        fname = strYear.ToString("0000") & "_Q03" & LogExt
+                        fname = intYear.ToString("0000") & "_Q03" & LogExt
                     Case 10, 11, 12
-                        fname = strYear.ToString("0000") & "_Q04" & LogExt
+                        fname = intYear.ToString("0000") & "_Q04" & LogExt
                 End Select
                 fil = New FileInfo(Path.Combine(ProtDir.FullName, fname))
                 If (fil.Exists) Then
@@ -827,7 +827,7 @@ Namespace Logging.Server
                     Exit Function
                 End If
 
-                fname = strYear.ToString("0000") & "_M" & strMonth.ToString("00") & LogExt
+                fname = intYear.ToString("0000") & "_M" & intMonth.ToString("00") & LogExt
                 fil = New FileInfo(Path.Combine(ProtDir.FullName, fname))
                 If (fil.Exists) Then
                     Me.OpenLog(fil)
