@@ -233,12 +233,10 @@ Namespace TlvBinary.Logging
             Get
                 ' The key "Params" must match the name registered in Initialize. After decoding,
                 ' this reads the object the handler put into the dictionary.
-                Return CType(TagDict.GetTag(Of KsTlvBinString)("Params"), _
-                             KsTlvBinString).value
+                Return TagDict.GetTag(Of KsTlvBinString)("Params").value
             End Get
             Set(value As String)
-                CType(TagDict.GetTag(Of KsTlvBinString)("Params"), _
-                      KsTlvBinString).value = value
+                TagDict.GetTag(Of KsTlvBinString)("Params").value = value
             End Set
         End Property
 
@@ -252,12 +250,10 @@ Namespace TlvBinary.Logging
             Get
                 ' The key "Stack" must match the name registered in Initialize and the one used by
                 ' the decode handler.
-                Return CType(TagDict.GetTag(Of KsTlvBinString)("Stack"), _
-                             KsTlvBinString).value
+                Return TagDict.GetTag(Of KsTlvBinString)("Stack").value
             End Get
             Set(value As String)
-                CType(TagDict.GetTag(Of KsTlvBinString)("Stack"), _
-                      KsTlvBinString).value = value
+                TagDict.GetTag(Of KsTlvBinString)("Stack").value = value
             End Set
         End Property
 
@@ -271,12 +267,10 @@ Namespace TlvBinary.Logging
             Get
                 ' The key "Function" must match the name registered in Initialize and the one used
                 ' by the decode handler.
-                Return CType(TagDict.GetTag(Of KsTlvBinString)("Function"), _
-                             KsTlvBinString).value
+                Return TagDict.GetTag(Of KsTlvBinString)("Function").value
             End Get
             Set(value As String)
-                CType(TagDict.GetTag(Of KsTlvBinString)("Function"), _
-                      KsTlvBinString).value = value
+                TagDict.GetTag(Of KsTlvBinString)("Function").value = value
             End Set
         End Property
 
