@@ -16,7 +16,7 @@ Partial Public Class KsDateTextBox
         _NextKey = New Keys() {Keys.Enter, Keys.Down}
         _PrevKey = New Keys() {Keys.Up}
         ' Typed separators are replaced by the date separator of the current culture.
-        _CharDecSep = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator.Chars(0)
+        _CharDateSep = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator.Chars(0)
     End Sub
 
 End Class

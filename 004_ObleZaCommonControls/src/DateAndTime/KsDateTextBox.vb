@@ -6,7 +6,7 @@ Namespace DateAndTime
     Implements IKsControlHandler
     Private _NextKey() As Keys
     Private _PrevKey() As Keys
-    Private _CharDecSep As Char
+    Private _CharDateSep As Char
     Private _CharMilSep As Char
     Private _IntDecStell As Int32
     Private _dteMaxVal As Date
@@ -323,13 +323,13 @@ Namespace DateAndTime
         MyBase.OnKeyPress(e)
         ' The base handler runs first, so KeyPress subscribers see the original character. Digits,
         ' backspace and minus pass through. Comma, period, slash, backslash and colon are all
-        ' replaced by _CharDecSep, and every other character is suppressed.
+        ' replaced by _CharDateSep, and every other character is suppressed.
         Select Case e.KeyChar
             Case Chr(48) To Chr(57), Chr(8), Chr(45)
                 e.Handled = False
                 _BooShowFormat = True
             Case Chr(44), Chr(46), Chr(47), Chr(92), Chr(58)
-                e.KeyChar = _CharDecSep
+                e.KeyChar = _CharDateSep
                 _BooShowFormat = True
             Case Else
                 e.Handled = True
