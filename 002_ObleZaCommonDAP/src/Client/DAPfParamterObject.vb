@@ -304,7 +304,7 @@ Friend Class fParameterCollection : Inherits DictionaryBase
         Dim intStart As Integer = 0, intNext As Integer = 0
         Dim booLesen As Boolean
         Dim intCount As Integer = 0
-        Dim clsLok As DAPfParamter
+        Dim NewParam As DAPfParamter
 
         clsInfo = New DAPTlvInfo
 
@@ -318,9 +318,9 @@ Friend Class fParameterCollection : Inherits DictionaryBase
                 ' Only 0x1111 elements become parameters; other tags are stepped over. If two
                 ' parameters share a key, Add rejects the second one and it is dropped.
                 Case 4369
-                    clsLok = New DAPfParamter()
-                    clsLok.FromTLV(TLV_Factory.GetDATAofStream(Data, intStart, intNext, booLesen))
-                    Me.Add(clsLok)
+                    NewParam = New DAPfParamter()
+                    NewParam.FromTLV(TLV_Factory.GetDATAofStream(Data, intStart, intNext, booLesen))
+                    Me.Add(NewParam)
                 Case Else
                     TLV_Factory.GetDATAofStream(Data, intStart, intNext, booLesen)
             End Select
