@@ -85,11 +85,11 @@ Namespace Server
       Dim bRet As Boolean
       Dim tmpTlv As DAPTlvInfo
       Dim i As Integer
-      Dim lenNull As Integer
+      Dim ReadPos As Integer
       Dim clsV As DAP_RetMsgCont
       Dim TLVoK As Boolean
 
-      lenNull = 0
+      ReadPos = 0
       i = 0
       tmpTlv = New DAPTlvInfo
       ' Old entries are cleared first, so after a stop the list holds only the containers decoded
@@ -101,7 +101,7 @@ Namespace Server
       Me.List.Clear()
       'Decode Datenstream
       While i >= 0
-        If Data.Length - lenNull < 18 Then
+        If Data.Length - ReadPos < 18 Then
           If Data.Length = 0 Then Exit While
           If WithExceptions = False Then
             bRet = False
@@ -109,13 +109,13 @@ Namespace Server
           End If
         End If
         'Take infos out of package
-        tmpTlv.GetInfos(Data.Substring(lenNull, 18))
+        tmpTlv.GetInfos(Data.Substring(ReadPos, 18))
         Select Case tmpTlv.TAGdec
           Case TLV_RETMGSCONT
             clsV = New DAP_RetMsgCont()
             ' DAP_RetMsgCont.FromTLV decodes its inner fields and throws on a bad inner tag, even
             ' when WithExceptions is False.
-            clsV.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            clsV.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
             ' A container whose read failed is dropped, not added half-filled.
             If TLVoK = True Then Me.Add(clsV)
           Case Else
@@ -131,7 +131,7 @@ Namespace Server
         'Check result of GetTLVofStream
         If TLVoK = True Then
           'Increase "NullStellen" for next iteration
-          lenNull = i
+          ReadPos = i
         Else
           'Exit loop -> error
           bRet = False

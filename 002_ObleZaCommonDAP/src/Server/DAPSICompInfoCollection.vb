@@ -88,11 +88,11 @@ Namespace Server
       Dim bRet As Boolean
       Dim tmpTlv As DAPTlvInfo
       Dim i As Integer
-      Dim lenNull As Integer
+      Dim ReadPos As Integer
       Dim clsV As DAP_SICompInfo
       Dim TLVoK As Boolean
 
-      lenNull = 0
+      ReadPos = 0
       i = 0
       tmpTlv = New DAPTlvInfo
       ' The list is cleared first, so after a stop it holds only the entries decoded before it.
@@ -103,16 +103,16 @@ Namespace Server
       Me.List.Clear()
 
       'Decode Datenstream
-      While i >= 0 AndAlso Data.Length - lenNull >= 18
+      While i >= 0 AndAlso Data.Length - ReadPos >= 18
         'Infos dazu aus dem Paket holen
-        tmpTlv.GetInfos(Data.Substring(lenNull, 18))
+        tmpTlv.GetInfos(Data.Substring(ReadPos, 18))
 
         Select Case tmpTlv.TAGdec
           Case SIC_CompCONTAINER
             clsV = New DAP_SICompInfo()
             ' DAP_SICompInfo.FromTLV throws on a bad inner tag or failed inner read, even when
             ' WithExceptions is False.
-            clsV.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            clsV.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
             ' An entry whose read failed is dropped, not added half-filled.
             If TLVoK = True Then Me.Add(clsV)
 
@@ -130,7 +130,7 @@ Namespace Server
         'Check result of GetTLVofStream
         If TLVoK = True Then
           'Increase "NullStellen" for next iteration
-          lenNull = i
+          ReadPos = i
         Else
           'Exit loop -> error
           bRet = False

@@ -364,11 +364,11 @@ Namespace Server
     Private Sub DecodeData(ByVal Data As String)
 
       Dim i As Integer
-      Dim lenNull As Integer
+      Dim ReadPos As Integer
       Dim TLVoK As Boolean
       Dim tmpTlv As DAPTlvInfo
 
-      lenNull = 0
+      ReadPos = 0
       i = 0
       tmpTlv = New DAPTlvInfo
       ' Optional parts are reset so tags absent from Data do not survive from an earlier decode.
@@ -380,27 +380,27 @@ Namespace Server
       'Decode Datenstream
       While i >= 0
         'Infos dazu aus dem Paket holen
-        tmpTlv.GetInfos(Data.Substring(lenNull, Math.Min(TLV_REDIRECTU, Data.Length - lenNull)))
+        tmpTlv.GetInfos(Data.Substring(ReadPos, Math.Min(TLV_REDIRECTU, Data.Length - ReadPos)))
 
         Select Case tmpTlv.TAGdec
 
           Case TLV_RETCODE
-            mclsRetCode.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            mclsRetCode.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case TLV_RETMSG
-            mclsRetMsg.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            mclsRetMsg.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case TLV_RETRYTIME
             mclsRetryTme = New DAPTLVAsciiInteger
-            mclsRetryTme.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            mclsRetryTme.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case TLV_REDIRECTI
             mclsRedirectIP = New DAPTLVAsciiIP
-            mclsRedirectIP.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            mclsRedirectIP.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case TLV_REDIRECTU
             mclsRedirectURL = New DAPTLVAsciiIPuc
-            mclsRedirectURL.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            mclsRedirectURL.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           ' A single container has no lenient mode, so an unknown tag always throws.
           Case Else
@@ -411,7 +411,7 @@ Namespace Server
         'Check result of GetTLVofStream
         If TLVoK = True Then
           'Increase "NullStellen" for next iteration
-          lenNull = i
+          ReadPos = i
         Else
           'Exit loop -> error; Throw exception
           Throw New GeneralExceptions.DAPPackageDecodeException("A ""TLV_Factory.GetTLVofStream""-call returned a failure-value." & _

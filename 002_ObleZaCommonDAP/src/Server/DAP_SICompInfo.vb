@@ -288,12 +288,12 @@ Namespace Server
 
       'Local Variables
       Dim i As Integer
-      Dim lenNull As Integer
+      Dim ReadPos As Integer
       Dim TLVoK As Boolean
       Dim tmpTlv As DAPTlvInfo
 
       'Reset i, curect null-pos etc.
-      lenNull = 0
+      ReadPos = 0
       i = 0
       ' Each header read takes 18 characters at the current offset, and a shorter tail makes
       ' Substring throw ArgumentOutOfRangeException.
@@ -311,40 +311,40 @@ Namespace Server
       'Decode Datenstream
       While i >= 0
         'Infos dazu aus dem Paket holen
-        tmpTlv.GetInfos(Data.Substring(lenNull, 18))
+        tmpTlv.GetInfos(Data.Substring(ReadPos, 18))
 
         Select Case tmpTlv.TAGdec
             'DBA_DAP_AP_SI_COMPNAME = 0x0120
           Case SIC_COMPNAME
-            Me.mClsCompName.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsCompName.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_COPYRIGHT
             Me.mClsCopyRight = New DAPTLVBase64Unicode(SIC_COPYRIGHT)
-            Me.mClsCopyRight.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsCopyRight.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_DESCRIPTION
             Me.mClsDesc = New DAPTLVBase64Unicode(SIC_DESCRIPTION)
-            Me.mClsDesc.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsDesc.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_FILENAME
             Me.mClsFileName = New DAPTLVBase64Unicode(SIC_FILENAME)
-            Me.mClsFileName.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsFileName.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_MANUFACT
             Me.mClsManufact = New DAPTLVBase64Unicode(SIC_MANUFACT)
-            Me.mClsManufact.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsManufact.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_STAND
             Me.mClsStand = New DAPTLVAsciiDate()
-            Me.mClsStand.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsStand.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_TRADEMARK
             Me.mClsTradeMark = New DAPTLVBase64Unicode(SIC_TRADEMARK)
-            Me.mClsTradeMark.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsTradeMark.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case SIC_VERSION
             Me.mClsCompVers = New DAPTLVAsciiVersionLong()
-            Me.mClsCompVers.FromTLV(TLV_Factory.GetDATAofStream(Data, lenNull, i, TLVoK))
+            Me.mClsCompVers.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
 
           Case Else
             ' Any tag outside 288 to 295 throws; there is no lenient mode here.
@@ -354,7 +354,7 @@ Namespace Server
         'Check result of GetTLVofStream
         If TLVoK = True Then
           'Increase "NullStellen" for next iteration
-          lenNull = i
+          ReadPos = i
         Else
           'Exit loop -> error
           Throw New GeneralExceptions.DAPPackageDecodeException("A ""TLV_Factory.GetTLVofStream""-call returned a failure-value." & _
