@@ -86,7 +86,7 @@ Namespace Server
       Dim tmpTlv As DAPTlvInfo
       Dim i As Integer
       Dim ReadPos As Integer
-      Dim clsV As DAP_RetMsgCont
+      Dim NewItem As DAP_RetMsgCont
       Dim TLVoK As Boolean
 
       ReadPos = 0
@@ -112,12 +112,12 @@ Namespace Server
         tmpTlv.GetInfos(Data.Substring(ReadPos, 18))
         Select Case tmpTlv.TAGdec
           Case TLV_RETMGSCONT
-            clsV = New DAP_RetMsgCont()
+            NewItem = New DAP_RetMsgCont()
             ' DAP_RetMsgCont.FromTLV decodes its inner fields and throws on a bad inner tag, even
             ' when WithExceptions is False.
-            clsV.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
+            NewItem.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
             ' A container whose read failed is dropped, not added half-filled.
-            If TLVoK = True Then Me.Add(clsV)
+            If TLVoK = True Then Me.Add(NewItem)
           Case Else
             If WithExceptions = True Then
               Throw New GeneralExceptions.DAPUnexpectedTypeException("Unexpected TAG. TAG is 0x" & tmpTlv.TAGhex, "DAPRetMsgContCollection.DecodeData")

@@ -89,7 +89,7 @@ Namespace Server
       Dim tmpTlv As DAPTlvInfo
       Dim i As Integer
       Dim ReadPos As Integer
-      Dim clsV As DAP_SICompInfo
+      Dim NewItem As DAP_SICompInfo
       Dim TLVoK As Boolean
 
       ReadPos = 0
@@ -109,12 +109,12 @@ Namespace Server
 
         Select Case tmpTlv.TAGdec
           Case SIC_CompCONTAINER
-            clsV = New DAP_SICompInfo()
+            NewItem = New DAP_SICompInfo()
             ' DAP_SICompInfo.FromTLV throws on a bad inner tag or failed inner read, even when
             ' WithExceptions is False.
-            clsV.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
+            NewItem.FromTLV(TLV_Factory.GetDATAofStream(Data, ReadPos, i, TLVoK))
             ' An entry whose read failed is dropped, not added half-filled.
-            If TLVoK = True Then Me.Add(clsV)
+            If TLVoK = True Then Me.Add(NewItem)
 
           Case Else
             If WithExceptions = True Then
