@@ -83,9 +83,7 @@ Public Class KsDbConnectionCounter
     Public Function CountDbAcc() As Integer
         Try
             ' The dictionary count is read without taking the lock.
-            Dim CntTMP As Integer = _ConnDict.Count
-
-            Return (CntTMP + _NoIdCnt)
+            Return (_ConnDict.Count + _NoIdCnt)
         Catch ex As Exception
             Return -1
         End Try

@@ -96,8 +96,7 @@ Public Class KsSqlConnectionCounter
     Public Function CountDbAcc() As Integer
         Try
             ' The result is all registered connections, named plus unnamed, or -1 on failure.
-            Dim cnt As Integer = _ConnDict.Count
-            Return cnt + _NoIdCnt
+            Return _ConnDict.Count + _NoIdCnt
         Catch ex As Exception
             Return -1
         End Try
