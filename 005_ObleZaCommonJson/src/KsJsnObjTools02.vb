@@ -291,18 +291,18 @@ Public Class KsJsnObjTools02
         Try
             Dim Result As Boolean = True
             ObjColl = New Collection()
-            Dim DbjObj As KsJsnObject = Nothing
+            Dim RowObj As KsJsnObject = Nothing
 
             If Reader.HasRows() = False Then
                 Result = True
                 Return Result
             End If
 
-            ' Reusing DbjObj is fine, because GetObjectOfDataRow creates a new KsJsnObject on
+            ' Reusing RowObj is fine, because GetObjectOfDataRow creates a new KsJsnObject on
             ' every call.
             Do While Reader.Read()
-                If GetObjectOfDataRow(Reader, FmtDate, DbjObj) Then
-                    ObjColl.Add(DbjObj)
+                If GetObjectOfDataRow(Reader, FmtDate, RowObj) Then
+                    ObjColl.Add(RowObj)
                 Else
                     Result = False
                     Exit Do
@@ -335,7 +335,7 @@ Public Class KsJsnObjTools02
         Try
             Dim Result As Boolean = True
             ObjArray = New KsJsnArray()
-            Dim DbjObj As KsJsnObject = Nothing
+            Dim RowObj As KsJsnObject = Nothing
 
             If Reader.HasRows() = False Then
                 Result = True
@@ -343,8 +343,8 @@ Public Class KsJsnObjTools02
             End If
 
             Do While Reader.Read()
-                If GetObjectOfDataRow(Reader, FmtDate, DbjObj) Then
-                    If ObjArray.Add(DbjObj) Then
+                If GetObjectOfDataRow(Reader, FmtDate, RowObj) Then
+                    If ObjArray.Add(RowObj) Then
                         ' continue
                     Else
                         Result = False
