@@ -113,8 +113,7 @@ Namespace Global.ObleZa.Common.DAP.Tools
                 Case TypeCode.Single
                     Return BitConverter.GetBytes(Convert.ToSingle(Data))
                 Case TypeCode.String
-                    Dim sData As String = Convert.ToString(Data)
-                    Return New System.Text.UnicodeEncoding().GetBytes(sData)
+                    Return New System.Text.UnicodeEncoding().GetBytes(Convert.ToString(Data))
                 Case TypeCode.UInt16
                     Return BitConverter.GetBytes(Convert.ToUInt16(Data))
                 Case TypeCode.UInt32
