@@ -305,8 +305,7 @@ Public Class KsJsnValueConverter
                     ' ArgumentNullException, and bad Base64 (wrong length or an illegal
                     ' character) raises FormatException. Both are caught and give an empty
                     ' array. Example: "AQID" decodes to the 3 bytes {1, 2, 3}.
-                    Dim strVal As String = tmpVal.RawData
-                    Return Convert.FromBase64String(strVal)
+                    Return Convert.FromBase64String(tmpVal.RawData)
                 Else
                     Return New Byte() {}
                 End If
@@ -657,8 +656,7 @@ Public Class KsJsnValueConverter
                 If tmpValue.ValueType = KsJsnValueTypes.String Then
                     ' RawData is decoded as Base64. Nothing or invalid Base64 throws, and the
                     ' catch returns an empty array.
-                    Dim strVal As String = tmpValue.RawData
-                    Return Convert.FromBase64String(strVal)
+                    Return Convert.FromBase64String(tmpValue.RawData)
                 Else
                     Return New Byte() {}
                 End If
