@@ -25,7 +25,7 @@ Partial Friend Class QuavitoGateWayAccess
     Private _TarifInfo As String = String.Empty
     Private _BlaBaseDataDict As New Dictionary(Of Integer, QuavitoBlaBaseData)
 
-    ''' <summary>The action text (or, with True, the end of the access) as QuavitoGateWayAccess.3 reports it.</summary>
+    ''' <summary>The action text (or, with True, the end of the access) as QuavitoGateWayAccess.ShiftExports.vb reports it.</summary>
     Private Overloads Sub RaiseEvent_Action(ByVal Sender As Object, ByVal Action As String)
         RaiseEvent_Action(Sender, New Weltenor.Server.Clients.QuavitoGatewayAccessActionEventArg(Action))
     End Sub
