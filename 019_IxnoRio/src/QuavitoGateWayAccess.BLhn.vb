@@ -46,8 +46,8 @@ Partial Class QuavitoGateWayAccess
       End With
 
 
-      Dim resstr As String = ""
-      If SendProgressRequest("QuavitoFClt/1.0/Personal/BLhn/EditTempl", params, "Schreibe Lohndaten", resstr) = True Then
+      Dim TaskID As String = ""
+      If SendProgressRequest("QuavitoFClt/1.0/Personal/BLhn/EditTempl", params, "Schreibe Lohndaten", TaskID) = True Then
 
         ' Both sides are lowercased, so the type matches regardless of case; any other type leaves
         ' the result True without setting prtResult here.
@@ -913,8 +913,8 @@ Partial Class QuavitoGateWayAccess
       End With
 
 
-      Dim resstr As String = ""
-      If SendProgressRequest("QuavitoFClt/1.0/Personal/AppAcc/GetAccData", params, "Lese Zugangsdaten", resstr) = True Then
+      Dim TaskID As String = ""
+      If SendProgressRequest("QuavitoFClt/1.0/Personal/AppAcc/GetAccData", params, "Lese Zugangsdaten", TaskID) = True Then
 
         ' Result handling follows the same rules as the template save.
         Select Case prtDataConn.ResultDataType.ToLower

@@ -20,7 +20,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function SetFzgWorkBreak(ByVal RS As ObleZa.Common.Server.Data.KsDataRow) As Boolean
         Try
             Dim PrmSnd As QuavitoParameters
-            Dim ResStr As String
+            Dim TaskID As String
             Dim IsOK As Boolean
             SetFzgWorkBreak = True
             Dim Result As String
@@ -38,8 +38,8 @@ Partial Class QuavitoGateWayAccess
                 ' "WriteData".
                 .Add("WriteData", New QuavitoParamItem("WriteData", RS.ToDataLine(True, True), QuavitoParamDataTypes.TlvBin64))
             End With
-            ResStr = String.Empty
-            IsOK = Me.SendProgressRequest("QuavitoFClt/1.0/Vehicle/Msg/EditBreak", PrmSnd, "Schreibe Betriebspause", ResStr)
+            TaskID = String.Empty
+            IsOK = Me.SendProgressRequest("QuavitoFClt/1.0/Vehicle/Msg/EditBreak", PrmSnd, "Schreibe Betriebspause", TaskID)
             If IsOK Then
                 ' Both sides are lowered, so the result type matches regardless of case.
                 Select Case prtDataConn.ResultDataType.ToLower
@@ -87,7 +87,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function SetFzgMsgConfirm(ByVal ConfGuid As String) As Boolean
         Try
             Dim PrmSnd As QuavitoParameters
-            Dim ResStr As String
+            Dim TaskID As String
             Dim IsOK As Boolean
             SetFzgMsgConfirm = True
             Dim Result As String
@@ -105,8 +105,8 @@ Partial Class QuavitoGateWayAccess
                 ' MsgConfType is always sent as 2, and callers cannot pass another value.
                 .Add("MsgConfType", New QuavitoParamItem("MsgConfType", 2, QuavitoParamDataTypes.Int))
             End With
-            ResStr = String.Empty
-            IsOK = Me.SendProgressRequest("QuavitoFClt/1.0/Vehicle/Msg/Confirm", PrmSnd, "Schreibe Bestätigung", ResStr)
+            TaskID = String.Empty
+            IsOK = Me.SendProgressRequest("QuavitoFClt/1.0/Vehicle/Msg/Confirm", PrmSnd, "Schreibe Bestätigung", TaskID)
             If IsOK Then
                 Select Case prtDataConn.ResultDataType.ToLower
                     Case "QuavitoOk".ToLower

@@ -102,7 +102,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function SetPersTermin(RS As ObleZa.Common.Server.Data.KsDataRowSet) As Boolean
         Const ProcNam As String = "SetPersTermin"
         Dim CmdName As String
-        Dim Progress As String
+        Dim TaskID As String
         Dim Tmp As String
         Dim Params As Common.FktHdl.TmxParameters
         Dim bolHasErr As Boolean
@@ -128,9 +128,9 @@ Partial Class QuavitoGateWayAccess
                                                                                Common.FktHdl.QuavitoParamDataTypes.Blob_InitData))
             End With
 
-            Progress = String.Empty
+            TaskID = String.Empty
             CmdName = "QuavitoFClt/1.0/Personal/Person/SetPersTermin"
-            If Me.SendProgressRequest(CmdName, Params, "Schreibe Termindaten", Progress) Then
+            If Me.SendProgressRequest(CmdName, Params, "Schreibe Termindaten", TaskID) Then
                 Select Case MyBase.prtDataConn.ResultDataType.ToLower()
                     Case "QuavitoOk".ToLower()
                         ' A QuavitoOk answer carries Base64-encoded ASCII text; for example
@@ -399,7 +399,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function GetRfidList(RfID As String, PersIdx As Integer) As Boolean
         Const ProcNam As String = "GetRfidList"
         Dim CmdName As String
-        Dim Progress As String
+        Dim TaskID As String
         Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean = True
         Dim RS As ObleZa.Common.Server.Data.KsDataRowSet
@@ -423,9 +423,9 @@ Partial Class QuavitoGateWayAccess
                 .Add("PersIdx", New Common.FktHdl.QuavitoParamItem("PersIdx", PersIdx, Common.FktHdl.QuavitoParamDataTypes.Integer))
             End With
 
-            Progress = String.Empty
+            TaskID = String.Empty
             CmdName = "QuavitoFClt/1.0/Personal/RFID/GetRfidList"
-            If Me.SendProgressRequest(CmdName, Params, "Abfrage RFID-Daten", Progress) Then
+            If Me.SendProgressRequest(CmdName, Params, "Abfrage RFID-Daten", TaskID) Then
                 Select Case MyBase.prtDataConn.ResultDataType.ToLower()
                     Case "BLOB!InitData".ToLower()
                         RS = New ObleZa.Common.Server.Data.KsDataRowSet()
@@ -465,7 +465,7 @@ Partial Class QuavitoGateWayAccess
                                  Deleted As Boolean, IgnorePers As Boolean) As Boolean
         Const ProcNam As String = "SaveRfidItem"
         Dim CmdName As String
-        Dim Progress As String
+        Dim TaskID As String
         Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean = True
         Dim RS As ObleZa.Common.Server.Data.KsDataRowSet
@@ -497,9 +497,9 @@ Partial Class QuavitoGateWayAccess
                 .Add("IgnPers", New Common.FktHdl.QuavitoParamItem("IgnPers", IgnorePers, Common.FktHdl.QuavitoParamDataTypes.Boolean))
             End With
 
-            Progress = String.Empty
+            TaskID = String.Empty
             CmdName = "QuavitoFClt/1.0/Personal/RFID/EditRfid"
-            If Me.SendProgressRequest(CmdName, Params, "Schreibe RFID-Daten", Progress) Then
+            If Me.SendProgressRequest(CmdName, Params, "Schreibe RFID-Daten", TaskID) Then
                 Select Case MyBase.prtDataConn.ResultDataType.ToLower()
                     Case "BLOB!InitData".ToLower()
                         RS = New ObleZa.Common.Server.Data.KsDataRowSet()
@@ -535,7 +535,7 @@ Partial Class QuavitoGateWayAccess
     Friend Function BLhnGetTmplList(fkPersID As Integer) As Boolean
         Const ProcNam As String = "BLhnGetTmplList"
         Dim CmdName As String
-        Dim Progress As String
+        Dim TaskID As String
         Dim Params As Common.FktHdl.TmxParameters
         Dim blnRet As Boolean = True
         Dim RS As ObleZa.Common.Server.Data.KsDataRowSetExt1
@@ -557,9 +557,9 @@ Partial Class QuavitoGateWayAccess
                 .Add("PersIdx", New Common.FktHdl.QuavitoParamItem("WithDel", False, Common.FktHdl.QuavitoParamDataTypes.Boolean))
             End With
 
-            Progress = String.Empty
+            TaskID = String.Empty
             CmdName = "QuavitoFClt/1.0/Personal/BLhn/GetTmplList"
-            If Me.SendProgressRequest(CmdName, Params, "Abfrage BLhn.-Daten", Progress) Then
+            If Me.SendProgressRequest(CmdName, Params, "Abfrage BLhn.-Daten", TaskID) Then
                 Select Case MyBase.prtDataConn.ResultDataType.ToLower()
                     Case "BLOB!InitData".ToLower()
                         RS = New ObleZa.Common.Server.Data.KsDataRowSetExt1()

@@ -574,11 +574,11 @@ Partial Friend Class QuavitoGateWayAccess
                 .Add("fkPersID", New QuavitoParamItem("fkPersID", fkPersID, QuavitoParamDataTypes.Int32))
             End With
             '
-            Dim PrgStaMsg As String = String.Empty
+            Dim TaskID As String = String.Empty
             ' This call goes through SendProgressRequest with a status caption instead of a
             ' plain SendCommand, and it uses the 1.0 command path instead of 0.6.
             If SendProgressRequest("QuavitoFClt/1.0/Shifts/Lists/AccountDataExt01v2", Params,
-                                   "Abfrage offene Schichten", PrgStaMsg) Then
+                                   "Abfrage offene Schichten", TaskID) Then
                 '
                 Select Case prtDataConn.ResultDataType.ToLower
                     '
@@ -641,12 +641,12 @@ Partial Friend Class QuavitoGateWayAccess
             Dim Params As QuavitoParameters = GetNewParams()
             Params.Add(New QuavitoParamItem("ShiftID", ShiftID, QuavitoParamDataTypes.Int32))
             '
-            Dim PrgStaMsg As String = String.Empty
+            Dim TaskID As String = String.Empty
             ' The request runs with a progress status. A failure here goes to
             ' HandleUnvalidReturn instead of the message box.
             If SendProgressRequest("QuavitoFClt/1.0/Shifts/Shift/GetShiftToRepair",
                                    Params, "Abfrage Schichtdaten",
-                                   PrgStaMsg) Then
+                                   TaskID) Then
                 '
                 Select Case prtDataConn.ResultDataType.ToLower
                     '

@@ -39,7 +39,7 @@ Partial Friend Class QuavitoGateWayAccess
         Try
             Dim iCnt As Integer
             Dim iCduh As Collection  'Result-Collection
-            Dim sErrMsg As String
+            Dim TaskID As String
             Dim CmdName As String
             Dim TmpParams As QuavitoParameters
             Dim shiftE As QuavitoParameters
@@ -132,7 +132,7 @@ Partial Friend Class QuavitoGateWayAccess
             End With
 
 
-            sErrMsg = String.Empty
+            TaskID = String.Empty
             CmdName = "QuavitoFClt/0.6/Shifts/Shift/Export2Csv2"
             ' The command depends on ExpMode and _WorkYear. ExpMode 4 uses Export2Csv3 only when
             ' _WorkYear is above 2014, so ExpMode 4 with _WorkYear 2014 still uses Export2Csv2.
@@ -143,7 +143,7 @@ Partial Friend Class QuavitoGateWayAccess
                 CmdName = "QuavitoFClt/1.0/Shifts/Shift/ExportTCv2"
             End If
 
-            If SendProgressRequest(CmdName, TmpParams, "Abfrage CSV-Export", sErrMsg) Then
+            If SendProgressRequest(CmdName, TmpParams, "Abfrage CSV-Export", TaskID) Then
                 '!!ResultData ist Base64-encoded!!
                 sitemp = prtDataConn.ResultDataType
                 ' Both sides are lowercased, so the result type matches regardless of case. The
@@ -183,9 +183,9 @@ Partial Friend Class QuavitoGateWayAccess
                     Case Else
                         prtResult = Nothing
                 End Select
-                If Not String.IsNullOrEmpty(sErrMsg) Then
+                If Not String.IsNullOrEmpty(TaskID) Then
                     'Remove TaskItem
-                    PrgrssDeleteTask(sErrMsg)
+                    PrgrssDeleteTask(TaskID)
                 End If
             Else
                 ' Only a failed SendProgressRequest reaches this line. isComplete then leads to
@@ -221,7 +221,7 @@ Partial Friend Class QuavitoGateWayAccess
     Friend Function GetShiftExportKasse1(Monat As Integer, BuchDat As Date, ExpModus As Integer, MitKorrekturen As Boolean) As Boolean
         Try
             Dim iCnt As Integer
-            Dim sErrMsg As String
+            Dim TaskID As String
             Dim CmdName As String
             Dim TmpParams As QuavitoParameters
             Dim shiftE As QuavitoParameters
@@ -272,9 +272,9 @@ Partial Friend Class QuavitoGateWayAccess
             End With
 
 
-            sErrMsg = String.Empty
+            TaskID = String.Empty
             CmdName = "QuavitoFClt/1.0/Shifts/Shift/ExportLexWv1"
-            If SendProgressRequest(CmdName, TmpParams, "Abfrage Kassen-Export", sErrMsg) Then
+            If SendProgressRequest(CmdName, TmpParams, "Abfrage Kassen-Export", TaskID) Then
                 '!!ResultData ist Base64-encoded!!
                 sitemp = prtDataConn.ResultDataType
                 Select Case prtDataConn.ResultDataType.ToLower
@@ -290,9 +290,9 @@ Partial Friend Class QuavitoGateWayAccess
                     Case Else
                         prtResult = Nothing
                 End Select
-                If Not String.IsNullOrEmpty(sErrMsg) Then
+                If Not String.IsNullOrEmpty(TaskID) Then
                     'Remove TaskItem
-                    PrgrssDeleteTask(sErrMsg)
+                    PrgrssDeleteTask(TaskID)
                 End If
             Else
                 isComplete = True
@@ -437,7 +437,7 @@ Partial Friend Class QuavitoGateWayAccess
         Try
             Dim TmpParams As QuavitoParameters
 
-            Dim sErrMsg As String
+            Dim TaskID As String
 
             GetShiftVerifyData3 = True
             RaiseEvent_Action(Me, "Lade Schichtdaten ...")
@@ -457,9 +457,9 @@ Partial Friend Class QuavitoGateWayAccess
                 .Add(New QuavitoParamItem("Ende", Ende, QuavitoParamDataTypes.QUAVITO_PRPMD_DATL64))
             End With
 
-            sErrMsg = String.Empty
+            TaskID = String.Empty
 
-            If SendProgressRequest("quavitoFClt/1.0/Shifts/Shift/VerifyExp3", TmpParams, "Abfrage INSIKA-Export", sErrMsg) Then
+            If SendProgressRequest("quavitoFClt/1.0/Shifts/Shift/VerifyExp3", TmpParams, "Abfrage INSIKA-Export", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
 
                     Case "ShiftVerifyDataInsika".ToLower

@@ -36,8 +36,8 @@ Partial Friend Class QuavitoGateWayAccess
         .Add("fkTaxiID", New Weltenor.Common.FktHdl.QuavitoParamItem("fkTaxiID", fkTaxiID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add("fkPersID", New Weltenor.Common.FktHdl.QuavitoParamItem("fkPersID", fkPersID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
       End With
-      Dim ServerReturnObject As String = String.Empty
-      If Me.SendProgressRequest("QuavitoFClt/1.0/Shifts/Lists/TreeData3", Params, "Abfrage Schichtdaten", ServerReturnObject) Then
+      Dim TaskID As String = String.Empty
+      If Me.SendProgressRequest("QuavitoFClt/1.0/Shifts/Lists/TreeData3", Params, "Abfrage Schichtdaten", TaskID) Then
         ' Both sides are lowered, so the type names match regardless of case.
         Select Case prtDataConn.ResultDataType.ToLower
           Case "BLOB!QuavitoSelItmLstBIN".ToLower
@@ -102,8 +102,8 @@ Partial Friend Class QuavitoGateWayAccess
         .Add("fkTaxiID", New Weltenor.Common.FktHdl.QuavitoParamItem("FzgIDs", TaxiIDs, Common.FktHdl.QuavitoParamDataTypes.C_VarCharVariable))
         .Add("fkPersID", New Weltenor.Common.FktHdl.QuavitoParamItem("PersIDs", PersIDs, Common.FktHdl.QuavitoParamDataTypes.C_VarCharVariable))
       End With
-      Dim ServerReturnObject As String = String.Empty
-      If Me.SendProgressRequest("QuavitoFClt/1.0/Shifts/Lists/ShiftData", Params, "Abfrage Liste Schichtdaten", ServerReturnObject) Then
+      Dim TaskID As String = String.Empty
+      If Me.SendProgressRequest("QuavitoFClt/1.0/Shifts/Lists/ShiftData", Params, "Abfrage Liste Schichtdaten", TaskID) Then
         Select Case prtDataConn.ResultDataType.ToLower
           Case "QuavitoSelItmLstBIN".ToLower
             Me.prtResult = Common.DataAcc.DataExchange.TmxSelectionItemCollection.Deserial(prtDataConn.ResultData)

@@ -340,10 +340,10 @@ Partial Friend Class QuavitoGateWayAccess
 
                End With
 
-               Dim UserID As String = String.Empty
+               Dim TaskID As String = String.Empty
 
                ' The text is the caption for the progress request.
-               If Me.SendProgressRequest("QuavitoFClt/1.0/Pdf/Report/VehicleTot2", prtParams, "Abfrage Fahrzeug-Gesamtumsätze", UserID) Then
+               If Me.SendProgressRequest("QuavitoFClt/1.0/Pdf/Report/VehicleTot2", prtParams, "Abfrage Fahrzeug-Gesamtumsätze", TaskID) Then
 
 
                    Select Case Me.prtDataConn.ResultDataType.ToLower
@@ -474,10 +474,10 @@ Partial Friend Class QuavitoGateWayAccess
                    .Add(New Weltenor.Common.FktHdl.QuavitoParamItem("Month", Month, Weltenor.Common.FktHdl.QuavitoParamDataTypes.Int32))
                End With
 
-               Dim UserID As String = String.Empty
+               Dim TaskID As String = String.Empty
 
                ' The text is the caption for the progress request.
-               If Me.SendProgressRequest("QuavitoFClt/1.0/Pdf/Report/VehicleDay2", prtParams, "Abfrage Fahrzeug-Tagesumsätze", UserID) Then
+               If Me.SendProgressRequest("QuavitoFClt/1.0/Pdf/Report/VehicleDay2", prtParams, "Abfrage Fahrzeug-Tagesumsätze", TaskID) Then
 
                    Select Case Me.prtDataConn.ResultDataType.ToLower
 
@@ -607,10 +607,10 @@ Partial Friend Class QuavitoGateWayAccess
 
                End With
 
-               Dim UserID As String = String.Empty
+               Dim TaskID As String = String.Empty
 
                ' The text is the caption for the progress request.
-               If Me.SendProgressRequest("QuavitoFClt/1.0/Pdf/Report/VehicleSingle2", prtParams, "Abfrage Fahrzeug-Schichtumsätze", UserID) Then
+               If Me.SendProgressRequest("QuavitoFClt/1.0/Pdf/Report/VehicleSingle2", prtParams, "Abfrage Fahrzeug-Schichtumsätze", TaskID) Then
 
                    Select Case Me.prtDataConn.ResultDataType.ToLower
                        Case "PDF".ToLower

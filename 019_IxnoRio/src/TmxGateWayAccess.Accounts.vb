@@ -35,9 +35,9 @@ Partial Class QuavitoGateWayAccess
 
             Params.Add("WriteData", New TmxParamItem("WriteData", DataStr, TmxParamDataTypes.TmxPStr01))
 
-            Dim SessId As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Shifts/Shift/SetShiftRepairData", Params, "Schreibe Reparaturdaten", SessId) Then
+            If SendProgressRequest("TmxFClt/1.0/Shifts/Shift/SetShiftRepairData", Params, "Schreibe Reparaturdaten", TaskID) Then
                 Dim RetItem As String = prtDataConn.ResultDataType.ToLower
                 Select Case prtDataConn.ResultDataType.ToLower
                     Case "TmxOk".ToLower
@@ -94,9 +94,9 @@ Partial Class QuavitoGateWayAccess
             Params.Add("ShiftID", New TmxParamItem("ShiftID", ShiftID, TmxParamDataTypes.TmxPInt32))
             Params.Add("NewDriverID", New TmxParamItem("NewDriverID", NewDriverID, TmxParamDataTypes.TmxPInt32))
 
-            Dim SessId As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Shifts/Shift/SetShiftChangeDriver", Params, "Schreibe Fahrerdaten", SessId) Then
+            If SendProgressRequest("TmxFClt/1.0/Shifts/Shift/SetShiftChangeDriver", Params, "Schreibe Fahrerdaten", TaskID) Then
                 Dim RetItem As String = prtDataConn.ResultDataType.ToLower
                 Select Case prtDataConn.ResultDataType.ToLower
                     Case "TmxOk".ToLower
@@ -204,9 +204,9 @@ Partial Class QuavitoGateWayAccess
             Params.Add("WriteData", New TmxParamItem("WriteData", AccntItem.MyCloneStrB64(), TmxParamDataTypes.TmxPStr01))
             Params.Add("DataType", New TmxParamItem("DataType", 0, TmxParamDataTypes.TmxPInt32))
 
-            Dim SessId As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Shifts/Accnt/Edit/Account2", Params, "Schreibe Abrechnungsdaten", SessId) Then
+            If SendProgressRequest("TmxFClt/1.0/Shifts/Accnt/Edit/Account2", Params, "Schreibe Abrechnungsdaten", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
                     Case "TmxOk".ToLower
                         Dim ASCI As New Text.ASCIIEncoding
@@ -379,9 +379,9 @@ Partial Class QuavitoGateWayAccess
 
             Params.Add("ID", New TmxParamItem("ID", ID, TmxParamDataTypes.TmxPInt32))
 
-            Dim SessId As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Shifts/Accnt/Edit/GetAccount2", Params, "Abfrage Abrechnungsdaten", SessId) Then
+            If SendProgressRequest("TmxFClt/1.0/Shifts/Accnt/Edit/GetAccount2", Params, "Abfrage Abrechnungsdaten", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
                     ' The BLOB! prefix marks a reply whose data BlobRead turns into a stream. If
                     ' BlobRead fails, the method returns False and prtResult is not assigned here.

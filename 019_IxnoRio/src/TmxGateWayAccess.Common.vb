@@ -44,8 +44,8 @@ Partial Friend Class QuavitoGateWayAccess
       End With
 
       ' An den Server senden
-      Dim LogMsg As String = String.Empty
-      If SendProgressRequest("TmxFClt/1.0/Pdf/Report/PersonalSingle2", Prms, "Abfrage Personal-Schichtumsätze", LogMsg) Then
+      Dim TaskID As String = String.Empty
+      If SendProgressRequest("TmxFClt/1.0/Pdf/Report/PersonalSingle2", Prms, "Abfrage Personal-Schichtumsätze", TaskID) Then
         ' Both sides are lowercased, so the server's type name is matched without regard to
         ' case.
         Select Case prtDataConn.ResultDataType.ToLower
@@ -103,8 +103,8 @@ Partial Friend Class QuavitoGateWayAccess
       End With
 
       ' An den Server senden
-      Dim LogMsg As String = String.Empty
-      If SendProgressRequest("TmxFClt/1.0/Pdf/Report/PersonalAzNw", Prms, "Abfrage Personal-Arbeitszeitnachweise", LogMsg) Then
+      Dim TaskID As String = String.Empty
+      If SendProgressRequest("TmxFClt/1.0/Pdf/Report/PersonalAzNw", Prms, "Abfrage Personal-Arbeitszeitnachweise", TaskID) Then
         Select Case prtDataConn.ResultDataType.ToLower
           Case "PDF".ToLower    ' Direkt ein PDF-Dokument
             prtResult = Convert.FromBase64String(prtDataConn.ResultData)
@@ -274,7 +274,7 @@ Partial Friend Class QuavitoGateWayAccess
   Private Function pvtGetTerminLists(ByVal PersID As Integer, ByVal FzgID As Integer, ByVal StartDate As Date, _
                                      ByVal WithEmpty As Boolean, ByVal WithBirthday As Boolean) As Boolean
     Try
-      Dim LogMsg As String
+      Dim TaskID As String
 
       If Not GetOK(True) Then ' Fehlermeldung muss sein !
         HandleUnvalidReturn()
@@ -297,10 +297,10 @@ Partial Friend Class QuavitoGateWayAccess
         .Add(New TmxParamItem("WithBirth", WithBirthday, TmxParamDataTypes.Bool01))
       End With
 
-      LogMsg = String.Empty
+      TaskID = String.Empty
 
       ' An den Server senden
-      If SendProgressRequest("TmxFClt/1.0/Common/Misc/TerminLists", Prms, "Abfrage Termindaten", LogMsg) Then
+      If SendProgressRequest("TmxFClt/1.0/Common/Misc/TerminLists", Prms, "Abfrage Termindaten", TaskID) Then
         Select Case prtDataConn.ResultDataType.ToLower
           Case "BLOB!TmxSelItmLstBIN".ToLower
             Dim lpDR As New KsDataRowSet

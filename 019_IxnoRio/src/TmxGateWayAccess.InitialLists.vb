@@ -41,9 +41,9 @@ Partial Class QuavitoGateWayAccess
                 .Add(New TmxParamItem("CountryID", CountryID, TmxParamDataTypes.Keine))
             End With
 
-            Dim FktErg As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Common/Misc/InitLists", Params, "Abfrage Basisdaten", FktErg) Then
+            If SendProgressRequest("TmxFClt/1.0/Common/Misc/InitLists", Params, "Abfrage Basisdaten", TaskID) Then
                 ' Type names are compared in lower case on both sides, so the match ignores the
                 ' server's casing.
                 Select Case prtDataConn.ResultDataType.ToLower
@@ -567,10 +567,10 @@ Partial Class QuavitoGateWayAccess
                 .Add("fkTaxiID", New TmxParamItem("fkTaxiID", fkTaxiID, TmxParamDataTypes.Ganzzahl))
                 .Add("fkPersID", New TmxParamItem("fkPersID", fkPersID, TmxParamDataTypes.Ganzzahl))
             End With
-            Dim FktErg As String = String.Empty
+            Dim TaskID As String = String.Empty
 
             ' SendProgressRequest reports progress under this caption while the request runs.
-            If SendProgressRequest("TmxFClt/1.0/Shifts/Lists/TreeData2", Params, "Abfrage Schichtdaten", FktErg) Then
+            If SendProgressRequest("TmxFClt/1.0/Shifts/Lists/TreeData2", Params, "Abfrage Schichtdaten", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
                     Case "TmxSelItmLstBIN".ToLower
                         prtResult = DataExchange.TmxSelectionItemCollection.Deserial(prtDataConn.ResultData)

@@ -159,9 +159,9 @@ Partial Friend Class QuavitoGateWayAccess
             ResetClass()
 
             Dim prms = GetNewParams()
-            Dim ResDataType As String = String.Empty
+            Dim TaskID As String = String.Empty
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
-            If SendProgressRequest("TmxFClt/1.0/Client/Data/CommList", prms, "Abfrage Kommunikationsdaten", ResDataType) Then
+            If SendProgressRequest("TmxFClt/1.0/Client/Data/CommList", prms, "Abfrage Kommunikationsdaten", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
 
                     ' The reply is parsed into a KsDataRowSet. If FromDataFile fails, prtResult is
@@ -220,9 +220,9 @@ Partial Friend Class QuavitoGateWayAccess
             With prms
                 .Add("WriteData", New TmxParamItem("WriteData", RS.ToDataLine(True), TmxParamDataTypes.Text))
             End With
-            Dim ResDataType As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Client/Data/SetCommData", prms, "Schreibe Kommunikationsdaten", ResDataType) Then
+            If SendProgressRequest("TmxFClt/1.0/Client/Data/SetCommData", prms, "Schreibe Kommunikationsdaten", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
 
                     Case "TmxOk".ToLower
@@ -412,9 +412,9 @@ Partial Friend Class QuavitoGateWayAccess
                 .Add(New TmxParamItem("ShftIDs", ShiftIDs, TmxParamDataTypes.String))
             End With
             '+++++++++++++++++++++++++++++++++++++++++++++++++++++
-            Dim ResDataType As String = String.Empty
+            Dim TaskID As String = String.Empty
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
-            If SendProgressRequest("TmxFClt/1.0/Pdf/Shifts/GetShift2", prms, "Abfrage Fahrzeug-Schichtzettel", ResDataType) Then
+            If SendProgressRequest("TmxFClt/1.0/Pdf/Shifts/GetShift2", prms, "Abfrage Fahrzeug-Schichtzettel", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
 
                     ' There are two reply forms. "PDF" carries the file inline and is decoded to
@@ -473,9 +473,9 @@ Partial Friend Class QuavitoGateWayAccess
                 .Add("IDList", New TmxParamItem("IDList", ShiftList, TmxParamDataTypes.String))
             End With
             '+++++++++++++++++++++++++++++++++++++++++++++++++++++
-            Dim ResDataType As String = String.Empty
+            Dim TaskID As String = String.Empty
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
-            If SendProgressRequest("TmxFClt/1.0/Pdf/Shifts/GetShiftBreak", prms, "Abfrage Schicht-Pausenzettel", ResDataType) Then
+            If SendProgressRequest("TmxFClt/1.0/Pdf/Shifts/GetShiftBreak", prms, "Abfrage Schicht-Pausenzettel", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
 
                     Case "PDF".ToLower
@@ -578,9 +578,9 @@ Partial Friend Class QuavitoGateWayAccess
                 .Add("ID", New TmxParamItem("ID", AcctID, TmxParamDataTypes.Int32))
             End With
             '+++++++++++++++++++++++++++++++++++++++++++++++++++++
-            Dim ResDataType As String = String.Empty
+            Dim TaskID As String = String.Empty
 
-            If SendProgressRequest("TmxFClt/1.0/Pdf/Shifts/GetAccnt2", prms, "Abfrage Abrechnung PDF", ResDataType) Then
+            If SendProgressRequest("TmxFClt/1.0/Pdf/Shifts/GetAccnt2", prms, "Abfrage Abrechnung PDF", TaskID) Then
                 Select Case prtDataConn.ResultDataType.ToLower
 
                     Case "BLOB!PDF".ToLower
