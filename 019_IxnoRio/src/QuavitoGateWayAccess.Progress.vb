@@ -397,13 +397,13 @@ Partial Friend Class QuavitoGateWayAccess
         Dim HdlMsgRes As QuavitoDataProgressEventArgs
         Dim TmMS As Integer
         Dim RateKbPS As Integer
-        Dim CP1 As QuavitoProgressInfo
-        Dim RSSI1 As QuavitoProgressResultInfoSet
+        Dim PrgInfo As QuavitoProgressInfo
+        Dim ResInfo As QuavitoProgressResultInfoSet
         Dim NowT As Date
         Dim PrgMsg As QuavitoPrgMsg
         Dim PrgRes As String
         Dim TempDtaA As Byte()
-        Dim TM1Exp As TimeSpan
+        Dim PartTime As TimeSpan
         Dim TmEst As Integer
         Dim CmdStr As String
         Dim ResStr As String
@@ -412,19 +412,19 @@ Partial Friend Class QuavitoGateWayAccess
 
             '* The Progress info object was overwritten ->
             '* To continue the data transport the result info set will be read again out of the server
-            RSSI1 = Nothing
-            If (Not (PrgrssReadResDataInfos(TaskID, RSSI1))) Then
+            ResInfo = Nothing
+            If (Not (PrgrssReadResDataInfos(TaskID, ResInfo))) Then
                 Return False
             End If
             ' The info set supplies DataLength and NativeDataType, and both drive the download
             ' loop below. A task that is not ready yields False without requesting any data.
-            If (RSSI1.TaskNotReady) Then
+            If (ResInfo.TaskNotReady) Then
                 Return False
             End If
 
             DtaStrm = New MemoryStream()
 
-            BtchLen = RSSI1.DataLength
+            BtchLen = ResInfo.DataLength
             BtchStrt = 0
             ' Parts are requested 30720 bytes at a time. The command string has the form
             ' "<TaskID>|<start>|<length>", e.g. "<TaskID>|0|30720" for the first part.
@@ -433,7 +433,7 @@ Partial Friend Class QuavitoGateWayAccess
             BtchErr = False
             CmdStr = TaskID & "|" & BtchStrt.ToString & "|" & BtchStep.ToString
             HdlMsgRes = Nothing
-            CP1 = Nothing
+            PrgInfo = Nothing
             TmMS = 0
             NowT = Now
             TmEst = 0
@@ -456,10 +456,10 @@ Partial Friend Class QuavitoGateWayAccess
                             '* Response provides a data part and hence the 'next' part will be 
                             '* exactly defined starting with the number of bytes at arriving
                             '* calculated from the time needed for the send and receive action
-                            TM1Exp = Now.Subtract(NowT)
+                            PartTime = Now.Subtract(NowT)
                             ' TotalMilliseconds is a Double and is rounded when stored in the
                             ' Integer.
-                            TmMS = TM1Exp.TotalMilliseconds
+                            TmMS = PartTime.TotalMilliseconds
 
                             '* calculate download rate
                             BtchStrt = prtDataConn.RangeTo
@@ -508,25 +508,25 @@ Partial Friend Class QuavitoGateWayAccess
                             '* get the transferred data part
                             TempDtaA = Convert.FromBase64String(prtDataConn.ResultData)
 
-                            If (RSSI1.NativeDataType = QuavitoProgressHdlr.QuavitoPrgHdrNativeType.DBSTRMUNPACKED) Then
+                            If (ResInfo.NativeDataType = QuavitoProgressHdlr.QuavitoPrgHdrNativeType.DBSTRMUNPACKED) Then
                                 '* Daten werden entpackt und dabei wird der letzte Record abgehandelt 
                                 '* (Record, der eine zu schmale Verbindung benötigt hätte)
-                                AbrtTransf = Not (prtDataConn.DecodeProgressData(TempDtaA, RSSI1, (BtchStrt >= BtchLen) Or BtchErr))
+                                AbrtTransf = Not (prtDataConn.DecodeProgressData(TempDtaA, ResInfo, (BtchStrt >= BtchLen) Or BtchErr))
 
                             Else
                                 DtaStrm.Write(TempDtaA, 0, TempDtaA.Length)
                             End If
 
                             '* raise progress information for the UI
-                            CP1 = New QuavitoProgressInfo(BtchStrt, BtchLen, RateKbPS, 200)
-                            CP1.CrntAction = "Datendownload..."
+                            PrgInfo = New QuavitoProgressInfo(BtchStrt, BtchLen, RateKbPS, 200)
+                            PrgInfo.CrntAction = "Datendownload..."
 
-                            HdlMsgRes = New QuavitoDataProgressEventArgs(CP1, True, ResStr)
+                            HdlMsgRes = New QuavitoDataProgressEventArgs(PrgInfo, True, ResStr)
                             RaiseEvent QuavitoDataProgress(Me, HdlMsgRes)
-                            ' Either a handler abort or CP1.IsToAbort ends the loop. This flag
+                            ' Either a handler abort or PrgInfo.IsToAbort ends the loop. This flag
                             ' is also what the next part's decode call sees as its last-part
                             ' signal.
-                            BtchErr = (HdlMsgRes.Abort Or (CP1.IsToAbort))
+                            BtchErr = (HdlMsgRes.Abort Or (PrgInfo.IsToAbort))
 
                             '* Prepare for the next read
                             BtchLC = BtchStrt
@@ -578,8 +578,8 @@ Partial Friend Class QuavitoGateWayAccess
                         ' After reconnecting, the last progress info is raised again to
                         ' restore the display. CmdStr is unchanged, so the part that failed is
                         ' requested again.
-                        If Not (CP1 Is Nothing) Then
-                            HdlMsgRes = New QuavitoDataProgressEventArgs(CP1)
+                        If Not (PrgInfo Is Nothing) Then
+                            HdlMsgRes = New QuavitoDataProgressEventArgs(PrgInfo)
                             RaiseEvent QuavitoDataProgress(Me, HdlMsgRes)
                         End If
 
@@ -597,10 +597,10 @@ Partial Friend Class QuavitoGateWayAccess
                 ' Unpacked data was already decoded during the loop, so success only depends
                 ' on the last decode result. Other types are decoded once from the accumulated
                 ' stream.
-                If (RSSI1.NativeDataType = QuavitoProgressHdlr.QuavitoPrgHdrNativeType.DBSTRMUNPACKED) Then
+                If (ResInfo.NativeDataType = QuavitoProgressHdlr.QuavitoPrgHdrNativeType.DBSTRMUNPACKED) Then
                     Return Not (AbrtTransf)
 
-                ElseIf prtDataConn.DecodeProgressData(DtaStrm, RSSI1) Then
+                ElseIf prtDataConn.DecodeProgressData(DtaStrm, ResInfo) Then
                     Return True
 
                 Else
@@ -609,9 +609,9 @@ Partial Friend Class QuavitoGateWayAccess
 
             Else
                 ' Server-side cleanup runs only when the abort did not come from
-                ' CP1.IsToAbort. The result of deleting the task is ignored, and False is
+                ' PrgInfo.IsToAbort. The result of deleting the task is ignored, and False is
                 ' returned either way.
-                If (CP1 Is Nothing) OrElse Not (CP1.IsToAbort) Then
+                If (PrgInfo Is Nothing) OrElse Not (PrgInfo.IsToAbort) Then
                     '* connection broken -> needs to be reestablished
                     prtDataConn.DeleteActualBlob()
                     If PrgrssDeleteTask(TaskID) Then
@@ -851,7 +851,7 @@ Partial Friend Class QuavitoGateWayAccess
     Private Function pvtGetSelListItemsOfRS(ByVal RS As KsDataRowSet) As QuavitoSelectionItemCollection
         Dim SelListItem As QuavitoSelectionItem
         Try
-            Dim scClr As New QuavitoSelectionItemCollection
+            Dim SelItems As New QuavitoSelectionItemCollection
 
             SelListItem = Nothing
             ' Same rule as above: rows are 1-based and rejected rows are skipped. An empty set
@@ -859,11 +859,11 @@ Partial Friend Class QuavitoGateWayAccess
             For RC As Integer = 1 To RS.RowCount
                 SelListItem = New QuavitoSelectionItem
                 If SelListItem.FromKsData(RS.Row(RC)) Then
-                    scClr.Add(SelListItem)
+                    SelItems.Add(SelListItem)
                 End If
             Next
 
-            Return scClr
+            Return SelItems
 
         Catch ex As Exception
             Return Nothing
@@ -877,21 +877,21 @@ Partial Friend Class QuavitoGateWayAccess
     ''' <returns>Returns the new created and populated resultset.
     ''' The return value contains the object or nothing when an error occured.</returns>
     Private Function pvtGetVATListOfRS(ByVal RS As KsDataRowSet) As QuavitoVatDataItemCol
-        Dim VT1 As QuavitoVatDataItem
+        Dim VatItem As QuavitoVatDataItem
         Try
-            Dim vtclr As New QuavitoVatDataItemCol
+            Dim VatItems As New QuavitoVatDataItemCol
 
-            VT1 = Nothing
+            VatItem = Nothing
             ' Same rule as above: rows are 1-based and rejected rows are skipped. An empty set
             ' gives an empty collection, and an exception gives Nothing.
             For RC As Integer = 1 To RS.RowCount
-                VT1 = New QuavitoVatDataItem
-                If VT1.FromKsData(RS.Row(RC)) Then
-                    vtclr.Add(VT1)
+                VatItem = New QuavitoVatDataItem
+                If VatItem.FromKsData(RS.Row(RC)) Then
+                    VatItems.Add(VatItem)
                 End If
             Next
 
-            Return vtclr
+            Return VatItems
 
         Catch ex As Exception
             Return Nothing
