@@ -38,7 +38,7 @@ Partial Friend Class QuavitoGateWayAccess
                                         KurzePausen As Boolean) As Boolean
         Try
             Dim iCnt As Integer
-            Dim iCduh As Collection  'Result-Collection
+            Dim ResultColl As Collection  'Result-Collection
             Dim TaskID As String
             Dim CmdName As String
             Dim TmpParams As QuavitoParameters
@@ -78,7 +78,7 @@ Partial Friend Class QuavitoGateWayAccess
 
             DataMode = 0
 
-            iCduh = New Collection()
+            ResultColl = New Collection()
 
             DatItems = String.Empty
 
