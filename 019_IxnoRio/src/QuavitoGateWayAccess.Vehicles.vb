@@ -44,7 +44,7 @@ Partial Friend Class QuavitoGateWayAccess
 				.Add("PwdIsNew", New QuavitoParamItem("PwdIsNew", PwdIsNew, QuavitoParamDataTypes.isBoolean))
 				.Add("BenLock", New QuavitoParamItem("BenLock", BenLock, QuavitoParamDataTypes.isBoolean))
 			End With
-			Dim TaskID As String = CStr(String.Empty)
+			Dim TaskID As String = String.Empty
 			If SendProgressRequest("QuavitoFClt/1.0/Personal/AppAcc/SetAccData", NewParams, "Schreibe Zugangsdaten", TaskID) Then
 				' Both sides are lowered, so the type match ignores case. A type with no Case
 				' leaves prtResult untouched and the return stays True.
@@ -259,7 +259,7 @@ Partial Friend Class QuavitoGateWayAccess
 				.Add(New QuavitoParamItem("Diff", MinDiff, QuavitoParamDataTypes.isDecimal))
 				.Add(New QuavitoParamItem("AsPdf", AsPdf, QuavitoParamDataTypes.isBoolean))
 			End With
-			Dim TaskID As String = CStr(String.Empty)
+			Dim TaskID As String = String.Empty
 			If SendProgressRequest("QuavitoFClt/1.0/Vehicle/Check/KmBtwnShifts", NewParams, "Abfrage Fahrzeug-Schichtzettel", TaskID) Then
 				Dim DispDataSet As New KsDataRowSet
 				Dim NewCurr As String = prtDataConn.ResultDataType.ToLower
@@ -340,7 +340,7 @@ Partial Friend Class QuavitoGateWayAccess
 				.Add(New QuavitoParamItem("MinKm", MinKm, QuavitoParamDataTypes.isDecimal))
 				.Add(New QuavitoParamItem("AsPdf", AsPdf, QuavitoParamDataTypes.isBoolean))
 			End With
-			Dim TaskID As String = CStr(String.Empty)
+			Dim TaskID As String = String.Empty
 			If SendProgressRequest("QuavitoFClt/1.0/Vehicle/Check/KmInShifts", NewParams, "Abfrage Fahrzeug-Schichtzettel", TaskID) Then
 				Dim DispDataSet As New KsDataRowSet
 				Dim NewCurr As String = prtDataConn.ResultDataType.ToLower
@@ -423,7 +423,7 @@ Partial Friend Class QuavitoGateWayAccess
 				.Add(New QuavitoParamItem("FzgID", FzgId, QuavitoParamDataTypes.is4ByteInteger))
 				.Add(New QuavitoParamItem("TimID", TimID, QuavitoParamDataTypes.is4ByteInteger))
 			End With
-			Dim TaskID As String = CStr(String.Empty)
+			Dim TaskID As String = String.Empty
 			If SendProgressRequest("QuavitoFClt/1.0/Vehicle/Lists/Messages", NewParams, "Abfrage Fzg-Nachrichten", TaskID) Then
 				Select Case prtDataConn.ResultDataType.ToLower
 					Case "BLOB!QuavitoSelItmLstBIN".ToLower
