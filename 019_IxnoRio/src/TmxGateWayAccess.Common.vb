@@ -429,8 +429,8 @@ Partial Friend Class QuavitoGateWayAccess
           Case (.Style And MsgBoxStyle.Exclamation) = MsgBoxStyle.Exclamation : Symb = Gui.ucQuavitoMsg.SymbolMode.Attention
           Case (.Style And MsgBoxStyle.Information) = MsgBoxStyle.Information : Symb = Gui.ucQuavitoMsg.SymbolMode.Information
           Case (.Style And MsgBoxStyle.Question) = MsgBoxStyle.Question : Symb = Gui.ucQuavitoMsg.SymbolMode.Attention
-          ' A style with none of the four flags becomes -1, which is none of the named symbols.
-          Case Else : Symb = CType(-1, Gui.ucQuavitoMsg.SymbolMode)
+          ' A style with none of the four flags gets no symbol (None, -1).
+          Case Else : Symb = Gui.ucQuavitoMsg.SymbolMode.None
         End Select
         Txt = .ToString(4)
         Capt = .Title
