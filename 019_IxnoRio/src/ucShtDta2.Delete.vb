@@ -309,7 +309,7 @@ Partial Public Class ucShtDta2
                                 ' saved line through fkStornoID.
                                 LookRelId.IDint32 = CrntShift.BookItemCol.GetNewTempIndex
                                 LookRelId.fkStornoID = RemBk.IDint32
-                                LookRelId.RowAction = CType(0, DataExchange.TmxRowAction)
+                                LookRelId.RowAction = DataExchange.TmxRowAction.None
                                 LookRelId.Amount = LookRelId.Amount * -1
                                 CrntShift.BookItemCol.Add(LookRelId)
                                 ''' Dazusetzen des neuen QuavitoShiftAddBookItem in diese Liste geschieht 
