@@ -520,7 +520,7 @@ Partial Public Class ucShtDta2
             If _LastEditTripRow > -1 Then
                 ' Scrolls so the last edited row appears about 8 rows down. For rows below 8 the
                 ' value is negative, e.g. row 3 gives -5.
-                lvwSelFare.DisplayFromIndex = _LastEditTripRow - 8
+                lvwSelFare.DisplayFromIndex = _LastEditTripRow - cDspFareLines
             Else
                 lvwSelFare.DisplayFromIndex = -1
             End If
@@ -723,7 +723,7 @@ Partial Public Class ucShtDta2
             If _LastEditCostRow > -1 Then
                 ' Same scrolling as the fare list but with an offset of 4. It runs only if all
                 ' removals succeed.
-                LvwSelKst.DisplayFromIndex = _LastEditCostRow - 4
+                LvwSelKst.DisplayFromIndex = _LastEditCostRow - cDspCostLines
             Else
                 LvwSelKst.DisplayFromIndex = -1
 
