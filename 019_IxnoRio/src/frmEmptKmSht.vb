@@ -603,18 +603,18 @@ Public Class frmEmptKmSht
     Private Sub lvwSel_QuavitoRowDoubleClicked(ByVal Sender As Object, ByVal e As QuavitoCcListEventArgs) Handles lvwSel.QuavitoRowDoubleClicked
         Try
             If _IsShiftKmCheck Then
-                Dim shmvm As QuavitoShiftEmptyKmBtwnShiftsData = CType(e.Row.Tag, QuavitoShiftEmptyKmBtwnShiftsData)
+                Dim BtwnShiftsData As QuavitoShiftEmptyKmBtwnShiftsData = CType(e.Row.Tag, QuavitoShiftEmptyKmBtwnShiftsData)
                 ' The two shifts are loaded on the first double-click and cached on the data item:
                 ' the end shift first (index 1), then the start shift (index 2). A load that
                 ' returns Nothing is stored as Nothing and is not retried, because Count is then
                 ' 2.
-                If shmvm.ShiftColl.Count = 0 Then
-                    shmvm.ShiftColl.Add(GetShift(shmvm.ShiftIDEnd), Nothing, Nothing, Nothing)
-                    shmvm.ShiftColl.Add(GetShift(shmvm.ShiftIDStart), Nothing, Nothing, Nothing)
+                If BtwnShiftsData.ShiftColl.Count = 0 Then
+                    BtwnShiftsData.ShiftColl.Add(GetShift(BtwnShiftsData.ShiftIDEnd), Nothing, Nothing, Nothing)
+                    BtwnShiftsData.ShiftColl.Add(GetShift(BtwnShiftsData.ShiftIDStart), Nothing, Nothing, Nothing)
                 End If
 
-                If shmvm.ShiftColl.Count > 0 Then
-                    _ColShft = shmvm.ShiftColl
+                If BtwnShiftsData.ShiftColl.Count > 0 Then
+                    _ColShft = BtwnShiftsData.ShiftColl
                     Me.FrmShift = New frmShiftInfo_02
                     Me.FrmShift.TmxInitControl(_gtwAcc, Nothing)
                     Me.FrmShift.FillData(CType(_ColShft(1), QuavitoShiftItem))
@@ -629,11 +629,11 @@ Public Class frmEmptKmSht
                     Me.FrmShift = Nothing
                 End If
             Else
-                Dim smvm As QuavitoTripEmptyKmData = CType(e.Row.Tag, QuavitoTripEmptyKmData)
-                Dim shft As QuavitoShiftItem = GetShift(smvm.SID)
+                Dim TripKmData As QuavitoTripEmptyKmData = CType(e.Row.Tag, QuavitoTripEmptyKmData)
+                Dim shft As QuavitoShiftItem = GetShift(TripKmData.SID)
                 Me.FrmShift = New frmShiftInfo_02
                 Me.FrmShift.TmxInitControl(_gtwAcc, Nothing)
-                Me.FrmShift.TmxSelTripID = smvm.ID
+                Me.FrmShift.TmxSelTripID = TripKmData.ID
                 Me.FrmShift.FillData(shft)
                 ' Prev and Next follow the selected row's position. With 5 rows, index 0 enables
                 ' only Next and index 4 enables only Prev. With a single row both stay off.
@@ -682,12 +682,12 @@ Public Class frmEmptKmSht
                     ' The selection must move before SelectedRow is read, so the list follows the
                     ' dialog and the Tag comes from the new row.
                     Me.lvwSel.SelectedIndex += 1
-                    Dim dty As QuavitoTripEmptyKmData = CType(Me.lvwSel.SelectedRow.Tag, QuavitoTripEmptyKmData)
+                    Dim TripKmData As QuavitoTripEmptyKmData = CType(Me.lvwSel.SelectedRow.Tag, QuavitoTripEmptyKmData)
                     ' The trip ID is set before FillData, in the same order as in the double-click
                     ' path.
-                    Me.FrmShift.TmxSelTripID = dty.ID
-                    Me.FrmShift.FillData(GetShift(dty.SID))
-                    dty = Nothing
+                    Me.FrmShift.TmxSelTripID = TripKmData.ID
+                    Me.FrmShift.FillData(GetShift(TripKmData.SID))
+                    TripKmData = Nothing
                 Else
                     e.NextEnabled = False
                 End If
@@ -715,10 +715,10 @@ Public Class frmEmptKmSht
                     ' The selection must move before SelectedRow is read, so the Tag comes from
                     ' the new row.
                     Me.lvwSel.SelectedIndex -= 1
-                    Dim dty As QuavitoTripEmptyKmData = CType(Me.lvwSel.SelectedRow.Tag, QuavitoTripEmptyKmData)
-                    Me.FrmShift.TmxSelTripID = dty.ID
-                    Me.FrmShift.FillData(GetShift(dty.SID))
-                    dty = Nothing
+                    Dim TripKmData As QuavitoTripEmptyKmData = CType(Me.lvwSel.SelectedRow.Tag, QuavitoTripEmptyKmData)
+                    Me.FrmShift.TmxSelTripID = TripKmData.ID
+                    Me.FrmShift.FillData(GetShift(TripKmData.SID))
+                    TripKmData = Nothing
                 Else
                     e.PrevEnabled = False
                 End If
