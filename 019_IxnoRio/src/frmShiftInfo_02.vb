@@ -311,17 +311,17 @@ Public Class frmShiftInfo_02
 
             Dim ConzNr As String = String.Empty
 
-            Dim BAatz As Integer = 0
+            Dim TourCnt As Integer = 0
 
             tmxBtnDet.Enabled = (_ShiftData.BookItemCol.Count > 0)
 
             With Shift
                 ' VehicleInfo is split at the first "/". "AB 12 / 345" gives "AB 12" for the plate
                 ' label and "345" for lblKonz; without "/" both get the whole string.
-                Dim Pph As Integer = .VehicleInfo.IndexOf("/")
-                If Pph > -1 Then
-                    Objektnm = .VehicleInfo.Substring(0, Pph).Trim
-                    ConzNr = .VehicleInfo.Substring(Pph + 1, .VehicleInfo.Length - Pph - 1).Trim
+                Dim SlashPos As Integer = .VehicleInfo.IndexOf("/")
+                If SlashPos > -1 Then
+                    Objektnm = .VehicleInfo.Substring(0, SlashPos).Trim
+                    ConzNr = .VehicleInfo.Substring(SlashPos + 1, .VehicleInfo.Length - SlashPos - 1).Trim
                 Else
                     ConzNr = .VehicleInfo
                     Objektnm = .VehicleInfo
@@ -489,7 +489,7 @@ Public Class frmShiftInfo_02
 
                     Dim CalLst As Integer = -1
                     Dim NullCnt As Integer = 0
-                    BAatz = 0
+                    TourCnt = 0
                     Dim AddBkClr As Boolean = False
 
                     Dim BackCol As System.Drawing.Color
@@ -521,7 +521,7 @@ Public Class frmShiftInfo_02
                             NullCnt += 1
 
                             If (ItemTrip.RdType = CShort(120)) Or _
-                            (ItemTrip.RdType = CShort(320)) Then BAatz += 1
+                            (ItemTrip.RdType = CShort(320)) Then TourCnt += 1
                             ' Only IDs above zero preselect a row; the default -1 leaves the
                             ' selection untouched.
                             If (_SelFhtID > 0) AndAlso (ItemTrip.IDint32 = _SelFhtID) Then CalLst = NullCnt
@@ -744,7 +744,7 @@ Public Class frmShiftInfo_02
                         ' replace the header values set above. Tours count types 120 and 320.
                         lblKmBes.Text = SumCAllKm.ToString("#,##0.0")
                         lblKmTot.Text = "--,--"
-                        lblTour.Text = BAatz.ToString("#,##0")
+                        lblTour.Text = TourCnt.ToString("#,##0")
                         lblUmsKm.Text = "--,--"
 
                         Dim km As Decimal = 0
@@ -933,15 +933,15 @@ Public Class frmShiftInfo_02
                     If .HasResult Then
 
                         ' Zielordner synchronisieren / Anlegen...
-                        Dim Pph As Integer
+                        Dim SlashPos As Integer
                         Dim ObjectNr As String
                         Dim ConzNr As String
 
-                        Pph = _ShiftData.VehicleInfo.IndexOf("/")
+                        SlashPos = _ShiftData.VehicleInfo.IndexOf("/")
 
-                        If Pph > -1 Then
-                            ObjectNr = _ShiftData.VehicleInfo.Substring(0, Pph).Trim
-                            ConzNr = _ShiftData.VehicleInfo.Substring(Pph + 1, _ShiftData.VehicleInfo.Length - Pph - 1).Trim
+                        If SlashPos > -1 Then
+                            ObjectNr = _ShiftData.VehicleInfo.Substring(0, SlashPos).Trim
+                            ConzNr = _ShiftData.VehicleInfo.Substring(SlashPos + 1, _ShiftData.VehicleInfo.Length - SlashPos - 1).Trim
                         Else
                             ObjectNr = _ShiftData.VehicleInfo
                             ConzNr = _ShiftData.VehicleInfo
