@@ -42,14 +42,14 @@ Public Class frmChngDrv
                     lblvon.Text = .StartDate.Date.ToString("dd/MM/yyyy HH:mm")
                     lblBis.Text = .EndDate.Date.ToString("dd/MM/yyyy HH:mm")
                     lblDrvr.Text = .InfoDriverName
-                    Dim TgIdx As Integer
+                    Dim SlashPos As Integer
                     ' Text before the first "/" is the plate and text after it the licence, so "AB
                     ' 12 / 7" gives "AB 12" and "7". Without a slash, both labels show the whole
                     ' text.
-                    TgIdx = .VehicleInfo.IndexOf("/")
-                    If TgIdx > -1 Then
-                        lblKennz.Text = .VehicleInfo.Substring(0, TgIdx).Trim
-                        lblKonz.Text = .VehicleInfo.Substring(TgIdx + 1, .VehicleInfo.Length - TgIdx - 1).Trim
+                    SlashPos = .VehicleInfo.IndexOf("/")
+                    If SlashPos > -1 Then
+                        lblKennz.Text = .VehicleInfo.Substring(0, SlashPos).Trim
+                        lblKonz.Text = .VehicleInfo.Substring(SlashPos + 1, .VehicleInfo.Length - SlashPos - 1).Trim
                     Else
                         lblKonz.Text = .VehicleInfo
                         lblKennz.Text = .VehicleInfo
