@@ -1277,8 +1277,8 @@ FinallyUsed:
                 Inf = Inf & "\" & cNMEHELPFILE
             End If
 
-            Dim ffa As New System.IO.FileInfo(Inf)
-            If ffa.Exists Then
+            Dim HelpFile As New System.IO.FileInfo(Inf)
+            If HelpFile.Exists Then
                 ' Opens the file with the program associated with its type.
                 System.Diagnostics.Process.Start(Inf)
                 Return True
