@@ -208,7 +208,7 @@ Public Class frmTank
 #Region "Keyboard  shortcuts and accelerator keys"
 
 
-    Private Sub frmTankt_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmTank_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
             e.SuppressKeyPress = True
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
