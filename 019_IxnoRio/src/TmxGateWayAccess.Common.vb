@@ -518,8 +518,7 @@ Partial Friend Class QuavitoGateWayAccess
     Try
       ' The Base64 text is decoded and the bytes are read as UTF-8 before being handed to the
       ' TLV constructor. Any failure yields Nothing.
-      Dim lpTlvRes As New TmxDbAccResult(New Text.UTF8Encoding().GetString(Convert.FromBase64String(DataB64)))
-      Return lpTlvRes
+      Return New TmxDbAccResult(New Text.UTF8Encoding().GetString(Convert.FromBase64String(DataB64)))
     Catch ex As Exception
       Return Nothing
     End Try
@@ -531,8 +530,7 @@ Partial Friend Class QuavitoGateWayAccess
     Try
       ' The binary form passes the Base64 string unchanged to Deserial. Any failure yields
       ' Nothing.
-      Dim lpRes As TmxDbAccResult = TmxDbAccResult.Deserial(DataB64)
-      Return lpRes
+      Return TmxDbAccResult.Deserial(DataB64)
     Catch ex As Exception
       Return Nothing
     End Try
