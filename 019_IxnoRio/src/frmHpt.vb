@@ -554,8 +554,7 @@ Public Class frmHpt
 
             ' hier Anmeldemaske öfnnen, anmelden, Daten laden
             ' das Abmelden funktioniert ja innerhalb des Anmeldefensters
-            Dim MnuRes As Boolean = LogInUser()
-            If MnuRes Then
+            If LogInUser() Then
                 ' Login done, do start proocessing
                 Me.Refresh()
                 Application.DoEvents()
