@@ -300,8 +300,8 @@ Public Class frmShiftInfo_02
             _ShiftData = Shift
 
             Dim Umsatz As Decimal = 0
-            Dim SumKmLer As Decimal
-            Dim SumKmBes As Decimal
+            Dim SumTank As Decimal
+            Dim SumSonst As Decimal
 
             Dim SumTime As System.TimeSpan
             Dim SumWait As System.TimeSpan
@@ -372,21 +372,21 @@ Public Class frmShiftInfo_02
                 lblFhr.Text = .InfoDriverName
 
 
-                Dim XCnt As Integer
+                Dim BookTypeID As Integer
                 ' Bookings are grouped by type ID range. 1200–1299 go to lblTank, 1600–1699 to
                 ' lblSonst and 1300–1399 to lblZuAb; other IDs are ignored.
                 For Each ItemAddBk As TmxShiftAddBookItem In .BookItemCol
-                    XCnt = ItemAddBk.fkDataTypeID
-                    If (XCnt >= 1200) AndAlso _
-                            (XCnt <= 1299) Then
-                        SumKmLer += ItemAddBk.GetValue
+                    BookTypeID = ItemAddBk.fkDataTypeID
+                    If (BookTypeID >= 1200) AndAlso _
+                            (BookTypeID <= 1299) Then
+                        SumTank += ItemAddBk.GetValue
 
-                    ElseIf (XCnt >= 1600) AndAlso _
-                            (XCnt <= 1699) Then
-                        SumKmBes += ItemAddBk.GetValue
+                    ElseIf (BookTypeID >= 1600) AndAlso _
+                            (BookTypeID <= 1699) Then
+                        SumSonst += ItemAddBk.GetValue
 
-                    ElseIf (XCnt >= 1300) AndAlso _
-                          (XCnt <= 1399) Then
+                    ElseIf (BookTypeID >= 1300) AndAlso _
+                          (BookTypeID <= 1399) Then
                         Dim BookAddData As TmxSpecialBookData
                         BookAddData = GetAddBkData(ItemAddBk.AddData)
                         ' A 1300-range booking counts when it has no special data line, or when
@@ -404,8 +404,8 @@ Public Class frmShiftInfo_02
                 Next
 
                 lblZuAb.Text = SumPrice.ToString("#,##0.00")
-                lblTank.Text = SumKmLer.ToString("#,##0.00")
-                lblSonst.Text = SumKmBes.ToString("#,##0.00")
+                lblTank.Text = SumTank.ToString("#,##0.00")
+                lblSonst.Text = SumSonst.ToString("#,##0.00")
                 lblLohn.Text = .GetPayment.ToString("#,##0.00")
 
                 ChkTmWchsl.Checked = .IsTmChange
