@@ -239,7 +239,7 @@ Partial Class QuavitoGateWayAccess
     ''' A TmxMsg reply returns whatever ShowTmxMsg returns. An unrecognised reply type leaves
     ''' prtResult Nothing.
     ''' </summary>
-    Friend Function AccntGetList(ByVal xMonth As Integer, ByVal PersID As Integer) As Boolean
+    Friend Function AccntGetList(ByVal Month As Integer, ByVal PersID As Integer) As Boolean
         Try
             AccntGetList = True
 
@@ -255,7 +255,7 @@ Partial Class QuavitoGateWayAccess
             Dim Params As TmxParameters
             Params = GetNewParams()
 
-            Params.Add(New TmxParamItem("Month", xMonth, TmxParamDataTypes.TmxPInt32))
+            Params.Add(New TmxParamItem("Month", Month, TmxParamDataTypes.TmxPInt32))
             Params.Add(New TmxParamItem("fkPersID", PersID, TmxParamDataTypes.TmxPInt32))
 
             If prtDataConn.SendCommand("TmxFClt/0.6/Shifts/Accnt/List/Account", Params) Then
