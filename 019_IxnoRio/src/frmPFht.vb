@@ -497,8 +497,7 @@ Public Class frmPFht
             Me._IsIntern = True
             ' Select Case True with Sender.Equals picks the box the user just checked and clears
             ' the other two. This makes the three boxes act as a single choice.
-            Const Const_Treuen As Boolean = True
-            Select Case Const_Treuen
+            Select Case True
                 Case Sender.Equals(Me.quavitoChkMwSt00) And Me.quavitoChkMwSt00.Checked()
                     Me.quavitoChkMwSt07.Checked = False
                     Me.quavitoChkMwSt19.Checked = False
@@ -528,8 +527,7 @@ Public Class frmPFht
             'Es ist nich bearbeitet, was sich geändert hat, also nur
             'die anderen zurücknehmen...
             Me._IsIntern = True
-            Const Const_Treuen As Boolean = True
-            Select Case Const_Treuen
+            Select Case True
                 Case sender.Equals(Me.quavitoChkArtK) And Me.quavitoChkArtK.Checked()
                     Me.quavitoChkArtP.Checked = False
                     Me.quavitoChkArtS.Checked = False
@@ -561,8 +559,7 @@ Public Class frmPFht
     ''' These return the same results as the Click handlers: OK, Cancel, and Yes for delete.
     ''' </summary>
     Private Sub quavitoButton_QuavitoCtrlEvent(ByVal Sender As Object, ByVal e As Weltenor.Common.Gui.QuavitoGuiCommonEventArgs) Handles quavitoDel.QuavitoCtrlEvent, quavitoCancel.QuavitoCtrlEvent, quavitoOK.QuavitoCtrlEvent
-        Const Const_Treuen As Boolean = True
-        Select Case Const_Treuen
+        Select Case True
             Case Sender.Equals(Me.quavitoOK)
                 Me.DialogResult = Windows.Forms.DialogResult.OK
             Case Sender.Equals(Me.quavitoCancel)
@@ -619,11 +616,10 @@ Public Class frmPFht
         ' stops that recursion and keeps these changes from enabling OK.
         If Me._IsIntern Then Return
         Me._IsIntern = True
-        Const Const_Treuen As Boolean = True
         ' Select Case True runs the first case whose expression is True. Only the field that
         ' raised the event drives the recalculation, and total = tour price + tip always holds
         ' afterwards.
-        Select Case Const_Treuen
+        Select Case True
             Case sender.Equals(Me.txtPrice)
                 ' Without a trip, editing the total moves the tour price and keeps the tip. With a
                 ' trip, the meter price is fixed, so the tip absorbs the change. Example: a fixed
