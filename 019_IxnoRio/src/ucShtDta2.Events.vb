@@ -15,7 +15,7 @@ Partial Public Class ucShtDta2
         ' Keys values are the codes of the upper-case letters, so subtracting 65 maps A to 0, B to
         ' 1, K to 10, P to 15, S to 18 and T to 19. KeyCode holds no modifiers, so Shift+T also
         ' ends up at 19.
-        Dim _idx As Integer = CInt(e.KeyCode) - 65 'Schnell-Taste
+        Dim _idx As Integer = CInt(e.KeyCode) - Keys.A 'Schnell-Taste
         Select Case _idx
             Case 1 'B
                 e.SuppressKeyPress = True
@@ -72,7 +72,7 @@ Partial Public Class ucShtDta2
                     ' Subtracting 75 instead counts from K: K gives 0, P gives 5, S gives 8. The
                     ' same mapping picks the row label further down, so both Select blocks must
                     ' stay in step.
-                    Select Case CInt(e.KeyCode) - 75 'Schnell-Taste
+                    Select Case CInt(e.KeyCode) - Keys.K 'Schnell-Taste
                         Case 5
                             .txtBuch.Text = "Personenfahrt ohne Taxameter"
                             .quavitoChkMwSt19.Checked = True
@@ -94,7 +94,7 @@ Partial Public Class ucShtDta2
                             Dim _newRow As QuavitoCcListRow = Nothing
                             'neue Zeile erstellen
                             _newRow = lvwSelFare.Rows.Add
-                            Select Case CInt(e.KeyCode) - 75 'Schnell-Taste
+                            Select Case CInt(e.KeyCode) - Keys.K 'Schnell-Taste
                                 Case 5
                                     _newRow.Add("Pers.fahrt")
                                 Case 0
