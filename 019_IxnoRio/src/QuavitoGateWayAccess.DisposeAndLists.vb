@@ -134,27 +134,27 @@ Partial Friend Class QuavitoGateWayAccess
                 Dim BeginVerf As Date = #1/1/1900#
                 Dim EndVerf As Date = #12/31/2100#
                 Try
-                    Dim Item2 As String = Item.ToString
+                    Dim ItemText As String = Item.ToString
                     ' Item text is expected as "Short, Long (ID)", e.g. "Miller, Anna (42)" gives
                     ' ID 42 and short name "Miller". A non-numeric ID falls back to ValueNumeric.
-                    Dim Pos0 As Integer = Item2.LastIndexOf("(")
-                    Dim Pos9 As Integer = Item2.LastIndexOf(")")
+                    Dim Pos0 As Integer = ItemText.LastIndexOf("(")
+                    Dim Pos9 As Integer = ItemText.LastIndexOf(")")
                     If Pos0 > -1 And Pos9 > -1 And Pos0 < Pos9 Then
-                        Dim ZahlStr As String = Item2.Substring(Pos0 + 1, Pos9 - Pos0 - 1)
+                        Dim ZahlStr As String = ItemText.Substring(Pos0 + 1, Pos9 - Pos0 - 1)
                         If Int32.TryParse(ZahlStr, IDint32) = False Then
                             IDint32 = Item.ValueNumeric
                         End If
                     End If
-                    Pos9 = Item2.LastIndexOf(",")
+                    Pos9 = ItemText.LastIndexOf(",")
                     ' The comma counts only when it comes before the "(". Otherwise all text
                     ' before the "(" becomes the short name.
                     If Pos9 > -1 And Pos9 < Pos0 Then
-                        StrShrtName = Item2.Substring(0, Pos9).Trim
-                        StrLngName = Item2.Substring(Pos9 + 1, Pos0 - Pos9).Trim
+                        StrShrtName = ItemText.Substring(0, Pos9).Trim
+                        StrLngName = ItemText.Substring(Pos9 + 1, Pos0 - Pos9).Trim
                     Else
                         ' Without a "(", Pos0 is -1 and this throws. The outer Catch then uses
                         ' ValueNumeric and the full item text.
-                        StrShrtName = Item2.Substring(0, Pos0).Trim
+                        StrShrtName = ItemText.Substring(0, Pos0).Trim
                         StrLngName = String.Empty
                     End If
                     If Not String.IsNullOrEmpty(Item.ValueString) Then
