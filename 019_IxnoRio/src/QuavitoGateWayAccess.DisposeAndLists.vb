@@ -223,24 +223,24 @@ Partial Friend Class QuavitoGateWayAccess
                     Dim ZahlStr As String = Item.ValueString
                     ' ValueString is expected as "Short|A/B", e.g. "TRK1|7/12" gives short name
                     ' "TRK1" and long name "12".
-                    Dim StrDg() As String = ZahlStr.Split("|".ToCharArray()(0))
-                    StrShrtName = StrDg(0)
-                    Dim StrDg2() As String = StrDg(1).Split("/".ToCharArray()(0))
+                    Dim ValueParts() As String = ZahlStr.Split("|".ToCharArray()(0))
+                    StrShrtName = ValueParts(0)
+                    Dim LongNameParts() As String = ValueParts(1).Split("/".ToCharArray()(0))
                     Try
                         Dim codenum As Integer
 
                         ' B is preferred if it is numeric, then A if it is numeric, otherwise the
                         ' text of A. If there is no "/", the whole part after "|" is used.
-                        If Int32.TryParse(StrDg2(1), codenum) Then
+                        If Int32.TryParse(LongNameParts(1), codenum) Then
                             StrLngName = codenum.ToString
-                        ElseIf Int32.TryParse(StrDg2(0), codenum) Then
+                        ElseIf Int32.TryParse(LongNameParts(0), codenum) Then
                             StrLngName = codenum.ToString
                         Else
-                            StrLngName = StrDg2(0)
+                            StrLngName = LongNameParts(0)
                         End If
 
                     Catch ex As Exception
-                        StrLngName = StrDg(1)
+                        StrLngName = ValueParts(1)
                     End Try
                 Catch ex As Exception
                     ' Without a "|" the parts are missing and the fallback uses ValueNumeric and
