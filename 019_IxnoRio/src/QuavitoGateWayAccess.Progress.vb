@@ -298,21 +298,21 @@ Partial Friend Class QuavitoGateWayAccess
 
             Else
                 '* Warten und neu versuchen ...
-                Dim PrgObj1 As QuavitoProgressInfo
+                Dim ReconnPrg As QuavitoProgressInfo
                 Dim HdlMsgRes As QuavitoDataProgressEventArgs
                 Dim RC As Integer
                 Dim ErrMsg As String
 
-                PrgObj1 = New QuavitoProgressInfo()
+                ReconnPrg = New QuavitoProgressInfo()
 
                 ' Each reconnect pass reports "n of 5" through the progress event. ReConnect
                 ' is called on every pass, and only an abort from a handler ends the loop
                 ' early.
                 For RC = 1 To 5
-                    PrgObj1.CrntAction = "Neuaufbau der Datenverbindung"
-                    PrgObj1.Prg1Max = 5
-                    PrgObj1.Prg1Crt = RC
-                    HdlMsgRes = New QuavitoDataProgressEventArgs(PrgObj1)
+                    ReconnPrg.CrntAction = "Neuaufbau der Datenverbindung"
+                    ReconnPrg.Prg1Max = 5
+                    ReconnPrg.Prg1Crt = RC
+                    HdlMsgRes = New QuavitoDataProgressEventArgs(ReconnPrg)
                     RaiseEvent QuavitoDataProgress(Me, HdlMsgRes)
                     If HdlMsgRes.Abort Then
                         Exit For
@@ -551,18 +551,18 @@ Partial Friend Class QuavitoGateWayAccess
                     End Select
                 Else
                     '* Warten und neu versuchen ...
-                    Dim PrgObj1 As QuavitoProgressInfo
+                    Dim ReconnPrg As QuavitoProgressInfo
                     Dim RC As Integer
                     Dim ErrMsg As String
 
-                    PrgObj1 = New QuavitoProgressInfo()
+                    ReconnPrg = New QuavitoProgressInfo()
 
                     For RC = 1 To 5
                         Application.DoEvents()
-                        PrgObj1.CrntAction = "Neuaufbau der Datenverbindung"
-                        PrgObj1.Prg1Max = 5
-                        PrgObj1.Prg1Crt = RC
-                        HdlMsgRes = New QuavitoDataProgressEventArgs(PrgObj1)
+                        ReconnPrg.CrntAction = "Neuaufbau der Datenverbindung"
+                        ReconnPrg.Prg1Max = 5
+                        ReconnPrg.Prg1Crt = RC
+                        HdlMsgRes = New QuavitoDataProgressEventArgs(ReconnPrg)
                         RaiseEvent QuavitoDataProgress(Me, HdlMsgRes)
                         If HdlMsgRes.Abort Then
                             '* Benutzer hat Systemabfrage mit Ja quittiert -> Task wird abgebrochen
