@@ -107,8 +107,8 @@ Public Class QuavitoBasicFunctionHandler
          Case TlvBinary.KsTlvBinDataTypes.StringUC
             FctnParams(p.Position) = cltprm.GetTypeSaveValue(Of String)()
          Case TlvBinary.KsTlvBinDataTypes.TlvObject
-            Dim thrdnfp1 As QuavitoThreadNotifyEventClass
-            thrdnfp1 = _QuavitoThrdNotifier
+            Dim Notifier As QuavitoThreadNotifyEventClass
+            Notifier = _QuavitoThrdNotifier
 
             Me.AddCommon(New AppLogEntry(KsLogLevel.mess00, _
                                          "Parameterzuordnung (Werte/TLV): """ & _
@@ -117,17 +117,17 @@ Public Class QuavitoBasicFunctionHandler
                                          ReqFctnNme & """", _
                                          WrkFctn))
 
-            thrdnfp1.ObjectOfThread = cltprm.TargetType
-            thrdnfp1.ReqestedAction = "GenerateObjectInstance"
-            thrdnfp1.ThreadName = System.Threading.Thread.CurrentThread.Name
-            If thrdnfp1.FireEvent Then
-               FctnParams(p.Position) = thrdnfp1.ObjectOfThread
+            Notifier.ObjectOfThread = cltprm.TargetType
+            Notifier.ReqestedAction = "GenerateObjectInstance"
+            Notifier.ThreadName = System.Threading.Thread.CurrentThread.Name
+            If Notifier.FireEvent Then
+               FctnParams(p.Position) = Notifier.ObjectOfThread
                QuavitoTlvHandler.FromTlv(cltprm.GetValueAsBinary, FctnParams(p.Position))
             End If
-            thrdnfp1 = Nothing
+            Notifier = Nothing
          Case Else
-            Dim thrdnfp2 As QuavitoThreadNotifyEventClass
-            thrdnfp2 = _QuavitoThrdNotifier
+            Dim Notifier As QuavitoThreadNotifyEventClass
+            Notifier = _QuavitoThrdNotifier
 
             Me.AddCommon(New AppLogEntry(KsLogLevel.mess00, _
                                          "Parameterzuordnung (Werte/Binär): """ & _
@@ -136,15 +136,15 @@ Public Class QuavitoBasicFunctionHandler
                                          ReqFctnNme & """", _
                                          WrkFctn))
 
-            thrdnfp2.ObjectOfThread = cltprm.TargetType
-            thrdnfp2.ReqestedAction = "GenerateObjectInstance"
-            thrdnfp2.ThreadName = System.Threading.Thread.CurrentThread.Name
-            If thrdnfp2.FireEvent Then
-               FctnParams(p.Position) = thrdnfp2.ObjectOfThread
+            Notifier.ObjectOfThread = cltprm.TargetType
+            Notifier.ReqestedAction = "GenerateObjectInstance"
+            Notifier.ThreadName = System.Threading.Thread.CurrentThread.Name
+            If Notifier.FireEvent Then
+               FctnParams(p.Position) = Notifier.ObjectOfThread
                If Not Weltenor.Common.Tools.Misc.TmxSerialiser.BytesToObjectEx(cltprm.GetValueAsBinary, FctnParams(p.Position)) Then
                End If
             End If
-            thrdnfp2 = Nothing
+            Notifier = Nothing
       End Select
    End Sub
 
@@ -213,8 +213,8 @@ Public Class QuavitoBasicFunctionHandler
          Case TlvBinary.KsTlvBinDataTypes.StringUC
             FctnParams(fctnindex) = New TlvBinary.KsTlvBinUCStr(Data)
          Case TlvBinary.KsTlvBinDataTypes.TlvObject
-            Dim thrdnfp1 As QuavitoThreadNotifyEventClass
-            thrdnfp1 = _QuavitoThrdNotifier
+            Dim Notifier As QuavitoThreadNotifyEventClass
+            Notifier = _QuavitoThrdNotifier
 
             Me.AddCommon(New AppLogEntry(KsLogLevel.mess00, _
                                          "Parameterzuordnung (Werte/TLV): ""Funktionsdaten"" -> """ & _
@@ -222,14 +222,14 @@ Public Class QuavitoBasicFunctionHandler
                                          """", _
                                          WrkFctn))
 
-            thrdnfp1.ObjectOfThread = TargetType
-            thrdnfp1.ReqestedAction = "GenerateObjectInstance"
-            thrdnfp1.ThreadName = System.Threading.Thread.CurrentThread.Name
-            If thrdnfp1.FireEvent Then
-               FctnParams(fctnindex) = thrdnfp1.ObjectOfThread
+            Notifier.ObjectOfThread = TargetType
+            Notifier.ReqestedAction = "GenerateObjectInstance"
+            Notifier.ThreadName = System.Threading.Thread.CurrentThread.Name
+            If Notifier.FireEvent Then
+               FctnParams(fctnindex) = Notifier.ObjectOfThread
                QuavitoTlvHandler.FromTlv(Data, FctnParams(fctnindex))
             End If
-            thrdnfp1 = Nothing
+            Notifier = Nothing
          Case Else
             Select Case TargetType.ToLower
                Case "bytearray", "tlvserial", "binserial"
@@ -279,23 +279,23 @@ Public Class QuavitoBasicFunctionHandler
                Case "base64"
                   FctnParams(fctnindex) = Convert.ToBase64String(Data)
                Case Else
-                  Dim thrdnfp1 As QuavitoThreadNotifyEventClass
-                  thrdnfp1 = _QuavitoThrdNotifier
+                  Dim Notifier As QuavitoThreadNotifyEventClass
+                  Notifier = _QuavitoThrdNotifier
 
                   Me.AddCommon(New AppLogEntry(KsLogLevel.mess00, _
                                                "Parameterzuordnung (Werte/Binär): ""Funktionsdaten"" -> """ & _
                                                ReqFctnNme & _
                                                """", _
                                                WrkFctn))
-                  thrdnfp1.ObjectOfThread = TargetType
-                  thrdnfp1.ReqestedAction = "GenerateObjectInstance"
-                  thrdnfp1.ThreadName = System.Threading.Thread.CurrentThread.Name
-                  If thrdnfp1.FireEvent Then
-                     FctnParams(fctnindex) = thrdnfp1.ObjectOfThread
+                  Notifier.ObjectOfThread = TargetType
+                  Notifier.ReqestedAction = "GenerateObjectInstance"
+                  Notifier.ThreadName = System.Threading.Thread.CurrentThread.Name
+                  If Notifier.FireEvent Then
+                     FctnParams(fctnindex) = Notifier.ObjectOfThread
                      If Not Weltenor.Common.Tools.Misc.TmxSerialiser.BytesToObjectEx(Data, FctnParams(fctnindex)) Then
                      End If
                   End If
-                  thrdnfp1 = Nothing
+                  Notifier = Nothing
             End Select
       End Select
    End Sub
@@ -327,18 +327,18 @@ Public Class QuavitoBasicFunctionHandler
    <QuavitoCodeInfo("John Doe", "2009-11-24", "0.1.1")> _
    Protected Overridable Function GetWorkClass(ByVal FktInf As QuavitoFctnInfoItem, _
                                                ByRef IsQuavitoFktn As Boolean) As Object
-      Dim etgetwrkcls As Object = FktInf.GetMemberClass()
-      Dim tmxfktnif As System.Type
-      If etgetwrkcls Is Nothing Then
+      Dim WorkClass As Object = FktInf.GetMemberClass()
+      Dim FctnInterface As System.Type
+      If WorkClass Is Nothing Then
          GetWorkClass = Nothing
          IsQuavitoFktn = False
       Else
-         tmxfktnif = etgetwrkcls.GetType.GetInterface("Weltenor.Common.DataAcc.IQuavitoFunctionClass")
-         If Not tmxfktnif Is Nothing Then
+         FctnInterface = WorkClass.GetType.GetInterface("Weltenor.Common.DataAcc.IQuavitoFunctionClass")
+         If Not FctnInterface Is Nothing Then
             IsQuavitoFktn = True
-            Dim etfktncls As IQuavitoFunctionClass = CType(etgetwrkcls, IQuavitoFunctionClass)
+            Dim FctnClass As IQuavitoFunctionClass = CType(WorkClass, IQuavitoFunctionClass)
 
-            With etfktncls
+            With FctnClass
                If .NeedsCommonLog Then
                   If Not .HasCommonLog Then
                      .CommonLog = _CommonLog
@@ -369,7 +369,7 @@ Public Class QuavitoBasicFunctionHandler
          Else
             IsQuavitoFktn = False
          End If
-         GetWorkClass = etgetwrkcls
+         GetWorkClass = WorkClass
       End If
    End Function
 
