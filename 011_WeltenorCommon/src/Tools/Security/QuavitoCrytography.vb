@@ -625,7 +625,7 @@ Namespace Tools.Security
             DataIndex = 0
             Do Until DataIndex > Length - 1
                 For Each cb As Byte In MaxNum
-                    Dim CBVal As Integer = CByte(cb)
+                    Dim CBVal As Integer = cb
                     Select Case CBVal
                         Case 33, 35 To 38, 40 To 43 : PwdChar(DataIndex) = cb : DataIndex += 1
                         Case 47 To 57, 60 To 93, 97 To 123, 125 : PwdChar(DataIndex) = cb : DataIndex += 1
