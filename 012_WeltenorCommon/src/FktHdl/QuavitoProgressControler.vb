@@ -379,7 +379,7 @@ Namespace FktHdl
                         Loop Until Now.Subtract(Start).TotalMilliseconds > 1000
                         '*** dann alle included die ignorierten löschen....
                         For Each TaskId In C
-                            _HndlerDict.Remove(CStr(TaskId))
+                            _HndlerDict.Remove(TaskId)
                         Next
                     End SyncLock
                 Catch ex As Exception
