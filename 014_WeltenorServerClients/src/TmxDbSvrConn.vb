@@ -592,10 +592,10 @@ Public Class TmxDbSvrConn
                         Else
                             Dim msg As String = "Die empfangenen Daten konnten nicht entschlüsselt werden"
                             WriteLog(cSource & "Datadecryption-ERROR")
-                            Dim Clnt90x = New TmxCommonRetCode(901, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
+                            Dim ClientError = New TmxCommonRetCode(901, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
 
-                            _ResObjType = Clnt90x.DexDataType
-                            _ResData = Clnt90x.ToString(3)
+                            _ResObjType = ClientError.DexDataType
+                            _ResData = ClientError.ToString(3)
 
                         End If
 
@@ -604,10 +604,10 @@ Public Class TmxDbSvrConn
                         Dim msg = "[" & _DexClient.LastRetCode.ToString & "] -> " & _DexClient.LastRetMessage
 
                         WriteLog(cSource & "Client-Connection-ERROR: """ & msg & """")
-                        Dim Clnt90x = New TmxCommonRetCode(900, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
+                        Dim ClientError = New TmxCommonRetCode(900, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
 
-                        _ResObjType = Clnt90x.DexDataType
-                        _ResData = Clnt90x.ToString(3)
+                        _ResObjType = ClientError.DexDataType
+                        _ResData = ClientError.ToString(3)
 
                         Return False
 
@@ -806,20 +806,20 @@ Public Class TmxDbSvrConn
 
                             WriteLog(cSource & "Client-Decryption ERROR!")
 
-                            Dim Clnt90x As New TmxCommonRetCode(901, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
+                            Dim ClientError As New TmxCommonRetCode(901, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
 
-                            _ResObjType = Clnt90x.DexDataType
-                            _ResData = Clnt90x.ToString(3)
+                            _ResObjType = ClientError.DexDataType
+                            _ResData = ClientError.ToString(3)
                         End If
 
                     Else
                         Dim msg = "[" & _DexClient.LastRetCode.ToString & "] -> " & _DexClient.LastRetMessage
 
                         WriteLog(cSource & "Client Connection ERROR: """ & msg & """")
-                        Dim Clnt90x As New TmxCommonRetCode(900, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
+                        Dim ClientError As New TmxCommonRetCode(900, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
 
-                        _ResObjType = Clnt90x.DexDataType
-                        _ResData = Clnt90x.ToString(3)
+                        _ResObjType = ClientError.DexDataType
+                        _ResData = ClientError.ToString(3)
 
                     End If
 
@@ -1596,20 +1596,20 @@ Public Class TmxDbSvrConn
                                         End If
                                     Else
                                         Dim msg As String = "Die empfangenen Daten konnten nicht entschlüsselt werden"
-                                        Dim Clnt90x = New TmxCommonRetCode(901, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
+                                        Dim ClientError = New TmxCommonRetCode(901, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
 
-                                        _ResObjType = Clnt90x.DexDataType
-                                        _ResData = Clnt90x.ToString(3)
+                                        _ResObjType = ClientError.DexDataType
+                                        _ResData = ClientError.ToString(3)
 
                                     End If
 
                                 Else
                                     Dim msg = "[" & _DexClient.LastRetCode.ToString & "] -> " & _DexClient.LastRetMessage
 
-                                    Dim Clnt90x = New TmxCommonRetCode(900, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
+                                    Dim ClientError = New TmxCommonRetCode(900, "Clientseitiger Verbinungsfehler", msg, True, "Fehler bei der Datenabfrage", MsgBoxStyle.Exclamation)
 
-                                    _ResObjType = Clnt90x.DexDataType
-                                    _ResData = Clnt90x.ToString(3)
+                                    _ResObjType = ClientError.DexDataType
+                                    _ResData = ClientError.ToString(3)
 
                                     _UsrLogIn = False
                                     _ConnEstablished = False
