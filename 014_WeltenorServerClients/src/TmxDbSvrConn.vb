@@ -860,11 +860,11 @@ Public Class TmxDbSvrConn
     End Function
 
     Public Function DecryptExternalResponse(ByVal DataString As String) As Boolean
-        Dim rt As String = String.Empty
-        Dim odc As String = String.Empty
-        If DecryptExternalResponse(DataString, rt, odc) Then
-            _ResObjType = rt
-            _ResData = odc
+        Dim ObjType As String = String.Empty
+        Dim ResltData As String = String.Empty
+        If DecryptExternalResponse(DataString, ObjType, ResltData) Then
+            _ResObjType = ObjType
+            _ResData = ResltData
             Return True
         Else
             Return False
