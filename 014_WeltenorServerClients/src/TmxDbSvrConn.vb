@@ -888,55 +888,55 @@ Public Class TmxDbSvrConn
 
 
     Public Function DecryptData(ByVal MemStrm As IO.MemoryStream) As Byte()
-        Dim SsSt As IO.MemoryStream = Nothing
+        Dim Decrypted As IO.MemoryStream = Nothing
         Try
-            SsSt = New IO.MemoryStream(KsSvrCrypt.DecryptData(MemStrm.ToArray, KsSvrCrypt.KsSvrMakeKeyS(_UsrPwd)))
+            Decrypted = New IO.MemoryStream(KsSvrCrypt.DecryptData(MemStrm.ToArray, KsSvrCrypt.KsSvrMakeKeyS(_UsrPwd)))
 
-            Return SsSt.ToArray
+            Return Decrypted.ToArray
 
         Catch ex As Exception
             Return New Byte() {}
         Finally
-            If SsSt IsNot Nothing Then
+            If Decrypted IsNot Nothing Then
                 Try
-                    SsSt.Close()
+                    Decrypted.Close()
                 Catch ex As Exception
 
                 End Try
                 Try
-                    SsSt.Dispose()
+                    Decrypted.Dispose()
                 Catch ex As Exception
 
                 End Try
-                SsSt = Nothing
+                Decrypted = Nothing
             End If
         End Try
     End Function
 
     Public Function EncryptData(ByVal MemStrm As IO.MemoryStream) As Byte()
-        Dim SsSt As IO.MemoryStream = Nothing
+        Dim Encrypted As IO.MemoryStream = Nothing
         Try
-            SsSt = New IO.MemoryStream(KsSvrCrypt.EncryptData(MemStrm.ToArray, KsSvrCrypt.KsSvrMakeKeyS(_UsrPwd)))
+            Encrypted = New IO.MemoryStream(KsSvrCrypt.EncryptData(MemStrm.ToArray, KsSvrCrypt.KsSvrMakeKeyS(_UsrPwd)))
 
-            Return SsSt.ToArray
+            Return Encrypted.ToArray
 
         Catch ex As Exception
             Return New Byte() {}
         Finally
-            If SsSt IsNot Nothing Then
+            If Encrypted IsNot Nothing Then
                 Try
-                    SsSt.Close()
+                    Encrypted.Close()
                 Catch ex As Exception
 
                 End Try
 
                 Try
-                    SsSt.Dispose()
+                    Encrypted.Dispose()
                 Catch ex As Exception
 
                 End Try
 
-                SsSt = Nothing
+                Encrypted = Nothing
             End If
         End Try
     End Function
