@@ -949,8 +949,7 @@ Public Class TmxDbSvrConn
                 'Hashcode überprüfen
                 If ResInf.CryptHash <> DatHash Then Return False
 
-                Dim DcrCrrDat As Byte() = DecryptData(Data)
-                Data = New IO.MemoryStream(DcrCrrDat)
+                Data = New IO.MemoryStream(DecryptData(Data))
                 DatHash = GenHashCode(Data)
 
                 If DatHash <> ResInf.DataHash Then Return False
