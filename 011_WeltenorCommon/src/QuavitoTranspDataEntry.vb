@@ -490,10 +490,10 @@ Public Class QuavitoTranspDataEntry
 
     Public Function GetDataHash() As String
         Try
-            Dim LIEN As Boolean = False
-            Dim dta As String = ToFileString(False, LIEN)
+            Dim IsOk As Boolean = False
+            Dim dta As String = ToFileString(False, IsOk)
             Dim bdta() As Byte = _Enc.GetBytes(dta.Substring(1, dta.Length - 1))
-            If LIEN Then
+            If IsOk Then
                 Dim Hash As Byte() = New Security.Cryptography.SHA1Managed().ComputeHash(bdta)
                 Return Convert.ToBase64String(Hash)
             End If
