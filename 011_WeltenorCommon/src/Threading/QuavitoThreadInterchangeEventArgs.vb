@@ -149,15 +149,15 @@ Public Class QuavitoThreadNotifyEventClass
     ''' handler throws, otherwise True, even when there are no subscribers.
     ''' </summary>
     Public Function FireEvent() As Boolean
-        Dim xEven As QuavitoThreadInterchangeEventArgs
+        Dim Args As QuavitoThreadInterchangeEventArgs
         SyncLock Me._objLock
             Try
-                xEven = New QuavitoThreadInterchangeEventArgs(_ThrdNme, _xObj, _Action)
-                RaiseEvent ThreadInterchangeEvent(Me, xEven)
+                Args = New QuavitoThreadInterchangeEventArgs(_ThrdNme, _xObj, _Action)
+                RaiseEvent ThreadInterchangeEvent(Me, Args)
                 ' A handler may replace the object on the args, and that replacement becomes the
                 ' new exchange object. This line is skipped when a handler throws, so the old
                 ' object stays.
-                _xObj = xEven.ObjOfThread
+                _xObj = Args.ObjOfThread
                 Return True
             Catch ex As Exception
                 Return False
