@@ -131,7 +131,7 @@ Namespace FktHdl
                     SyncLock _HndlerDict
                         ' Returns the stored handler itself. Anything the caller changes on it
                         ' later happens outside the dictionary lock. An unknown id gives Nothing.
-                        Return CType(_HndlerDict(TaskID), QuavitoProgressHdlr)
+                        Return _HndlerDict(TaskID)
                     End SyncLock
                 Catch ex As Exception
                     Return Nothing
