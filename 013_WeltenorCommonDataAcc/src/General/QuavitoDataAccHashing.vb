@@ -207,13 +207,13 @@ Namespace General
                 ' another namespace passes this test and then fails the assignment below.
                 If mTyp.GetInterface(GetType(IQuavitoTlvHdl).Name) IsNot Nothing Then
                     Dim TlvHdl As IQuavitoTlvHdl = Data
-                    ' CType(New Boolean, Boolean) passes False.
-                    Return TlvHdl.ToTlv(CType(New Boolean, Boolean))
+                    ' New Boolean passes False.
+                    Return TlvHdl.ToTlv(New Boolean)
                 ElseIf TypeOf Data Is ObleZa.Common.DAP.TlvBinary.KsTlvBinBase Then
                     Dim TlvBo As ObleZa.Common.DAP.TlvBinary.KsTlvBinBase = Data
                     Return TlvBo.GetTlvBytes
                 ElseIf mTyp.GetCustomAttributes(GetType(QuavitoHandleTlvAttribute), True).Length > 0 Then
-                    Return QuavitoTlvHandler.ToTlv(Data, CType(New Boolean, Boolean))
+                    Return QuavitoTlvHandler.ToTlv(Data, New Boolean)
                 Else
                     Return Common.Tools.Misc.TmxSerialiser.ObjectToBytesEx(Data)
                 End If
