@@ -359,14 +359,14 @@ Namespace DataExchange
       ''' the "" result.
       ''' </summary>
       Protected Function GetRowSetHashCode(ByVal Data() As Byte) As String
-         Return Me.GetRowSetHashCode(Data, CType(New Boolean, Boolean))
+         Return Me.GetRowSetHashCode(Data, New Boolean)
       End Function
 
       ''' <summary>
       ''' As with the byte overload, failure shows only as "".
       ''' </summary>
       Protected Function GetRowSetHashCode(ByVal Data As String) As String
-         Return Me.GetRowSetHashCode(Data, CType(New Boolean, Boolean))
+         Return Me.GetRowSetHashCode(Data, New Boolean)
       End Function
 
       ''' <summary>Erstellt einen Hash-Code für dieses Objekt.</summary>
