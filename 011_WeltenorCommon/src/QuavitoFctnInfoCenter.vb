@@ -250,10 +250,10 @@ Partial Public Class QuavitoFctnInfoCenter
                 ' which is the full display name. Without "@", IndexOf returns -1 and
                 ' Substring throws, which gives the empty array.
                 Dim MbrPosSel As Integer = MemberString.IndexOf("@")
-                Dim MbrDtaTrNane As String = MemberString.Substring(0, MbrPosSel)
+                Dim MbrTypeName As String = MemberString.Substring(0, MbrPosSel)
                 Dim MbrAsmName As String = MemberString.Substring(MbrPosSel + 1, MemberString.Length - (MbrPosSel + 1))
 
-                Dim MbrInst As Object = _Assemblies(MbrAsmName).CreateInstance(MbrDtaTrNane)
+                Dim MbrInst As Object = _Assemblies(MbrAsmName).CreateInstance(MbrTypeName)
                 ' The created type must be serializable for BinaryFormatter, otherwise the
                 ' catch returns an empty array. Callers can only detect failure by a Length of
                 ' 0.
@@ -290,10 +290,10 @@ Partial Public Class QuavitoFctnInfoCenter
                 ' GetNewInstOfMbrDeepCopy. A missing "@", a Nothing string or an unknown
                 ' assembly name all end in Nothing.
                 Dim MbrPosSel As Integer = MemberString.IndexOf("@")
-                Dim MbrDtaTrNane As String = MemberString.Substring(0, MbrPosSel)
+                Dim MbrTypeName As String = MemberString.Substring(0, MbrPosSel)
                 Dim MbrAsmName As String = MemberString.Substring(MbrPosSel + 1, MemberString.Length - (MbrPosSel + 1))
 
-                Return _Assemblies(MbrAsmName).CreateInstance(MbrDtaTrNane)
+                Return _Assemblies(MbrAsmName).CreateInstance(MbrTypeName)
 
             Catch ex As Exception
                 Return Nothing
