@@ -182,8 +182,7 @@ Public Class QuavitoTranspDataHandler
         Return False
       End If
     Catch ex As Exception
-      Dim ex1 As Exception = ex
-      _LastExcp = ex1
+      _LastExcp = ex
       Return False
     End Try
   End Function
