@@ -162,8 +162,7 @@ Public Class QuavitoTranspDataHandler
       If FileIsOpen Then Return False
       If _FileName.Trim.Length > 0 Then
         If Not _Create Then
-          Dim FI As FileInfo = New FileInfo(_FileName)
-          Return FI.Exists
+          Return New FileInfo(_FileName).Exists
         Else
           Return True
         End If
