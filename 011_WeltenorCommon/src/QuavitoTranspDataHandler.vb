@@ -677,8 +677,7 @@ Public Class QuavitoTranspDataHandler
     Try
       Dim ManSHA1 As SHA1Managed = New SHA1Managed()
       Dim ByteHash() As Byte = ManSHA1.ComputeHash(_Enc.GetBytes(Line.Substring(1, (Line.Length - 1))))
-      Dim StrHash As String = Convert.ToBase64String(ByteHash)
-      Return StrHash
+      Return Convert.ToBase64String(ByteHash)
     Catch ex As Exception
       Return String.Empty
     End Try
