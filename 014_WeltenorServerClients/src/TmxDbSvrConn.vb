@@ -1093,8 +1093,7 @@ Public Class TmxDbSvrConn
 
     Private Function GetNewFileName() As String
         Try
-            Dim wo As String = Path.GetFileNameWithoutExtension(Path.GetRandomFileName) & ".BLOB"
-            Return Path.GetTempPath & "TmxCltBlobs\" & wo
+            Return Path.GetTempPath & "TmxCltBlobs\" & Path.GetFileNameWithoutExtension(Path.GetRandomFileName) & ".BLOB"
         Catch ex As Exception
             Return String.Empty
         End Try
