@@ -1339,8 +1339,7 @@ Public Class TmxDbSvrConn
             End If
 
             If _DexClient IsNot Nothing Then
-                Dim tmp As TimeSpan = _DexClient.CtrlConnCloseTime.Subtract(Now())
-                If tmp.TotalSeconds < 10 Then
+                If _DexClient.CtrlConnCloseTime.Subtract(Now()).TotalSeconds < 10 Then
                     WriteLog(cSource & "Reconn (Ctrl-Close-Time)")
 
                     DoReconnect = True
