@@ -1712,11 +1712,6 @@ Public Class TmxDbSvrConn
             DecryptResponse = True
             If Response.DataCryption = "DexStandardCrpyt_01" Then
 
-                Dim Bl As Byte() = Convert.FromBase64String(PwdHash)
-                Dim bk As Byte() = KsSvrCrypt.KsSvrMakeKeyOfData(Bl, 32)
-
-                Dim b64 As String = Convert.ToBase64String(bk)
-
                 hshKey = Convert.ToBase64String(KsSvrCrypt.KsSvrMakeKeyOfData(Convert.FromBase64String(PwdHash), 32))
 
                 DecryptResponse = KsDexHelpers.DecryptData(hshKey, Response)
