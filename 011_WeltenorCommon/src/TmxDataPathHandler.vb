@@ -602,9 +602,7 @@ Public Class TmxDataPathHandler
   ''' Returns 2 to 99 ms; the upper bound of Random.Next is exclusive.
   ''' </summary>
   Private Function GetRandomTime() As Integer
-    Dim rndm As Random = New Random
-
-    Return rndm.Next(2, 100)
+    Return New Random().Next(2, 100)
   End Function
 
   Private Function GetValidatedDir(ByVal Data As String) As String
