@@ -1155,10 +1155,6 @@ Public Class TmxDbSvrConn
     Private Function WriteBlobData(ByVal Data As Byte(), ByVal FileName As String) As Boolean
         Dim blbstrm As FileStream = Nothing
 
-        Dim BnlFlNme As String = String.Empty
-        Dim actCtr As Integer = 1
-        Dim lne_ctr As String = String.Empty
-
         Try
             Dim Fi As New FileInfo(FileName)
             If Not Fi.Directory.Exists Then Fi.Directory.Create()
