@@ -256,7 +256,6 @@ Public Class QuavitoGenCmnQuavitoRetCodes
         Dim SR As StreamReader = Nothing
 
         Try
-            Dim RetCode As Integer
             Dim ActSt As Integer = 0
             Dim RetID As Integer = 0
             Dim RetTxt As String = String.Empty
