@@ -20,7 +20,7 @@ Namespace General
         ''' accessors.
         ''' </summary>
         Private Sub Initialize()
-            mBytTypId = &H8F
+            mBytTypId = KsTlvBinDataTypes.TLVstruct
             MyBase.TagID = &H1111
             TagDict = New KsTagCollector
             TagDict.Add("TagID", New KsTlvBinInt32(&H1112))
