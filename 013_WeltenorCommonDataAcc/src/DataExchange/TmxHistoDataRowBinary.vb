@@ -183,7 +183,7 @@ Public Class TmxHistoDataRowBinary
             'Struktur-Header aufbauen...
             MS.Write(BitConverter.GetBytes(cTAGID), 0, 4)
             MS.Write(BitConverter.GetBytes(LDataLen), 0, 4)
-            MS.WriteByte(&H8F)
+            MS.WriteByte(TlvBinary.KsTlvBinDataTypes.TLVstruct)
 
 
             '   dieses Objekt Konvertieren....
