@@ -309,7 +309,7 @@ Namespace General
             ' DataLen counts only what follows this flags byte. For example, a 20-byte
             ' description, a 15-byte name and one 60-byte item give DataLen 95 and a 104-byte
             ' result.
-            DestStrm.WriteByte(143)
+            DestStrm.WriteByte(KsTlvBinDataTypes.TLVstruct)
             'Beschreibung und Name einfügen
             DestStrm.Write(Me._Description.GetTlvBytes, 0, Me._Description.TotalLength)
             DataLen += Me._Description.TotalLength
