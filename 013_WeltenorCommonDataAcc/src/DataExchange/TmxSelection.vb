@@ -475,7 +475,7 @@ Namespace DataExchange
 				Dim mLngValueLen As UInt32			'Datenlänge wird nachträglich eingesetzt
 				ms.Write(BitConverter.GetBytes(_CollectionTag), 0, 4)
 				ms.Write(BitConverter.GetBytes(mLngValueLen), 0, 4)
-				ms.WriteByte(143) ' Daten- bzw. Typencode 
+				ms.WriteByte(KsTlvBinDataTypes.TLVstruct) ' Daten- bzw. Typencode 
 
 				Dim m_bytes As Byte() = Nothing
 				For Each ti As Object In List
