@@ -72,10 +72,10 @@ Public Class QuavitoBasicFunctionHandler
             bytval = Byte.Parse(cltprm.TargetType.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
             paramtp = CType(bytval, TlvBinary.KsTlvBinDataTypes)
          Catch ex As Exception
-            paramtp = CType(255, TlvBinary.KsTlvBinDataTypes)
+            paramtp = TlvBinary.KsTlvBinDataTypes.Unknown
          End Try
       Else
-         paramtp = CType(255, TlvBinary.KsTlvBinDataTypes)
+         paramtp = TlvBinary.KsTlvBinDataTypes.Unknown
       End If
       Select Case paramtp
          Case TlvBinary.KsTlvBinDataTypes.Array
@@ -163,10 +163,10 @@ Public Class QuavitoBasicFunctionHandler
             bytval = Byte.Parse(TargetType.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
             paramtp = CType(bytval, TlvBinary.KsTlvBinDataTypes)
          Catch ex As Exception
-            paramtp = CType(255, TlvBinary.KsTlvBinDataTypes)
+            paramtp = TlvBinary.KsTlvBinDataTypes.Unknown
          End Try
       Else
-         paramtp = CType(255, TlvBinary.KsTlvBinDataTypes)
+         paramtp = TlvBinary.KsTlvBinDataTypes.Unknown
       End If
 
       For Each parm As Reflection.ParameterInfo In Params
