@@ -210,11 +210,11 @@ Namespace TlvHandling
 
 					rVal = .pName & "|"
 
-					Dim rDt As TlvBinary.KsTlvBinDataTypes = CType(&HFF, TlvBinary.KsTlvBinDataTypes)
+					Dim rDt As TlvBinary.KsTlvBinDataTypes = TlvBinary.KsTlvBinDataTypes.Unknown
 
 					If .TargetType.StartsWith("0x") Then
 
-						' Only the two hex digits after "0x" are used. The &HFF default is always
+						' Only the two hex digits after "0x" are used. The Unknown default is always
 						' replaced before the Select.
 						rDt = CType(&H0 + Byte.Parse(.TargetType.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier), TlvBinary.KsTlvBinDataTypes)
 						' Writes the digits without "0x", the form ParseParameter expects in
