@@ -1102,7 +1102,7 @@ Public Class TmxDbSvrConn
 
     Private Function ReadBlobData(ByVal Start As Integer, ByVal Count As Integer, ByRef Read As Integer) As Byte()
         Dim blbstrm As FileStream = Nothing
-        Dim nseStrm As MemoryStream = Nothing
+        Dim BufferStream As MemoryStream = Nothing
 
         Try
             Dim FlInf As New FileInfo(_BlobFileName)
@@ -1119,9 +1119,9 @@ Public Class TmxDbSvrConn
             Read = blbstrm.Read(buffer, 0, Count)
 
 
-            nseStrm = New MemoryStream(buffer)
+            BufferStream = New MemoryStream(buffer)
 
-            Return nseStrm.ToArray
+            Return BufferStream.ToArray
         Catch ex As Exception
             Read = -1
             Return New Byte() {}
@@ -1138,16 +1138,16 @@ Public Class TmxDbSvrConn
                 End Try
                 blbstrm = Nothing
             End If
-            If nseStrm IsNot Nothing Then
+            If BufferStream IsNot Nothing Then
                 Try
-                    nseStrm.Close()
+                    BufferStream.Close()
                 Catch ex As Exception
                 End Try
                 Try
-                    nseStrm.Dispose()
+                    BufferStream.Dispose()
                 Catch ex As Exception
                 End Try
-                nseStrm = Nothing
+                BufferStream = Nothing
             End If
         End Try
     End Function
