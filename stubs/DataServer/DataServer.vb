@@ -9,7 +9,7 @@
 '   GetOK                         the connection test of the gateway (answer type "GetOK").
 '   ServerDateTime                the server's clock, DateTime.ToBinary as text.
 '   TmxFClt/1.0/DEX/?/GetServers  servers.txt of the data folder as it is (the client writes it as its Servers.txt).
-' Everything else goes to the area files, one for each area of the client (the layout is in ../shared/stand-ins.md):
+' Everything else goes to the area files, one for each area of the client:
 '   Common.vb      InitLists (a progress task), the general lists, password, communication data, appointments
 '   Personal.vb    drivers          Vehicle.vb   vehicles, messages, breaks, activity
 '   Shifts.vb      shift sheets (module Shifts) and driver accounts (module ShiftAccounts)
