@@ -183,7 +183,7 @@ Public Class ucChldBrtLPrn
 
   Private Sub FillList()
     Dim strPerson As String
-    Dim Vnon, Bis As Date
+    Dim Von, Bis As Date
     Dim NeuItem As Weltenor.Common.Gui.QuavitoCcListItem
     Dim NeuRow As Weltenor.Common.Gui.QuavitoCcListRow
     Try
@@ -191,8 +191,8 @@ Public Class ucChldBrtLPrn
       NeuItem = Nothing
       ' The period runs from the first to the last day of the month. For example, month 2 of a
       ' leap year ends on the 29th and month 4 ends on the 30th.
-      Vnon = New Date(_GtwAcc.WorkYear, _CrntMonth, 1)
-      Bis = Vnon.AddMonths(1).AddDays(-1)
+      Von = New Date(_GtwAcc.WorkYear, _CrntMonth, 1)
+      Bis = Von.AddMonths(1).AddDays(-1)
       strPerson = String.Empty
       Me.lvwSel.Rows.Clear()
       ' If an entry is missing, the exception is swallowed and the rows added so far stay in the
@@ -202,7 +202,7 @@ Public Class ucChldBrtLPrn
       NeuRow = Me.lvwSel.Rows.Add
       With NeuRow
         .Add(strPerson)
-        .Add(Vnon)
+        .Add(Von)
         .Add(Bis)
         .Add("aktuell")
         .Add(CInt(3))
@@ -216,7 +216,7 @@ Public Class ucChldBrtLPrn
         ' check them.
         .IsStrikeOut = True
         .Add(strPerson)
-        .Add(Vnon)
+        .Add(Von)
         .Add(Bis)
         .Add("storno")
         .Add(CInt(2))
@@ -228,7 +228,7 @@ Public Class ucChldBrtLPrn
       With NeuRow
         .IsStrikeOut = True
         .Add(strPerson)
-        .Add(Vnon)
+        .Add(Von)
         .Add(Bis)
         .Add("storno")
         .Add(CInt(1))
@@ -240,7 +240,7 @@ Public Class ucChldBrtLPrn
       NeuRow = Me.lvwSel.Rows.Add
       With NeuRow
         .Add(strPerson)
-        .Add(Vnon)
+        .Add(Von)
         .Add(Bis)
         .Add("aktuell")
         .Add(CInt(1))
@@ -252,7 +252,7 @@ Public Class ucChldBrtLPrn
       NeuRow = Me.lvwSel.Rows.Add
       With NeuRow
         .Add(strPerson)
-        .Add(Vnon)
+        .Add(Von)
         .Add(Bis)
         .Add("aktuell")
         .Add(CInt(2))
@@ -265,7 +265,7 @@ Public Class ucChldBrtLPrn
       With NeuRow
         .IsStrikeOut = True
         .Add(strPerson)
-        .Add(Vnon)
+        .Add(Von)
         .Add(Bis)
         .Add("storno")
         .Add(CInt(1))
