@@ -205,8 +205,8 @@ Public Class ucChldBrtLPrn
         .Add(Von)
         .Add(Bis)
         .Add("aktuell")
-        .Add(CInt(3))
-        .Add(CDbl(1385.26))
+        .Add(3)
+        .Add(1385.26)
       End With
 
       'Row1a
@@ -219,8 +219,8 @@ Public Class ucChldBrtLPrn
         .Add(Von)
         .Add(Bis)
         .Add("storno")
-        .Add(CInt(2))
-        .Add(CDbl(1137.54))
+        .Add(2)
+        .Add(1137.54)
       End With
 
       'Row2
@@ -231,8 +231,8 @@ Public Class ucChldBrtLPrn
         .Add(Von)
         .Add(Bis)
         .Add("storno")
-        .Add(CInt(1))
-        .Add(CDbl(2375.98))
+        .Add(1)
+        .Add(2375.98)
       End With
 
       strPerson = GetDrvrNme(_GtwAcc.ListOfPersons(3))
@@ -243,8 +243,8 @@ Public Class ucChldBrtLPrn
         .Add(Von)
         .Add(Bis)
         .Add("aktuell")
-        .Add(CInt(1))
-        .Add(CDbl(1546.28))
+        .Add(1)
+        .Add(1546.28)
       End With
 
       strPerson = GetDrvrNme(_GtwAcc.ListOfPersons(8))
@@ -255,8 +255,8 @@ Public Class ucChldBrtLPrn
         .Add(Von)
         .Add(Bis)
         .Add("aktuell")
-        .Add(CInt(2))
-        .Add(CDbl(1002.37))
+        .Add(2)
+        .Add(1002.37)
       End With
 
       strPerson = GetDrvrNme(_GtwAcc.ListOfPersons(8))
@@ -268,8 +268,8 @@ Public Class ucChldBrtLPrn
         .Add(Von)
         .Add(Bis)
         .Add("storno")
-        .Add(CInt(1))
-        .Add(CDbl(822.79))
+        .Add(1)
+        .Add(822.79)
       End With
 
     Catch ex As Exception
