@@ -33,9 +33,9 @@ Public Class ccQuavitoEinsatz
     Private Sub DrawTimes(ByVal Grf As Graphics)
         ' Nothing means no Graphics was passed in, so one is created here and disposed in Finally;
         ' a passed-in Graphics belongs to the caller and stays open.
-        Dim Disposeabe As Boolean = Grf Is Nothing
+        Dim Disposable As Boolean = Grf Is Nothing
         Try
-            If (Disposeabe) Then Grf = Me.CreateGraphics
+            If (Disposable) Then Grf = Me.CreateGraphics
             Dim TxtTmeTxt As String = String.Empty
             Dim StrFrmt As Drawing.StringFormat
             ' 0 To 24 gives 25 labels, so _RctRow needs indices 0 to 24; i = 7 gives "07:00".
@@ -47,14 +47,14 @@ Public Class ccQuavitoEinsatz
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString())
         Finally
-            If (Disposeabe) Then Grf.Dispose()
+            If (Disposable) Then Grf.Dispose()
         End Try
 
     End Sub
     Private Sub DrawHdr(ByVal Grf As Graphics)
-        Dim Disposeabe As Boolean = Grf Is Nothing
+        Dim Disposable As Boolean = Grf Is Nothing
         Try
-            If (Disposeabe) Then Grf = Me.CreateGraphics
+            If (Disposable) Then Grf = Me.CreateGraphics
             Dim StrFrmt As Drawing.StringFormat
             ' _HdrTxt and _RctHdr both need indices 0 to 7.
             For i As Integer = 0 To 7
@@ -64,15 +64,15 @@ Public Class ccQuavitoEinsatz
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString())
         Finally
-            If (Disposeabe) Then Grf.Dispose()
+            If (Disposable) Then Grf.Dispose()
         End Try
 
     End Sub
 
     Private Sub DrawGrid(ByVal Grf As Graphics)
-        Dim Disposeabe As Boolean = Grf Is Nothing
+        Dim Disposable As Boolean = Grf Is Nothing
         Try
-            If (Disposeabe) Then Grf = Me.CreateGraphics
+            If (Disposable) Then Grf = Me.CreateGraphics
             Grf.FillRectangle(Brushes.White, _RctDispl)
             Using LnePen As New Pen(Color.LightGray, 1)
                 ' Separators sit only at the right edges of columns 1 to 6, between the seven day
@@ -88,7 +88,7 @@ Public Class ccQuavitoEinsatz
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString())
         Finally
-            If (Disposeabe) Then Grf.Dispose()
+            If (Disposable) Then Grf.Dispose()
         End Try
     End Sub
 End Class
