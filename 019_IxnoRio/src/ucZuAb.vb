@@ -936,7 +936,7 @@ Partial Public Class ucZuAb
             BkItmBar = Nothing
             Dim BkItmTrans As New QuavitoShiftAddBookItem
             Dim AddStorno As Boolean = False
-            Dim ShitTxt As String = String.Empty
+            Dim BuchTxt As String = String.Empty
             Dim BfT As String = String.Empty
             If (ItemSel > -2) Then
                 BkItm.Date = CDate(Sht.StartDate)
@@ -953,11 +953,11 @@ Partial Public Class ucZuAb
                 End If
                 BkItm.AddDataFmt = "Mixed"
                 If (_ucBFHT.Visible) Then
-                    ShitTxt = _ucBFHT.txtBuch.Text
+                    BuchTxt = _ucBFHT.txtBuch.Text
                     BfT = _ucBFHT.QuavitoGetData()
                     BkItm.AddData &= vbCrLf & _ucBFHT.QuavitoGetData()
                 ElseIf (_ucPFHT.Visible) Then
-                    ShitTxt = _ucPFHT.txtBuch.Text()
+                    BuchTxt = _ucPFHT.txtBuch.Text()
                     BfT = _ucPFHT.QuavitoGetData
                     BkItm.AddData &= vbCrLf & _ucPFHT.QuavitoGetData()
                 End If
@@ -992,10 +992,10 @@ Partial Public Class ucZuAb
                         .Amount = .Amount * -1
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Ausbuchung Fehlfahrt"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         .AddData = (New QuavitoBookItemAddDataRelatedTrip(Trip, Sht)).ToDataLine(True)
@@ -1013,10 +1013,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Abzug für """ & _ucBFHT.txtBuch.Text & """"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         .RelationID = strRelID
@@ -1044,10 +1044,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = _ucBFHT.txtBuch.Text
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         If (cmbZhlg.SelectedIndex <> 0) Then
@@ -1063,10 +1063,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Ausbuchung Personenfahrt " & BkItm.VATRate.ToString("#0.0") & " % (" & cmbArt.Text & ")"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = -1
                     End With
@@ -1077,10 +1077,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Personenfahrt ohne Taxameter, weniger 50 km"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         If (cmbZhlg.SelectedIndex <> 0) Then
@@ -1109,10 +1109,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Personenfahrt weiter als 50 km mit Taxameter"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         .RelationID = "!=>" & strRelID
@@ -1128,10 +1128,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Personenfahrt weiter als 50 km ohne Taxameter"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         If (cmbZhlg.SelectedIndex <> 0) Then
@@ -1147,10 +1147,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Ausbuchung Krankenfahrt " & BkItm.VATRate.ToString("#0.0") & " % (" & cmbArt.Text & ")"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = -1
                     End With
@@ -1167,14 +1167,14 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             If (cmbArt.SelectedIndex = 8) Then
                                 .Labelling = "Krankenfahrt ohne Taxameter, kürzer 50 km"
                             Else
                                 .Labelling = "Krankenfahrt ohne Taxameter, weiter als 50 km"
                             End If
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         If (cmbZhlg.SelectedIndex <> 0) Then
@@ -1193,10 +1193,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Abzug für Krankenfahrt " & .VATRate.ToString("#0.0") & " % mit Taxameter (" & BkItm.Amount.ToString("#,##0.00") & ")"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         .RelationID = strRelID
@@ -1222,10 +1222,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Behindertenfahrt ohne USt."
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         If (cmbZhlg.SelectedIndex <> 0) Then
@@ -1252,10 +1252,10 @@ Partial Public Class ucZuAb
                         .VATRate = VatR.VatRates(.VatIDX)
                         .BasePrice = .Amount
                         .Quantity = 1
-                        If (ShitTxt.Length = 0) Then
+                        If (BuchTxt.Length = 0) Then
                             .Labelling = "Schülerfahrt (MwSt. " & .VATRate.ToString("#0.0") & ")"
                         Else
-                            .Labelling = ShitTxt
+                            .Labelling = BuchTxt
                         End If
                         .Multiplier = 1
                         If (cmbZhlg.SelectedIndex <> 0) Then
