@@ -279,7 +279,7 @@ Partial Public Class ucShiftInfo
             Dim prf As Decimal = 0
             Dim tmp As Decimal = 0
             Dim fzg As String = String.Empty
-            Dim krnz As String = String.Empty
+            Dim konz As String = String.Empty
 
             Dim pos As Integer = 0
             Dim posSep As Integer
@@ -292,9 +292,9 @@ Partial Public Class ucShiftInfo
                 If posSep > -1 Then
                     'quavito/xx
                     fzg = .VehicleInfo.Substring(0, posSep).Trim.ToUpper
-                    krnz = .VehicleInfo.Substring(posSep + 1, .VehicleInfo.Length - posSep - 1).Trim
+                    konz = .VehicleInfo.Substring(posSep + 1, .VehicleInfo.Length - posSep - 1).Trim
                 Else
-                    krnz = .VehicleInfo
+                    konz = .VehicleInfo
                     fzg = .VehicleInfo
                 End If
                 lblFhr.Text = .InfoDriverName
@@ -302,7 +302,7 @@ Partial Public Class ucShiftInfo
                 lblKennz.Text = fzg.ToUpper
                 lblKmBes.Text = .KmBes.Difference.ToString("#,##0.0")
                 lblKmTot.Text = .KmTot.Difference.ToString("#,##0.0")
-                lblKonz.Text = krnz
+                lblKonz.Text = konz
                 lblStart.Text = .StartDate.Date.ToString("dd/MM/yyyy HH:mm")
                 lblTour.Text = .Hirings.Difference.ToString("#,##0")
                 ' With both record keys present the shift is closed, and its totals come from the
