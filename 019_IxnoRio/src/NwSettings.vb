@@ -187,7 +187,7 @@ Friend Class NwSettings
       If _InitSvr Is Nothing Then _InitSvr = New RemoteServer
 
       If String.IsNullOrEmpty(_InitSvr.Address) Then _InitSvr.Address = "gateway.example"
-      If (_InitSvr.Port < 1) Or (_InitSvr.Port > 65535) Then _InitSvr.Port = 25552
+      If (_InitSvr.Port < 1) Or (_InitSvr.Port > 65535) Then _InitSvr.Port = GblAppSetting.SVRINITPORT
       Return _InitSvr
     End Get
   End Property
