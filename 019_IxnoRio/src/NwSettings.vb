@@ -186,7 +186,7 @@ Friend Class NwSettings
       ' repair reaches the file only if this getter ran first.
       If _InitSvr Is Nothing Then _InitSvr = New RemoteServer
 
-      If String.IsNullOrEmpty(_InitSvr.Address) Then _InitSvr.Address = "gateway.example"
+      If String.IsNullOrEmpty(_InitSvr.Address) Then _InitSvr.Address = GblAppSetting.SVRINITADRESS
       If (_InitSvr.Port < 1) Or (_InitSvr.Port > 65535) Then _InitSvr.Port = GblAppSetting.SVRINITPORT
       Return _InitSvr
     End Get
