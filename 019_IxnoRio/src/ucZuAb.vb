@@ -1535,7 +1535,7 @@ Partial Public Class ucZuAb
                                 ' text, then back to -1. The combo then shows the booked trip as
                                 ' text while listing only free trips.
                                 fht.DisplayMode = -1
-                                ipIdx = CType(fht, QuavitoTripItem)
+                                ipIdx = fht
                                 Exit For
                             End If
                         Next
