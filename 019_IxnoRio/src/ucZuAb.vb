@@ -1556,7 +1556,7 @@ Partial Public Class ucZuAb
                 For ipIdx = 0 To cmbZuord.Rows.Count - 1
                     If (Not cmbZuord.Rows.Item(ipIdx).ListItem(0).Value Is Nothing) Then
                         Try
-                            If CType(CType(cmbZuord.Rows.Item(ipIdx).ListItem(0).Value, QuavitoShiftAccountItemExt01), QuavitoShiftAccountItemExt01).IDint32 = lshtID Then
+                            If CType(cmbZuord.Rows.Item(ipIdx).ListItem(0).Value, QuavitoShiftAccountItemExt01).IDint32 = lshtID Then
                                 cmbZuord.SelectedIndex = ipIdx
                                 Exit For
                             End If
