@@ -1527,7 +1527,7 @@ Partial Public Class ucZuAb
             If (lftID > 0) Then
                 For Each ESht As QuavitoShiftAccountItemExt01 In _ShiftList
                     If (ESht.IDint32 = lshtID) Then
-                        Dim ipIdx As QuavitoTripItem = Nothing
+                        Dim BookedTrip As QuavitoTripItem = Nothing
                         For Each fht As QuavitoTripItem In ESht.Trips
                             If (fht.IDint32 = lftID) Then
                                 ' The booked trip is set to -1 so that the refill below leaves it
@@ -1535,15 +1535,15 @@ Partial Public Class ucZuAb
                                 ' text, then back to -1. The combo then shows the booked trip as
                                 ' text while listing only free trips.
                                 fht.DisplayMode = -1
-                                ipIdx = fht
+                                BookedTrip = fht
                                 Exit For
                             End If
                         Next
                         FillZuordFht(_CrntBookItem.Date, -1, False)
-                        If Not ipIdx Is Nothing Then
-                            ipIdx.DisplayMode = 2
-                            cmbZuord.Text = ipIdx.ToString()
-                            ipIdx.DisplayMode = -1
+                        If Not BookedTrip Is Nothing Then
+                            BookedTrip.DisplayMode = 2
+                            cmbZuord.Text = BookedTrip.ToString()
+                            BookedTrip.DisplayMode = -1
                         End If
                         Exit For
                     End If
