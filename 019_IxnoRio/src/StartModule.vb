@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Module StartModule
 
     Sub Main(ByVal args As String())
-        Dim quavitoIsIDE As Boolean = True
+        Dim quavitoNotIDE As Boolean = True
         Try
             Application.EnableVisualStyles()
             Dim arrCmdLineArgs() As String = Nothing
@@ -16,10 +16,10 @@ Module StartModule
                 For Each strTmp As String In arrCmdLineArgs
                     Dim strCmdLineArg As String = strTmp.ToLower.Trim
                     ' Arguments are trimmed and lower-cased, so "-N" also matches. It makes
-                    ' quavitoIsIDE False, so the updater step shows a message instead of
+                    ' quavitoNotIDE False, so the updater step shows a message instead of
                     ' launching.
                     If strCmdLineArg = "-n" Then
-                        quavitoIsIDE = False
+                        quavitoNotIDE = False
                     End If
                 Next
             Catch ex As Exception
@@ -110,7 +110,7 @@ Module StartModule
             End Try
             ' The updater starts only after the settings are saved and temp files are deleted.
             If m_QuavitoNwSettings.UpdateAndRestart Then
-                If quavitoIsIDE Then
+                If quavitoNotIDE Then
                     Process.Start("DorreNex.exe", "copyonly restart")
                 Else
                     MsgBox("Kein Update-Manager, da IDE!" & vbNewLine & vbNewLine & _
