@@ -1156,7 +1156,7 @@ Partial Public Class ucShiftInfoSel
                 Me.ShowRepairInfo()
             Else
                 If Not Me._GtwAcc.HandleRight("FtClt\1.0\Shift\HdlSpec") Then Exit Sub
-                If Me.IsItemBorrowed2(Me.ShiftDisp.SelectedRow) Then
+                If Me.IsItemBorrowed(Me.ShiftDisp.SelectedRow) Then
                     Me.ShowBorrowInfo()
                 Else
                     ' Flipped before the call so the new state is sent. Both flags are sent
@@ -1170,7 +1170,7 @@ Partial Public Class ucShiftInfoSel
                                           Me.tsmiTmWechsel.Checked) Then
                             ' On success the list cell and the row tag are updated locally instead
                             ' of reloading the list.
-                            Me.SetNewData2(Me.ShiftDisp.SelectedRow, CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow), Me.tsmiWerkst.Checked, Me.tsmiTmWechsel.Checked)
+                            Me.SetNewData(Me.ShiftDisp.SelectedRow, CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow), Me.tsmiWerkst.Checked, Me.tsmiTmWechsel.Checked)
                             Me.ShiftDisp.Refresh()
                         Else
                             ' The server refused the change, so the check mark goes back to the
@@ -1233,14 +1233,14 @@ Partial Public Class ucShiftInfoSel
             Me.ShowRepairInfo()
         Else
             If Not Me._GtwAcc.HandleRight("FtClt\1.0\Shift\HdlSpec") Then Exit Sub
-            If Me.IsItemBorrowed2(Me.ShiftDisp.SelectedRow) Then
+            If Me.IsItemBorrowed(Me.ShiftDisp.SelectedRow) Then
                 Me.ShowBorrowInfo()
             Else
                 Me.tsmiWerkst.Checked = Not Me.tsmiWerkst.Checked
                 With Me._GtwAcc
                     If .ShiftEditType(CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow).Field("ShiftID").GetInt32, _
                                       DateTime.Now, Me.tsmiWerkst.Checked, Me.tsmiTmWechsel.Checked) Then
-                        Me.SetNewData2(Me.ShiftDisp.SelectedRow, CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow), Me.tsmiWerkst.Checked, Me.tsmiTmWechsel.Checked)
+                        Me.SetNewData(Me.ShiftDisp.SelectedRow, CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow), Me.tsmiWerkst.Checked, Me.tsmiTmWechsel.Checked)
                         Me.ShiftDisp.Refresh()
                     Else
                         Me.tsmiWerkst.Checked = Not Me.tsmiWerkst.Checked
@@ -1306,7 +1306,7 @@ Partial Public Class ucShiftInfoSel
     ''' uses the same W-before-T order as FillList2. SelItm is changed in place, so later menu
     ''' openings and the PDF export see the new flags.
     ''' </summary>
-    Private Sub SetNewData2(ByVal LstRow As Weltenor.Common.Gui.QuavitoCcListRow, ByRef SelItm As ObleZa.Common.Server.Data.KsDataRow, ByVal Werkst As Boolean, ByVal TmWechsel As Boolean)
+    Private Sub SetNewData(ByVal LstRow As Weltenor.Common.Gui.QuavitoCcListRow, ByRef SelItm As ObleZa.Common.Server.Data.KsDataRow, ByVal Werkst As Boolean, ByVal TmWechsel As Boolean)
         Dim NewText As String = String.Empty
         Select Case True
             Case (Werkst And TmWechsel)
@@ -1346,7 +1346,7 @@ Partial Public Class ucShiftInfoSel
                         If Not Me.ShiftHasErrors(Me.ShiftDisp.SelectedRow) Then
                             ' A lent-out shift only raises the hint flag here; its ID is still
                             ' appended.
-                            If Me.IsLentExtern2(Me.ShiftDisp.SelectedRow) Then LentMsgShown = True
+                            If Me.IsLentExtern(Me.ShiftDisp.SelectedRow) Then LentMsgShown = True
                             Dim ListRow As ObleZa.Common.Server.Data.KsDataRow = CType(Me.ShiftDisp.SelectedRow.Tag, ObleZa.Common.Server.Data.KsDataRow)
                             ExprtPersStr.Append(ListRow.Field("ShiftID").GetInt32.ToString & ",")
 
@@ -1361,7 +1361,7 @@ Partial Public Class ucShiftInfoSel
                     Try
                         If Not Me.ShiftHasErrors(Itm) Then
                             If TypeOf (Itm.Tag) Is ObleZa.Common.Server.Data.KsDataRow Then
-                                If Me.IsLentExtern2(Itm) Then LentMsgShown = True
+                                If Me.IsLentExtern(Itm) Then LentMsgShown = True
                                 Dim ListRow As ObleZa.Common.Server.Data.KsDataRow = CType(Itm.Tag, ObleZa.Common.Server.Data.KsDataRow)
                                 ExprtPersStr.Append(ListRow.Field("ShiftID").GetInt32.ToString & ",")
                             Else
@@ -1441,10 +1441,10 @@ Partial Public Class ucShiftInfoSel
     End Function
 
     ''' <summary>
-    ''' True for any non-zero Leihe, which covers both directions. IsLentExtern2 is true only for
+    ''' True for any non-zero Leihe, which covers both directions. IsLentExtern is true only for
     ''' positive values.
     ''' </summary>
-    Private Function IsItemBorrowed2(ByVal Row As TmxCcListRow) As Boolean
+    Private Function IsItemBorrowed(ByVal Row As TmxCcListRow) As Boolean
         Try
             Dim SelItm As ObleZa.Common.Server.Data.KsDataRow = CType(Row.Tag, ObleZa.Common.Server.Data.KsDataRow)
             Return (SelItm.Field("Leihe").GetInt32 <> 0)
@@ -1453,7 +1453,7 @@ Partial Public Class ucShiftInfoSel
         End Try
     End Function
 
-    Private Function IsLentExtern2(ByVal Row As TmxCcListRow) As Boolean
+    Private Function IsLentExtern(ByVal Row As TmxCcListRow) As Boolean
         Try
             Dim SelItm As ObleZa.Common.Server.Data.KsDataRow = CType(Row.Tag, ObleZa.Common.Server.Data.KsDataRow)
             Return (SelItm.Field("Leihe").GetInt32 > 0)
