@@ -44,28 +44,28 @@ Public Class ucChildTermin
                 txtBez.Text = Term.Field(cTAGBEZ).GetString()
                 txtBez.Enabled = Term.Field(cTAGEDT).GetBoolean()
 
-                Dim ganz As Int32 = 0
+                Dim gelbe As Int32 = 0
                 Dim rote As Int32 = 0
 
                 ' A due year after 2099 means no deadline. The box shows 2100-01-01, its empty
                 ' value, and both lead times show as 0.
                 If Term.Field(cABLAUF).GetDateTime().Year > 2099 Then
                     txtDte.Value = New Date(2100, 1, 1)
-                    ganz = 0
+                    gelbe = 0
                     rote = 0
                 Else
                     txtDte.Value = Term.Field(cABLAUF).GetDateTime()
                     ' The lead time is due date minus warning date in whole days, rounded by CInt.
                     ' For example, due 20.03 and warned 13.03 gives 7.
-                    ganz = CInt(Term.Field(cABLAUF).GetDateTime().Subtract(Term.Field(cWARNGB).GetDateTime()).TotalDays)
+                    gelbe = CInt(Term.Field(cABLAUF).GetDateTime().Subtract(Term.Field(cWARNGB).GetDateTime()).TotalDays)
                     rote = CInt(Term.Field(cABLAUF).GetDateTime().Subtract(Term.Field(cWARNRT).GetDateTime()).TotalDays)
                 End If
                 ' A warning date after the due date gives a negative lead time, which is shown as
                 ' 0.
-                If ganz < 0 Then ganz = 0
+                If gelbe < 0 Then gelbe = 0
                 If rote < 0 Then rote = 0
 
-                txtWrn1.Value = ganz
+                txtWrn1.Value = gelbe
                 txtWrn2.Value = rote
             Else
                 Return False
