@@ -137,7 +137,7 @@ Public Class ucChld_ExpLxwQuavaria
 
     Private Sub btnExport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExport.Click
         Try
-            Dim De As Boolean = False
+            Dim BlobMoved As Boolean = False
             Dim MldTxt As String = String.Empty
             Dim ExportFile As FileInfo = Nothing
 
@@ -232,10 +232,10 @@ Public Class ucChld_ExpLxwQuavaria
                     Case "BLOB!KassenExport".ToLower
 
                         ' Datei aus dem BLOB kopieren:
-                        De = gwa.BlobMove(CType(gwa.Result, String), Me.tmxTxtFile.Text)
+                        BlobMoved = gwa.BlobMove(CType(gwa.Result, String), Me.tmxTxtFile.Text)
 
                         ' Nothing is reported on success, because the written file is the result.
-                        If De Then
+                        If BlobMoved Then
                             ' Kopier- bzw. Speicheraktion war erfolgreich, der Anwender kann über die Existenz der Datei entscheiden
                         Else
                             ' Blob konnte nicht kopiert werden
