@@ -340,23 +340,23 @@ Friend Class ucPersSel
                             End With
                         End If                                      ' with new person
 
-                        Dim myFWX As QuavitoSelectionItem
+                        Dim mySelItem As QuavitoSelectionItem
                         Dim myVal As Integer
-                        For Each myFWX In myResCol              ' fill the list
+                        For Each mySelItem In myResCol              ' fill the list
                             ' -1 is kept when the text has no "(...)" pair.
                             myVal = -1
                             Try
                                 ' The number column takes the integer between the last "(" and the
                                 ' last ")" of the text, e.g. "Name (1234)" gives 1234. Non-numeric
                                 ' content such as "()" or "(abc)" falls back to ValueNumeric.
-                                Dim tempStr As String = myFWX.ToString        ' format should be "FahrerNrX (Fahrername)"
+                                Dim tempStr As String = mySelItem.ToString        ' format should be "FahrerNrX (Fahrername)"
                                 Dim StartPos As Integer = tempStr.LastIndexOf("(")
                                 Dim EndPos As Integer = tempStr.LastIndexOf(")")
                                 ' StartPos < EndPos keeps the Substring length at zero or more.
                                 If ((StartPos > -1) And (EndPos > -1) And (StartPos < EndPos)) Then
                                     Dim tempStr1 As String = tempStr.Substring(StartPos + 1, (EndPos - StartPos) - 1)
                                     If Not Integer.TryParse(tempStr1, myVal) Then
-                                        myVal = myFWX.ValueNumeric
+                                        myVal = mySelItem.ValueNumeric
                                     End If
 
                                 End If
@@ -366,19 +366,19 @@ Friend Class ucPersSel
 
                             myRow = lvwSel.Rows.Add
                             With myRow
-                                .Tag = myFWX.MyClone
+                                .Tag = mySelItem.MyClone
                                 .Add(myVal)
                                 ' An item with IDint32 0 shows a fixed placeholder instead of its
                                 ' own text.
-                                If myFWX.IDint32 = 0 Then
+                                If mySelItem.IDint32 = 0 Then
                                     .Add("<nicht zugeordnet>")
                                 Else
-                                    .Add(myFWX.ToString)
+                                    .Add(mySelItem.ToString)
                                 End If
 
                                 ' Deleted employees appear only when _WithDel is set. Their name
                                 ' cell is struck out, based on the name column's row font.
-                                If myFWX.IsDeleted Then
+                                If mySelItem.IsDeleted Then
                                     myItem = .ListItem(1)
                                     With myItem
                                         .UseStandardFont = False
