@@ -571,8 +571,7 @@ Public Class ucFhrAbr
     Private Sub ShiftSelect_TmxSelectionChanged(ByVal Sender As Object, ByVal e As TmxGuiCommonEventArgsOld) Handles _AbrShtSel.QuavitoSelectionChanged
         Try
             tmxMove.TmxPrevEnabled = True
-            Dim i As Integer = CInt(e.EventData)
-            If i > 0 Then
+            If CInt(e.EventData) > 0 Then
                 tmxStep.QuavitoEnable("3;4;5;6") 'Sichern und Drucken sind außerhalb!
                 tmxMove.TmxNextEnabled = True
             Else
