@@ -227,8 +227,7 @@ Partial Public Class ucFzgAktiv
     ''' but still refill the list.
     ''' </summary>
     Private Sub lvwSel_QuavitoHeaderClicked(ByVal Sender As Object, ByRef e As QuavitoCcListHdrEventArgs) Handles lvwSel.QuavitoHeaderClicked
-        Dim MyIdx As Integer = e.Column.ColumnIDX
-        Select Case MyIdx
+        Select Case e.Column.ColumnIDX
             Case 0 'Konzstat
                 lvwSel.Headers(1).SortMode = QuavitoCcListSortMode.NotSortable
                 lvwSel.Headers(2).SortMode = QuavitoCcListSortMode.NotSortable
