@@ -930,8 +930,7 @@ Partial Public Class ucZuAb
                 Res = False
                 Exit Function
             End If
-            Dim uid As Guid = Guid.NewGuid
-            Dim strRelID As String = uid.ToString
+            Dim strRelID As String = Guid.NewGuid.ToString
             Dim BkItmBar As QuavitoShiftAddBookItem
             BkItmBar = Nothing
             Dim BkItmTrans As New QuavitoShiftAddBookItem
