@@ -641,8 +641,7 @@ Public Class ucLohn
             Dim EditMode As Integer = 0
             Dim ModeEdit As Boolean = False
             ' ColumnIDX indexes the row items in the same order as the headers.
-            Dim tLIt As Weltenor.Common.Gui.QuavitoCcListItem = e.Row.ListItem(e.Column.ColumnIDX)
-            Dim vls As Decimal = tLIt.Value
+            Dim vls As Decimal = e.Row.ListItem(e.Column.ColumnIDX).Value
             Dim sht As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.TmxShiftAccountItemExt01 = e.Row.Tag
             Dim bkBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
             Dim CloneBitm As Weltenor.Common.DataAcc.DataTransportClasses.ShiftTripMovement.QuavitoShiftAddBookItem = Nothing
