@@ -64,8 +64,7 @@ Module StartModule
                 ' s, the loop sleeps about 3 more seconds in 100 ms steps.
                 Do
                     System.Threading.Thread.Sleep(100)
-                    Dim nowTime As Date = Now
-                    diff = nowTime.Subtract(startTime)
+                    diff = Now.Subtract(startTime)
                 Loop While diff.TotalSeconds <= 5
                 scrn.Close()
                 scrn = Nothing
