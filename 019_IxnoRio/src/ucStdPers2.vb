@@ -270,8 +270,7 @@ Public Class ucStdPers2
                     ' Answering No restores the old key, so the loaded data and _PersDbID agree
                     ' again.
                     If _CrntData.IDint32 <> _PersDbID Then
-                        Dim xs As Boolean = QuavitoMsgBox.ShowYesNo(Me, "Sollen die bisher eingegebenen Änderungen verworfen werden?", "Wechsel des Fahrers!", ucQuavitoMsg.SymbolMode.Question) = MsgBoxResult.Yes
-                        If xs Then
+                        If QuavitoMsgBox.ShowYesNo(Me, "Sollen die bisher eingegebenen Änderungen verworfen werden?", "Wechsel des Fahrers!", ucQuavitoMsg.SymbolMode.Question) = MsgBoxResult.Yes Then
                             _CrntData = GetNewPersData(_PersDbID)
                         Else
                             '--- keep the current person ---
