@@ -938,7 +938,7 @@ Partial Public Class ucZuAb
             Dim BuchTxt As String = String.Empty
             Dim BfT As String = String.Empty
             If (ItemSel > -2) Then
-                BkItm.Date = CDate(Sht.StartDate)
+                BkItm.Date = Sht.StartDate
                 If (Trip Is Nothing) Then
                     BkItm.AddData = New QuavitoBookItemAddDataRelatedShift(Sht).ToDataLine(True)
                 Else
@@ -1005,7 +1005,7 @@ Partial Public Class ucZuAb
                     ' GUID, which makes it the group head.
                     BkItmBar = New QuavitoShiftAddBookItem
                     With BkItmBar
-                        .Date = CDate(Sht.StartDate)
+                        .Date = Sht.StartDate
                         .Amount = BkItm.Amount * -1
                         .fkDataTypeID = 1102
                         .VatIDX = 2
@@ -1091,7 +1091,7 @@ Partial Public Class ucZuAb
                 Case 5 ' Personenfahrt 19% laut Taxameter
                     BkItmBar = New QuavitoShiftAddBookItem
                     With BkItmBar
-                        .Date = CDate(Sht.StartDate)
+                        .Date = Sht.StartDate
                         .Amount = BkItm.Amount * -1
                         .fkDataTypeID = 1102
                         .VatIDX = 2
@@ -1185,7 +1185,7 @@ Partial Public Class ucZuAb
                 Case 9 ' Krankenfahrt 19% laut Taxameter
                     BkItmBar = New QuavitoShiftAddBookItem
                     With BkItmBar
-                        .Date = CDate(Sht.StartDate)
+                        .Date = Sht.StartDate
                         .Amount = BkItm.Amount * -1
                         .fkDataTypeID = 1102
                         .VatIDX = 2
