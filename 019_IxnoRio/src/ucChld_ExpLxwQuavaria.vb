@@ -49,7 +49,7 @@ Public Class ucChld_ExpLxwQuavaria
                 chkKopfz.Checked = .KopfZeilen
                 chkDatUeber.Checked = .ExpDatUeberschr
                 tmxTxtFile.Text = .ExportDatei
-                txtDteBDat.Value = CDate(Now.Date)
+                txtDteBDat.Value = Now.Date
                 txtDteBDat.Format = "dd/MM/yyyy"
 
             End With
