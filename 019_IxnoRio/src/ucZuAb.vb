@@ -535,7 +535,7 @@ Partial Public Class ucZuAb
     ''' </summary>
     Private Sub FillSelectedComboData(ByVal Expand As Boolean)
         _TestData &= "FillSelectedComboData-2a: " & cmbZhlg.CanSelect.ToString() & vbCrLf
-        Dim SelKZ As Integer = CInt(cmbArt.SelectedIndex)
+        Dim SelKZ As Integer = cmbArt.SelectedIndex
         Dim Datum As Date = Nothing
         Dim Betrag As Decimal = Nothing
         Try
