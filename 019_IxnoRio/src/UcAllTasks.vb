@@ -17,7 +17,7 @@ Public Class UcAllTasks
                 If Not _HooveredItem.Equals(e.Item) Then
                     _HooveredItem.ImageKey = _HooveredOrgImage
                     _HooveredItem = Nothing
-                    _HooveredItem = CType(e.Item, ListViewItem)
+                    _HooveredItem = e.Item
                     _HooveredOrgImage = e.Item.ImageKey
                     ' Every tile key needs a matching "_A" image in imgLstLage2, so "PrgUpd2"
                     ' becomes "PrgUpd2_A". The previous item has already been restored above
@@ -35,7 +35,7 @@ Public Class UcAllTasks
                     End Try
                 End If
             Else
-                _HooveredItem = CType(e.Item, ListViewItem)
+                _HooveredItem = e.Item
                 _HooveredOrgImage = e.Item.ImageKey
                 e.Item.ImageKey = e.Item.ImageKey + "_A"
             End If
