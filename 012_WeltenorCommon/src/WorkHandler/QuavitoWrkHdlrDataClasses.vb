@@ -552,6 +552,7 @@ Namespace WorkHandler
             End If
             strm = New IO.MemoryStream(Convert.FromBase64String(Data))
             Fmt = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            Fmt.Binder = New WHdataItemBinder()
             strm.Position = 0
             _Data = Fmt.Deserialize(strm)
             Return True
@@ -560,6 +561,18 @@ Namespace WorkHandler
             Return False
          End Try
       End Function
+
+      'only the work handler's own data classes may be created from a data string
+      Private NotInheritable Class WHdataItemBinder
+         Inherits System.Runtime.Serialization.SerializationBinder
+
+         Public Overrides Function BindToType(ByVal asmName As String, ByVal tpName As String) As Type
+            If tpName = GetType(QuavitoWrkHdlrDtaError).FullName Then Return GetType(QuavitoWrkHdlrDtaError)
+            If tpName = GetType(QuavitoWrkHdlrDtaMessage).FullName Then Return GetType(QuavitoWrkHdlrDtaMessage)
+            If tpName = GetType(QuavitoWrkHdlrDtaProgress).FullName Then Return GetType(QuavitoWrkHdlrDtaProgress)
+            Throw New System.Runtime.Serialization.SerializationException("Unexpected type: " & tpName)
+         End Function
+      End Class
 #End Region
 
    End Class
