@@ -541,6 +541,7 @@ Public Class QuavitoTranspDataEntry
             Dim ret As Object = Nothing
             If Me.Encoding.ToUpper.Equals("B") Then
                 Dim bf As New BinaryFormatter
+                bf.Binder = New TranspDataBinder()
                 Dim ser As IO.MemoryStream = New IO.MemoryStream(Me.DataBin)
                 ser.Position = 0
                 ret = bf.Deserialize(ser)
@@ -558,6 +559,17 @@ Public Class QuavitoTranspDataEntry
             Return Nothing
         End Try
     End Function
+
+    'no caller stores a class in an entry: only simple values (primitives, String, Date, Decimal, TimeSpan) may be created from its data
+    Private NotInheritable Class TranspDataBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+
+        Public Overrides Function BindToType(ByVal asmName As String, ByVal tpName As String) As Type
+            Dim tp As Type = Type.GetType(tpName, False)
+            If tp IsNot Nothing AndAlso (tp.IsPrimitive OrElse tp Is GetType(String) OrElse tp Is GetType(Date) OrElse tp Is GetType(Decimal) OrElse tp Is GetType(TimeSpan)) Then Return tp
+            Throw New System.Runtime.Serialization.SerializationException("Unexpected type: " & tpName)
+        End Function
+    End Class
 
 #End Region
 
