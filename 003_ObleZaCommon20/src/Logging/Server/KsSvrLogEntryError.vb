@@ -323,7 +323,7 @@ Namespace Logging.Server
         End Function
 
         ' Only exception types and the simple types they carry may be restored
-        Private Class ExceptTypeBinder
+        Public Class ExceptTypeBinder
             Inherits SerializationBinder
 
             Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type

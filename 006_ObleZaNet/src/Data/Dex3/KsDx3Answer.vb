@@ -74,6 +74,7 @@ Namespace Data.Dex3
           xMem = New MemoryStream(xByte)
           xMem.Position = 0
           xBinFormat = New BinaryFormatter()
+          xBinFormat.Binder = New ObleZa.Common20.Logging.Server.KsSvrLogEntryError.ExceptTypeBinder()
           _Excpt = CType(xBinFormat.Deserialize(xMem), Exception)
         End If
         '
