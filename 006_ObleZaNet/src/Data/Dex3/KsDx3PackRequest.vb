@@ -170,6 +170,7 @@ Public Class KsDx3PackRequest
   ''' Paket = kssvr.Read20Rqst(tmt)
   ''' Dim t As (gleicher Objekttyp wie Obj mit OBJ gefüllt wurde)
   ''' t = CType(Paket.ReadNextObject(), Millipde2)
+  ''' ReadNextObject reads back only simple values (primitives, String, Date, Decimal, TimeSpan) and their arrays; any other object is refused.
   ''' </remarks>
   Public Function AppendObject(ByVal Obj As Object, _
     ByVal Override As Boolean) As Boolean
@@ -307,12 +308,14 @@ Public Class KsDx3PackRequest
   ''' Paket = kssvr.Read20Rqst(tmt)
   ''' Dim t As (gleicher Objekttyp wie Obj mit OBJ gefüllt wurde)
   ''' t = CType(Paket.ReadNextObject(), Millipde2)
+  ''' ReadNextObject reads back only simple values (primitives, String, Date, Decimal, TimeSpan) and their arrays; any other object is refused.
   ''' </remarks>
   Public Function ReadNextObject() As Object
     Try
       ReadNextObject = Nothing
       If _Data Is Nothing Then Return Nothing
       Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+      bf.Binder = New PayloadObjBinder
       ReadNextObject = bf.Deserialize(_Data)
     Catch ex As Exception
       _LastExcpt = ex
@@ -345,6 +348,21 @@ Public Class KsDx3PackRequest
       HandleOverride = False
     End Try
   End Function
+
+  ''' <summary>
+  ''' Nothing in the project appends an object (AppendObject), so ReadNextObject of the request
+  ''' and the response reads only simple values: primitives, String, Date, Decimal, TimeSpan and
+  ''' their arrays.
+  ''' </summary>
+  Friend NotInheritable Class PayloadObjBinder
+    Inherits System.Runtime.Serialization.SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+      Dim tp As Type = Type.GetType(typeName, False)
+      If tp IsNot Nothing AndAlso (tp.IsPrimitive OrElse tp Is GetType(String) OrElse tp Is GetType(Date) OrElse tp Is GetType(Decimal) OrElse tp Is GetType(TimeSpan)) Then Return tp
+      Throw New System.Runtime.Serialization.SerializationException(typeName)
+    End Function
+  End Class
 
 #End Region
 
