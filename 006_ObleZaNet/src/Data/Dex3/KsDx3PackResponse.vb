@@ -170,6 +170,7 @@ Public Class KsDx3PackResponse
   ''' Paket = kssvr.Read20Rqst(tmt)
   ''' Dim t As (gleicher Objekttyp wie Obj mit OBJ gefüllt wurde)
   ''' t = CType(Paket.ReadNextObject(), Millipde2)
+  ''' ReadNextObject reads back only simple values (primitives, String, Date, Decimal, TimeSpan) and their arrays; any other object is refused.
   ''' </remarks>
   Public Function AppendObject(ByVal Obj As Object, _
     ByVal Override As Boolean) As Boolean
@@ -307,12 +308,14 @@ Public Class KsDx3PackResponse
   ''' Paket = kssvr.Read20Rqst(tmt)
   ''' Dim t As (gleicher Objekttyp wie Obj mit OBJ gefüllt wurde)
   ''' t = CType(Paket.ReadNextObject(), Millipde2)
+  ''' ReadNextObject reads back only simple values (primitives, String, Date, Decimal, TimeSpan) and their arrays; any other object is refused.
   ''' </remarks>
   Public Function ReadNextObject() As Object
     Try
       ReadNextObject = Nothing
       If _Data Is Nothing Then Return Nothing
       Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+      bf.Binder = New KsDx3PackRequest.PayloadObjBinder
       ReadNextObject = bf.Deserialize(_Data)
     Catch ex As Exception
       _LastExcpt = ex
