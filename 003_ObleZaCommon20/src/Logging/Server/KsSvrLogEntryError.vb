@@ -331,7 +331,7 @@ Namespace Logging.Server
                 If xType IsNot Nothing Then
                     If GetType(Exception).IsAssignableFrom(xType) OrElse xType.IsPrimitive _
                     OrElse xType Is GetType(String) OrElse xType Is GetType(Hashtable) _
-                    OrElse xType.FullName = "System.Collections.ListDictionaryInternal" _
+                    OrElse xType.FullName.StartsWith("System.Collections.ListDictionaryInternal") _
                     OrElse (xType.IsArray AndAlso xType.GetElementType.IsPrimitive) Then
                         Return xType
                     End If
