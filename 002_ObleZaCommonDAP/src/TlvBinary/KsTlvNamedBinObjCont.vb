@@ -128,6 +128,7 @@ Namespace TlvBinary
                 Try
                     MS = New MemoryStream(TagDict.GetTag(Of KsTlvBinArray)("Data").Value)
                     MS.Position = 0
+                    FMT.Binder = New KsTlvObjContBinder(GetType(T))
                     Return CType(FMT.Deserialize(MS), T)
 
                 Catch ex As Exception
@@ -183,5 +184,31 @@ Namespace TlvBinary
 
 #End Region
 
+    End Class
+
+    ''' <summary>
+    ''' Admits only T (and types derived from it) for a container of T; for an Exception container also
+    ''' the Data dictionary types of the exception graph. Any other type throws SerializationException.
+    ''' </summary>
+    Friend NotInheritable Class KsTlvObjContBinder
+        Inherits Runtime.Serialization.SerializationBinder
+
+        Private ReadOnly RootType As Type
+
+        Public Sub New(ByVal RootType As Type)
+            Me.RootType = RootType
+        End Sub
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim xType As Type = Type.GetType(typeName & ", " & assemblyName, False)
+            If xType IsNot Nothing Then
+                If RootType.IsAssignableFrom(xType) OrElse (GetType(Exception).IsAssignableFrom(RootType) _
+                AndAlso (xType.FullName = "System.Collections.ListDictionaryInternal" _
+                OrElse xType.FullName = "System.Collections.ListDictionaryInternal+DictionaryNode")) Then
+                    Return xType
+                End If
+            End If
+            Throw New Runtime.Serialization.SerializationException("Type not allowed: " & typeName)
+        End Function
     End Class
 End Namespace
