@@ -819,6 +819,7 @@ Namespace TlvBinary
                 Try
                     Me.MS = New MemoryStream(GetDataBytes)
                     MS.Position = 0
+                    FMT.Binder = New KsTlvObjContBinder(GetType(T))
                     Return CType(FMT.Deserialize(MS), T)
                 Catch ex As Exception
                     Return Nothing
