@@ -102,6 +102,7 @@ Public Class QuavitoBorrowCabCol
   Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoBorrowCabCol
     Try
       Dim bf As New BinaryFormatter
+      bf.Binder = New BorrowCabBinder
 
       MS.Position = 0
       Return CType(bf.Deserialize(MS), QuavitoBorrowCabCol)
@@ -109,6 +110,18 @@ Public Class QuavitoBorrowCabCol
       Return Nothing
     End Try
   End Function
+
+  ' Also used by QuavitoBorrowCab.Deserial: a borrow cab's types are a part of the collection's.
+  Friend NotInheritable Class BorrowCabBinder
+    Inherits System.Runtime.Serialization.SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+      For Each t As Type In New Type() {GetType(QuavitoBorrowCabCol), GetType(QuavitoBorrowCab), GetType(ArrayList), GetType(Object)}
+        If typeName = t.FullName Then Return t
+      Next
+      Throw New System.Runtime.Serialization.SerializationException("Type not allowed: " & typeName)
+    End Function
+  End Class
 
 
 End Class
