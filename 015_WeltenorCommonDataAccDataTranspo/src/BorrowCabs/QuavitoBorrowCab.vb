@@ -131,6 +131,7 @@ Public Class QuavitoBorrowCab
   Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoBorrowCab
     Try
       Dim bf As New BinaryFormatter
+      bf.Binder = New QuavitoBorrowCabCol.BorrowCabBinder
 
       MS.Position = 0
       Return CType(bf.Deserialize(MS), QuavitoBorrowCab)
