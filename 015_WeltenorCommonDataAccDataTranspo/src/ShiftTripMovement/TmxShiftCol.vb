@@ -225,12 +225,26 @@ Namespace ShiftTripMovement
       Public Shared Function Deserial(ByVal MS As IO.MemoryStream) As TmxShiftCol
          Try
             Dim bf As New Binary.BinaryFormatter
+            bf.Binder = New ShiftColBinder
             MS.Position = 0
             Return (CType(bf.Deserialize(MS), TmxShiftCol))
          Catch ex As Exception
             Return (Nothing)
          End Try
       End Function
+
+      ''' <summary>Admits only the types of a shift collection: shifts with their dates, figures, trips and booking items.</summary>
+      Private NotInheritable Class ShiftColBinder
+         Inherits System.Runtime.Serialization.SerializationBinder
+         Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            For Each t As Type In New Type() {GetType(TmxShiftCol), GetType(TmxShiftItem), GetType(QuavitoShiftDateItem), GetType(QuavitoShiftDiffMoneyItem), _
+                  GetType(TmxTripCol), GetType(QuavitoTripItem), GetType(QuavitoShiftAddBookItemCol), GetType(QuavitoShiftAddBookItemCol.TmxBookItemColMode), _
+                  GetType(TmxShiftAddBookItem), GetType(ArrayList), GetType(Object)}
+               If typeName = t.FullName Then Return (t)
+            Next
+            Throw New System.Runtime.Serialization.SerializationException("Type not allowed: " & typeName)
+         End Function
+      End Class
 
    End Class
 #End Region 'Helper classes
