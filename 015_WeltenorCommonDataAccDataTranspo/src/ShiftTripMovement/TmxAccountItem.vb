@@ -316,12 +316,30 @@ Namespace ShiftTripMovement
         Public Shared Function Deserial(ByVal MS As MemoryStream) As TmxAccountItem
             Try
                 Dim bf1 As BinaryFormatter = New BinaryFormatter
+                bf1.Binder = New AccountBinder
                 MS.Position = 0
                 Return CType(bf1.Deserialize(MS), TmxAccountItem)
             Catch ex As Exception
                 Return Nothing
             End Try
         End Function
+
+        ''' <summary>
+        ''' Admits only the types of an account: its shifts (TmxShiftAccountList) with their trips and booking
+        ''' items. Also used by TmxShiftAccountList.Deserial, whose types are a part of these.
+        ''' </summary>
+        Friend NotInheritable Class AccountBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                For Each t As Type In New Type() {GetType(TmxAccountItemList), GetType(TmxAccountItem), GetType(TmxAccountItemExt01), GetType(TmxAccountItem()), _
+                        GetType(TmxShiftAccountList), GetType(TmxShiftAccountListExt01), GetType(TmxShiftAccountItem), GetType(TmxShiftAccountItemExt01), _
+                        GetType(TmxShiftAccountItem()), GetType(TmxShiftDiffMoneyItem), GetType(TmxTripCol), GetType(QuavitoTripItem), GetType(TmxShiftAddBookItemCol), _
+                        GetType(TmxShiftAddBookItemCol.TmxBookItemColMode), GetType(TmxShiftAddBookItem), GetType(ArrayList), GetType(Object)}
+                    If typeName = t.FullName Then Return t
+                Next
+                Throw New System.Runtime.Serialization.SerializationException("Type not allowed: " & typeName)
+            End Function
+        End Class
 
         '
         ' compare implementation
@@ -405,6 +423,7 @@ Namespace ShiftTripMovement
         Public Shared Shadows Function Deserial(ByVal MS As MemoryStream) As TmxAccountItem
             Try
                 Dim bf1 As BinaryFormatter = New BinaryFormatter
+                bf1.Binder = New AccountBinder
                 MS.Position = 0
                 Return CType(bf1.Deserialize(MS), TmxAccountItem)
             Catch ex As Exception
@@ -429,6 +448,7 @@ Namespace ShiftTripMovement
         Public Shared Function DeserialExt(ByVal MS As MemoryStream) As TmxAccountItemExt01
             Try
                 Dim bf1 As BinaryFormatter = New BinaryFormatter
+                bf1.Binder = New AccountBinder
                 MS.Position = 0
                 Return CType(bf1.Deserialize(MS), TmxAccountItemExt01)
             Catch ex As Exception
@@ -540,6 +560,7 @@ Namespace ShiftTripMovement
         Public Shared Function Deserial(ByVal MS As MemoryStream) As TmxAccountItemList
             Try
                 Dim bf1 As BinaryFormatter = New BinaryFormatter
+                bf1.Binder = New TmxAccountItem.AccountBinder
                 MS.Position = 0
                 Return CType(bf1.Deserialize(MS), TmxAccountItemList)
             Catch ex As Exception
