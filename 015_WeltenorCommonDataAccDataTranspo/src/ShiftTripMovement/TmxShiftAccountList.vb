@@ -304,6 +304,7 @@ Public Class TmxShiftAccountList
         Try
             '<---- Klassendefinition /Schlüssel anpassen
             Dim binForm As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            binForm.Binder = New TmxAccountItem.AccountBinder
             MS.Position = 0
             Return DirectCast(binForm.Deserialize(MS), TmxShiftAccountList)
             '---->
