@@ -455,6 +455,7 @@ Namespace Personal
     Public Shared Function Deserial(ByVal MS As MemoryStream) As TmxPersonItem
       Try
         Dim BinFormatter As New BinaryFormatter
+        BinFormatter.Binder = New PersonalBinder
         MS.Position = 0
         Return CType(BinFormatter.Deserialize(MS), TmxPersonItem)
       Catch ex As System.Exception
@@ -613,6 +614,25 @@ Namespace Personal
         Return False
       End Try
     End Function
+    '----------------------------------------------------------------------------------------------------------------------------
+    ''' <summary>
+    ''' Used by the Deserial of the person, address and communication items and of their collections: only these
+    ''' classes, the TLV string and boolean fields (and their arrays) of the address and communication items, the
+    ''' ArrayList inside CollectionBase and System.Object may be read; any other type throws.
+    ''' </summary>
+    Friend NotInheritable Class PersonalBinder
+      Inherits Runtime.Serialization.SerializationBinder
+
+      Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        For Each T As Type In New Type() {GetType(TmxPersonItem), GetType(QuavitoPersonCol), GetType(QuavitoAddressItem), _
+                                          GetType(TmxAddressItemCol), GetType(TmxCommItem), GetType(KsTlvBinUCStr), _
+                                          GetType(KsTlvBinUCStr()), GetType(KsTlvBinBoolean), GetType(KsTlvBinBoolean()), _
+                                          GetType(ArrayList), GetType(Object)}
+          If typeName = T.FullName Then Return T
+        Next
+        Throw New Runtime.Serialization.SerializationException(typeName)
+      End Function
+    End Class
     '----------------------------------------------------------------------------------------------------------------------------
 
   End Class
