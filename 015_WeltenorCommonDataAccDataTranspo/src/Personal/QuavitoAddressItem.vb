@@ -438,6 +438,7 @@ Namespace Personal
 		Public Shared Function Deserial(ByVal MS As IO.MemoryStream) As QuavitoAddressItem
 			Try
 				Dim xBF As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+				xBF.Binder = New TmxPersonItem.PersonalBinder
 				MS.Position = 0
 				Return xBF.Deserialize(MS)
 			Catch ex As Exception
