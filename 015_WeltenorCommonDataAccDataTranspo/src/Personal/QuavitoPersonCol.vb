@@ -323,6 +323,7 @@ Namespace Personal
             ' deserialisieren 
             Try
                 Dim Formatter As New BinaryFormatter
+                Formatter.Binder = New TmxPersonItem.PersonalBinder
                 MS.Position = 0
                 Deserial = CType(Formatter.Deserialize(MS), QuavitoPersonCol)
             Catch ex As Exception
