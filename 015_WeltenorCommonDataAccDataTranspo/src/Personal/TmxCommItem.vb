@@ -380,6 +380,7 @@ Public Class TmxCommItem
     Public Shared Function Deserial(ByVal MS As MemoryStream) As TmxCommItem
         Try
             Dim BF As New BinaryFormatter()
+            BF.Binder = New TmxPersonItem.PersonalBinder
             MS.Position = 0
             Return BF.Deserialize(MS)
         Catch ex As Exception
