@@ -674,6 +674,7 @@ Namespace ShiftTripMovement
         Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoShiftItem
             Try
                 Dim bFormatter As BinaryFormatter = New BinaryFormatter
+                bFormatter.Binder = New TmxShiftCol.ShiftColBinder
                 MS.Position = 0
                 Deserial = CType(bFormatter.Deserialize(MS), QuavitoShiftItem)
             Catch ex As Exception

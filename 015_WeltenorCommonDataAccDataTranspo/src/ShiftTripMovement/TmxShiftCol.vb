@@ -233,8 +233,8 @@ Namespace ShiftTripMovement
          End Try
       End Function
 
-      ''' <summary>Admits only the types of a shift collection: shifts with their dates, figures, trips and booking items.</summary>
-      Private NotInheritable Class ShiftColBinder
+      ''' <summary>Admits only the types of a shift collection: shifts with their dates, figures, trips and booking items. Also used by QuavitoShiftItem.Deserial.</summary>
+      Friend NotInheritable Class ShiftColBinder
          Inherits System.Runtime.Serialization.SerializationBinder
          Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
             For Each t As Type In New Type() {GetType(TmxShiftCol), GetType(TmxShiftItem), GetType(QuavitoShiftDateItem), GetType(QuavitoShiftDiffMoneyItem), _
