@@ -634,6 +634,7 @@ Namespace ShiftTripMovement
             Dim retval As TmxShiftAddBookItemCol
             Try
                 Dim myBinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                myBinaryFormatter.Binder = New TmxAccountItem.AccountBinder
                 MS.Position = 0
                 retval = myBinaryFormatter.Deserialize(MS)
             Catch ex As Exception
