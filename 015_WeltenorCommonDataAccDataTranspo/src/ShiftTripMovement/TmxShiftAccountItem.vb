@@ -919,6 +919,7 @@ Namespace ShiftTripMovement
             Try
                 'neuen Formatter erstellen
                 Dim BinFormat As New BinaryFormatter
+                BinFormat.Binder = New TmxAccountItem.AccountBinder
                 'Speicher zurücksetzen
                 MS.Position = 0
                 'Binärformat in Klasse wandeln
