@@ -99,6 +99,7 @@ Public Class TmxShiftAccountItemExt01
         Try
             '<---- Klassendefinition /Schlüssel anpassen
             Dim binForm As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            binForm.Binder = New TmxAccountItem.AccountBinder
             MS.Position = 0
             Return DirectCast(binForm.Deserialize(MS), TmxShiftAccountItem)
             '---->
