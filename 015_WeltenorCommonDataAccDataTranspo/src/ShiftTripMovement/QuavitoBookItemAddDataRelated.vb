@@ -183,6 +183,7 @@ Namespace ShiftTripMovement
 		Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoTripCol
 			Try
 				Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+				bf.Binder = New TmxAccountItem.AccountBinder
 				' Und jetzt idiotensicher zurück ...
 				MS.Position = 0
 				Return CType(bf.Deserialize(MS), QuavitoTripCol)
