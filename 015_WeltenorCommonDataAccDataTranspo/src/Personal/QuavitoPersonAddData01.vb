@@ -329,6 +329,7 @@ Namespace Personal
         Public Shared Function Deserial(MS As MemoryStream) As QuavitoPersonAddData01
             Try
                 Dim br As BinaryFormatter = New BinaryFormatter()
+                br.Binder = New TmxPersonItem.PersonalBinder
                 MS.Position = 0
                 Return CType(br.Deserialize(MS), QuavitoPersonAddData01)
             Catch ex As Exception

@@ -616,7 +616,7 @@ Namespace Personal
     End Function
     '----------------------------------------------------------------------------------------------------------------------------
     ''' <summary>
-    ''' Used by the Deserial of the person, address and communication items and of their collections: only these
+    ''' Used by the Deserial of the Personal classes listed below (items and their collections): only these
     ''' classes, the TLV string and boolean fields (and their arrays) of the address and communication items, the
     ''' ArrayList inside CollectionBase and System.Object may be read; any other type throws.
     ''' </summary>
@@ -627,7 +627,7 @@ Namespace Personal
         For Each T As Type In New Type() {GetType(TmxPersonItem), GetType(QuavitoPersonCol), GetType(QuavitoAddressItem), _
                                           GetType(TmxAddressItemCol), GetType(TmxCommItem), GetType(KsTlvBinUCStr), _
                                           GetType(KsTlvBinUCStr()), GetType(KsTlvBinBoolean), GetType(KsTlvBinBoolean()), _
-                                          GetType(ArrayList), GetType(Object)}
+                                          GetType(ArrayList), GetType(Object), GetType(QuavitoPersonAddData01)}
           If typeName = T.FullName Then Return T
         Next
         Throw New Runtime.Serialization.SerializationException(typeName)
