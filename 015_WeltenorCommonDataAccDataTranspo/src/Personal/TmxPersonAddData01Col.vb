@@ -393,6 +393,7 @@ Namespace Personal
     Public Shared Function Deserial(ByVal MS As MemoryStream) As TmxPersonAddData01Col
         Try
             Dim BF As New BinaryFormatter()
+            BF.Binder = New TmxPersonItem.PersonalBinder
             MS.Position = 0 : Return CType(BF.Deserialize(MS), TmxPersonAddData01Col)
         Catch ex As Exception
             Return Nothing

@@ -627,7 +627,8 @@ Namespace Personal
         For Each T As Type In New Type() {GetType(TmxPersonItem), GetType(QuavitoPersonCol), GetType(QuavitoAddressItem), _
                                           GetType(TmxAddressItemCol), GetType(TmxCommItem), GetType(KsTlvBinUCStr), _
                                           GetType(KsTlvBinUCStr()), GetType(KsTlvBinBoolean), GetType(KsTlvBinBoolean()), _
-                                          GetType(ArrayList), GetType(Object), GetType(QuavitoPersonAddData01)}
+                                          GetType(ArrayList), GetType(Object), GetType(QuavitoPersonAddData01), _
+                                          GetType(TmxPersonAddData01Col)}
           If typeName = T.FullName Then Return T
         Next
         Throw New Runtime.Serialization.SerializationException(typeName)
