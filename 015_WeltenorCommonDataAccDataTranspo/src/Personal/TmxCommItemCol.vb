@@ -188,6 +188,7 @@ Public Class TmxCommItemCol
     Public Shared Function Deserial(ByVal MS As System.IO.MemoryStream) As TmxCommItemCol
         Try
             Dim fmt As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+            fmt.Binder = New TmxPersonItem.PersonalBinder
             MS.Position = 0
             Return CType(fmt.Deserialize(MS), TmxCommItemCol)
         Catch ex As Exception

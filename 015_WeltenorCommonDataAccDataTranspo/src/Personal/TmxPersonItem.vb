@@ -628,7 +628,7 @@ Namespace Personal
                                           GetType(TmxAddressItemCol), GetType(TmxCommItem), GetType(KsTlvBinUCStr), _
                                           GetType(KsTlvBinUCStr()), GetType(KsTlvBinBoolean), GetType(KsTlvBinBoolean()), _
                                           GetType(ArrayList), GetType(Object), GetType(QuavitoPersonAddData01), _
-                                          GetType(TmxPersonAddData01Col)}
+                                          GetType(TmxPersonAddData01Col), GetType(TmxCommItemCol)}
           If typeName = T.FullName Then Return T
         Next
         Throw New Runtime.Serialization.SerializationException(typeName)
