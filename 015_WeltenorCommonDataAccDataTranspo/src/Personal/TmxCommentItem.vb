@@ -209,6 +209,7 @@ Namespace Personal
         Public Shared Function Deserial(ByVal MS As MemoryStream) As TmxCommentItem
             Try
                 Dim BF As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                BF.Binder = New TmxPersonItem.PersonalBinder
                 MS.Position = 0
                 Return CType(BF.Deserialize(MS), TmxCommentItem)
             Catch ex As Exception

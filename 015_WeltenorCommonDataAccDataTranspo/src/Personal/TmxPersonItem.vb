@@ -628,7 +628,8 @@ Namespace Personal
                                           GetType(TmxAddressItemCol), GetType(TmxCommItem), GetType(KsTlvBinUCStr), _
                                           GetType(KsTlvBinUCStr()), GetType(KsTlvBinBoolean), GetType(KsTlvBinBoolean()), _
                                           GetType(ArrayList), GetType(Object), GetType(QuavitoPersonAddData01), _
-                                          GetType(TmxPersonAddData01Col), GetType(TmxCommItemCol)}
+                                          GetType(TmxPersonAddData01Col), GetType(TmxCommItemCol), GetType(TmxCommentItem), _
+                                          GetType(TmxCommentItemCol)}
           If typeName = T.FullName Then Return T
         Next
         Throw New Runtime.Serialization.SerializationException(typeName)
