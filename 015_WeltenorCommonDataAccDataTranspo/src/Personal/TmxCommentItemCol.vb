@@ -316,6 +316,7 @@ Namespace Personal
 			Try
 				Dim ret As TmxCommentItemCol
 				Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+				bf.Binder = New TmxPersonItem.PersonalBinder
 
 				MS.Position = 0
 				ret = CType(bf.Deserialize(MS), TmxCommentItemCol)
