@@ -352,6 +352,7 @@ Namespace Personal
 			Try
 				Dim ret As TmxDbUserItem
 				Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+				bf.Binder = New TmxPersonItem.PersonalBinder
 
 				MS.Position = 0
 				ret = CType(bf.Deserialize(MS), TmxDbUserItem)

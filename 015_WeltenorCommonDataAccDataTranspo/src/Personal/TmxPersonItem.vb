@@ -629,7 +629,7 @@ Namespace Personal
                                           GetType(KsTlvBinUCStr()), GetType(KsTlvBinBoolean), GetType(KsTlvBinBoolean()), _
                                           GetType(ArrayList), GetType(Object), GetType(QuavitoPersonAddData01), _
                                           GetType(TmxPersonAddData01Col), GetType(TmxCommItemCol), GetType(TmxCommentItem), _
-                                          GetType(TmxCommentItemCol)}
+                                          GetType(TmxCommentItemCol), GetType(TmxDbUserItem)}
           If typeName = T.FullName Then Return T
         Next
         Throw New Runtime.Serialization.SerializationException(typeName)
