@@ -253,12 +253,26 @@ Public Class QuavitoHistoDataResult
         Public Shared Function Deserial(ByVal MS As MemoryStream) As QuavitoHistoDataResult
             Try
                 Dim bform As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                bform.Binder = New HistoDataResultBinder
                 MS.Position = 0
                 Return CType((bform.Deserialize(MS)), QuavitoHistoDataResult)
             Catch ex As Exception
                 Return Nothing
             End Try
         End Function
+
+        ''' <summary>Lässt beim Deserialisieren nur die Typen des Ergebnisses zu: die Zeilen-Collection, das Dictionary der
+        ''' Feldbeschreibungen und alles, was der HistoDataRowBinder der Datenzeilen zulässt</summary>
+        Friend NotInheritable Class HistoDataResultBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                For Each T As Type In New Type() {GetType(Collection), EqualityComparer(Of Integer).Default.GetType(), GetType(KeyValuePair(Of Integer, TmxHistoFieldDef))}
+                    If typeName = T.FullName Then Return T
+                Next
+                Return New TmxHistoDataRowBinary.HistoDataRowBinder().BindToType(assemblyName, typeName)
+            End Function
+        End Class
 #End Region
 
 #End Region
