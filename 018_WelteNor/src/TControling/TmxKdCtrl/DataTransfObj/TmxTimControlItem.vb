@@ -441,12 +441,25 @@ Namespace TControling.TmxKdCtrl.DataTransfObj
     Public Overloads Shared Function Deserial(ByVal MS As IO.MemoryStream) As TmxTimControlItem
       Try
         Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        bf.Binder = New TimControlItemBinder
         MS.Position = 0
         Return CType(bf.Deserialize(MS), TmxTimControlItem)
       Catch ex As Exception
         Return Nothing
       End Try
     End Function
+
+    ''' <summary>Lässt beim Deserialisieren nur diese Klasse und System.Object (_thrdObj) zu.</summary>
+    Private NotInheritable Class TimControlItemBinder
+      Inherits System.Runtime.Serialization.SerializationBinder
+
+      Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        For Each T As Type In New Type() {GetType(TmxTimControlItem), GetType(Object)}
+          If typeName = T.FullName Then Return T
+        Next
+        Throw New System.Runtime.Serialization.SerializationException(typeName)
+      End Function
+    End Class
 
   End Class
 
