@@ -901,6 +901,7 @@ Namespace TCP
                 serStr.AppendLine(cPrmCnnTO & ":" & TimeOutConnect.ToString)
                 serStr.AppendLine(cPrmHost & ":" & Host)
                 serStr.AppendLine(cPrmInfoInterv & ":" & InfoInterv.ToString)
+                serStr.AppendLine(cPrmLinger & ":" & LingerTime.ToString)
                 serStr.AppendLine(cPrmPingInterv & ":" & PingIntervall.ToString)
                 serStr.AppendLine(cPrmPort & ":" & Port.ToString)
                 serStr.AppendLine(cPrmPrgRecBffSize & ":" & SizeReceiveBuffer.ToString)
