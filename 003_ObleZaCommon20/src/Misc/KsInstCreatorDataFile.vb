@@ -181,10 +181,10 @@ Public Class KsInstCreatorDataFile
                 TmpFI = New System.IO.FileInfo(_BaseDir & Name & cFleExtNmeT)
             End If
 
-            ' An existing file is truncated before the data is built. A new file first gets its
-            ' folder created.
+            ' An existing file is opened without truncating and cut to the new length only after the
+            ' data is written. A new file first gets its folder created.
             If TmpFI.Exists = True Then
-                FS = TmpFI.Open(System.IO.FileMode.Truncate, System.IO.FileAccess.Write, System.IO.FileShare.Read)
+                FS = TmpFI.Open(System.IO.FileMode.Open, System.IO.FileAccess.Write, System.IO.FileShare.Read)
             Else
                 If TmpFI.Directory.Exists = False Then TmpFI.Directory.Create()
 
@@ -204,10 +204,11 @@ Public Class KsInstCreatorDataFile
                 Buff = (New System.Text.UTF8Encoding).GetBytes(ToSerialString(False, Dummy))
             End If
 
-            ' Leaving here returns True with no bytes written to the opened file.
-            If Dummy = False Then Exit Try
+            ' Leaving here returns False with no bytes written, so an existing file keeps its content.
+            If Dummy = False Then Write = False : Exit Try
 
             FS.Write(Buff, 0, Buff.Length)
+            FS.SetLength(Buff.Length)
             FS.Flush()
         Catch ex As Exception
             Write = False
