@@ -135,6 +135,26 @@ Namespace P006_Net
         End Sub
 
         <Fact>
+        Public Sub HttpLoggerWritesFailedRequestWithResponseLoggingOff()
+            Dim Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "HttpLog" & Guid.NewGuid.ToString("N"))
+            Dim Raw() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 404 Not Found" & vbCrLf & "Content-Length: 0" & vbCrLf & vbCrLf)
+            Using Rqst As New KsHttpRequest, Resp As New KsHttpResponse
+                Rqst.Method = KsHttpMethods.Get
+                Rqst.TotalURI = "http://127.0.0.1/fzg"
+                Assert.True(Resp.AddData(Raw, Raw.Length))
+                Dim Log As New KsHttpLogger
+                Log.DirectoryName = Dir
+                Log.LogRequestItemsOnError = 1
+                Log.LogResponseItems = False
+                Assert.True(Log.WriteResponse(Resp, Rqst, Date.UtcNow))
+                Dim Files() As String = IO.Directory.GetFiles(Dir)
+                Assert.Single(Files)
+                Assert.StartsWith("ERIN - ", IO.File.ReadAllText(Files(0)))
+            End Using
+            IO.Directory.Delete(Dir, True)
+        End Sub
+
+        <Fact>
         Public Sub ResponseArrivingInPiecesIsParsed()
             Dim Raw() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 404 Not Found" & vbCrLf &
                                                         "content-type: text/plain" & vbCrLf &

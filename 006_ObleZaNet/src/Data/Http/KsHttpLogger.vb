@@ -696,7 +696,7 @@ Namespace Data.Http
         _InProgress = True
 
         'check
-        If (Not (_WriteResponse Or (_WriteReqstErr = 0 And (Response.StatusCode < 200 Or Response.StatusCode > 299)))) Then
+        If (Not (_WriteResponse Or (Response.StatusCode < 200 Or Response.StatusCode > 299))) Then
           WriteResponse = True
           Exit Function
         End If
