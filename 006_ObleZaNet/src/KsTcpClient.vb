@@ -14,7 +14,7 @@ Public Class KsTcpClient
 
 #Region " Properties and Variables MyGroup "
 
-  Private _Logger As Common20.Logging.KsStandardLogger
+  Private _Logger As New Common20.Logging.KsStandardLogger
   Private _MyThread As Threading.Thread
   Private _StopWork As Boolean = False
   Private _Protocol As String = String.Empty

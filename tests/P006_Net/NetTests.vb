@@ -155,6 +155,13 @@ Namespace P006_Net
         End Sub
 
         <Fact>
+        Public Sub TcpClientWithoutLoggerRejectsMissingHost()
+            Using Clt As New KsTcpClient
+                Assert.False(Clt.Start("", 80, False))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub ResponseArrivingInPiecesIsParsed()
             Dim Raw() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 404 Not Found" & vbCrLf &
                                                         "content-type: text/plain" & vbCrLf &
