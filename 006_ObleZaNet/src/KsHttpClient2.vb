@@ -18,8 +18,8 @@ Public Class KsHttpClient2 : Implements IDisposable
     Private Const cBffSize As Integer = 1024 * 10
     Private _Logger As New KsStandardLogger    ' Works always and enables a instance of logger 
     ''' <summary>
-    ''' Only ever set, never cleared. Once a progress or connection handler returns Abort, or
-    ''' Dispose runs, every later send and receive of this instance is skipped.
+    ''' Set once a progress or connection handler returns Abort, or Dispose runs; the rest of
+    ''' that send and receive is then skipped. Each SendRequest clears it unless Dispose set it.
     ''' </summary>
     Private _StopWork As Boolean = False       ' User work break - jump out all loops
 
@@ -358,6 +358,7 @@ Public Class KsHttpClient2 : Implements IDisposable
             ' Set result
             SendRequest = True
             _LastExcpt = Nothing
+            _StopWork = _Disposing
             _SendinProgress = True
             ' SSL is chosen from the URI scheme, case-insensitive. Host and port come from the
             ' request's control fields, not from the URI.

@@ -134,6 +134,36 @@ Namespace P006_Net
             End Using
         End Sub
 
+        Private Shared Sub AbortProgress(ByVal Sender As Object, ByRef e As KsHttpChnkPrgsEventArgs)
+            e.Abort = True
+        End Sub
+
+        <Fact>
+        Public Sub HttpClientSendsAgainAfterAbortedRequest()
+            Dim Answer As String = "HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 2" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & "ok"
+            Dim Srv1 As New LoopbackServer(Answer)
+            Dim Srv2 As New LoopbackServer(Answer)
+            Using Clt As New KsHttpClient2
+                Clt.FireEvents = True
+                Dim Resp As KsHttpResponse = Nothing
+                AddHandler Clt.Progress, AddressOf AbortProgress
+                Dim Rqst As New KsHttpRequest
+                Rqst.Method = KsHttpMethods.Get
+                Rqst.TotalURI = "http://127.0.0.1:" & Srv1.Port & "/a"
+                Clt.SendRequest(Rqst, Resp)
+                RemoveHandler Clt.Progress, AddressOf AbortProgress
+
+                ' The next request is sent and answered, not skipped.
+                Rqst = New KsHttpRequest
+                Rqst.Method = KsHttpMethods.Get
+                Rqst.TotalURI = "http://127.0.0.1:" & Srv2.Port & "/b"
+                Assert.True(Clt.SendRequest(Rqst, Resp))
+                Srv2.WaitDone()
+                Assert.StartsWith("GET /b HTTP/1.1", Srv2.Received)
+                Assert.Equal(200, Resp.StatusCode)
+            End Using
+        End Sub
+
         <Fact>
         Public Sub HttpLoggerWritesFailedRequestWithResponseLoggingOff()
             Dim Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "HttpLog" & Guid.NewGuid.ToString("N"))
