@@ -417,14 +417,14 @@ Public Class KsHttpClient2 : Implements IDisposable
             _MyRqst = Request
             If SendRequest() Then
                 _ServerReachable = True
-                If ReceiveResponse() Then
+                If ReceiveResponse() And Not _StopWork Then
                     _HasResult = True
                     ' This is the internal object, not a copy. It is disposed by the next
                     ' SendRequest or by Dispose.
                     Response = _MyResp
                     Return (True)
                 End If
-                ' On a failed receive, Response keeps whatever the caller passed in.
+                ' On a failed or aborted receive, Response keeps whatever the caller passed in.
                 _HasResult = False
                 Return (False)
             End If

@@ -150,7 +150,8 @@ Namespace P006_Net
                 Dim Rqst As New KsHttpRequest
                 Rqst.Method = KsHttpMethods.Get
                 Rqst.TotalURI = "http://127.0.0.1:" & Srv1.Port & "/a"
-                Clt.SendRequest(Rqst, Resp)
+                Assert.False(Clt.SendRequest(Rqst, Resp))
+                Assert.Null(Resp)
                 RemoveHandler Clt.Progress, AddressOf AbortProgress
 
                 ' The next request is sent and answered, not skipped.
