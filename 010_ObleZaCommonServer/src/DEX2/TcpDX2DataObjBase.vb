@@ -171,9 +171,9 @@ Namespace DEX2
                                    ByVal IsDataComplete As Boolean) As Boolean
             Try
                 _TaskLastActivity = Now
-                ' An empty chunk returns True without changing the queue or the completion flag. A
-                ' final empty chunk therefore does not mark the response complete.
-                If (String.IsNullOrEmpty(RspData)) Then
+                ' An empty chunk is not queued. An empty final chunk still marks the response
+                ' complete; any other empty chunk returns True and changes nothing.
+                If (String.IsNullOrEmpty(RspData) AndAlso Not IsDataComplete) Then
                     Return True
                 End If
                 SyncLock _RespData
@@ -198,7 +198,7 @@ Namespace DEX2
                                    ByVal TskMax As Integer) As Boolean
             Try
                 _TaskLastActivity = Now
-                If (String.IsNullOrEmpty(RspData)) Then
+                If (String.IsNullOrEmpty(RspData) AndAlso Not IsDataComplete) Then
                     Return True
                 End If
                 SyncLock _RespData
@@ -224,16 +224,16 @@ Namespace DEX2
         Public Function AddRspData(ByVal DataPart As KsDx2DataPart) As Boolean
             Try
                 _TaskLastActivity = Now
-                ' A missing or empty part counts as success and leaves the completion flag
-                ' unchanged.
+                ' A missing part, or an empty one that is not the last, counts as success and
+                ' leaves the completion flag unchanged. An empty part is not queued.
                 If (DataPart Is Nothing) Then
                     Return True
                 End If
-                If (String.IsNullOrEmpty(DataPart.Data)) Then
+                If (String.IsNullOrEmpty(DataPart.Data) AndAlso Not DataPart.IsDataComplete) Then
                     Return True
                 End If
                 SyncLock _RespData
-                    _RespData.Enqueue(DataPart)
+                    If (Not String.IsNullOrEmpty(DataPart.Data)) Then _RespData.Enqueue(DataPart)
                 End SyncLock
                 SyncLock _thrdObj
                     ' The completion flag comes from the part itself, so the last part added
@@ -254,11 +254,11 @@ Namespace DEX2
                 If (DataPart Is Nothing) Then
                     Return True
                 End If
-                If (String.IsNullOrEmpty(DataPart.Data)) Then
+                If (String.IsNullOrEmpty(DataPart.Data) AndAlso Not DataPart.IsDataComplete) Then
                     Return True
                 End If
                 SyncLock _RespData
-                    _RespData.Enqueue(DataPart)
+                    If (Not String.IsNullOrEmpty(DataPart.Data)) Then _RespData.Enqueue(DataPart)
                 End SyncLock
                 SyncLock _taskInf
                     _taskInf.TaskCurrent = TskCrnt

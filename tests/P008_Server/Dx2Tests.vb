@@ -1,0 +1,19 @@
+Imports Xunit
+Imports ObleZa.Common.Server.DEX2
+
+Namespace P008_Server
+
+    Public Class Dx2Tests
+
+        <Fact>
+        Public Sub EmptyFinalResponseChunkMarksTaskComplete()
+            Dim Task As New KsDx2TaskObj(300, "t1")
+            Assert.True(Task.AddRspData("Fahrt 17", 0UL, 8UL, False))
+            Assert.True(Task.AddRspData(String.Empty, 8UL, 8UL, True))
+            Assert.True(Task.RespondeDataComplete)
+            Assert.Equal(1, Task.CountRespData)
+        End Sub
+
+    End Class
+
+End Namespace
