@@ -181,6 +181,7 @@ Public Class KsSvrHelpers
     ''' <remarks>
     ''' Falls zur Range-String (='Range'?'Start'-'End') nicht vorhanden oder untypisch geschrieben
     ''' wird, wird sofort mit dem fehlerfreien Fall []Start='0', []End='-1') beantwortet.
+    ''' Eine Suffix-Angabe 'bytes=-N' (die letzten N Bytes) liefert Start='-N', End='-1'.
     ''' </remarks>
     Public Shared Function GetRange(ByVal Range As String, ByRef Start As Long, ByRef [End] As Long) As Boolean
         Try
@@ -209,6 +210,8 @@ Public Class KsSvrHelpers
             ' Zähle auf, was wichtig ist
             If Not Long.TryParse(SE(0).Trim(), Start) Then Start = 0
             If Not Long.TryParse(SE(1).Trim(), [End]) Then [End] = -1
+            ' "bytes=-N" fordert die letzten N Bytes an: Start wird -N (vom Ende gezählt), End bleibt offen
+            If SE(0).Trim().Length = 0 And [End] > 0 Then Start = -[End] : [End] = -1
         Catch ex As Exception
             Return False
         End Try

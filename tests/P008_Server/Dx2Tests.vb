@@ -1,4 +1,5 @@
 Imports Xunit
+Imports ObleZa.Common.Server
 Imports ObleZa.Common.Server.DEX2
 
 Namespace P008_Server
@@ -12,6 +13,17 @@ Namespace P008_Server
             Assert.True(Task.AddRspData(String.Empty, 8UL, 8UL, True))
             Assert.True(Task.RespondeDataComplete)
             Assert.Equal(1, Task.CountRespData)
+        End Sub
+
+        <Fact>
+        Public Sub SuffixRangeAsksForTheLastBytes()
+            Dim Start As Long, [End] As Long
+            Assert.True(KsSvrHelpers.GetRange("bytes=-500", Start, [End]))
+            Assert.Equal(-500L, Start)
+            Assert.Equal(-1L, [End])
+            Assert.True(KsSvrHelpers.GetRange("bytes=100-199", Start, [End]))
+            Assert.Equal(100L, Start)
+            Assert.Equal(199L, [End])
         End Sub
 
     End Class
