@@ -1,6 +1,7 @@
 Imports Xunit
 Imports Weltenor.Common.FktHdl
 Imports Weltenor.Common.Tools.Security
+Imports Weltenor.Common.Tools.DB
 
 Namespace P011_WeltenorCommon
 
@@ -89,6 +90,26 @@ Namespace P011_WeltenorCommon
         Public Sub PasswordHashIsStableAndDiffersPerInput()
             Assert.Equal(PwdHash("Taxi#2010"), PwdHash("Taxi#2010"))
             Assert.NotEqual(PwdHash("Taxi#2010"), PwdHash("Taxi#2011"))
+        End Sub
+
+    End Class
+
+    Public Class BackgroundWorkTests
+
+        <Fact>
+        Public Sub DbReachCheckKeepsMonitoringWhenPingCannotResolveServer()
+            Using Chk As New QuavitoDbReachCheck()
+                Assert.True(Chk.Start("no-such-host.invalid", True, 5))
+                Dim Until As DateTime = Now.AddSeconds(10)
+                Do While Chk.LastMessage.Length = 0 And Now < Until
+                    Threading.Thread.Sleep(50)
+                Loop
+                Threading.Thread.Sleep(100)
+                Assert.True(Chk.IsWorking)
+                Assert.False(Chk.ServerIsReachable)
+                Assert.Contains("Error on ""Ping""", Chk.LastMessage)
+                Assert.True(Chk.Stop())
+            End Using
         End Sub
 
     End Class

@@ -289,13 +289,14 @@ Public Class QuavitoDbReachCheck
                     If Me._CheckWithPing Then
                         Dim Pging As New Ping
                         ' The ping timeout is 2 milliseconds.
-                        Dim repl = Pging.Send(Me.DbServer, 2)
-                        Dim rStatus As IPStatus = repl.Status
                         Try
+                            Dim repl = Pging.Send(Me.DbServer, 2)
+                            Dim rStatus As IPStatus = repl.Status
                             status = (rStatus = IPStatus.Success)
                             If Not status Then Me._LastMsg = """Ping"" not sucessfull"
                         Catch ex As Exception
 							Me._SvrIsReachable = False
+							status = False
 							Me._LastMsg = "Error on ""Ping"": [" & ex.GetType.Name & "] - " & ex.Message
                         End Try
                     Else
