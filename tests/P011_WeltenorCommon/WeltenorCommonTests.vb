@@ -2,6 +2,7 @@ Imports Xunit
 Imports Weltenor.Common.FktHdl
 Imports Weltenor.Common.Tools.Security
 Imports Weltenor.Common.Tools.DB
+Imports Weltenor.Common.WorkHandler
 
 Namespace P011_WeltenorCommon
 
@@ -109,6 +110,62 @@ Namespace P011_WeltenorCommon
                 Assert.False(Chk.ServerIsReachable)
                 Assert.Contains("Error on ""Ping""", Chk.LastMessage)
                 Assert.True(Chk.Stop())
+            End Using
+        End Sub
+
+        Private Class SilentWorker : Inherits QuavitoWHWorkerClass
+            Protected Overrides Sub WriteTraceItm(ByVal Source As String, ByVal MsgStr As String)
+            End Sub
+            Protected Overrides Sub WriteTraceItm(ByVal Source As String, ByVal MsgStr As String, ByVal Excpt As Exception)
+            End Sub
+            Protected Overrides Sub WriteTimeItm()
+            End Sub
+            Protected Overrides Sub DisposeMe()
+            End Sub
+            Public Overrides Function InitWorker(ByVal Params() As Object) As Boolean
+                _Creator = CType(Params(0), IQuavitoWHWorkerCreatorInterface)
+                _InitSuccessful = True
+                Return True
+            End Function
+        End Class
+
+        ' Has no routine for any request, so each request ends with error 105.
+        Private Class NoRoutineCreator : Implements IQuavitoWHWorkerCreatorInterface
+            Public Function W1(ByVal Request As Object) As IQuavitoWHWorkFctnInterface Implements IQuavitoWHWorkerCreatorInterface.GetWorker
+                Return Nothing
+            End Function
+            Public Function W2(ByVal Request As Object, ByRef IsOk As Boolean) As IQuavitoWHWorkFctnInterface Implements IQuavitoWHWorkerCreatorInterface.GetWorker
+                Return Nothing
+            End Function
+            Public Function W3(ByVal RqstTsk As QuavitoWHReqTaskHandler) As IQuavitoWHWorkFctnInterface Implements IQuavitoWHWorkerCreatorInterface.GetWorker
+                Return Nothing
+            End Function
+            Public Function W4(ByVal RqstTsk As QuavitoWHReqTaskHandler, ByRef IsOk As Boolean) As IQuavitoWHWorkFctnInterface Implements IQuavitoWHWorkerCreatorInterface.GetWorker
+                Return Nothing
+            End Function
+            Public Property Logger As Object Implements IQuavitoWHWorkerCreatorInterface.Logger
+        End Class
+
+        <Fact>
+        Public Sub WorkerTakesTheNextRequestAfterTheFirstEnds()
+            Dim Tasks As New QuavitoHWReqTaskColl
+            For Each ID As String In {"r1", "r2"}
+                Dim T As New QuavitoWHReqTaskHandler
+                T.AddReceiveItm(New QuavitoWHdataItem(ID, True, "Fahrt"))
+                T.GetNextReceiveItm()
+                Tasks.AddReqTask(T)
+            Next
+            Using W As New SilentWorker
+                W.InitWorker({New NoRoutineCreator})
+                W.StartWork(Tasks)
+                Dim Until As DateTime = Now.AddSeconds(3)
+                Do While W.State = QuavitoWHWorkerStates.Bussy And Now < Until
+                    Threading.Thread.Sleep(10)
+                Loop
+                Assert.Equal(QuavitoWHWorkerStates.Idle, W.State)
+                W.StartWork(Tasks)
+                Assert.Equal(W.WorkerID, Tasks("r1").WorkerID)
+                Assert.Equal(W.WorkerID, Tasks("r2").WorkerID)
             End Using
         End Sub
 

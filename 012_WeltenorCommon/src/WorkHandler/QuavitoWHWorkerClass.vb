@@ -88,6 +88,7 @@ Namespace WorkHandler
                             NoThread.ErrSrc = "DBServer.QuavitoWHWorkerClass.StartWork"
                             NoThread.RequestFailed = True
                             _RqstTsk.AddSendItm(New QuavitoWHdataItem(_RqstTsk.RequestID, True, NoThread))
+                            _WorkerState = QuavitoWHWorkerStates.Idle
                         Else
                             Dim MyMsg As New QuavitoWrkHdlrDtaMessage("Starte Verarbeitung der Anfrage...", "Db-Server.QuavitoWHWorkerClass.StartWork")
                             _RqstTsk.AddSendItm(New QuavitoWHdataItem(_RqstTsk.RequestID, False, MyMsg))
@@ -228,10 +229,12 @@ Namespace WorkHandler
                 Call WriteTraceItm("QuavitoWHWorkerClass.DoWork", "Unexpected exception!", ex)
             Finally
                 ' Runs on every exit path, including early exits and thread aborts. Clearing
-                ' _MyThread lets the next StartWork create a new thread.
+                ' _MyThread and going back from Bussy to Idle lets the next StartWork take a new
+                ' task on a new thread.
                 _RqstEnd = Now
                 Call WriteTimeItm()
                 _MyThread = Nothing
+                If _WorkerState = QuavitoWHWorkerStates.Bussy Then _WorkerState = QuavitoWHWorkerStates.Idle
             End Try
 
         End Sub
