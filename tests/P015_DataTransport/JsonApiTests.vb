@@ -1,5 +1,6 @@
 Imports Xunit
 Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api
+Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Milavio
 
 Namespace P015_DataTransport
 
@@ -30,6 +31,15 @@ Namespace P015_DataTransport
             Dim tCmd As New TmxDallavelCommand With {.Command = "Keep"}
             Assert.False(tCmd.FromJsonText("Cmd=GetShiftList"))
             Assert.Equal("Keep", tCmd.Command)
+        End Sub
+
+        <Fact>
+        Public Sub StRequest_LoginReadFromJsonText()
+            Dim tReq As New TmxJsStRequest
+            Assert.True(tReq.FromJsonText("{""cmd"":""Login"",""version"":1,""username"":""driver@acme"",""password"":""pw""}"))
+            Assert.Equal("Login", tReq.Command)
+            Assert.Equal("driver", tReq.UserName)
+            Assert.Equal("acme", tReq.CompanyID)
         End Sub
 
     End Class

@@ -397,8 +397,9 @@ Namespace JSON.Milavio
           Return False
         End If
         '
+        xErg = SetItemDataFromJsnObj(xParser(0))
       Catch ex As Exception
-        xErg = True
+        xErg = False
       End Try
       '
       Return xErg
