@@ -68,6 +68,17 @@ Namespace P015_DataTransport
             Next
         End Sub
 
+#Region "Borrow-cab info clone"
+        <Fact>
+        Public Sub BorrowCabInfoCol_MyCloneKeepsItems()
+            Dim tCol As New Weltenor.Common.DataAcc.DataTransportClasses.BorrowCabs.TmxBorrowCabInfoCol
+            tCol.Add(New Weltenor.Common.DataAcc.DataTransportClasses.BorrowCabs.QuavitoBorrowCabInfoItem With {.ID = 7, .TrafficLicence = "B-TX 42"})
+            Dim tCopy As Object = tCol.MyClone()
+            Assert.NotNull(tCopy)
+            Assert.Equal("B-TX 42", DirectCast(tCopy, Weltenor.Common.DataAcc.DataTransportClasses.BorrowCabs.TmxBorrowCabInfoCol)(0).TrafficLicence)
+        End Sub
+#End Region
+
     End Class
 
 End Namespace

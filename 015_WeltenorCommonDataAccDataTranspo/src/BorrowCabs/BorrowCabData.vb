@@ -45,7 +45,7 @@ Namespace BorrowCabs
 			End Get
 		End Property
 
-		Public Function MyClone() As TmxBorrowCabCol
+		Public Function MyClone() As TmxBorrowCabInfoCol
 			SyncLock _thrdObj
 				Dim obj As BinaryFormatter
 				Dim memS As MemoryStream
@@ -54,7 +54,7 @@ Namespace BorrowCabs
 					memS = New MemoryStream
 					obj.Serialize(memS, Me)
 					memS.Position = 0
-					Return DirectCast(obj.Deserialize(memS), TmxBorrowCabCol)
+					Return DirectCast(obj.Deserialize(memS), TmxBorrowCabInfoCol)
 				Catch ex As Exception
 					Return Nothing
 				End Try
