@@ -1,6 +1,7 @@
 Imports Xunit
 Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api
 Imports Weltenor.Common.DataAcc.DataTransportClasses.JSON.Milavio
+Imports Weltenor.Common.DataAcc.DataTransportClasses.BLA
 
 Namespace P015_DataTransport
 
@@ -40,6 +41,16 @@ Namespace P015_DataTransport
             Assert.Equal("Login", tReq.Command)
             Assert.Equal("driver", tReq.UserName)
             Assert.Equal("acme", tReq.CompanyID)
+        End Sub
+
+        <Fact>
+        Public Sub BlaTemplate_EntryTypeKeptThroughJson()
+            Dim tTmpl As New QuavitoBlaTmplData With {.ID = 5, .EntryType = 2}
+            Dim tJson As String = String.Empty
+            Assert.True(tTmpl.ToJsonText(tJson, False))
+            Dim tBack As New QuavitoBlaTmplData
+            Assert.True(tBack.FromJsonText(tJson))
+            Assert.Equal(2, tBack.EntryType)
         End Sub
 
     End Class

@@ -562,7 +562,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
       With ooCnv
         bFlg.BoolVal = .GetValOfObjInt32(ooJsnObj, cNmeID, _ID)
         bFlg.BoolVal = .GetValOfObjInt32(ooJsnObj, cNmefkPersID, _fkPersID)
-        bFlg.BoolVal = .GetValOfObjInt32(ooJsnObj, cNmeEntryType, iTmp)
+        bFlg.BoolVal = .GetValOfObjInt32(ooJsnObj, cNmeEntryType, _EntryType)
         ' These two dates go straight into the fields, so they skip the clamp and the time-of-day
         ' removal done in Von and Bis.
         bFlg.BoolVal = .GetValOfObjDate(ooJsnObj, cNmeFrom, cDteFmt, _From)
@@ -629,7 +629,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
       With ooCnv
         bFlg.BoolVal = .SetValOfObjInt32(ooJsnObj, cNmeID, _ID)
         bFlg.BoolVal = .SetValOfObjInt32(ooJsnObj, cNmefkPersID, _fkPersID)
-        bFlg.BoolVal = .SetValOfObjInt32(ooJsnObj, cNmeEntryType, iTmp)
+        bFlg.BoolVal = .SetValOfObjInt32(ooJsnObj, cNmeEntryType, _EntryType)
         bFlg.BoolVal = .SetValOfObjDate(ooJsnObj, cNmeFrom, cDteFmt, _From)
         bFlg.BoolVal = .SetValOfObjDate(ooJsnObj, cNmeUpTo, cDteFmt, _UpTo)
         ' Written as Unspecified so the text carries the UTC clock time without a zone marker.
