@@ -53,6 +53,13 @@ Namespace P015_DataTransport
             Assert.Equal(2, tBack.EntryType)
         End Sub
 
+        <Fact>
+        Public Sub BlaTemplate_DallavelCmdCarriesNetPaymAndDelete()
+            Dim tCmd As TmxDallavelCommand = New QuavitoBlaTmplData With {.ZhlgProvNetto = True}.GetDallavelCmd(True, False, False)
+            Assert.True(CBool(tCmd("IsPaymNet").Value))
+            Assert.True(CBool(tCmd("Deleted").Value))
+        End Sub
+
     End Class
 
 End Namespace

@@ -464,7 +464,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
   End Function 'MakeMyHash
 
   ''' <summary>
-  ''' Builds the server command that stores this template. Returns Nothing if building fails, so
+  ''' Builds the server command that stores (with Delete: deletes) this template. Returns Nothing if building fails, so
   ''' callers must check before sending.
   ''' </summary>
   Public Function GetDallavelCmd(ByVal Delete As Boolean, ByVal IgnoreDates As Boolean, ByVal IgnoreChges As Boolean) As Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelCommand
@@ -486,6 +486,7 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmePaymPerHour, CObj(_PaymPerHour)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeFeePercent, CObj(_FeePercent)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeIsFeePaym, CObj(_IsFeePaym)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeIsPaymNet, CObj(_IsPaymNet)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddNight, CObj(_AddNight)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddNightPlus, CObj(_AddNightPlus)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeAddSunday, CObj(_AddSunday)))
@@ -501,6 +502,10 @@ Public Class QuavitoBlaTmplData : Implements IKsJsnItem, IKsJsnConvert
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeCalcDutyStroke, CObj(_CalcDutyStroke)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeDutyStrokeSec, CObj(_DutyStrokeSec)))
         .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmePrcAddition, CObj(_PrcAddition)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeKurzePause, CObj(_KurzePause)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeDeleted, CObj(Delete)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeIgnoreDates, CObj(IgnoreDates)))
+        .AddParameter(New Weltenor.Common.DataAcc.DataTransportClasses.JSON.Api.TmxDallavelParameter(cNmeIgnoreChges, CObj(IgnoreChges)))
       End With
       Return DallavelCmd
     Catch ex As Exception
