@@ -45,6 +45,16 @@ Namespace P015_DataTransport
         End Sub
 
         <Fact>
+        Public Sub Comments_TlvAndBackKeepItems()
+            Dim tCmts As New TmxCommentItemCol(7)
+            tCmts.Add(New TmxCommentItem With {.ID = 11, .ChildOf = 7})
+            tCmts.Add(New TmxCommentItem With {.ID = 12, .ChildOf = 7})
+            Dim tBack = DirectCast(RoundTrip(tCmts, New TmxCommentItemCol(7)), TmxCommentItemCol)
+            Assert.Equal(2, tBack.Count)
+            Assert.Equal(12UI, tBack(1).ID)
+        End Sub
+
+        <Fact>
         Public Sub PersonWithAddresses_TlvAndBackEqual()
             Dim tPers As New TmxPersonItem With {.PersNr = 4711, .PersID = "P4711", .Rufname = "Toni", .Nachname = "Muster", .Sex = 1}
             Dim tBackPers = DirectCast(RoundTrip(tPers, New TmxPersonItem), TmxPersonItem)

@@ -207,7 +207,7 @@ Namespace Personal
 				Dim tli As ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx
 				For Each tli In tlvColl
 					Select Case tli.TagID
-						Case &H30800
+						Case &H30C00
 							cmi = New TmxCommentItem
 							o = cmi
 							TmxTlvHandler.FromTlv(tmp, tli, o)
