@@ -55,6 +55,15 @@ Namespace P015_DataTransport
         End Sub
 
         <Fact>
+        Public Sub TimMonitors_TransportAndBackReadByIndex()
+            Dim tMons As New Weltenor.Common.DataAcc.DataTransportClasses.TimMonitoring.TmxTimMonitorItemCol
+            tMons.Add(New Weltenor.Common.DataAcc.DataTransportClasses.TimMonitoring.TmxTimMonitorItem With {.TIM = "TIM7", .Kennz = "B-TX 1"})
+            Dim tBack As New Weltenor.Common.DataAcc.DataTransportClasses.TimMonitoring.TmxTimMonitorItemCol(tMons.MakeTransportData)
+            Dim tItem As Object = tBack(0)
+            Assert.Equal("B-TX 1", DirectCast(tItem, Weltenor.Common.DataAcc.DataTransportClasses.TimMonitoring.TmxTimMonitorItem).Kennz)
+        End Sub
+
+        <Fact>
         Public Sub PersonWithAddresses_TlvAndBackEqual()
             Dim tPers As New TmxPersonItem With {.PersNr = 4711, .PersID = "P4711", .Rufname = "Toni", .Nachname = "Muster", .Sex = 1}
             Dim tBackPers = DirectCast(RoundTrip(tPers, New TmxPersonItem), TmxPersonItem)

@@ -73,12 +73,12 @@ Namespace TimMonitoring
         End Function
 
 
-        Default Public ReadOnly Property Item(ByVal Index As Integer) As TmxTimMonitorItemCol
+        Default Public ReadOnly Property Item(ByVal Index As Integer) As TmxTimMonitorItem
 
             Get
 
                 Try
-                    Return CType(MyBase.List.Item(index:=Index), TmxTimMonitorItemCol)
+                    Return CType(MyBase.List.Item(index:=Index), TmxTimMonitorItem)
                 Catch ex As Exception
                     Return Nothing
                 End Try
