@@ -351,7 +351,7 @@ Namespace ShiftTripMovement.DALLAVEL
               _ShtStart = .GetDateTime(I)
             ElseIf N = "ShiftEnd".ToLower Then
               _ShtEnd = .GetDateTime(I)
-            ElseIf N = "".ToLower Then
+            ElseIf N = "UmsTaxam".ToLower Then
               _ShtTurnOverTxm = .GetDecimal(I)
             ElseIf N = "UmsGesamt".ToLower Then
               _ShtTurnOverTot = .GetDecimal(I)
