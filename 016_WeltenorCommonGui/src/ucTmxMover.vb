@@ -135,6 +135,9 @@ Partial Public Class ucTmxMover
         InitializeComponent()
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
+        ' This clears the designer placeholder text here, so a caption the host sets before the
+        ' first display is kept.
+        Label1.Text = ""
 
     End Sub
 #Region "Properties"
@@ -306,9 +309,6 @@ Partial Public Class ucTmxMover
     End Sub
 
     Private Sub ucTmxMover_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' This clears the designer placeholder text before the first display.
-        Label1.Text = ""
-
         ' This keeps the next button inside the client area with a 5 pixel margin. For example, at
         ' width 997 and button width 150, a Left above 847 is set to 842.
         If tmxBtnNext.Left > ClientSize.Width - tmxBtnNext.Width Then

@@ -217,6 +217,20 @@ Namespace P016_Gui
                        End Sub)
         End Sub
 
+        ''' <summary>The step bar of the wizard screens keeps a caption its screen sets before it is first shown.</summary>
+        <Fact>
+        Public Sub Mover_CaptionSetBeforeFirstShow_IsKept()
+            OnUiThread(Sub()
+                           Using frm As New Form With {.ClientSize = New Size(1000, 80)}
+                               Dim mover As New ucTmxMover With {.Text = "F3 = Speichern"}
+                               frm.Controls.Add(mover)
+                               frm.Show()
+                               Application.DoEvents()
+                               Assert.Equal("F3 = Speichern", mover.Text)
+                           End Using
+                       End Sub)
+        End Sub
+
         ''' <summary>As the login dialog fills its year list in the designer and before it is shown: an early
         ''' window is never moved into the dialog under Mono, so the list would stay invisible.</summary>
         <Fact>
