@@ -282,7 +282,7 @@ Public Class TmxCommItem
         End Try
     End Function
 
-    <TmxHandleTlv(199178, KsTlvBinDataTypes.Unknown)> _
+    <TmxHandleTlv(199178, KsTlvBinDataTypes.ByteArray)> _
     Private Property ArrTlvHdl() As Byte()
         Get
             Dim NewMS As MemoryStream = Nothing
