@@ -98,6 +98,16 @@ Namespace P015_DataTransport
         End Sub
 #End Region
 
+        <Fact>
+        Public Sub CommItems_TlvAndBackKeepItems()
+            Dim tComms As New TmxCommItemCol
+            tComms.Add(New TmxCommItem(4711) With {.EntryName = "Mobil", .CommData = "0171 123456"})
+            tComms.Add(New TmxCommItem(4711) With {.EntryName = "Büro", .CommData = "030 98765"})
+            Dim tBack = DirectCast(RoundTrip(tComms, New TmxCommItemCol), TmxCommItemCol)
+            Assert.Equal(2, tBack.Count)
+            Assert.Equal("030 98765", tBack(1).CommData)
+        End Sub
+
     End Class
 
 End Namespace

@@ -121,7 +121,7 @@ Public Class TmxCommItemCol
 
             For Each lTlvBinInfoEx As ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx In loTlvCollection
                 Select Case lTlvBinInfoEx.TagID
-                    Case &H30800
+                    Case &H30A00
                         Dim loCommItem As New TmxCommItem
                         Dim loObj As Object = loCommItem
                         TmxTlvHandler.FromTlv(lb, lTlvBinInfoEx, loObj)
