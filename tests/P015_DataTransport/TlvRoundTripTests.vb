@@ -108,6 +108,16 @@ Namespace P015_DataTransport
             Assert.Equal("030 98765", tBack(1).CommData)
         End Sub
 
+        <Fact>
+        Public Sub Persons_TlvAndBackKeepItems()
+            Dim tPersons As New QuavitoPersonCol
+            tPersons.Add(New TmxPersonItem With {.PersNr = 4711, .Nachname = "Muster"})
+            tPersons.Add(New TmxPersonItem With {.PersNr = 4712, .Nachname = "Beispiel"})
+            Dim tBack = DirectCast(RoundTrip(tPersons, New QuavitoPersonCol), QuavitoPersonCol)
+            Assert.Equal(2, tBack.Count)
+            Assert.Equal("Beispiel", tBack(1).Nachname)
+        End Sub
+
     End Class
 
 End Namespace

@@ -168,7 +168,7 @@ Namespace Personal
                 For Each tlvEx In tlvListe
                     Select Case tlvEx.TagID
 
-                        Case &H30800
+                        Case &H31700
                             item = New QuavitoPersonItem
                             obj = item
                             QuavitoTlvHandler.FromTlv(Value, tlvEx, obj)
