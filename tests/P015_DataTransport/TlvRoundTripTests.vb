@@ -118,6 +118,16 @@ Namespace P015_DataTransport
             Assert.Equal("Beispiel", tBack(1).Nachname)
         End Sub
 
+        <Fact>
+        Public Sub Licences_TlvAndBackKeepItems()
+            Dim tLics As New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol
+            tLics.Add(New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceItem(7) With {.LicenceID = "K-101"})
+            tLics.Add(New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceItem(7) With {.LicenceID = "K-102"})
+            Dim tBack = DirectCast(RoundTrip(tLics, New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol), Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol)
+            Assert.Equal(2, tBack.Count)
+            Assert.Equal("K-102", tBack(1).LicenceID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -149,10 +149,10 @@ Namespace Licences
                 mItemCol = mTlvFact.AnalyseData(mIsOk)
                 If Not mIsOk Then Throw New TlvHandling.QuavitoTlvGeneralException("Fehler bei der Analyse der TLV-Strukturen", "TmxCommItemCol.FromTLV")
                 ' In der Item-Col befinden sich die einzelnen Banddaten
-                ' - Licence (=198656)
+                ' - Licence (=201472)
                 For Each mInfClass In mItemCol
                     Select Case mInfClass.TagID
-                        Case 198656
+                        Case 201472
                             mLicenceItem = New TmxLicenceItem : mObjRef = mLicenceItem
                             Call TlvHandling.TmxTlvHandler.FromTlv(mBuff32, mInfClass, mObjRef)
                             Call Me.Add(mLicenceItem)
