@@ -128,6 +128,21 @@ Namespace P015_DataTransport
             Assert.Equal("K-102", tBack(1).LicenceID)
         End Sub
 
+        <Fact>
+        Public Sub ShiftsAndBookItems_TlvAndBackKeepItems()
+            Dim tShifts As New TmxShiftCol
+            tShifts.Add(New QuavitoShiftItem With {.ID = 21})
+            tShifts.Add(New QuavitoShiftItem With {.ID = 22})
+            Dim tBackShifts = DirectCast(RoundTrip(tShifts, New TmxShiftCol), TmxShiftCol)
+            Assert.Equal(2, tBackShifts.Count)
+            Assert.Equal(22UI, tBackShifts(1).ID)
+            Dim tBooks As New TmxShiftAddBookItemCol(TmxShiftAddBookItemCol.TmxBookItemColMode.AllItems)
+            tBooks.Add(New QuavitoShiftAddBookItem(5, 0) With {.ID = 31})
+            Dim tBackBooks = DirectCast(RoundTrip(tBooks, New TmxShiftAddBookItemCol(TmxShiftAddBookItemCol.TmxBookItemColMode.AllItems)), TmxShiftAddBookItemCol)
+            Assert.Equal(1, tBackBooks.Count)
+            Assert.Equal(31UI, tBackBooks(0).ID)
+        End Sub
+
     End Class
 
 End Namespace

@@ -453,7 +453,7 @@ Namespace ShiftTripMovement
                 End If
                 For Each mTlv As ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx In MyTlvDataCol
                     Select Case mTlv.TagID
-                        Case 198656
+                        Case 204544
                             Dim tmpData As New TmxShiftAddBookItem
                             Weltenor.Common.DataAcc.TlvHandling.TmxTlvHandler.FromTlv(tmpBuffer, mTlv, CObj(tmpData))
                             Me.Add(tmpData)

@@ -125,7 +125,7 @@ Namespace ShiftTripMovement
             For Each info As ObleZa.Common.DAP.TlvBinary.KsTlvBinInfoEx In gc
                Select Case info.TagID
 
-                  Case 198656  ' 0x30800 // Block of z07Shift - Entries
+                  Case 203520  ' 0x31B00 // Block of z07Shift - Entries
 
                      Dim s As New TmxShiftItem
                      Dim obj As Object = s
