@@ -194,4 +194,30 @@ Namespace P008_Server
 
     End Class
 
+    Public Class HttpPeerTests
+
+        <Fact>
+        Public Sub TcpClient2_ServerClosesBeforeAnswer_ReturnsFailure()
+            Dim Lsn As New TcpListener(IPAddress.Loopback, 0)
+            Lsn.Start()
+            ' The server reads the request and closes without an answer.
+            Threading.Tasks.Task.Run(Sub()
+                                         Using Peer As TcpClient = Lsn.AcceptTcpClient()
+                                             Peer.GetStream().Read(New Byte(4095) {}, 0, 4096)
+                                         End Using
+                                         Lsn.Stop()
+                                     End Sub)
+            Dim Clt As New Http.KsHttpTcpClient2(5000, 5000)
+            Dim Resp As Http.KsHttpResponse = Nothing
+            Dim Url As String = "http://127.0.0.1:" & CType(Lsn.LocalEndpoint, IPEndPoint).Port & "/schicht"
+            Dim Sending = Threading.Tasks.Task.Run(Function() Clt.SendRequest(Url, Resp))
+            Dim Done As Boolean = Sending.Wait(10000)
+            Clt.StopWork = True
+            Assert.True(Done, "SendRequest did not return after the server closed")
+            Assert.False(Sending.Result)
+            Assert.Equal(-102, Clt.ReturnCode)
+        End Sub
+
+    End Class
+
 End Namespace

@@ -489,10 +489,9 @@ Namespace Http
 
                     Else
                         _ExitStep = 25
-                        ' A read of 0 bytes does not end the loop. It keeps polling every
-                        ' millisecond until the response state leaves NoData/Reading/HeaderReceived
-                        ' or StopWork is set.
-                        Threading.Thread.Sleep(1)
+                        ' A read of 0 bytes means the server closed the connection, so nothing
+                        ' more can arrive. The loop ends, and an unfinished response gives -102.
+                        Exit Do
                     End If
                 Loop While ((_RecState = KsMsgReceiveState.NoData) Or (_RecState = KsMsgReceiveState.Reading) Or (_RecState = KsMsgReceiveState.HeaderReceived)) And (Not _StopWork)
 
