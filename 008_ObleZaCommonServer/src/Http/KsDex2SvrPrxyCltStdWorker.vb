@@ -1562,9 +1562,10 @@ Namespace Http
 
 
                 ' Reads until Resp.AddReceivedData reports a state outside the three in-progress
-                ' states, or StopWork is set. A read returning 0 bytes only sleeps 1 ms and tries
-                ' again. A read running past ReceiveTimeout throws from the stream and ends in a
-                ' Catch block with a negative code, which drops the socket.
+                ' states, or StopWork is set. A read returning 0 bytes means the server closed the
+                ' socket and ends the loop, and an unfinished response gives -102. A read running
+                ' past ReceiveTimeout throws from the stream and ends in a Catch block with a
+                ' negative code, which drops the socket.
                 Do
 
                     If Not SSLTrans Then
@@ -1604,7 +1605,7 @@ Namespace Http
                         '   Schrittzahl: Debugzwecke
                         Pos = 25
 
-                        System.Threading.Thread.Sleep(1)
+                        Exit Do
 
                     End If
 
