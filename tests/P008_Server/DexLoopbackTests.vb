@@ -218,6 +218,25 @@ Namespace P008_Server
             Assert.Equal(-102, Clt.ReturnCode)
         End Sub
 
+        <Fact>
+        Public Sub Http2wConn_AnswersACompleteRequest()
+            Dim Lsn As New TcpListener(IPAddress.Loopback, 0)
+            Lsn.Start()
+            Using Clt As New TcpClient("127.0.0.1", CType(Lsn.LocalEndpoint, IPEndPoint).Port)
+                Dim Params As New KsSvrConnParams With {.GenActionTimeOut = 10, .GenMaxConnDuration = 10}
+                Dim Conn As New Http2w.KsHttp2wConn(Params, Lsn.AcceptTcpClient(), New Dictionary(Of String, Http2w.KsHttp2wConn), Nothing, Nothing, "", False)
+                Lsn.Stop()
+                Dim Strm As NetworkStream = Clt.GetStream()
+                Strm.ReadTimeout = 5000
+                Dim Req As Byte() = Text.Encoding.ASCII.GetBytes("GET /KsHttp2w/PING/ HTTP/1.1" & vbCrLf & "Host: a" & vbCrLf & vbCrLf)
+                Strm.Write(Req, 0, Req.Length)
+                Dim Buf(4095) As Byte
+                Dim Got As Integer = Strm.Read(Buf, 0, Buf.Length)
+                Conn.Stop()
+                Assert.StartsWith("HTTP/1.1 200", Text.Encoding.ASCII.GetString(Buf, 0, Got))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -514,6 +514,9 @@ Namespace Http2w
                                         End If
                                         ' Determine alive-state of this call
                                         CloseConn = Not Req.KeepAlive
+                                        ' Each request gets its own response, which the command
+                                        ' handling below fills.
+                                        Resp = New KsHttpResponse
 
                                         ' Test for each type of command:
                                         Select Case GetH2wCmdOfReq(Req).ToLower
