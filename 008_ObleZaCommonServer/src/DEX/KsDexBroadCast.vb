@@ -97,8 +97,9 @@ Namespace DEX
 
 #Region "Constructor"
         ''' <summary>
-        ''' Registers the connection as a free broadcaster under its remote endpoint and starts the
-        ''' worker thread. It stays free until a dex_connect attaches it to a control channel.
+        ''' Registers the connection as a free broadcaster under its remote endpoint. It stays free
+        ''' until a dex_connect attaches it to a control channel. The caller sets ConnectionDict,
+        ''' X509Cert and TotalValueHandler and then starts the worker thread with Start(True).
         ''' </summary>
         Public Sub New(ByVal ConnParams As KsSvrConnParams, ByVal Client As TcpClient, ByVal FreeBroadCastDict As Dictionary(Of String, KsDexBroadCast), ByVal LogFiles As IKsDexLogger, ByVal Worker As IKsDexWorker, _
                         ByVal ThreadLogFileName As String, ByVal StreamerUse As Boolean, ByVal StreamerDir As String, ByVal StreamerReopen As Boolean)
@@ -122,9 +123,6 @@ Namespace DEX
             ' Referenz in der globalen Liste freier Broadcast-Kanaele
 
             If StreamerUse = True Then Me._ConnStreamer = New KsStreamlogger(StreamerDir, "", StreamerReopen) ' Streamlogger festlegen
-            ' The thread starts last, after every field DoWork reads has been set.
-            Me.Start(True)
-            ' Thread
         End Sub
 #End Region
 

@@ -704,6 +704,7 @@ Public Class KsDexServer
                 ' work connections. This handler keeps no reference to it afterwards.
                 tmpConnection = New KsDexBroadCast(_Settings.ConnParamsMainBrdCst, e.NewClient, _BrdCstTmpDict, tmpLogger, Nothing, _Settings.ServerThreadLogFileName, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
                 tmpConnection.ConnectionDict = _MainConnDict
+                tmpConnection.Start(True)
             Catch ex As Exception
                 _MainLogWrp.AddTraceEntry("Exception on ""MainListenerBroadCast_NewClient"": " & ex.Message)
             End Try
@@ -825,6 +826,7 @@ Public Class KsDexServer
             Try
                 tmpConnection = New KsDexBroadCast(_Settings.ConnParamsSvrBrdCst, e.NewClient, _SvrBrdCstTmpDict, tmpLogger, Nothing, _Settings.ServerThreadLogFileName, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
                 tmpConnection.ConnectionDict = _SvrCtrlConnDict
+                tmpConnection.Start(True)
             Catch ex As Exception
                 _MainLogWrp.AddTraceEntry("Exception on ""Server-MainListenerBroadCast_NewClient"": " & ex.Message)
             End Try

@@ -826,6 +826,7 @@ Namespace DEX
 
                     _TotalValues.BrdCst.NewConnection()
                     newConn.TotalValueHandler = _TotalValues.BrdCst
+                    newConn.Start(True)
                 Catch ex As Exception
                     _MainLogWrp.AddTraceEntryDex("Exception on ""MainListenerBroadCast_NewClient"": " & ex.Message)
                     Exit Try
@@ -989,6 +990,7 @@ Namespace DEX
 
                     _TotalValues.SvrCtrlBrdCst.NewConnection()
                     newConn.TotalValueHandler = _TotalValues.SvrCtrlBrdCst
+                    newConn.Start(True)
                 Catch ex As Exception
                     _MainLogWrp.AddTraceEntryDex("Exception on ""Server-MainListenerBroadCast_NewClient"": " & ex.Message)
                     Exit Try

@@ -1395,6 +1395,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
           .X509Cert = _Settings.ConnSvrSvrBrdCstX509
           _TotalValues.SvrCtrlBrdCst.NewConnection()
           .TotalValueHandler = _TotalValues.SvrCtrlBrdCst
+          .Start(True)
         End With
       Catch ex As Exception
         _MainLogWrp.AddTraceEntryHTTP("Excption on " + Chr(34) + "Server-MainListenerBroadCast_NewClient" + Chr(34) + ": " + ex.Message)
