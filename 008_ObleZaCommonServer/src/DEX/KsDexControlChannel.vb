@@ -189,8 +189,7 @@ Namespace DEX
             Me._Logger = New KsTcpSvrCommLogWrapper(LogFiles)
             Me._LastActionTime = DateAndTime.Now
             If StreamerUse Then Me._ConnStreamer = New KsStreamlogger(StreamerDir, "", StreamerReopen)
-
-            MyBase.Start(True)
+            ' The caller sets X509Cert and TotalValueHandler and then starts the thread with Start(True).
         End Sub
 
         ''' <summary>Handles a single client connection at a TcpServer (Broadcast Channel is used)</summary>
@@ -222,8 +221,7 @@ Namespace DEX
             Me._LastActionTime = DateAndTime.Now
             Me._UserData = UserData
             If StreamerUse Then Me._ConnStreamer = New KsStreamlogger(StreamerDir, "", StreamerReopen)
-
-            MyBase.Start(True)
+            ' The caller sets X509Cert and TotalValueHandler and then starts the thread with Start(True).
         End Sub
 
 #End Region

@@ -785,8 +785,10 @@ Public Class KsDexServer
                 ' When login is required, the overload that also takes the user list is used.
                 If _Settings.ConnParamsMain.DexRequiresLoggedInUser Then
                     Dim tmpCnnct As KsDexControlChannel = New KsDexControlChannel(_Settings.ConnParamsMain, e.NewClient, _MainConnDict, tmpLogger, tmpWorker, _Settings.ServerThreadLogFileName, Overflow, _Users, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
+                    tmpCnnct.Start(True)
                 Else
                     Dim tmpCnnct As KsDexControlChannel = New KsDexControlChannel(_Settings.ConnParamsMain, e.NewClient, _MainConnDict, tmpLogger, tmpWorker, _Settings.ServerThreadLogFileName, Overflow, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
+                    tmpCnnct.Start(True)
                 End If
                 _MainLogWrp.AddTraceEntry("""MainChannelListener_NewClient"": New connection detected ->" & e.NewClient.Client.RemoteEndPoint.ToString)
             Catch ex As Exception
@@ -900,8 +902,10 @@ Public Class KsDexServer
             Try
                 If Settings.ConnParamsSvrCtrl.DexRequiresLoggedInUser Then
                     Dim tmpCnnct As KsDexControlChannel = New KsDexControlChannel(_Settings.ConnParamsSvrCtrl, e.NewClient, _SvrCtrlConnDict, tmpLogger, tmpWorker, _Settings.ServerThreadLogFileName, Overflow, _Users, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
+                    tmpCnnct.Start(True)
                 Else
                     Dim tmpCnnct As KsDexControlChannel = New KsDexControlChannel(_Settings.ConnParamsSvrCtrl, e.NewClient, _SvrCtrlConnDict, tmpLogger, tmpWorker, _Settings.ServerThreadLogFileName, Overflow, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
+                    tmpCnnct.Start(True)
                 End If
                 _MainLogWrp.AddTraceEntry("""ServerChannelListener_NewClient"": New connection detected ->" & e.NewClient.Client.RemoteEndPoint.ToString)
             Catch ex As Exception

@@ -931,12 +931,14 @@ Namespace DEX
                         ' failing constructor is logged and not counted.
                         _TotalValues.Main.NewConnection()
                         newConn.TotalValueHandler = _TotalValues.Main
+                        newConn.Start(True)
                     Else
                         newConn2 = New KsDexControlChannel(_Settings.ConnParamsMain, e.NewClient, _MainConnDict, usedLogger, usedWorker, _Settings.ServerThreadLogFileName, stopWork, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
                         newConn2.X509Cert = _Settings.ConnSvrMainX509
 
                         _TotalValues.Main.NewConnection()
                         newConn2.TotalValueHandler = _TotalValues.Main
+                        newConn2.Start(True)
                     End If
 
                     _MainLogWrp.AddTraceEntryDex("""MainChannelListener_NewClient"": New connection detected ->" & e.NewClient.Client.RemoteEndPoint.ToString)
@@ -1088,12 +1090,14 @@ Namespace DEX
 
                         _TotalValues.SvrCtrl.NewConnection()
                         newConn.TotalValueHandler = _TotalValues.SvrCtrl
+                        newConn.Start(True)
                     Else
                         newConn2 = New KsDexControlChannel(_Settings.ConnParamsSvrCtrl, e.NewClient, _SvrCtrlConnDict, usedLogger, usedWorker, _Settings.ServerThreadLogFileName, stopWork, _Settings.SvrConnsUseStreaming, _Settings.SvrConnsStreamingDir, _Settings.SvrConnsStreamerReopen)
                         newConn2.X509Cert = _Settings.ConnSvrSvrCtrlX509
 
                         _TotalValues.SvrCtrl.NewConnection()
                         newConn2.TotalValueHandler = _TotalValues.SvrCtrl
+                        newConn2.Start(True)
                     End If
 
                     _MainLogWrp.AddTraceEntryDex("""ServerChannelListener_NewClient"": New connection detected ->" & e.NewClient.Client.RemoteEndPoint.ToString)

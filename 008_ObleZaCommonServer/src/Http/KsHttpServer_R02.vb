@@ -1499,6 +1499,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
             .X509Cert = _Settings.ConnSvrSvrCtrlX509
             _TotalValues.SvrCtrl.NewConnection()
             .TotalValueHandler = _TotalValues.SvrCtrl
+            .Start(True)
           End With
         Else
           Dim NewControlChannel As New KsDexControlChannel(_Settings.ConnParamsSvrCtrl,
@@ -1510,6 +1511,7 @@ Public Class KsHttpServer_R02 : Inherits KsSvrThreadWrapperBase
             .X509Cert = _Settings.ConnSvrSvrCtrlX509
             _TotalValues.SvrCtrl.NewConnection()
             .TotalValueHandler = _TotalValues.SvrCtrl
+            .Start(True)
           End With
         End If
       Catch ex As Exception
