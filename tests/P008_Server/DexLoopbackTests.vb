@@ -219,6 +219,13 @@ Namespace P008_Server
         End Sub
 
         <Fact>
+        Public Sub HttpResponse_KeepsAHeaderSetByField()
+            Dim Resp As New Http.KsHttpResponse
+            Resp.Headers(Http.KsHttpHeaderFields.XKeyHeader) = "Zentrale"
+            Assert.Equal("Zentrale", Resp.Headers(Http.KsHttpHeaderFields.XKeyHeader))
+        End Sub
+
+        <Fact>
         Public Sub Http2wConn_AnswersACompleteRequest()
             Dim Lsn As New TcpListener(IPAddress.Loopback, 0)
             Lsn.Start()

@@ -55,7 +55,7 @@ Public Class KsHttpResponse
         Get
             Dim Res As String
             Try
-                Res = Headers(CType(Header, Int32))
+                Res = MyBase.HeaderValue(CType(Header, Int32))
             Catch ex As System.Exception
                 Res = String.Empty
             End Try
@@ -64,7 +64,7 @@ Public Class KsHttpResponse
         Set(ByVal value As String)
             Try
                 ' Prefixing String.Empty turns Nothing into "" before Trim.
-                Headers(CType(Header, Int32)) = (String.Empty & value).Trim
+                MyBase.HeaderValue(CType(Header, Int32)) = (String.Empty & value).Trim
             Catch ex As System.Exception
             End Try
         End Set
