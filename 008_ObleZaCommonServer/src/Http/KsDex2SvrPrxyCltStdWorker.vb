@@ -665,7 +665,7 @@ Namespace Http
 
                 With Task
                     '   Alle Daten gegeben
-                    If Not .RespondeDataComplete Then
+                    If Not .RequestDataComplete Then
                         Return False
                     End If
 
