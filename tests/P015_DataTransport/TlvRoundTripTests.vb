@@ -98,38 +98,30 @@ Namespace P015_DataTransport
         End Sub
 #End Region
 
+        ''' <summary>Each collection reads back the items that its ToTlv wrote under the item class's own tag.</summary>
         <Fact>
-        Public Sub CommItems_TlvAndBackKeepItems()
+        Public Sub Collections_TlvAndBackKeepItems()
             Dim tComms As New TmxCommItemCol
             tComms.Add(New TmxCommItem(4711) With {.EntryName = "Mobil", .CommData = "0171 123456"})
             tComms.Add(New TmxCommItem(4711) With {.EntryName = "Büro", .CommData = "030 98765"})
-            Dim tBack = DirectCast(RoundTrip(tComms, New TmxCommItemCol), TmxCommItemCol)
-            Assert.Equal(2, tBack.Count)
-            Assert.Equal("030 98765", tBack(1).CommData)
-        End Sub
+            Dim tBackComms = DirectCast(RoundTrip(tComms, New TmxCommItemCol), TmxCommItemCol)
+            Assert.Equal(2, tBackComms.Count)
+            Assert.Equal("030 98765", tBackComms(1).CommData)
 
-        <Fact>
-        Public Sub Persons_TlvAndBackKeepItems()
             Dim tPersons As New QuavitoPersonCol
             tPersons.Add(New TmxPersonItem With {.PersNr = 4711, .Nachname = "Muster"})
             tPersons.Add(New TmxPersonItem With {.PersNr = 4712, .Nachname = "Beispiel"})
-            Dim tBack = DirectCast(RoundTrip(tPersons, New QuavitoPersonCol), QuavitoPersonCol)
-            Assert.Equal(2, tBack.Count)
-            Assert.Equal("Beispiel", tBack(1).Nachname)
-        End Sub
+            Dim tBackPersons = DirectCast(RoundTrip(tPersons, New QuavitoPersonCol), QuavitoPersonCol)
+            Assert.Equal(2, tBackPersons.Count)
+            Assert.Equal("Beispiel", tBackPersons(1).Nachname)
 
-        <Fact>
-        Public Sub Licences_TlvAndBackKeepItems()
             Dim tLics As New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol
             tLics.Add(New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceItem(7) With {.LicenceID = "K-101"})
             tLics.Add(New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceItem(7) With {.LicenceID = "K-102"})
-            Dim tBack = DirectCast(RoundTrip(tLics, New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol), Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol)
-            Assert.Equal(2, tBack.Count)
-            Assert.Equal("K-102", tBack(1).LicenceID)
-        End Sub
+            Dim tBackLics = DirectCast(RoundTrip(tLics, New Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol), Weltenor.Common.DataAcc.DataTransportClasses.Licences.TmxLicenceCol)
+            Assert.Equal(2, tBackLics.Count)
+            Assert.Equal("K-102", tBackLics(1).LicenceID)
 
-        <Fact>
-        Public Sub ShiftsAndBookItems_TlvAndBackKeepItems()
             Dim tShifts As New TmxShiftCol
             tShifts.Add(New QuavitoShiftItem With {.ID = 21})
             tShifts.Add(New QuavitoShiftItem With {.ID = 22})
