@@ -244,6 +244,41 @@ Namespace P008_Server
             End Using
         End Sub
 
+        <Fact>
+        Public Sub ProxyWorker_TaskAbortLost_IsSentAgain()
+            Dim Lsn As New TcpListener(IPAddress.Loopback, 0)
+            Lsn.Start()
+            Dim ReadRequest = Function(Strm As NetworkStream) As String
+                                  Dim Req As New Http.KsHttpRequest, Buf(4095) As Byte, Got As Integer
+                                  Do
+                                      Got = Strm.Read(Buf, 0, Buf.Length)
+                                  Loop Until Got = 0 OrElse Req.AddReceivedData(Convert.ToBase64String(Buf, 0, Got)) = KsMsgReceiveState.Ready
+                                  Return Req.URI
+                              End Function
+            ' The server opens the DEX-2 session, then reads the TaskAbort and closes without an answer.
+            Dim Srv = Threading.Tasks.Task.Run(Function()
+                                                   Using Peer As TcpClient = Lsn.AcceptTcpClient()
+                                                       ReadRequest(Peer.GetStream())
+                                                       Dim Wire As String = String.Empty
+                                                       Dim Dx As New KsDx2Response With {.Status = 200, .StatusMsg = "OK"}
+                                                       Dx.ToSendData(Wire)
+                                                       Dim Ans As Byte() = New Http.KsHttpResponse With {.ContentUTF8 = Wire}.ToTransportData()
+                                                       Peer.GetStream().Write(Ans, 0, Ans.Length)
+                                                       Lsn.Stop()
+                                                       Return ReadRequest(Peer.GetStream())
+                                                   End Using
+                                               End Function)
+            Dim Wrk As New Http.KsDex2SvrPrxyCltStdWorker("w1", "http://127.0.0.1:" & CType(Lsn.LocalEndpoint, IPEndPoint).Port, "", "")
+            Dim Task As New KsDx2TaskObjProxy(300, "t1") With {.SentToServer = True, .SendAbortRqstToServer = True}
+            Wrk.TaskObjectProxy = Task
+            Wrk.HasExtraThread = False
+            Assert.True(Wrk.StartWork())
+            Assert.True(Srv.Wait(10000))
+            Assert.EndsWith("/DEX2/TaskAbort", Srv.Result)
+            Assert.True(Task.SendAbortRqstToServer)
+            Assert.False(Task.AbortSentToServer)
+        End Sub
+
     End Class
 
 End Namespace

@@ -850,6 +850,7 @@ Namespace Http
                                 _InternalRecon = False
                             End Try
                         End If
+                        Return False
 
                     End If
 
@@ -1021,6 +1022,7 @@ Namespace Http
                                 _InternalRecon = False
                             End Try
                         End If
+                        Return False
 
                     End If
 
@@ -1145,6 +1147,7 @@ Namespace Http
                                 _InternalRecon = False
                             End Try
                         End If
+                        Return False
 
                     End If
 
@@ -1223,6 +1226,7 @@ Namespace Http
                                 _InternalRecon = False
                             End Try
                         End If
+                        Return False
                     End If
                 End If
 
