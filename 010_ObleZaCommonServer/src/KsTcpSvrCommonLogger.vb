@@ -653,7 +653,7 @@ Public Class KsTcpSvrCommonLogger
                         PollObj = Nothing
                     Case TypeOf DataObj Is KsDx2IsAlive
                     Case TypeOf DataObj Is KsDx2TaskStates
-                        Dim StatusObj As KsDx2DataPoll = CType(DataObj, KsDx2DataPoll)
+                        Dim StatusObj As KsDx2TaskStates = CType(DataObj, KsDx2TaskStates)
                         s &= ", TaskID: """ & StatusObj.TaskID & """"
                         StatusObj = Nothing
                     Case TypeOf DataObj Is KsDx2TaskAbort

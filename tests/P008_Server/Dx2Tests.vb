@@ -26,6 +26,12 @@ Namespace P008_Server
             Assert.Equal(199L, [End])
         End Sub
 
+        <Fact>
+        Public Sub TraficEntryOfTaskStatesIsWritten()
+            Dim Lggr As New KsTcpSvrCommonLogger("")
+            Assert.True(Lggr.AddTraficEntry(New KsDx2TaskStates("t1")))
+        End Sub
+
     End Class
 
 End Namespace
