@@ -189,7 +189,7 @@ Public Class QuavitoBasicFunctionHandler
          Case TlvBinary.KsTlvBinDataTypes.Boolean
             FctnParams(fctnindex) = (New TlvBinary.KsTlvBinBoolean(Data)).Value
          Case TlvBinary.KsTlvBinDataTypes.Byte
-            Exit Sub
+            FctnParams(fctnindex) = (New TlvBinary.KsTlvBinNative(Of Byte)(Data)).Value
          Case TlvBinary.KsTlvBinDataTypes.Date
             FctnParams(fctnindex) = (New TlvBinary.KsTlvBinDate(Data)).Value
          Case TlvBinary.KsTlvBinDataTypes.DateQuavito
