@@ -222,10 +222,9 @@ Public Class ucProgSets
                 ' instance.
                 With Me._NwSetts
                     .InitialSvr.Address = Me._ucNwSets.txtAdr.Text
-                    ' Integer.Parse throws on empty, non-numeric or out-of-range port text, and
-                    ' nothing here catches it, so the write and the close request are both
-                    ' skipped.
-                    .InitialSvr.Port = Integer.Parse(Me._ucNwSets.txtPort.Text)
+                    ' The port box's own reading: empty or non-numeric text gives 0, as the box
+                    ' itself turns it into 0 when it is left.
+                    .InitialSvr.Port = Me._ucNwSets.txtPort.Value
                     .CltId = Me._ucNwSets.txtClt.Text
 
                     Me._NwSetts.prmAutoUpdate = Me._ucPrgSets.chkAutoUpd.Checked

@@ -154,6 +154,24 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>Entry 105: the port emptied on "Netzwerk" and the settings saved there are written, the empty port
+        ''' as the 0 that the port box itself makes of it.</summary>
+        <Fact>
+        Public Sub Settings_PortEmptied_SavedAsZero()
+            Using Srv As New StandInServer
+                Dim Written As String() = Nothing
+                ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Nw As Control = S.Open(105).Controls("NwSets")
+                        Nw.Controls.Find("txtPort", True)(0).Text = ""
+                        Nw.Controls.Find("txtClt", True)(0).Text = "Zweit"
+                        S.Click(Nw.Controls.Find("quavitoBtnOK", True)(0))
+                        Written = IO.File.ReadAllLines(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Weltenor", "Client10", "NwSetts.txt"))
+                    End Sub)
+                Assert.Equal({"xS = 127.0.0.1:0", "Zweit"}, Written.Take(2))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
