@@ -179,6 +179,12 @@ Public Class ucQuavariaManEing
             .BText = tmxTxtBTxt.Text
             .MwStSatz = tmxDecMwst.Value
             .MwStIdX = CInt(tmxDecMwst.Tag)
+            ' Both sides are reset first, so an edited posting whose amount moved between income and
+            ' expense keeps no amount or tax of its old side.
+            .SollB = 0D
+            .HabenB = 0D
+            .USt = 0D
+            .VSt = 0D
 
             ' Only a positive amount builds a posting. The book's EingSoll flag decides whether
             ' the cash book is placed on the debit (S) or the credit (H) side, and the contra

@@ -248,6 +248,26 @@ Namespace P019_IxnoRio
 
 #End Region
 
+        ''' <summary>A saved payment chosen from the list on "Buchen" and its amount moved to income: the saved booking
+        ''' carries the income alone, no longer the payment.</summary>
+        <Fact>
+        Public Sub Booking_EditedFromPaymentToIncome_OldAmountCleared()
+            Using Srv As New StandInServer()
+                Run(Srv,
+                    Sub(S)
+                        Dim Man As Control = ShowTab(S, S.Open(3), 1, "QuavariaMan")
+                        Dim Lst As ccQuavitoList = Part(Of ccQuavitoList)(Man, "lvwSel")
+                        Lst.SelectedIndex = Lst.Rows.Cast(Of QuavitoCcListRow).First(Function(r) CStr(r("Txt").Value) = "Briefmarken").Index
+                        S.Key(Lst, Keys.Enter)
+                        Part(Of ccQuavitoTextBoxDec)(Man, "tmxDecEin").Value = 17D
+                        S.MouseClick(Part(Of ccQuavitoButton)(Man, "tmxBtnOK"))
+                    End Sub)
+
+                Dim Bk As String() = Srv.Rows("quavaria_bookings.txt").Single(Function(r) r(5) = "Briefmarken")
+                Assert.Equal({17D, 0D}, {Num(Bk(8)), Num(Bk(9))})
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
