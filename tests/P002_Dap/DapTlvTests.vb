@@ -142,5 +142,17 @@ Namespace P002_Dap
             Assert.Equal(element, TLV.TLV_Factory.GetDATAofStream(data, 0, nextPos))
             Assert.Equal(-1, nextPos)
         End Sub
+
+        <Fact>
+        Public Sub RightList_EncodedAndDecoded_KeepsRights()
+            Dim list As New Server.DAP_AppDefRightList
+            list.Rights.Add(New Server.DAP_AppDefRightCont("Lesen", 1))
+            list.Rights.Add(New Server.DAP_AppDefRightCont("Schreiben", 2))
+            Dim decoded As New Server.DAP_AppDefRightList
+            decoded.FromTLV(list.ToTLV())
+            Assert.Equal(2, decoded.Rights.Count)
+            Assert.Equal("Schreiben", decoded.Rights(1).RightName)
+            Assert.Equal(2L, decoded.Rights(1).RightFlags)
+        End Sub
     End Class
 End Namespace

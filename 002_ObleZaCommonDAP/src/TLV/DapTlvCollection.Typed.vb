@@ -6,7 +6,7 @@ Namespace TLV
     ''' Typed form of DapTlvCollection. Add, Remove, RemoveAt and the indexer follow the same
     ''' never-throw rules.
     ''' </summary>
-    Public Class DapTlvCollection(Of T As ObleZa.Common.DAP.TLV.DAP_BASE_TVL)
+    Public Class DapTlvCollection(Of T As {ObleZa.Common.DAP.TLV.DAP_BASE_TVL, New})
         Inherits CollectionBase
 
         Public Overridable Function Add(ByVal DAPTLV As T) As Boolean
@@ -76,9 +76,8 @@ Namespace TLV
         End Function
 
         ''' <summary>
-        ''' Replaces the contents with the decoded elements and always returns True. The factory
-        ''' picks each element's class from its header type code, not from T. An element whose class
-        ''' is not T therefore makes the cast throw.
+        ''' Replaces the contents with the decoded elements and always returns True. Each element
+        ''' is read into a new T, so its own FromTLV splits the element's payload.
         ''' </summary>
         Friend Overridable Function DecodeData(ByVal Data As String) As Boolean
 
@@ -93,8 +92,10 @@ Namespace TLV
 
             While NextPos >= 0
                 TlvInf.GetInfos((Data.Substring(StartPos, 18)))
-                Dim itemout As T = CType(ObleZa.Common.DAP.TLV.TLV_Factory.GetTLVofStream(Data, StartPos, NextPos, IsOK), T)
+                Dim itemout As New T
+                Dim Element As String = ObleZa.Common.DAP.TLV.TLV_Factory.GetDATAofStream(Data, StartPos, NextPos, IsOK)
                 If Not IsOK Then Exit While
+                itemout.FromTLV(Element)
 
                 Add(itemout)
 
