@@ -68,6 +68,16 @@ Namespace P003_Common20
             Assert.Equal("7", Back("Nr").FieldRawData)
         End Sub
 
+        <Fact>
+        Public Sub ConnectionCounter_RemovingConnectedNoIdConnection_LowersConnectedCount()
+            Dim Counter As New DB.KsDbConnectionCounter
+            Counter.Handler.Invoke("", True, False, True)
+            Counter.Handler.Invoke("", True, False, False)
+            Counter.Handler.Invoke("", False, True, True)
+            Assert.Equal(1, Counter.CountDbAcc())
+            Assert.Equal(0, Counter.CountDbAccConnected())
+        End Sub
+
     End Class
 
 End Namespace

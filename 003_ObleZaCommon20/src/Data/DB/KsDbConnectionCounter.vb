@@ -160,6 +160,7 @@ Public Class KsDbConnectionCounter
                     SyncLock (_ConnDict)
                         _NoIdCnt -= 1
                         If (_NoIdCnt < 0) Then _NoIdCnt = 0
+                        If (IsConnect And _NoIdConn > 0) Then _NoIdConn -= 1
                         ' Keeps the connected count of connections without an ID from exceeding their
                         ' total count.
                         If (_NoIdConn > _NoIdCnt) Then _NoIdConn = _NoIdCnt
