@@ -982,10 +982,10 @@ Namespace FileHandling
         For Each Anchg As KsSettingChange In Me._Changes
           ChgLine = Anchg.ToDataString(ChgPwd)
           ChgCount += 1
-          ' Changes are sorted oldest first, so only the oldest MaxChangeEntries are written. With
-          ' 30 changes and a limit of 25, the five newest are left out of the file.
-          If ChgCount > Me._MaxChge Then
-            Exit For
+          ' Changes are sorted oldest first, so only the newest MaxChangeEntries are written. With
+          ' 30 changes and a limit of 25, the five oldest are left out of the file.
+          If ChgCount <= Me._Changes.Count - Me._MaxChge Then
+            Continue For
           Else
             TMPs &= Anchg.ToDataString(ChgPwd) & vbNewLine
             Strs.AppendLine(Anchg.ToDataString(ChgPwd))
