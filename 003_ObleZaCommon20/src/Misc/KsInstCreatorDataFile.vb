@@ -237,7 +237,7 @@ Public Class KsInstCreatorDataFile
                 Exit Try
             End If
 
-            FS = TmpFI.Open(System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite)
+            FS = TmpFI.Open(System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
             ' The whole file is read at once. CInt throws above Integer.MaxValue bytes, which ends
             ' up as a False result.
