@@ -354,6 +354,7 @@ Partial Public Class KsTcpConnection : Implements IDisposable
             ' _UseSSL is read by OpenStreams, which runs on the first send or receive, not during
             ' connect.
             _UseSSL = SSL
+            If Not _LastExcpt Is Nothing Then Return False
             'Client-Verbindung initialisieren
             Connect = Me.Connect
         Catch excp As Exception

@@ -323,6 +323,22 @@ Namespace P006_Net
             Assert.Equal(0, Ntp.LastRequestDuration)
         End Sub
 
+        <Fact>
+        Public Sub TcpConnectionRefusesPortOutOfRangeInsteadOfReusingOldPort()
+            Dim Listener As New TcpListener(IPAddress.Loopback, 0)
+            Listener.Start()
+            Try
+                Using Conn As New KsTcpConnection
+                    Assert.True(Conn.Connect("127.0.0.1", CType(Listener.LocalEndpoint, IPEndPoint).Port, False))
+                    Conn.Disconnect()
+                    Assert.False(Conn.Connect("127.0.0.1", 70000, False))
+                    Assert.Equal("Port out of range!", Conn.LastException.Message)
+                End Using
+            Finally
+                Listener.Stop()
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
