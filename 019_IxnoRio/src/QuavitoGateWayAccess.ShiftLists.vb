@@ -322,7 +322,7 @@ Partial Friend Class QuavitoGateWayAccess
         .Add(New Common.FktHdl.QuavitoParamItem("ID", ShiftID, Common.FktHdl.QuavitoParamDataTypes.C_Long))
         .Add(New Common.FktHdl.QuavitoParamItem("WithTrips", True, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
         .Add(New Common.FktHdl.QuavitoParamItem("WithAddData", True, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
-        .Add(New Common.FktHdl.QuavitoParamItem("ExportType", ExportType, Common.FktHdl.QuavitoParamDataTypes.C_Boolean))
+        .Add(New Common.FktHdl.QuavitoParamItem("ExportType", ExportType, Common.FktHdl.QuavitoParamDataTypes.C_Long))
       End With
 
       If prtDataConn.SendCommand("QuavitoFClt/0.6/Shifts/Shift/Export", Params) Then
