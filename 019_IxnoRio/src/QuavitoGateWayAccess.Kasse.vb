@@ -177,6 +177,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaGetKtoList
                 End Select
             Else
+                QuavariaGetKtoList = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If
@@ -220,6 +221,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaGetBtxtList
                 End Select
             Else
+                QuavariaGetBtxtList = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If
@@ -265,6 +267,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaGetBuchList
                 End Select
             Else
+                QuavariaGetBuchList = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If
@@ -312,6 +315,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaGetPrnSelect
                 End Select
             Else
+                QuavariaGetPrnSelect = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If
@@ -363,6 +367,7 @@ Partial Class QuavitoGateWayAccess
                         Return QuavariaGetAbrchngList
                 End Select
             Else
+                QuavariaGetAbrchngList = False
                 If _ShowMsgBox Then
                     Call Me.ShowMsgBox()
                 End If

@@ -319,6 +319,7 @@ Partial Class QuavitoGateWayAccess
                     Case Else
                 End Select
             Else
+                blnRet = False
                 If Me._ShowMsgBox Then MyBase.ShowMsgBox()
 
             End If

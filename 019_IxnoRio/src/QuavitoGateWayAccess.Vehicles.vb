@@ -60,6 +60,7 @@ Partial Friend Class QuavitoGateWayAccess
 						SetWebAccData = ShowQuavitoMsg(prtDataConn.ResultData)
 				End Select
 			Else
+				SetWebAccData = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
 		Catch ex As Exception
@@ -102,6 +103,7 @@ Partial Friend Class QuavitoGateWayAccess
 						GetFzgList = ShowQuavitoMsg(prtDataConn.ResultData)
 				End Select
 			Else
+				GetFzgList = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
 		Catch ex As Exception
@@ -137,7 +139,7 @@ Partial Friend Class QuavitoGateWayAccess
 						GetFzgData = ShowQuavitoMsg(prtDataConn.ResultData)
 				End Select
 			Else
-				' Unlike the list calls, a failed send here makes the function return False.
+				' As in the list calls, a failed send makes the function return False.
 				GetFzgData = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
@@ -174,6 +176,7 @@ Partial Friend Class QuavitoGateWayAccess
 						GetTimList = ShowQuavitoMsg(prtDataConn.ResultData)
 				End Select
 			Else
+				GetTimList = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
 		Catch ex As Exception
@@ -230,6 +233,7 @@ Partial Friend Class QuavitoGateWayAccess
 					End Select
 				End If
 			Else
+				GetTimEvtData = False
 				If _ShowMsgBox Then ShowMsgBox()
 			End If
 		Catch ex As Exception

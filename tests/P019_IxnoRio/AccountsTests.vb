@@ -298,6 +298,16 @@ Namespace P019_IxnoRio
             End Using
         End Sub
 
+        ''' <summary>The bookings of a cash book that the server does not know: the refused request is reported as failed, not as a load without a list.</summary>
+        <Fact>
+        Public Sub CashBookBookings_UnknownBook_ReportedAsFailed()
+            Using Srv As New StandInServer()
+                Dim Loaded As Object = Nothing
+                ClientSession.Run(Srv, Sub(S) Loaded = S.Gateway.GetType.GetMethod("QuavariaGetBuchList", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(S.Gateway, {4711}))
+                Assert.False(CBool(Loaded))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
