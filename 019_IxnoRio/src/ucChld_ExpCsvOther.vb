@@ -52,6 +52,7 @@ Public Class ucChld_ExpCsvOther
     ''' </summary>
     Friend Function QuavitoInitControl(ByVal GtwAcc As QuavitoGateWayAccess) As Boolean
         Try
+            QuavitoInitControl = True
             _GtwAcc = GtwAcc
             _GtwAcc.OwnerControl = Me
             ' The extended Excel target is only offered for work years after 2014.

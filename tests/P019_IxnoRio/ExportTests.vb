@@ -211,6 +211,19 @@ Namespace P019_IxnoRio
             Application.DoEvents()
         End Sub
 
+        ''' <summary>The other-formats tab set up with its export folders in place: its set-up reports success.</summary>
+        <Fact>
+        Public Sub OtherFormats_InitialisedWithItsFolders_ReportsSuccess()
+            Using Srv As New StandInServer(GrantTariff:=True)
+                Dim Done As Object = Nothing
+                ClientSession.Run(Srv, Sub(S)
+                                           Dim Other As Control = S.Open(110).Controls("OtherExp")
+                                           Done = Other.GetType.GetMethod("QuavitoInitControl", All).Invoke(Other, {S.Gateway})
+                                       End Sub)
+                Assert.True(CBool(Done))
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
