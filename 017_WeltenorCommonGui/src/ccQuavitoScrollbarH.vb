@@ -147,6 +147,15 @@ Public Class ccQuavitoScrollbarH
     End Sub
 
     Private Sub DrawSlider(grf As Graphics, Optional Rct As Rectangle = Nothing)
+        ' Without the rectangle of a drag, the slider is placed from Value: of the track it takes
+        ' the share ShownItems / (Max - Min + 1) and starts at the share (Value - Min) / (Max -
+        ' Min + 1), held inside the track.
+        If Rct.IsEmpty Then
+            Dim Trk As Int32 = Me.ClientSize.Width - 46
+            Dim Len As Int32 = Math.Min(Trk, Trk * _ShownItems \ (_Max - _Min + 1))
+            Dim Pos As Int32 = Math.Max(0, Math.Min(Trk - Len, Trk * (_Value - _Min) \ (_Max - _Min + 1)))
+            _SldRct = New Rectangle(23 + Pos, 0, Len, Me.ClientSize.Height)
+        End If
         With _drwHlp
             '-Slider bg
             .tmxDrawScrbSlideBar(grf, New Rectangle(23, 0, Me.ClientSize.Width - 46, Me.ClientSize.Height))
@@ -188,11 +197,11 @@ Public Class ccQuavitoScrollbarH
 
         If _Crn >= Me.ClientSize.Width - 23 AndAlso _Crn <= Me.ClientSize.Width Then Exit Sub
 
-        ' A press on the track outside the slider jumps Value proportionally: width 150, X 60,
-        ' range 0..100 gives (60 - 23) / 127 * 100 = 29.1, stored as 29.
+        ' A press on the track outside the slider moves the slider's start there and Value with
+        ' it: width 150, X 60, range 0..100 gives (60 - 23) * 101 \ 104 = 35.
         If Not (e.X > _SldRct.X And e.X < _SldRct.X + _SldRct.Width) Then
             'turn slider to pos
-            _Value = (e.X - 23) / (Me.ClientSize.Width - 23) * (_Max - _Min)
+            _Value = _Min + (e.X - 23) * (_Max - _Min + 1) \ (Me.ClientSize.Width - 46)
         Else
             _crntMouseVal = e.X
         End If
@@ -231,7 +240,7 @@ Public Class ccQuavitoScrollbarH
                 DrawSlider(Me.CreateGraphics, _SldRct)
 
                 'calc value 
-                _Value = (_CrnSldX - 23) / (Me.ClientSize.Width - 23) * (_Max - _Min)
+                _Value = _Min + (_CrnSldX - 23) * (_Max - _Min + 1) \ (Me.ClientSize.Width - 46)
                 If _Value > _Max - _ShownItems + 1 Then _Value = _Max - _ShownItems + 1
                 If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
                 If OldSliderX <> _SldRct.X Then RaiseEvent QuavitoScroll(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))

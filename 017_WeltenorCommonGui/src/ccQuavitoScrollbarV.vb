@@ -153,6 +153,15 @@ Public Class ccQuavitoScrollbarV
     End Sub
 
     Private Sub DrawSlider(grf As Graphics, Optional Rct As Rectangle = Nothing)
+        ' Without the rectangle of a drag, the slider is placed from Value: of the track's
+        ' _NettoLength pixels it takes the share ShownItems / (Max - Min + 1) and starts at the
+        ' share (Value - Min) / (Max - Min + 1), held inside the track.
+        If Rct.IsEmpty Then
+            _NettoLength = Me.ClientSize.Height - 46
+            Dim Len As Int32 = Math.Min(_NettoLength, _NettoLength * _ShownItems \ (_Max - _Min + 1))
+            Dim Pos As Int32 = Math.Max(0, Math.Min(_NettoLength - Len, _NettoLength * (_Value - _Min) \ (_Max - _Min + 1)))
+            _SldRct = New Rectangle(0, 23 + Pos, Me.ClientSize.Width, Len)
+        End If
         With _drwHlp
             '-Slider bg
             '-slider
@@ -195,11 +204,11 @@ Public Class ccQuavitoScrollbarV
         If _Crn >= 0 AndAlso _Crn <= 23 Then Exit Sub
 
         If _Crn >= Me.ClientSize.Height - 23 AndAlso _Crn <= Me.ClientSize.Height Then Exit Sub
-        ' A press on the track outside the slider jumps Value proportionally: height 150, Y 100,
-        ' range 0..100 gives (100 - 23) / 127 * 100 = 60.6, stored as 61.
+        ' A press on the track outside the slider moves the slider's top there and Value with it:
+        ' height 150, Y 100, range 0..100 gives (100 - 23) * 101 \ 104 = 74.
         If Not (e.Y > _SldRct.Y And e.Y < _SldRct.Y + _SldRct.Height) Then
             'turn slider to pos
-            _Value = (e.Y - 23) / (Me.ClientSize.Height - 23) * (_Max - _Min)
+            _Value = _Min + (e.Y - 23) * (_Max - _Min + 1) \ (Me.ClientSize.Height - 46)
         Else
             ' A press on the slider only records the grab point for dragging.
             _crntMouseVal = e.Y
@@ -241,7 +250,7 @@ Public Class ccQuavitoScrollbarV
                 DrawSlider(Me.CreateGraphics, _SldRct)
 
                 'calc value 
-                _Value = (_CrnSldY - 23) / (Me.ClientSize.Height - 23) * (_Max - _Min)
+                _Value = _Min + (_CrnSldY - 23) * (_Max - _Min + 1) \ (Me.ClientSize.Height - 46)
 
                 If _Value > _Max - _ShownItems + 1 Then _Value = _Max - _ShownItems + 1
 

@@ -307,6 +307,35 @@ Namespace P016_Gui
                        End Sub)
         End Sub
 
+        ''' <summary>Presses a bar's slider at the track's start and drags it in small steps to the track's end.</summary>
+        Private Shared Sub DragSlider(ByVal bar As Control, ByVal vertical As Boolean)
+            Dim len As Integer = If(vertical, bar.ClientSize.Height, bar.ClientSize.Width)
+            For p As Integer = 25 To len - 24 Step 4
+                Dim e As New MouseEventArgs(MouseButtons.Left, 1, If(vertical, 5, p), If(vertical, p, 5), 0)
+                GetType(Control).GetMethod(If(p = 25, "OnMouseDown", "OnMouseMove"), BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bar, {e})
+            Next
+        End Sub
+
+        <Fact>
+        Public Sub ScrollbarDrag_TakesTheSliderAndValueToTheLastPage()
+            OnUiThread(Sub()
+                           Using frm As New Form With {.ClientSize = New Size(320, 280)}
+                               Dim lst As ScreenList = ShowList(frm, Enumerable.Range(1, 50).Select(Function(i) "Fahrer " & i).ToArray())
+                               Dim barV As ccQuavitoScrollbarV = CType(lst.Controls("scrlBar"), ccQuavitoScrollbarV)
+                               DragSlider(barV, True)
+                               Assert.Equal(50 - barV.ShownItems, lst.DisplayFromIndex)
+
+                               Dim barH As New ccQuavitoScrollbarH With {.Size = New Size(150, 25)}
+                               Dim scrolledTo As Integer = -1
+                               AddHandler barH.QuavitoScroll, Sub(s, e) scrolledTo = barH.Value
+                               frm.Controls.Add(barH)
+                               barH.Refresh()
+                               DragSlider(barH, False)
+                               Assert.Equal(100 - 33 + 1, scrolledTo)
+                           End Using
+                       End Sub)
+        End Sub
+
     End Class
 
 End Namespace
