@@ -175,10 +175,10 @@ Public Class ccQuavitoScrollbarH
         Dim OldSliderY As Int32 = _SldRct.Y
 
         If e.X < 23 Then
-            _Value -= _Step
+            Me.Value -= _Step
             DrawSlider(Me.CreateGraphics)
         ElseIf e.X > Me.ClientSize.Width - 23 Then
-            _Value += _Step
+            Me.Value += _Step
             DrawSlider(Me.CreateGraphics)
         End If
         If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
@@ -253,9 +253,9 @@ Public Class ccQuavitoScrollbarH
         ' A negative Delta (wheel turned toward the user) raises Value; here Scroll is raised
         ' before ValueChanged, the reverse of the click and drag handlers.
         If e.Delta < 0 Then
-            _Value += _WheelWidth
+            Me.Value += _WheelWidth
         ElseIf e.Delta > 0 Then
-            _Value -= _WheelWidth
+            Me.Value -= _WheelWidth
         End If
 
         If _Value <> OldValue Then

@@ -182,10 +182,10 @@ Public Class ccQuavitoScrollbarV
         Dim OldSliderY As Int32 = _SldRct.Y
 
         If e.Y < 23 Then
-            _Value -= _Step
+            Me.Value -= _Step
             DrawSlider(Me.CreateGraphics)
         ElseIf e.Y > Me.ClientSize.Height - 23 Then
-            _Value += _Step
+            Me.Value += _Step
             DrawSlider(Me.CreateGraphics)
         End If
         If _Value <> OldValue Then RaiseEvent QuavitoValueChanged(Me, New quavitoCcScrollBarEventArgs(_Value, OldValue))
@@ -267,9 +267,9 @@ Public Class ccQuavitoScrollbarV
     Private Sub quavitoScrollbarV_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
         Dim OldValue As Int32 = _Value
         If e.Delta < 0 Then
-            _Value += _WheelWidth
+            Me.Value += _WheelWidth
         ElseIf e.Delta > 0 Then
-            _Value -= _WheelWidth
+            Me.Value -= _WheelWidth
         End If
 
         If _Value <> OldValue Then

@@ -336,6 +336,19 @@ Namespace P016_Gui
                        End Sub)
         End Sub
 
+        <Fact>
+        Public Sub ScrollbarUpArrowClick_AtTheTop_KeepsTheFirstRowShown()
+            OnUiThread(Sub()
+                           Using frm As New Form With {.ClientSize = New Size(320, 280)}
+                               Dim lst As ScreenList = ShowList(frm, Enumerable.Range(1, 50).Select(Function(i) "Fahrer " & i).ToArray())
+                               GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lst.Controls("scrlBar"), {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                               Assert.Equal(0, lst.DisplayFromIndex)
+                               lst.ClickAt(20, lst.RowY(0))
+                               Assert.Equal("Fahrer 1", lst.SelectedRow.ListItem(0).Value)
+                           End Using
+                       End Sub)
+        End Sub
+
     End Class
 
 End Namespace
