@@ -385,9 +385,12 @@ Partial Public Class ucShtDta2
             '' durchsetzen STUMMEL
             For Each exBy As QuavitoShiftAddBookItem In lKey
                 ' A "!=>" prefix marks a reversal whose RelationID points to its original. Strip
-                ' the prefix, e.g. "!=>K17" gives "K17", to find that original.
+                ' the prefix, e.g. "!=>K17" gives "K17", to find that original. A line without it
+                ' points to none and pulls in nothing.
                 If exBy.RelationID.StartsWith("!=>") Then
                     lStornKey = exBy.RelationID.Substring("!=>".Length)
+                Else
+                    Continue For
                 End If
                 For Each bItm As QuavitoShiftAddBookItem In Me._ShiftCrnt.BookItemCol
                     ' Only non-reversal lines (fkStornoID = -1) whose RelationID equals the key

@@ -365,6 +365,61 @@ Namespace P019_IxnoRio
             Return String.Join(" | ", Row.Cast(Of QuavitoCcListItem).Select(Function(i) Convert.ToString(i.Value, Globalization.CultureInfo.InvariantCulture)))
         End Function
 
+        ''' <summary>Driver accounting (1): Anna Becker's first November shift saved with its first trip marked "Fehlfahrt"
+        ''' and fuel of 45.60; reopened, the mark taken off and saved again: the fuel, which belongs to no trip, is cancelled
+        ''' once and booked anew as the shift is saved, and not cancelled a second time with the trip's booking.</summary>
+        <Fact>
+        Public Sub Accounting_FailureMarkTakenOffInAReopenedAccount_FuelCancelledOnce()
+            Using Srv As New StandIn.StandInServer(GrantTariff:=True)
+                StandIn.ClientSession.Run(Srv,
+                    Sub(S)
+                        Dim Abr As Control = S.Open(1)
+                        Dim Find As Func(Of String, Control) = Function(n) Abr.Controls.Find(n, True)(0)
+                        Dim Tick As Action(Of Control, Integer, Integer) =
+                            Sub(Sel, Row, Col)
+                                Dim L As ccQuavitoList = ListOf(Sel)
+                                GetType(Control).GetMethod("OnMouseClick", All).Invoke(L, {New MouseEventArgs(MouseButtons.Left, 1, L.Headers(Col).Start + L.ColumnSpace + 4, L.DataRectangle.Y + Row * L.ItemHeight + L.ItemHeight \ 2, 0)})
+                                S.Pump(200)
+                            End Sub
+                        For Each Reopen As Boolean In {False, True}
+                            Pick(Abr.Controls("ucPSel2a"), "Becker")
+                            S.Key(ListOf(Abr.Controls("ucPSel2a")), Keys.Enter)
+                            S.Pump(1500)
+                            If Reopen Then
+                                ListOf(Find("AbrSel")).SelectedIndex = 0
+                                S.Key(ListOf(Find("AbrSel")), Keys.Enter)
+                                S.Pump(1500)
+                            Else
+                                Tick(Find("ShiftSel"), 0, 0)
+                            End If
+                            S.Click(Find("tmxBtnNext"))
+                            S.Pump(500)
+                            Tick(Find("lvwSelFare"), 0, 3)
+                            If Not Reopen Then
+                                S.OnModal(Function(F As Form)
+                                              F.Controls.Find("txtPrice", True)(0).Text = "45,60"
+                                              F.Controls.Find("txtLiter", True)(0).Text = "24"
+                                              CType(F.Controls.Find("quavitoOK", True)(0), ccQuavitoButton).QuavitoClickExtern()
+                                              Return True
+                                          End Function)
+                                S.Key(Find("lvwSelFare"), Keys.T)
+                                S.OnModal(Nothing)
+                            End If
+                            S.MouseClick(Find("quavitoNavNext"))
+                            S.Click(Find("tmxBtnNext"))
+                            S.Pump(500)
+                            Find("txtGiven").Text = "20,00"
+                            S.Click(Find("btnSave"))
+                            S.Pump(500)
+                        Next
+                    End Sub)
+                Dim Acc As String = Srv.Rows("accounts.txt").Single(Function(r) r(0) = "Test" AndAlso r(3) = "1")(1)
+                Dim Books As String()() = Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = Acc).ToArray
+                Dim Fuel As String = Books.First(Function(r) r(11) = "45.60" AndAlso r(17) = "-1")(3)
+                Assert.Single(Books, Function(r) r(17) = Fuel)
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
