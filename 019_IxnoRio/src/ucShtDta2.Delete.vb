@@ -301,7 +301,9 @@ Partial Public Class ucShtDta2
                     Dim LookupRel As String = BkItem.RelationID
                     If LookupRel.StartsWith("!=>") Then LookupRel = LookupRel.Substring("!=>".Length)
                     For Each RemBk As QuavitoShiftAddBookItem In SetBkItemList
-                        If RemBk.RelationID.EndsWith(LookupRel) Then
+                        ' A line already cancelled (e.g. by DeleteForChange) or itself a reversal is
+                        ' not cancelled again.
+                        If RemBk.RelationID.EndsWith(LookupRel) And Not RemBk.IsStorno And RemBk.fkStornoID < 1 Then
                             ''' Storno-Datensatz erstellen
                             Try
                                 LookRelId = RemBk.MyClone

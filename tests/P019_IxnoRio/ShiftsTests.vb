@@ -366,10 +366,10 @@ Namespace P019_IxnoRio
         End Function
 
         ''' <summary>Driver accounting (1): Anna Becker's first November shift saved with its first trip marked "Fehlfahrt"
-        ''' and fuel of 45.60; reopened, the mark taken off and saved again: the fuel, which belongs to no trip, is cancelled
-        ''' once and booked anew as the shift is saved, and not cancelled a second time with the trip's booking.</summary>
+        ''' and fuel of 45.60 (bookings 1 and 2); reopened, the mark taken off and saved again: each is cancelled once, the
+        ''' fuel, which belongs to no trip, not a second time with the trip's booking, nor the trip's booking twice.</summary>
         <Fact>
-        Public Sub Accounting_FailureMarkTakenOffInAReopenedAccount_FuelCancelledOnce()
+        Public Sub Accounting_FailureMarkTakenOffInAReopenedAccount_EachBookingCancelledOnce()
             Using Srv As New StandIn.StandInServer(GrantTariff:=True)
                 StandIn.ClientSession.Run(Srv,
                     Sub(S)
@@ -415,8 +415,8 @@ Namespace P019_IxnoRio
                     End Sub)
                 Dim Acc As String = Srv.Rows("accounts.txt").Single(Function(r) r(0) = "Test" AndAlso r(3) = "1")(1)
                 Dim Books As String()() = Srv.Rows("accountbooks.txt").Where(Function(r) r(1) = Acc).ToArray
-                Dim Fuel As String = Books.First(Function(r) r(11) = "45.60" AndAlso r(17) = "-1")(3)
-                Assert.Single(Books, Function(r) r(17) = Fuel)
+                Dim Cancelled As String() = Books.Where(Function(r) r(17) <> "-1").Select(Function(r) r(17)).ToArray
+                Assert.Equal({"1", "2"}, Cancelled.OrderBy(Function(x) x))
             End Using
         End Sub
 
