@@ -317,11 +317,16 @@ Namespace P016_Gui
         End Sub
 
         <Fact>
-        Public Sub ScrollbarDrag_TakesTheSliderAndValueToTheLastPage()
+        Public Sub Scrollbar_UpClickAtTheTopKeepsTheFirstRow_DragReachesTheLastPage()
             OnUiThread(Sub()
                            Using frm As New Form With {.ClientSize = New Size(320, 280)}
                                Dim lst As ScreenList = ShowList(frm, Enumerable.Range(1, 50).Select(Function(i) "Fahrer " & i).ToArray())
                                Dim barV As ccQuavitoScrollbarV = CType(lst.Controls("scrlBar"), ccQuavitoScrollbarV)
+                               GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(barV, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                               Assert.Equal(0, lst.DisplayFromIndex)
+                               lst.ClickAt(20, lst.RowY(0))
+                               Assert.Equal("Fahrer 1", lst.SelectedRow.ListItem(0).Value)
+
                                DragSlider(barV, True)
                                Assert.Equal(50 - barV.ShownItems, lst.DisplayFromIndex)
 
@@ -332,19 +337,6 @@ Namespace P016_Gui
                                barH.Refresh()
                                DragSlider(barH, False)
                                Assert.Equal(100 - 33 + 1, scrolledTo)
-                           End Using
-                       End Sub)
-        End Sub
-
-        <Fact>
-        Public Sub ScrollbarUpArrowClick_AtTheTop_KeepsTheFirstRowShown()
-            OnUiThread(Sub()
-                           Using frm As New Form With {.ClientSize = New Size(320, 280)}
-                               Dim lst As ScreenList = ShowList(frm, Enumerable.Range(1, 50).Select(Function(i) "Fahrer " & i).ToArray())
-                               GetType(Control).GetMethod("OnMouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lst.Controls("scrlBar"), {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
-                               Assert.Equal(0, lst.DisplayFromIndex)
-                               lst.ClickAt(20, lst.RowY(0))
-                               Assert.Equal("Fahrer 1", lst.SelectedRow.ListItem(0).Value)
                            End Using
                        End Sub)
         End Sub
