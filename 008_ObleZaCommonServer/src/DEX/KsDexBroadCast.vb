@@ -98,8 +98,9 @@ Namespace DEX
 #Region "Constructor"
         ''' <summary>
         ''' Registers the connection as a free broadcaster under its remote endpoint. It stays free
-        ''' until a dex_connect attaches it to a control channel. The caller sets ConnectionDict,
-        ''' X509Cert and TotalValueHandler and then starts the worker thread with Start(True).
+        ''' until a dex_connect attaches it to a control channel. The caller sets ConnectionDict, and
+        ''' X509Cert and TotalValueHandler where it uses them, then starts the worker thread with
+        ''' Start(True).
         ''' </summary>
         Public Sub New(ByVal ConnParams As KsSvrConnParams, ByVal Client As TcpClient, ByVal FreeBroadCastDict As Dictionary(Of String, KsDexBroadCast), ByVal LogFiles As IKsDexLogger, ByVal Worker As IKsDexWorker, _
                         ByVal ThreadLogFileName As String, ByVal StreamerUse As Boolean, ByVal StreamerDir As String, ByVal StreamerReopen As Boolean)

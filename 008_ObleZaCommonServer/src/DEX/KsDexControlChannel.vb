@@ -189,7 +189,8 @@ Namespace DEX
             Me._Logger = New KsTcpSvrCommLogWrapper(LogFiles)
             Me._LastActionTime = DateAndTime.Now
             If StreamerUse Then Me._ConnStreamer = New KsStreamlogger(StreamerDir, "", StreamerReopen)
-            ' The caller sets X509Cert and TotalValueHandler and then starts the thread with Start(True).
+            ' The caller sets X509Cert and TotalValueHandler where it uses them, then starts the thread
+            ' with Start(True).
         End Sub
 
         ''' <summary>Handles a single client connection at a TcpServer (Broadcast Channel is used)</summary>
@@ -221,7 +222,8 @@ Namespace DEX
             Me._LastActionTime = DateAndTime.Now
             Me._UserData = UserData
             If StreamerUse Then Me._ConnStreamer = New KsStreamlogger(StreamerDir, "", StreamerReopen)
-            ' The caller sets X509Cert and TotalValueHandler and then starts the thread with Start(True).
+            ' The caller sets X509Cert and TotalValueHandler where it uses them, then starts the thread
+            ' with Start(True).
         End Sub
 
 #End Region
